@@ -1,0 +1,41 @@
+Friend Class FLayoutRelationGeneral
+	Public Sub New()
+		MyBase.New()
+		If m_vb6FormDefInstance Is Nothing Then
+			If m_InitializingDefInstance Then
+				m_vb6FormDefInstance = Me
+			Else
+				Try
+					'For the start-up form, the first instance created is the default instance.
+					If System.Reflection.Assembly.GetExecutingAssembly.EntryPoint.DeclaringType Is Me.GetType Then
+						m_vb6FormDefInstance = Me
+					End If
+				Catch
+				End Try
+			End If
+		End If
+		'This call is required by the Windows Form Designer.
+        InitializeComponent()
+	End Sub
+	
+#Region "Upgrade Support "
+	Private Shared m_vb6FormDefInstance As FLayoutRelationGeneral
+	Private Shared m_InitializingDefInstance As Boolean
+	Public Shared Property DefInstance() As FLayoutRelationGeneral
+		Get
+			' A disposed page is replaced by a fresh one, so callers never get a closed form back.
+			If m_vb6FormDefInstance Is Nothing OrElse m_vb6FormDefInstance.IsDisposed Then
+				' The flag makes the constructor store the new page itself, before
+				' InitializeComponent runs.
+				m_InitializingDefInstance = True
+				m_vb6FormDefInstance = New FLayoutRelationGeneral
+				m_InitializingDefInstance = False
+			End If
+			DefInstance = m_vb6FormDefInstance
+		End Get
+		Set
+			m_vb6FormDefInstance = Value
+		End Set
+	End Property
+#End Region 
+End Class

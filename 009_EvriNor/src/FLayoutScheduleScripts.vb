@@ -1,0 +1,43 @@
+Partial Friend Class FLayoutScheduleScripts
+	Inherits System.Windows.Forms.Form
+#Region "Upgrade Support "
+	Private Shared m_vb6FormDefInstance As FLayoutScheduleScripts
+	Private Shared m_InitializingDefInstance As Boolean
+	Public Sub New()
+		MyBase.New()
+		If m_vb6FormDefInstance Is Nothing Then
+			If m_InitializingDefInstance Then
+				m_vb6FormDefInstance = Me
+			Else
+				Try
+					'For the start-up form, the first instance created is the default instance.
+					If System.Reflection.Assembly.GetExecutingAssembly.EntryPoint.DeclaringType Is Me.GetType Then
+						m_vb6FormDefInstance = Me
+					End If
+				Catch
+					'The application is in SDI mode and the second instance of the form is being created
+				End Try
+			End If
+		End If
+		'This call is required by the Windows Form Designer.
+		InitializeComponent()
+	End Sub
+
+	Public Shared Property DefInstance() As FLayoutScheduleScripts
+		Get
+			' A disposed form is also replaced, so a page read after closing comes back new.
+			If m_vb6FormDefInstance Is Nothing OrElse m_vb6FormDefInstance.IsDisposed Then
+				' The flag tells New to register itself, since only a form built here or the
+				' start-up form becomes the default instance.
+				m_InitializingDefInstance = True
+				m_vb6FormDefInstance = New FLayoutScheduleScripts()
+				m_InitializingDefInstance = False
+			End If
+			DefInstance = m_vb6FormDefInstance
+		End Get
+		Set(ByVal Value As FLayoutScheduleScripts)
+			m_vb6FormDefInstance = Value
+		End Set
+	End Property
+#End Region
+End Class

@@ -1,0 +1,3 @@
+Module ICommon
+    Public iSyncCmd As New SyncCommand
+End Module
