@@ -1,9 +1,9 @@
 Imports System.Text
 Imports System.Data.SqlClient
 Imports System.Runtime.InteropServices
-Imports MELRADEXCommonLib.MELRADEXCommon
-Imports MELRADEXCommonLib.MELRADEXException
-Imports MELRADEXLicenseLib.MELRADEXCrypto
+Imports SPICommonLib.SPICommon
+Imports SPICommonLib.SPIException
+Imports SPILicenseLib.SPICrypto
 Imports System.Net
 Imports System.Net.Mail
 Imports System.Text.RegularExpressions
@@ -152,7 +152,7 @@ Public Class SendEmail
 		Private Get
 			' The stored value is decoded on every read. The getter is private, so callers can
 			' only set the value.
-			Register1 = MELRADEXLicenseLib.MELRADEXCrypto.Symmetric.TranslateFrom(m_Register1, 1)
+			Register1 = SPILicenseLib.SPICrypto.Symmetric.TranslateFrom(m_Register1, 1)
 		End Get
 		Set(ByVal Value As String)
 			m_Register1 = Value
@@ -161,7 +161,7 @@ Public Class SendEmail
 
 	Public Property Register2() As String
 		Private Get
-			Register2 = MELRADEXLicenseLib.MELRADEXCrypto.Symmetric.TranslateFrom(m_Register2, 2)
+			Register2 = SPILicenseLib.SPICrypto.Symmetric.TranslateFrom(m_Register2, 2)
 		End Get
 		Set(ByVal Value As String)
 			m_Register2 = Value
@@ -193,7 +193,7 @@ Public Class SendEmail
 
 		Try
 			' Each push is paired with the pop in Finally, which runs on every exit path.
-			l = cMELRADEX.MELRADEX_RoutinePush("SendEmail.SendEmail", MELRADEX_RoutinePush_Flags.MELRADEX_RoutinePush_BasicRoutine)
+			l = cSPI.SPI_RoutinePush("SendEmail.SendEmail", SPI_RoutinePush_Flags.SPI_RoutinePush_BasicRoutine)
 			ErrorMessage = ""
 			lResults = False
 			NumMsgsSent = 0
@@ -219,14 +219,14 @@ Public Class SendEmail
 			'Check Properties
 			If Len(m_MsgTo) = 0 Then
 				'Error Message 4416=No To email address provided
-				ErrorMessage = MELRADEX_Msg(4416)
+				ErrorMessage = SPI_Msg(4416)
 				' Exit Try still runs the Finally block, and the function returns False.
 				Exit Try
 			End If
 
 			If Len(m_MsgFrom) = 0 Then
 				'Error Message 4417=No From email address provided
-				ErrorMessage = MELRADEX_Msg(4417)
+				ErrorMessage = SPI_Msg(4417)
 				Exit Try
 			End If
 
@@ -245,7 +245,7 @@ Public Class SendEmail
 			'Verify Mail from is valid
 			If Not Regex.IsMatch(m_MsgFrom, "\w+([-+.']\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*") Then
 				'Error Message 4418=Invalid From email address provided
-				ErrorMessage = MELRADEX_Msg(4418)
+				ErrorMessage = SPI_Msg(4418)
 				Exit Try
 			End If
 
@@ -253,18 +253,18 @@ Public Class SendEmail
 			' its recipients to those already in To and Bcc; only From is overwritten.
 			m_MailMsg.From = New MailAddress(m_MsgFrom, m_MsgFromName)
 
-			cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("From: <{0}>{1}", m_MailMsg.From.DisplayName, m_MailMsg.From.Address), , True)
+			cSPI.cSPILog.InsertMsg(String.Format("From: <{0}>{1}", m_MailMsg.From.DisplayName, m_MailMsg.From.Address), , True)
 
 			m_MsgTo = Replace(m_MsgTo, ";", ",")
 			'Parse and add each To recipient
 			Do
 				' This loop has no other exit than an empty entry, so each call must hand back
 				' the next entry and finally an empty one.
-				lAddr = cMELRADEX.MELRADEX_ParseDelimitedString(m_MsgTo, ",")
+				lAddr = cSPI.SPI_ParseDelimitedString(m_MsgTo, ",")
 				lAddr.Trim()
 				' Display names are paired with addresses by position: the second name goes
 				' with the second address.
-				lDisp = cMELRADEX.MELRADEX_ParseDelimitedString(m_MsgToName, ";")
+				lDisp = cSPI.SPI_ParseDelimitedString(m_MsgToName, ";")
 				FixEMailAddress(lAddr, lDisp)
 				If lAddr.Length <= 0 Then
 					Exit Do
@@ -272,7 +272,7 @@ Public Class SendEmail
 				'Verify To is valid
 				If Not Regex.IsMatch(lAddr, "\w+([-+.']\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*") Then
 					'Error Message 4419=Invalid From email address provided lAddr
-					ErrorMessage = ErrorMessage & String.Format(MELRADEX_Msg(4419), lAddr, lDisp) & vbCrLf
+					ErrorMessage = ErrorMessage & String.Format(SPI_Msg(4419), lAddr, lDisp) & vbCrLf
 
 				Else
 					' Each recipient is added on its own, so one rejected address only appends
@@ -280,16 +280,16 @@ Public Class SendEmail
 					' even when the function returns True.
 					Try
 						If lDisp.Length > 0 Then
-							cMELRADEX.cMELRADEXLog.InsertMsg("Recipient TO: " & lAddr & ", DisplayName=" & lDisp, , True)
+							cSPI.cSPILog.InsertMsg("Recipient TO: " & lAddr & ", DisplayName=" & lDisp, , True)
 							m_MailMsg.To.Add(New MailAddress(lAddr, lDisp))
 						Else
-							cMELRADEX.cMELRADEXLog.InsertMsg("Recipient TO: " & lAddr, , True)
+							cSPI.cSPILog.InsertMsg("Recipient TO: " & lAddr, , True)
 							m_MailMsg.To.Add(New MailAddress(lAddr))
 						End If
 					Catch ex As Exception
-						cMELRADEX.MELRADEX_ErrAttach(, , True, , , , , , ex)
+						cSPI.SPI_ErrAttach(, , True, , , , , , ex)
 						'Error Message 4420=Could not add recipient: lAddr
-						ErrorMessage = ErrorMessage & String.Format(MELRADEX_Msg(4420), lAddr) & vbCrLf
+						ErrorMessage = ErrorMessage & String.Format(SPI_Msg(4420), lAddr) & vbCrLf
 					End Try
 				End If
 			Loop
@@ -297,7 +297,7 @@ Public Class SendEmail
 			m_MsgBCC = Replace(m_MsgBCC, ";", ",")
 			'Parse and BCC
 			Do
-				lAddr = cMELRADEX.MELRADEX_ParseDelimitedString(m_MsgBCC, ",")
+				lAddr = cSPI.SPI_ParseDelimitedString(m_MsgBCC, ",")
 				lAddr.Trim()
 				lDisp = ""
 				FixEMailAddress(lAddr, lDisp)
@@ -307,24 +307,24 @@ Public Class SendEmail
 				'Verify To is valid
 				If Not Regex.IsMatch(lAddr, "\w+([-+.']\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*") Then
 					'Error Message 4419=Invalid From email address provided lAddr
-					ErrorMessage = ErrorMessage & String.Format(MELRADEX_Msg(4419), lAddr, lDisp) & vbCrLf
+					ErrorMessage = ErrorMessage & String.Format(SPI_Msg(4419), lAddr, lDisp) & vbCrLf
 
 				Else
 					Try
-						cMELRADEX.cMELRADEXLog.InsertMsg("Recipient BCC: " & lAddr & ", Name=" & lDisp, , True)
+						cSPI.cSPILog.InsertMsg("Recipient BCC: " & lAddr & ", Name=" & lDisp, , True)
 						m_MailMsg.Bcc.Add(New MailAddress(lAddr))
 					Catch ex As Exception
-						cMELRADEX.cMELRADEXLog.InsertMsg("Recipient exception caught", , True)
-						cMELRADEX.MELRADEX_ErrAttach(, , True, , , , , , ex)
+						cSPI.cSPILog.InsertMsg("Recipient exception caught", , True)
+						cSPI.SPI_ErrAttach(, , True, , , , , , ex)
 						'Error Message 4420=Could not add recipient: lAddr
-						ErrorMessage = ErrorMessage & String.Format(MELRADEX_Msg(4420), lAddr) & vbCrLf
+						ErrorMessage = ErrorMessage & String.Format(SPI_Msg(4420), lAddr) & vbCrLf
 					End Try
 				End If
 			Loop
 
 			'Any recipients?
 			If m_MailMsg.To.Count = 0 AndAlso m_MailMsg.Bcc.Count = 0 Then
-				ErrorMessage = ErrorMessage & MELRADEX_Msg(4415)
+				ErrorMessage = ErrorMessage & SPI_Msg(4415)
 				Exit Try
 			End If
 
@@ -333,17 +333,17 @@ Public Class SendEmail
 				'Verify ReplyTo is valid
 				If Not Regex.IsMatch(m_MsgReplyTo, "\w+([-+.']\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*") Then
 					'Error Message 4421=Invalid Reply To: m_MsgReplyTo
-					ErrorMessage = ErrorMessage & String.Format(MELRADEX_Msg(4421), m_MsgReplyTo) & vbCrLf
+					ErrorMessage = ErrorMessage & String.Format(SPI_Msg(4421), m_MsgReplyTo) & vbCrLf
 				Else
 					' Added as a raw header. An invalid Reply-To only appends a message; the
 					' send goes ahead without it.
 					m_MailMsg.Headers.Add("Reply-To", m_MsgReplyTo)
 				End If
-				cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Reply To: {0}", m_MsgReplyTo), , True)
+				cSPI.cSPILog.InsertMsg(String.Format("Reply To: {0}", m_MsgReplyTo), , True)
 			End If
 
 			m_MailMsg.Subject = m_MsgSubject
-			cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Subject: {0}", m_MsgSubject), , True)
+			cSPI.cSPILog.InsertMsg(String.Format("Subject: {0}", m_MsgSubject), , True)
 			'This line should be UTF8 to avoid problems with email hijacking and cross-site scripting. To avoid painting yourself into a hole with obsolete client
 			'software that does not support UTF8 you need to support multiple charsets automatically. Some HTML coding to perform content negotiation is required.
 			'The Content-Type headers (in mail or HTML) should identify the correct charset.
@@ -371,21 +371,21 @@ Public Class SendEmail
 				End If
 			End If
 
-			cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("SMTP Server: {0}", m_SMTPServer), , True)
+			cSPI.cSPILog.InsertMsg(String.Format("SMTP Server: {0}", m_SMTPServer), , True)
 			m_SmtpClient.UseDefaultCredentials = False
 
 			' Credentials are set only when both decoded values are non-empty.
 			If Len(Me.Register1) > 0 AndAlso Len(Me.Register2) > 0 Then
-				cMELRADEX.cMELRADEXLog.InsertMsg("Setting credentials", , True)
+				cSPI.cSPILog.InsertMsg("Setting credentials", , True)
 				m_SmtpClient.Credentials = New NetworkCredential(Me.Register1, Me.Register2)
 			Else
 				If Len(m_SMTPServer) > 0 Then
-					cMELRADEX.cMELRADEXLog.InsertMsg("Anonymous Credential will be used. ", , True)
+					cSPI.cSPILog.InsertMsg("Anonymous Credential will be used. ", , True)
 				End If
 			End If
 
 			If EnableSsl Then
-				cMELRADEX.cMELRADEXLog.InsertMsg("Forcing Default Credential of currently logged on user. ", , True)
+				cSPI.cSPILog.InsertMsg("Forcing Default Credential of currently logged on user. ", , True)
 				m_SmtpClient.UseDefaultCredentials = True
 			End If
 			' 120000 ms is two minutes.
@@ -399,19 +399,19 @@ Public Class SendEmail
 			lResults = True
 
 		Catch ex As SmtpException
-			cMELRADEX.MELRADEX_ErrAttach(0, "StatusCode=" & ex.StatusCode.ToString, True, , , , , , ex)
+			cSPI.SPI_ErrAttach(0, "StatusCode=" & ex.StatusCode.ToString, True, , , , , , ex)
 			' The SMTP status code is appended so the caller can tell the kind of server
 			' failure.
-			ErrorMessage &= ex.MELRADEX_ExceptionMessage() & vbCrLf & "StatusCode=" & ex.StatusCode.ToString()
+			ErrorMessage &= ex.SPI_ExceptionMessage() & vbCrLf & "StatusCode=" & ex.StatusCode.ToString()
 		Catch ex As Exception
-			cMELRADEX.MELRADEX_ErrAttach(, , True, , , , , , ex)
-			ErrorMessage &= ex.MELRADEX_ExceptionMessage()
+			cSPI.SPI_ErrAttach(, , True, , , , , , ex)
+			ErrorMessage &= ex.SPI_ExceptionMessage()
 		Finally
-			If cMELRADEX.cMELRADEXLog.LogIsActive Then
+			If cSPI.cSPILog.LogIsActive Then
 				' The summary line also carries every message gathered during the call.
-				cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Message sent to {0} recipients. ", NumMsgsSent) & ErrorMessage, , True)
+				cSPI.cSPILog.InsertMsg(String.Format("Message sent to {0} recipients. ", NumMsgsSent) & ErrorMessage, , True)
 			End If
-			cMELRADEX.MELRADEX_RoutinePop(l)
+			cSPI.SPI_RoutinePop(l)
 		End Try
 
 		Return lResults
@@ -463,23 +463,23 @@ Public Class SendEmail
 
 	Public Function AddAttachment(ByVal AttachmentPath As String) As Boolean
 		Dim l As Integer
-		l = cMELRADEX.MELRADEX_RoutinePush("SendEmail.AddAttachment", MELRADEX_RoutinePush_Flags.MELRADEX_RoutinePush_BasicRoutine)
+		l = cSPI.SPI_RoutinePush("SendEmail.AddAttachment", SPI_RoutinePush_Flags.SPI_RoutinePush_BasicRoutine)
 		AddAttachment = False
 
 		' Attachments can be added only while the message exists, that is after construction
 		' and before Dispose; otherwise this returns False.
 		If Not m_MailMsg Is Nothing Then
-			cMELRADEX.cMELRADEXLog.InsertMsg("Creating Attachment " & AttachmentPath, , True)
+			cSPI.cSPILog.InsertMsg("Creating Attachment " & AttachmentPath, , True)
 			m_MailMsg.Attachments.Add(New Attachment(AttachmentPath))
 			AddAttachment = True
 		End If
 
-		cMELRADEX.MELRADEX_RoutinePop(l)
+		cSPI.SPI_RoutinePop(l)
 	End Function
 
 	Public Function AddAttachment(ByVal Attachment As Attachment) As Boolean
 		Dim l As Integer
-		l = cMELRADEX.MELRADEX_RoutinePush("SendEmail.AddAttachment", MELRADEX_RoutinePush_Flags.MELRADEX_RoutinePush_BasicRoutine)
+		l = cSPI.SPI_RoutinePush("SendEmail.AddAttachment", SPI_RoutinePush_Flags.SPI_RoutinePush_BasicRoutine)
 		AddAttachment = False
 
 		If Not m_MailMsg Is Nothing AndAlso Not Attachment Is Nothing Then
@@ -489,7 +489,7 @@ Public Class SendEmail
 			AddAttachment = True
 		End If
 
-		cMELRADEX.MELRADEX_RoutinePop(l)
+		cSPI.SPI_RoutinePop(l)
 	End Function
 
 	' #####################################################################################################################################################
@@ -508,8 +508,8 @@ Public Class SendEmail
 		Dim l As Integer
 		Try
 			' With True, the call only logs and returns.
-			If FromFinalize Then cMELRADEX.cMELRADEXLog.InsertMsg("SendEmail.Finalize called",, True) : Return
-			l = cMELRADEX.MELRADEX_RoutinePush("SendEmail.Dispose", MELRADEX_RoutinePush_Flags.MELRADEX_RoutinePush_BasicRoutine)
+			If FromFinalize Then cSPI.cSPILog.InsertMsg("SendEmail.Finalize called",, True) : Return
+			l = cSPI.SPI_RoutinePush("SendEmail.Dispose", SPI_RoutinePush_Flags.SPI_RoutinePush_BasicRoutine)
 
 			If Not m_MailMsg Is Nothing AndAlso Not m_MailMsg.Attachments Is Nothing Then
 				For Each at1 As System.Net.Mail.Attachment In m_MailMsg.Attachments
@@ -524,11 +524,11 @@ Public Class SendEmail
 			' A new client is created on every send, so only the reference is dropped here.
 			m_SmtpClient = Nothing
 
-			cMELRADEX.MELRADEX_RoutinePop(l)
+			cSPI.SPI_RoutinePop(l)
 
 		Catch ex As Exception
-			MELRADEX_AssertErrAttach(ex)
-			cMELRADEX.MELRADEX_DebugNotify("", MsgBoxStyle.Critical, False)
+			SPI_AssertErrAttach(ex)
+			cSPI.SPI_DebugNotify("", MsgBoxStyle.Critical, False)
 		End Try
 	End Sub
 
@@ -539,12 +539,12 @@ Public Class SendEmail
 	Private Sub m_SmtpClient_SendCompleted(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs) Handles m_SmtpClient.SendCompleted
 		Dim l As Integer
 		Try
-			l = cMELRADEX.MELRADEX_RoutinePush("SendEmail.m_SmtpClient_SendCompleted", MELRADEX_RoutinePush_Flags.MELRADEX_RoutinePush_BasicRoutine)
+			l = cSPI.SPI_RoutinePush("SendEmail.m_SmtpClient_SendCompleted", SPI_RoutinePush_Flags.SPI_RoutinePush_BasicRoutine)
 
 		Catch ex As Exception
-			MELRADEX_AssertNotify(ex)
+			SPI_AssertNotify(ex)
 		Finally
-			cMELRADEX.MELRADEX_RoutinePop(l)
+			cSPI.SPI_RoutinePop(l)
 		End Try
 
 	End Sub
@@ -552,10 +552,10 @@ Public Class SendEmail
 	' #####################################################################################################################################################
 	' Purpose:					Create an instance of this class
 	' #####################################################################################################################################################
-	Public Sub New(ByVal clsMELRADEX As MELRADEXCommonLib.MELRADEXCommon)
+	Public Sub New(ByVal clsSPI As SPICommonLib.SPICommon)
 		'Create the main framework class
-		cMELRADEX = clsMELRADEX
-		cMELRADEX.cMELRADEXLog.InsertMsg("Creating MailMessage class", , True)
+		cSPI = clsSPI
+		cSPI.cSPILog.InsertMsg("Creating MailMessage class", , True)
 		m_MailMsg = New MailMessage
 
 	End Sub

@@ -4,10 +4,10 @@ Option Explicit On
 Imports System.Text
 Imports DorriLix.M_DorriLix
 Imports System.IO
-Imports MELRADEXMsgManager
+Imports SPIMsgManager
 Imports SyncDBLib.SyncDBAccess
-Imports SPIDBLib.MELRADEXAdoNet
-Imports MELRADEXCommonLib
+Imports SPIDBLib.SPIAdoNet
+Imports SPICommonLib
 
 ''' <summary>
 ''' Startup sequence that builds the shared data objects, applies the command-line options, opens
@@ -24,19 +24,19 @@ Friend Class AppInitialize
 
         Try
 
-            routineName = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".AppInit")
+            routineName = cSPI.SPI_RoutinePush(ModuleName & ".AppInit")
 
-            cAdoNet = New SPIDBLib.MELRADEXAdoNet(cMELRADEX)
-            ' This object inherits from the MELRADEXAdoNet Class
-            cSyncDBAccess = New SyncDBLib.SyncDBAccess(cMELRADEX, cAdoNet)
+            cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
+            ' This object inherits from the SPIAdoNet Class
+            cSyncDBAccess = New SyncDBLib.SyncDBAccess(cSPI, cAdoNet)
             ' Use the above object variable to create the cSyncCommon object
-            ' This object also inherits MELRADEXAdoNet through it's parent object (cSyncDBAccess)
-            cSyncCommon = New SyncCommonLib.SyncCommon(cMELRADEX, True, cSyncDBAccess)
+            ' This object also inherits SPIAdoNet through it's parent object (cSyncDBAccess)
+            cSyncCommon = New SyncCommonLib.SyncCommon(cSPI, True, cSyncDBAccess)
 
             ' Parse OEM.xml if it exists
             cSyncDBAccess.ReadOEMxml()
 
-            cMELRADEX.ProductRegBaseKey = "Software\Fabrikam Tools\" & cMELRADEX.ProductName
+            cSPI.ProductRegBaseKey = "Software\Fabrikam Tools\" & cSPI.ProductName
 
             ' Must run before SetHelpNamespace, because /C changes CurrentUICulture, which picks
             ' the help file. It also opens the database that the adapter fills below need.
@@ -56,11 +56,11 @@ Friend Class AppInitialize
             AppInit = True
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex)
-            cMELRADEX.MELRADEX_DebugNotify()
+            SPI_AssertErrAttach(ex)
+            cSPI.SPI_DebugNotify()
         Finally
             ' This runs on every exit, balancing the routine push above.
-            cMELRADEX.MELRADEX_RoutinePop(routineName)
+            cSPI.SPI_RoutinePop(routineName)
         End Try
 
     End Function
@@ -97,7 +97,7 @@ Friend Class AppInitialize
 
             ' Keep track of where we are for error reporting
 
-            routineName = cMELRADEX.MELRADEX_RoutinePush(ModuleName & "." & methodName)
+            routineName = cSPI.SPI_RoutinePush(ModuleName & "." & methodName)
 
             cmdLine = Command()
 
@@ -105,7 +105,7 @@ Friend Class AppInitialize
 
                 ' Get the next argument
                 ' Parsing is slightly different for argument switch and value
-                arg = Trim(cMELRADEX.MELRADEX_ParseDelimitedString(cmdLine))
+                arg = Trim(cSPI.SPI_ParseDelimitedString(cmdLine))
 
                 If Len(arg) <> 0 Then
 
@@ -114,7 +114,7 @@ Friend Class AppInitialize
                     ' gives key "/J" with the value parsed from "C:\a.mdb".
                     argKey = UCase(arg.Substring(0, 2))   ' Get the paramater key
                     If Len(arg) > 2 Then
-                        argVal = Trim(cMELRADEX.MELRADEX_ParseDelimitedString(Mid(arg, 3)))
+                        argVal = Trim(cSPI.SPI_ParseDelimitedString(Mid(arg, 3)))
                     Else
                         argVal = ""
                     End If
@@ -125,61 +125,61 @@ Friend Class AppInitialize
 
                        Case "/?"
                             With s
-                                .Append(String.Format(MELRADEX_Msg(2810), cMELRADEX.MELRADEX_ProgramName))
+                                .Append(String.Format(SPI_Msg(2810), cSPI.SPI_ProgramName))
                                 .Append(vbCrLf)
-                                .Append(MELRADEX_Msg(2831))
-                                .Append(MELRADEX_Msg(2811))
-                                .Append(MELRADEX_Msg(2812))
-                                .Append(MELRADEX_Msg(2813))
-                                .Append(MELRADEX_Msg(2814))
+                                .Append(SPI_Msg(2831))
+                                .Append(SPI_Msg(2811))
+                                .Append(SPI_Msg(2812))
+                                .Append(SPI_Msg(2813))
+                                .Append(SPI_Msg(2814))
                                 .Append(vbCrLf)
                                 .Append(vbCrLf)
                                 .Append("/?")
                                 .Append(vbTab)
-                                .Append(MELRADEX_Msg(2815))
+                                .Append(SPI_Msg(2815))
                                 .Append(vbCrLf)
                                 .Append(vbTab)
-                                .Append(MELRADEX_Msg(2816))
+                                .Append(SPI_Msg(2816))
                                 .Append(vbCrLf)
                                 .Append("/T")
                                 .Append(vbTab)
-                                .Append(MELRADEX_Msg(2817))
+                                .Append(SPI_Msg(2817))
                                 .Append(vbCrLf)
                                 .Append("/TW")
                                 .Append(vbTab)
-                                .Append(MELRADEX_Msg(2820))
+                                .Append(SPI_Msg(2820))
                                 .Append(vbCrLf)
-                                .Append(MELRADEX_Msg(3630))
-                                .Append(vbCrLf)
-                                .Append(vbTab)
-                                .Append(MELRADEX_Msg(2822))
-                                .Append(vbCrLf)
-                                .Append(vbCrLf)
-                                .Append(MELRADEX_Msg(2829))
+                                .Append(SPI_Msg(3630))
                                 .Append(vbCrLf)
                                 .Append(vbTab)
-                                .Append(MELRADEX_Msg(2833))
+                                .Append(SPI_Msg(2822))
+                                .Append(vbCrLf)
+                                .Append(vbCrLf)
+                                .Append(SPI_Msg(2829))
                                 .Append(vbCrLf)
                                 .Append(vbTab)
-                                .Append(MELRADEX_Msg(2834))
-                                .Append(vbCrLf)
-                                .Append(MELRADEX_Msg(2830))
+                                .Append(SPI_Msg(2833))
                                 .Append(vbCrLf)
                                 .Append(vbTab)
-                                .Append(MELRADEX_Msg(2835))
+                                .Append(SPI_Msg(2834))
+                                .Append(vbCrLf)
+                                .Append(SPI_Msg(2830))
+                                .Append(vbCrLf)
+                                .Append(vbTab)
+                                .Append(SPI_Msg(2835))
                                 .Append(vbCrLf)
                                 .Append("/I""Sql Server Name\Instance Name"" used only if /D is specified. ")
                                 .Append(vbCrLf)
                                 .Append(vbTab)
-                                .Append(MELRADEX_Msg(2837))
+                                .Append(SPI_Msg(2837))
                                 .Append(vbCrLf)
                                 .Append(vbCrLf)
                                 .Append(vbTab)
-                                .Append(MELRADEX_Msg(2824))
+                                .Append(SPI_Msg(2824))
                                 .Append(vbCrLf)
                                 .Append(vbCrLf)
                             End With
-                            cMELRADEX.MELRADEXMsgBox(s.ToString)
+                            cSPI.SPIMsgBox(s.ToString)
                             ' /? only shows usage and returns False, so AppInit stops before any
                             ' database work.
                             GoTo LeaveTry
@@ -196,7 +196,7 @@ Friend Class AppInitialize
                                 s.Append("Unable to set culture to ")
                                 s.Append(argVal)
                                 s.Append(". ")
-                                s.Append(MELRADEXException.MELRADEX_ExceptionMessage(ex))
+                                s.Append(SPIException.SPI_ExceptionMessage(ex))
                             End Try
                         Case "/T"   ' Tracing
                             ' "/TW" turns on verbose tracing, a bare "/T" turns on interactive
@@ -206,51 +206,51 @@ Friend Class AppInitialize
                             ElseIf Len(argVal) = 0 Then
                                 interactive = True
                             Else
-                                s.Append(String.Format(MELRADEX_Msg(2825), argKey, argVal))
+                                s.Append(String.Format(SPI_Msg(2825), argKey, argVal))
                                 s.Append(vbCrLf)
                             End If
                         Case "/J"   '  JET
                             ' /J and /D exclude each other, and repeating either one is an error.
                             ' /J may be empty, but /D must have a value.
                             If Len(jet) > 0 Then
-                                s.Append(String.Format(MELRADEX_Msg(2838), argKey))
+                                s.Append(String.Format(SPI_Msg(2838), argKey))
                                 s.Append(vbCrLf)
                             ElseIf Len(data) > 0 Then
-                                s.Append(MELRADEX_Msg(2839))
+                                s.Append(SPI_Msg(2839))
                                 s.Append(vbCrLf)
                             Else
                                 jet = argVal
                             End If
                         Case "/D"   '  SQL Server Database
                             If Len(data) > 0 Then
-                                s.Append(String.Format(MELRADEX_Msg(2838), argKey))
+                                s.Append(String.Format(SPI_Msg(2838), argKey))
                                 s.Append(vbCrLf)
                             ElseIf Len(jet) > 0 Then
-                                s.Append(MELRADEX_Msg(2839))
+                                s.Append(SPI_Msg(2839))
                                 s.Append(vbCrLf)
                             ElseIf Len(argVal) = 0 Then
-                                s.Append(MELRADEX_Msg(2840))
+                                s.Append(SPI_Msg(2840))
                                 s.Append(vbCrLf)
                             Else
                                 data = argVal
                             End If
                         Case "/I"   '  SQL Server Instance
                             If Len(logon) > 0 Then
-                                s.Append(String.Format(MELRADEX_Msg(2838), argKey))
+                                s.Append(String.Format(SPI_Msg(2838), argKey))
                                 s.Append(vbCrLf)
                             Else
                                 logon = argVal
                             End If
                         Case "/P"   '  Path for Log Files (Trace)
                             If Len(path) > 0 Then
-                                s.Append(String.Format(MELRADEX_Msg(2838), argKey))
+                                s.Append(String.Format(SPI_Msg(2838), argKey))
                                 s.Append(vbCrLf)
                             Else
                                 path = argVal
                             End If
 
                         Case Else
-                            s.Append(String.Format(MELRADEX_Msg(2841), arg))
+                            s.Append(String.Format(SPI_Msg(2841), arg))
                             s.Append(vbCrLf)
                     End Select
                 End If
@@ -259,32 +259,32 @@ Friend Class AppInitialize
 
             ' The folder is set before LogStart so that the trace goes to the /P path. If /P is
             ' not given, it is set to an empty string.
-            cMELRADEX.cMELRADEXLog.LogFolder = path
+            cSPI.cSPILog.LogFolder = path
 
             ' If both /T and /TW are given, verbose tracing wins whatever their order.
             If verboseLogging Then
-                cMELRADEX.cMELRADEXLog.LogStart(True, True, 1000)
+                cSPI.cSPILog.LogStart(True, True, 1000)
             ElseIf interactive Then
-                cMELRADEX.cMELRADEXLog.LogStart(True, True, 0)
+                cSPI.cSPILog.LogStart(True, True, 0)
             End If
 
             ' Any queued error ends the run with False before a connection is attempted, and
             ' tracing has already started by this point.
             If s.Length > 0 Then
                 Err.Clear()
-                cMELRADEX.MELRADEX_DebugNotify(s.ToString, MsgBoxStyle.Exclamation, True)
+                cSPI.SPI_DebugNotify(s.ToString, MsgBoxStyle.Exclamation, True)
                 GoTo LeaveTry
             End If
 
             ' Save the path in case we're Jet
-            cAdoNet = New SPIDBLib.MELRADEXAdoNet(cMELRADEX)
+            cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
             cAdoNet.SaveConnectionInfo(jet, logon, data)
 
             If cAdoNet.IsJet Then
                 ' A missing Jet file is reported with its path here, before OpenDatabase is tried.
                 If Not File.Exists(cAdoNet.JetPath) Then
-                    MsgBox(MELRADEX_Msg(3740) & MELRADEX_Msg(3741) & vbCrLf & _
-                           String.Format(MELRADEX_Msg(3742), cAdoNet.JetPath))
+                    MsgBox(SPI_Msg(3740) & SPI_Msg(3741) & vbCrLf & _
+                           String.Format(SPI_Msg(3742), cAdoNet.JetPath))
                     GoTo LeaveTry
                 End If
             End If
@@ -293,23 +293,23 @@ Friend Class AppInitialize
             ' Any nonzero result means the open failed. The error is cleared so that only the
             ' product-level message is shown.
             If dbErr <> 0 Then
-                cMELRADEX.MELRADEX_ErrClear()
-                cMELRADEX.MELRADEX_DebugNotify(String.Format(MELRADEX_Msg(2827), cMELRADEX.ProductName), MsgBoxStyle.Exclamation, True)
+                cSPI.SPI_ErrClear()
+                cSPI.SPI_DebugNotify(String.Format(SPI_Msg(2827), cSPI.ProductName), MsgBoxStyle.Exclamation, True)
                 GoTo LeaveTry
             End If
 
             ok = True
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex)
-            cMELRADEX.MELRADEX_DebugNotify()
+            SPI_AssertErrAttach(ex)
+            cSPI.SPI_DebugNotify()
         End Try
 
 ' This label sits outside the Try, so the GoTo exits skip "ok = True". With no Finally, the pop
 ' below balances the push on every path, including after an exception.
 LeaveTry:
 
-        cMELRADEX.MELRADEX_RoutinePop(routineName)
+        cSPI.SPI_RoutinePop(routineName)
 
         Return ok
 
@@ -326,13 +326,13 @@ LeaveTry:
         ' ProductName & ".fr.chm".
         CultureName = Threading.Thread.CurrentThread.CurrentUICulture.TwoLetterISOLanguageName.ToLower
 
-        cSyncCommon.HelpNamespace = AppPath & CultureName & "\" & cMELRADEX.ProductName & "." & CultureName & ".chm"
+        cSyncCommon.HelpNamespace = AppPath & CultureName & "\" & cSPI.ProductName & "." & CultureName & ".chm"
 
         ' If the Help file for the application does not exist, use the default
         '---------------------------------------------------------------------
         If Not File.Exists(cSyncCommon.HelpNamespace) Then
             ' The neutral file is used for any culture that has no localised help folder.
-            cSyncCommon.HelpNamespace = AppPath & cMELRADEX.ProductName & ".chm"
+            cSyncCommon.HelpNamespace = AppPath & cSPI.ProductName & ".chm"
         End If
     End Sub
 

@@ -23,21 +23,21 @@ Friend Class F_AddProfile
 
     Private Sub AddNewRow()
         Const SubName As String = ModuleName & ".AddNewRow"
-        Dim ErrCode As Integer = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush(SubName)
+        Dim ErrCode As Integer = SPIMsgManager.cSPI.SPI_RoutinePush(SubName)
 
         ' The port editor is limited by MinValue 1 and MaxValue 65000 and starts at 25, so CInt
         ' receives a value in that range.
         M_DorriLix.AddNewProfileRow(txtProfileName.Text, txtReplyAddress.Text, txtSenderAddress.Text, txtSenderName.Text, _
            txtSMTPServer.Text, CInt(nudSMTPPort.Value), txtUserName.Text, txtPassword.Text)
 
-        MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(ErrCode)
+        SPIMsgManager.cSPI.SPI_RoutinePop(ErrCode)
     End Sub
 
     Private Sub UpdateCurrentRow(ByVal ProfileRow As DBTables.SmtpProfilesRow)
         Dim ProfileNameChanged As Boolean = False
         Dim OldName As String = ""
         Const SubName As String = ModuleName & ".UpdateCurrentRow"
-        Dim ErrCode As Integer = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush(SubName)
+        Dim ErrCode As Integer = SPIMsgManager.cSPI.SPI_RoutinePush(SubName)
 
         Dim indx As Integer
         ' The name is compared before the update because UpdateProfileRow may write the new name
@@ -50,7 +50,7 @@ Friend Class F_AddProfile
         ' If the update fails, the alerts are left untouched and still reference the old name.
         If Not M_DorriLix.UpdateProfileRow(ProfileRow, txtProfileName.Text, txtReplyAddress.Text, txtSenderAddress.Text, _
          txtSenderName.Text, txtSMTPServer.Text, CInt(nudSMTPPort.Value), txtUserName.Text, txtPassword.Text) Then
-            MessageBox.Show(MELRADEXMsgManager.MELRADEX_Msg(3326), MELRADEXMsgManager.MELRADEX_Msg(2556), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show(SPIMsgManager.SPI_Msg(3326), SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             GoTo bye
         End If
 
@@ -75,7 +75,7 @@ Friend Class F_AddProfile
 
 ' Every path, including the failed update, reaches this label, so each RoutinePush is matched by a
 ' RoutinePop.
-bye:    MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(ErrCode)
+bye:    SPIMsgManager.cSPI.SPI_RoutinePop(ErrCode)
     End Sub
 
     ''' <summary>
@@ -85,28 +85,28 @@ bye:    MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(ErrCode)
     Private Function EditUserInput() As Boolean
         EditUserInput = False
         Const SubName As String = ModuleName & ".EditUserInput"
-        Dim ErrCode As Integer = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush(SubName)
+        Dim ErrCode As Integer = SPIMsgManager.cSPI.SPI_RoutinePush(SubName)
 
         If (txtProfileName.Text.Length = 0) Then
-            MessageBox.Show(MELRADEXMsgManager.MELRADEX_Msg(2541), MELRADEXMsgManager.MELRADEX_Msg(2556), MessageBoxButtons.OK)
+            MessageBox.Show(SPIMsgManager.SPI_Msg(2541), SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
             txtProfileName.Focus()
             GoTo bye
         End If
 
         If (txtSMTPServer.Text.Length = 0) Then
-            MessageBox.Show(MELRADEXMsgManager.MELRADEX_Msg(2542), MELRADEXMsgManager.MELRADEX_Msg(2556), MessageBoxButtons.OK)
+            MessageBox.Show(SPIMsgManager.SPI_Msg(2542), SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
             txtSMTPServer.Focus()
             GoTo bye
         End If
 
         If (txtSenderName.Text.Length = 0) Then
-            MessageBox.Show(MELRADEXMsgManager.MELRADEX_Msg(2544), MELRADEXMsgManager.MELRADEX_Msg(2556), MessageBoxButtons.OK)
+            MessageBox.Show(SPIMsgManager.SPI_Msg(2544), SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
             txtSenderName.Focus()
             GoTo bye
         End If
 
         If (txtSenderAddress.Text.Length = 0) Then
-            MessageBox.Show(MELRADEXMsgManager.MELRADEX_Msg(2545), MELRADEXMsgManager.MELRADEX_Msg(2556), MessageBoxButtons.OK)
+            MessageBox.Show(SPIMsgManager.SPI_Msg(2545), SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
             txtSenderAddress.Focus()
             GoTo bye
         End If
@@ -117,28 +117,28 @@ bye:    MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(ErrCode)
         End If
         ' User name and password must be given together. Leaving both empty means no login.
         If txtUserName.Text.Length > 0 AndAlso txtPassword.Text.Length = 0 Then
-            MessageBox.Show(MELRADEXMsgManager.MELRADEX_Msg(3779), _
-            MELRADEXMsgManager.MELRADEX_Msg(2556), MessageBoxButtons.OK)
+            MessageBox.Show(SPIMsgManager.SPI_Msg(3779), _
+            SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
             txtPassword.Focus()
             GoTo bye
         End If
         If txtPassword.Text.Length > 0 Then
             If txtUserName.Text.Length = 0 Then
-                MessageBox.Show(MELRADEXMsgManager.MELRADEX_Msg(3780), MELRADEXMsgManager.MELRADEX_Msg(2556), MessageBoxButtons.OK)
+                MessageBox.Show(SPIMsgManager.SPI_Msg(3780), SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
                 txtUserName.Focus()
                 GoTo bye
             End If
             ' A confirmation is required only when a password is entered.
             If txtConfirmPswd.Text.Length = 0 Then
-                MessageBox.Show(MELRADEXMsgManager.MELRADEX_Msg(3781), _
-                MELRADEXMsgManager.MELRADEX_Msg(2556), MessageBoxButtons.OK)
+                MessageBox.Show(SPIMsgManager.SPI_Msg(3781), _
+                SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
                 txtConfirmPswd.Focus()
                 GoTo bye
             End If
             ' On a mismatch both password fields are cleared so the user retypes both.
             If txtPassword.Text <> txtConfirmPswd.Text Then
-                MessageBox.Show(MELRADEXMsgManager.MELRADEX_Msg(3782), _
-                MELRADEXMsgManager.MELRADEX_Msg(2556), MessageBoxButtons.OK)
+                MessageBox.Show(SPIMsgManager.SPI_Msg(3782), _
+                SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
                 txtPassword.Text = ""
                 txtConfirmPswd.Text = ""
                 txtPassword.Focus()
@@ -148,12 +148,12 @@ bye:    MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(ErrCode)
 
         EditUserInput = True
 
-bye:    MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(ErrCode)
+bye:    SPIMsgManager.cSPI.SPI_RoutinePop(ErrCode)
     End Function
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
         Const SubName As String = ModuleName & ".btnOK_Click"
-        Dim ErrCode As Integer = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush(SubName)
+        Dim ErrCode As Integer = SPIMsgManager.cSPI.SPI_RoutinePush(SubName)
 
         If EditUserInput() Then
             Dim NewRow As DBTables.SmtpProfilesRow
@@ -163,16 +163,16 @@ bye:    MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(ErrCode)
             Select Case M_DorriLix.m_UserFunction
 
                 Case 1
-                    MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox(MELRADEXMsgManager.MELRADEX_Msg(3327), , , MsgBoxResult.Cancel)
+                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3327), , , MsgBoxResult.Cancel)
 
                 Case 2
-                    MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox(MELRADEXMsgManager.MELRADEX_Msg(3777), , , MsgBoxResult.Cancel)
+                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3777), , , MsgBoxResult.Cancel)
 
                 Case 3
-                    MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox(MELRADEXMsgManager.MELRADEX_Msg(3331), , , MsgBoxResult.Cancel)
+                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3331), , , MsgBoxResult.Cancel)
 
                 Case 4
-                    MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox(MELRADEXMsgManager.MELRADEX_Msg(3328), , , MsgBoxResult.Cancel)
+                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3328), , , MsgBoxResult.Cancel)
 
                 Case 5
                     ' An existing profile with the typed name is overwritten rather than
@@ -191,21 +191,21 @@ bye:    MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(ErrCode)
                     UpdateCurrentRow(M_DorriLix.cSyncDBAccess.Tables.SmtpProfiles(M_DorriLix.m_rowSMTPProfiles))
 
                 Case Else
-                    MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox(MELRADEXMsgManager.MELRADEX_Msg(3248) & CStr(M_DorriLix.m_UserFunction), , , MsgBoxResult.Cancel)
+                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3248) & CStr(M_DorriLix.m_UserFunction), , , MsgBoxResult.Cancel)
 
             End Select
             Me.Close()
         End If
 
-        MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(ErrCode)
+        SPIMsgManager.cSPI.SPI_RoutinePop(ErrCode)
     End Sub
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCancel.Click
         Const SubName As String = ModuleName & ".btnCancel_Click"
-        Dim ErrCode As Integer = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush(SubName)
+        Dim ErrCode As Integer = SPIMsgManager.cSPI.SPI_RoutinePush(SubName)
 
         Me.Close()
 
-        MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(ErrCode)
+        SPIMsgManager.cSPI.SPI_RoutinePop(ErrCode)
     End Sub
 
     Private Sub F_AddProfile_HelpRequested(ByVal sender As Object, ByVal hlpevent As HelpEventArgs) Handles MyBase.HelpRequested
@@ -218,8 +218,8 @@ bye:    MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(ErrCode)
 
         Catch excError As Exception
             ' Error Logging info:
-            MELRADEXMsgManager.MELRADEX_AssertErrAttach(excError, "", "")
-            MELRADEXMsgManager.cMELRADEX.MELRADEX_DebugNotify("", MsgBoxStyle.Critical, False)
+            SPIMsgManager.SPI_AssertErrAttach(excError, "", "")
+            SPIMsgManager.cSPI.SPI_DebugNotify("", MsgBoxStyle.Critical, False)
 
         End Try
     End Sub
@@ -239,16 +239,16 @@ bye:    MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(ErrCode)
         Dim ErrCode As Integer
 
         Try
-            ErrCode = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush(SubName)
+            ErrCode = SPIMsgManager.cSPI.SPI_RoutinePush(SubName)
             Resources = New System.Resources.ResourceManager( _
-               System.Reflection.Assembly.GetExecutingAssembly.GetName.Name & ".MELRADEXResources", _
+               System.Reflection.Assembly.GetExecutingAssembly.GetName.Name & ".SPIResources", _
                System.Reflection.Assembly.GetExecutingAssembly)
             Me.Icon = CType(Resources.GetObject("Alert"), System.Drawing.Icon)
         Catch e1 As Exception
             '   Handle exception from resource loading...
-            MELRADEXMsgManager.MELRADEX_AssertNotify(e1, "", "", MsgBoxStyle.Critical)
+            SPIMsgManager.SPI_AssertNotify(e1, "", "", MsgBoxStyle.Critical)
         Finally
-            MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(ErrCode)
+            SPIMsgManager.cSPI.SPI_RoutinePop(ErrCode)
         End Try
     End Sub
 End Class

@@ -13,19 +13,19 @@ Friend Class FArchiveRuleName
     Dim CurrentRuleName As String
     Dim CurrentRuleId As Integer
 
-    Dim ArchiveRuleSet As MELRADEXArchiveRuleSet
+    Dim ArchiveRuleSet As SPIArchiveRuleSet
     Dim ArchiveRuleForm As FArchiveRule
 
     ''' <summary>
     ''' Returns True only when every step below ran without an exception; otherwise the result stays
     ''' False.
     ''' </summary>
-    Friend Function Initialize(ByRef RuleName As String, ByRef RuleId As Integer, ByRef CallingForm As FArchiveRule, ByRef RuleSet As MELRADEXArchiveRuleSet) As Boolean
+    Friend Function Initialize(ByRef RuleName As String, ByRef RuleId As Integer, ByRef CallingForm As FArchiveRule, ByRef RuleSet As SPIArchiveRuleSet) As Boolean
         Dim HRP As Integer
 
 
         Try
-            HRP = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("FArchiveRuleName.Initialize", -2)
+            HRP = SPIMsgManager.cSPI.SPI_RoutinePush("FArchiveRuleName.Initialize", -2)
 
             Me.Icon = Global.EvriNor.MSPIDesktop.fDesktop.Icon
             ToolTip.Active = MSPIDesktop.fDesktop.ToolTip.Active
@@ -43,7 +43,7 @@ Friend Class FArchiveRuleName
             MSPIDesktop.AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
         End Try
 
-        MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(HRP)
+        SPIMsgManager.cSPI.SPI_RoutinePop(HRP)
 
     End Function
 
@@ -62,13 +62,13 @@ Friend Class FArchiveRuleName
         Dim HRP As Integer
 
         Try
-            HRP = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("FArchiveRuleName.cmdSave_Click", -2)
+            HRP = SPIMsgManager.cSPI.SPI_RoutinePush("FArchiveRuleName.cmdSave_Click", -2)
 
             ' Trimming first means a name of only spaces is refused like an empty one, and the
             ' dialog stays open for another try.
             CurrentRuleName = Trim(txtRuleName.Text)
             If Len(CurrentRuleName) = 0 Then
-                MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox(MELRADEXMsgManager.MELRADEX_Msg(MELRADEXMsgManager.eMELRADEXMsgs.MsgArchiveRuleNameNull), MsgBoxStyle.OkOnly, MELRADEXMsgManager.MELRADEX_Msg(MELRADEXMsgManager.eMELRADEXMsgs.MsgArchiveRuleNameTitle), MsgBoxResult.Cancel)
+                SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(SPIMsgManager.eSPIMsgs.MsgArchiveRuleNameNull), MsgBoxStyle.OkOnly, SPIMsgManager.SPI_Msg(SPIMsgManager.eSPIMsgs.MsgArchiveRuleNameTitle), MsgBoxResult.Cancel)
             Else
                 If CurrentRuleId = 0 Then
                     Dim Id As Integer = ArchiveRuleSet.NewRule(CurrentRuleName)
@@ -90,7 +90,7 @@ Friend Class FArchiveRuleName
             MSPIDesktop.AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
         End Try
 
-        MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(HRP)
+        SPIMsgManager.cSPI.SPI_RoutinePop(HRP)
 
     End Sub
 

@@ -41,7 +41,7 @@ Friend Class FPreviewRestore
 
         Try
 
-            iFuncDepth = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("FArchiveRuleInterval.PreviewRestore", MsgInfoType.Trace)
+            iFuncDepth = SPIMsgManager.cSPI.SPI_RoutinePush("FArchiveRuleInterval.PreviewRestore", MsgInfoType.Trace)
 
             ' Set default selection
             optsPreviewNow.CheckedIndex = PreviewRestoreMODE.PreviewNow
@@ -61,7 +61,7 @@ Friend Class FPreviewRestore
 
         ' This runs after the Catch too, so the push above is always balanced; on an exception the
         ' function returns 0.
-        MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(iFuncDepth)
+        SPIMsgManager.cSPI.SPI_RoutinePop(iFuncDepth)
 
     End Function
 

@@ -5,14 +5,14 @@ Imports Microsoft.VisualBasic.CallType
 Imports System.ServiceProcess
 Imports Microsoft.VisualBasic.MsgBoxStyle
 Imports System.Runtime.InteropServices
-Imports MELRADEX
+Imports SPI
 Imports Microsoft.VisualBasic.Compatibility
 Imports Microsoft.VisualBasic
 Imports Microsoft.Win32
 Imports SPIDBLib
 Imports ObteLix
 Imports System.Data.SqlClient
-Imports MELRADEXCommonLib.MELRADEXCommon
+Imports SPICommonLib.SPICommon
 Imports SyncDBLib
 Imports SyncDBLib.DBTables
 Imports System.Collections.Generic
@@ -24,7 +24,7 @@ Imports Infragistics.Win.UltraWinTabControl
 Imports Infragistics.Win.UltraWinToolbars
 Imports Infragistics.Win.Misc
 Imports Infragistics.Win.UltraWinStatusBar
-Imports MELRADEXLicenseLib
+Imports SPILicenseLib
 Imports System.data
 Imports SyncLicenseLib
 Imports SyncAsyncMsgsLib
@@ -47,11 +47,11 @@ Partial Friend Class FSPIDesktop
         Dim StatusBarIndex As Integer = -1
         Try
 
-            RoutineId = cMELRADEX.MELRADEX_RoutinePush("FSPIDesktop.CancelJob", -2)
+            RoutineId = cSPI.SPI_RoutinePush("FSPIDesktop.CancelJob", -2)
 
 
             If Not WizPropertyMgr Is Nothing Then
-                cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(3182))
+                cSPI.SPIMsgBox(SPI_Msg(3182))
                 Exit Try
             End If
             If Not PropertyMgr.ConfirmClose Then
@@ -60,7 +60,7 @@ Partial Friend Class FSPIDesktop
             End If
 
             If Not Node Is Nothing Then
-                If cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(792), MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2) <> MsgBoxResult.Yes Then
+                If cSPI.SPIMsgBox(SPI_Msg(792), MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2) <> MsgBoxResult.Yes Then
                     Exit Try
                 End If
 
@@ -75,11 +75,11 @@ Partial Friend Class FSPIDesktop
 
             ' Cancelling requires the Run permission on the node, not just visibility.
             If (TV.Permissions And TreeViewTag.TreeViewPermissions.Run) = 0 Then
-                cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(3989))
+                cSPI.SPIMsgBox(SPI_Msg(3989))
                 Exit Try
             End If
 
-            StatusBarIndex = cForms.MELRADEX_UpdateStatusBar(ObteLix.MELRADEXForms.MELRADEXStatusBarEnum.pnlInfo, "Cancelling job", -1, Windows.Forms.Cursors.WaitCursor)
+            StatusBarIndex = cForms.SPI_UpdateStatusBar(ObteLix.SPIForms.SPIStatusBarEnum.pnlInfo, "Cancelling job", -1, Windows.Forms.Cursors.WaitCursor)
 
             ' ExecId is 0 when nothing is executing or the node is not a relation or schedule.
             ' Then no cancel is sent, but CancelJob still returns True.
@@ -87,7 +87,7 @@ Partial Friend Class FSPIDesktop
 
 
             If cObjSecurity Is Nothing Then
-                cObjSecurity = New SyncObjSecurity(cMELRADEX, cSyncCommon)
+                cObjSecurity = New SyncObjSecurity(cSPI, cSyncCommon)
             End If
             CurUserSecurityGroups = cObjSecurity.GetUserGroups
 
@@ -95,7 +95,7 @@ Partial Friend Class FSPIDesktop
             If ExecId <> 0 Then
                 cSyncAsyncMsgs.SendSecurityUser(, CurUserSecurityGroups, ExecId)
                 If cSyncAsyncMsgs.SendCancel(Nothing, 0, ExecId) = False Then
-                    cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(3090) & MELRADEX_Msg(3091))
+                    cSPI.SPIMsgBox(SPI_Msg(3090) & SPI_Msg(3091))
                     Exit Try
                 End If
             End If
@@ -108,9 +108,9 @@ Partial Friend Class FSPIDesktop
             ' StatusBarIndex stays -1 when an early exit happens before the status update, so only
             ' a panel this call set is cleared.
             If StatusBarIndex >= 0 Then
-                cForms.MELRADEX_UpdateStatusBar(ObteLix.MELRADEXForms.MELRADEXStatusBarEnum.pnlStatus, "", StatusBarIndex)
+                cForms.SPI_UpdateStatusBar(ObteLix.SPIForms.SPIStatusBarEnum.pnlStatus, "", StatusBarIndex)
             End If
-            cMELRADEX.MELRADEX_RoutinePop(RoutineId)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
 
     End Function
@@ -120,7 +120,7 @@ Partial Friend Class FSPIDesktop
         Dim RoutineId As Integer
         Try
 
-            RoutineId = cMELRADEX.MELRADEX_RoutinePush("FSPIDesktop.ExecIdForNode", -2)
+            RoutineId = cSPI.SPI_RoutinePush("FSPIDesktop.ExecIdForNode", -2)
 
             ' SelectedNodes(0) throws when nothing is selected. The Catch turns that into a return
             ' of 0.
@@ -132,7 +132,7 @@ Partial Friend Class FSPIDesktop
                     Dim RelationRoot As RelationRootsRow = cSyncDBAccess.Tables.RelationRoots.FindByRelationId(TV.RelationId)
 
                     If RelationRoot Is Nothing Then
-                        cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(3186) & MELRADEX_Msg(3132))
+                        cSPI.SPIMsgBox(SPI_Msg(3186) & SPI_Msg(3132))
                         ' A missing row means the tree is stale, so it is rebuilt and the function
                         ' returns 0.
                         RefreshTree(True, True, False)
@@ -145,7 +145,7 @@ Partial Friend Class FSPIDesktop
                     Dim ScheduleRoot As SchedulesRow = cSyncDBAccess.Tables.Schedules.FindByScheduleId(TV.ScheduleId)
 
                     If ScheduleRoot Is Nothing Then
-                        cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(3188) & MELRADEX_Msg(3132))
+                        cSPI.SPIMsgBox(SPI_Msg(3188) & SPI_Msg(3132))
                         RefreshTree(True, True, False)
                         Exit Try
                     End If
@@ -158,7 +158,7 @@ Partial Friend Class FSPIDesktop
             AssertDebugNotify(ex)
         End Try
         ' This sits after End Try so it runs after both Exit Try and a caught exception.
-        cMELRADEX.MELRADEX_RoutinePop(RoutineId)
+        cSPI.SPI_RoutinePop(RoutineId)
     End Function
     Private Function RescanFiles(ByVal Node As UltraTreeNode) As Boolean
 
@@ -171,25 +171,25 @@ Partial Friend Class FSPIDesktop
         Dim YesNo As String
         Try
 
-            RoutineId = cMELRADEX.MELRADEX_RoutinePush("FSPIDesktop.RescanFiles", -2)
+            RoutineId = cSPI.SPI_RoutinePush("FSPIDesktop.RescanFiles", -2)
 
 
 
             If Not WizPropertyMgr Is Nothing Then
-                cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(3182))
+                cSPI.SPIMsgBox(SPI_Msg(3182))
                 Exit Try
             End If
 
             If Not Node Is Nothing Then
                 TV = CType(Node.Tag, TreeViewTag)
                 If TV.PropPageType = SyncAsyncMsgs.PropertyPageTypes.ScheduleSummary Then
-                    YesNo = MELRADEX_Msg(3766)
+                    YesNo = SPI_Msg(3766)
                 ElseIf TV.PropPageType = SyncAsyncMsgs.PropertyPageTypes.ScheduleProperties Then
                     YesNo = "Do you want to force the re-scan of all files processed by all Relations in the selected Schedule? "
                 Else
                     YesNo = "Do you want to force the re-scan of all files processed by the selected Relation? "
                 End If
-                If cMELRADEX.MELRADEXMsgBox(YesNo, MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2) <> MsgBoxResult.Yes Then
+                If cSPI.SPIMsgBox(YesNo, MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2) <> MsgBoxResult.Yes Then
                     Exit Try
                 End If
                 If Not PropertyMgr.ConfirmClose Then
@@ -212,7 +212,7 @@ Partial Friend Class FSPIDesktop
                     Dim RelationRoot As RelationRootsRow = cSyncDBAccess.Tables.RelationRoots.FindByRelationId(TV.RelationId)
 
                     If RelationRoot Is Nothing Then
-                        cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(3186) & MELRADEX_Msg(3132))
+                        cSPI.SPIMsgBox(SPI_Msg(3186) & SPI_Msg(3132))
                         RefreshTree(True, True, False)
                         Exit Try
                     End If
@@ -225,12 +225,12 @@ Partial Friend Class FSPIDesktop
                     ' RelationId 12 the pattern 'Jrnl.12.%' matches 'Jrnl.12.x' but not
                     ' 'Jrnl.123.x'. The command timeout is 600 seconds.
                     If RelationRoot.BusyProcessId = 0 Then
-                        Dim RowsAffected As Integer = cAdoNet.ExecuteCmd("Update MELRADEX_Control Set IntegerValue=0, CurrencyValue=0 Where ItemName like 'Jrnl." & RelationId & ".%' ", CommandType.Text, 600)
+                        Dim RowsAffected As Integer = cAdoNet.ExecuteCmd("Update SPI_Control Set IntegerValue=0, CurrencyValue=0 Where ItemName like 'Jrnl." & RelationId & ".%' ", CommandType.Text, 600)
                         ' The message is chosen only from the count that ExecuteCmd returns.
                         If RowsAffected > 0 Then
-                            cMELRADEX.MELRADEXMsgBox("Relation has been marked to be re-scanned on its next execution. ")
+                            cSPI.SPIMsgBox("Relation has been marked to be re-scanned on its next execution. ")
                         Else
-                            cMELRADEX.MELRADEXMsgBox("This Relation was already marked to be re-scanned on its next execution. ")
+                            cSPI.SPIMsgBox("This Relation was already marked to be re-scanned on its next execution. ")
                         End If
                         Exit Try
                     End If
@@ -244,7 +244,7 @@ Partial Friend Class FSPIDesktop
                     Dim Jobs() As JobDefinitionsRow
 
                     If ScheduleRoot Is Nothing Then
-                        cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(3188) & MELRADEX_Msg(3132))
+                        cSPI.SPIMsgBox(SPI_Msg(3188) & SPI_Msg(3132))
                         RefreshTree(True, True, False)
                         Exit Try
                     End If
@@ -260,14 +260,14 @@ Partial Friend Class FSPIDesktop
                     Jobs = CType(cSyncDBAccess.Tables.JobDefinitions.Select("ScheduleId=" & ScheduleRoot.ScheduleId), JobDefinitionsRow())
 
                     For Each JobsRow As JobDefinitionsRow In Jobs
-                        iRows += cAdoNet.ExecuteCmd("Update MELRADEX_Control Set IntegerValue=0, CurrencyValue=0 Where ItemName like 'Jrnl." & JobsRow.RelationId & ".%' ", CommandType.Text, 600)
+                        iRows += cAdoNet.ExecuteCmd("Update SPI_Control Set IntegerValue=0, CurrencyValue=0 Where ItemName like 'Jrnl." & JobsRow.RelationId & ".%' ", CommandType.Text, 600)
                     Next
 
                     If ScheduleRoot.Status <> "B" AndAlso ScheduleRoot.Status <> "M" Then
                         If iRows > 0 Then
-                            cMELRADEX.MELRADEXMsgBox("Relations have been marked to be re-scanned on their next execution. ")
+                            cSPI.SPIMsgBox("Relations have been marked to be re-scanned on their next execution. ")
                         Else
-                            cMELRADEX.MELRADEXMsgBox("The Relations in this job were already marked to be re-scanned on their next execution. ")
+                            cSPI.SPIMsgBox("The Relations in this job were already marked to be re-scanned on their next execution. ")
                         End If
                     End If
                     Exit Try
@@ -277,16 +277,16 @@ Partial Friend Class FSPIDesktop
             End Select
 
             If SendRecReScan(ExecId, RelationId) = False Then
-                cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(3768))
+                cSPI.SPIMsgBox(SPI_Msg(3768))
                 Exit Try
             Else
                 RescanFiles = True
-                cMELRADEX.MELRADEXMsgBox("Your re-scan request has been transmitted to the active job. ")
+                cSPI.SPIMsgBox("Your re-scan request has been transmitted to the active job. ")
             End If
         Catch ex As Exception
             AssertDebugNotify(ex)
         End Try
-        cMELRADEX.MELRADEX_RoutinePop(RoutineId)
+        cSPI.SPI_RoutinePop(RoutineId)
     End Function
 #Region " FormChanged Property "
     Public Property FormChanged() As Boolean
@@ -316,7 +316,7 @@ Partial Friend Class FSPIDesktop
         Dim RoutineId As Integer
 
         Try
-            RoutineId = cMELRADEX.MELRADEX_RoutinePush("FSPIDesktop.ActivateScheduler", -2)
+            RoutineId = cSPI.SPI_RoutinePush("FSPIDesktop.ActivateScheduler", -2)
 
             ' An empty ServerName skips the status check and goes straight to prompting.
             If Len(ServerName) > 0 Then
@@ -346,12 +346,12 @@ Partial Friend Class FSPIDesktop
                     If SchedulerRows.Length = 0 Then
                         Exit Try
                     End If
-                    MsgText = MELRADEX_Msg(3189) & MELRADEX_Msg(3190)
-                    rsp = CType(cMELRADEX.MELRADEXMsgBox(MsgText, MsgBoxStyle.YesNo Or MsgBoxStyle.Question), MsgBoxResult)
+                    MsgText = SPI_Msg(3189) & SPI_Msg(3190)
+                    rsp = CType(cSPI.SPIMsgBox(MsgText, MsgBoxStyle.YesNo Or MsgBoxStyle.Question), MsgBoxResult)
 
                 Case LoadSchedPrompt.OverdueJob
-                    MsgText = MELRADEX_Msg(798) & MELRADEX_Msg(799)
-                    rsp = CType(cMELRADEX.MELRADEXMsgBox(MsgText, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, MELRADEX_Msg(800)), MsgBoxResult)
+                    MsgText = SPI_Msg(798) & SPI_Msg(799)
+                    rsp = CType(cSPI.SPIMsgBox(MsgText, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, SPI_Msg(800)), MsgBoxResult)
 
             End Select
 
@@ -359,8 +359,8 @@ Partial Friend Class FSPIDesktop
             If rsp = MsgBoxResult.Yes Then  'load the data, no questions
 
                 If SchedulerRows.Length = 0 Then
-                    MsgText = MELRADEX_Msg(3191) & MELRADEX_Msg(3192) & MELRADEX_Msg(3193)
-                    cMELRADEX.MELRADEXMsgBox(MsgText)
+                    MsgText = SPI_Msg(3191) & SPI_Msg(3192) & SPI_Msg(3193)
+                    cSPI.SPIMsgBox(MsgText)
                     Exit Try
 
 
@@ -390,7 +390,7 @@ Partial Friend Class FSPIDesktop
 
             AssertDebugNotify(ex)
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(RoutineId)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Function
     Private Sub cmdCancel_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdCancel.Click
@@ -425,11 +425,11 @@ Partial Friend Class FSPIDesktop
     End Sub
 
     Public Sub Initialize(ByRef CallingClass As _StdPropClass)
-        Dim hRoutine As Integer = cMELRADEX.MELRADEX_RoutinePush("FSPIDesktop.Initialize", -2)
+        Dim hRoutine As Integer = cSPI.SPI_RoutinePush("FSPIDesktop.Initialize", -2)
 
         PropClass = CallingClass
         UserCancel = False
-        cMELRADEX.MELRADEX_RoutinePop(hRoutine)
+        cSPI.SPI_RoutinePop(hRoutine)
     End Sub
 
     Private Function NodeToScheduler(ByVal Node As UltraTreeNode, ByRef SchedulerRow As AgentLogonsRow) As Boolean
@@ -438,7 +438,7 @@ Partial Friend Class FSPIDesktop
         Dim Found As Boolean
         Dim UserInformed As Boolean
         Try
-            RoutineId = cMELRADEX.MELRADEX_RoutinePush("FSPIDesktop.NodeToScheduler", -2)
+            RoutineId = cSPI.SPI_RoutinePush("FSPIDesktop.NodeToScheduler", -2)
 
             Found = False
             ' UserInformed is set by NodeToSchedulerWanted and decides the path taken if
@@ -455,7 +455,7 @@ Partial Friend Class FSPIDesktop
                     End If
                 Next
                 If Not Found Then
-                    cMELRADEX.MELRADEXMsgBox(String.Format(MELRADEX_Msg(3195), SchdulerName) & MELRADEX_Msg(3196))
+                    cSPI.SPIMsgBox(String.Format(SPI_Msg(3195), SchdulerName) & SPI_Msg(3196))
                     ' When the named computer has no scheduler row, the function returns False
                     ' with no row.
                     SchedulerRow = Nothing
@@ -469,7 +469,7 @@ Partial Friend Class FSPIDesktop
                     ' below.
                     If UserInformed Then
                         SchedulerRow = Nothing
-                        If cMELRADEX.MELRADEXMsgBox(String.Format(MELRADEX_Msg(3197), SchdulerName) & MELRADEX_Msg(3198), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+                        If cSPI.SPIMsgBox(String.Format(SPI_Msg(3197), SchdulerName) & SPI_Msg(3198), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                             NodeToScheduler = True
                         End If
                         Exit Try
@@ -482,18 +482,18 @@ Partial Friend Class FSPIDesktop
                 ' Only rows with an AgentGUID count as a logged-on scheduler.
                 If Not SR.AgentGUID = "" Then
                     'The selected Computer is running a scheduler
-                    If SchedulerRow Is Nothing OrElse SchedulerRow.Computer.ToLower = cMELRADEX.MELRADEX_GetComputerName.ToLower Then
+                    If SchedulerRow Is Nothing OrElse SchedulerRow.Computer.ToLower = cSPI.SPI_GetComputerName.ToLower Then
                         SchedulerRow = SR
                     End If
                 End If
             Next
             ' For the SPA product the result is True even when no scheduler row was found.
-            If cMELRADEX.MELRADEX_ProductId = MELRADEXCommonLib.MELRADEXCommon.ProductIds.SPA Then
+            If cSPI.SPI_ProductId = SPICommonLib.SPICommon.ProductIds.SPA Then
                 NodeToScheduler = True
                 Exit Try
             ElseIf SchedulerRow Is Nothing Then
                 ' With no logged-on scheduler, the user decides whether to continue without one.
-                If cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(3199) & MELRADEX_Msg(3198), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+                If cSPI.SPIMsgBox(SPI_Msg(3199) & SPI_Msg(3198), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     NodeToScheduler = True
                 End If
             Else
@@ -503,7 +503,7 @@ Partial Friend Class FSPIDesktop
         Catch ex As Exception
             AssertDebugNotify(ex)
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(RoutineId)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
 
     End Function
@@ -521,7 +521,7 @@ Partial Friend Class FSPIDesktop
         Dim UpdateException As System.Data.DBConcurrencyException
 
         Try
-            iRoutine = cMELRADEX.MELRADEX_RoutinePush("FSPIDesktop.AnySchedulerIsActive", -2)
+            iRoutine = cSPI.SPI_RoutinePush("FSPIDesktop.AnySchedulerIsActive", -2)
             ' Retries are bounded by a 7-second window on UTC time. Each wait is 500 ms per
             ' pending row, so several pending rows lengthen a pass.
             TimeOut = Date.UtcNow.AddSeconds(7)
@@ -551,11 +551,11 @@ Partial Friend Class FSPIDesktop
                             Else
                                 If Date.UtcNow < TimeOut Then
                                     ReloadScheds = True ' Wait for the internal scheduler to fail or connect
-                                    cMELRADEX.MELRADEX_Sleep(500)
+                                    cSPI.SPI_Sleep(500)
                                 Else
                                     ' After the window ends nothing sets ReloadScheds, so the loop
                                     ' ends. This message can appear once per row in that state.
-                                    cMELRADEX.MELRADEXMsgBox("The scheduler service on " & row.Computer & " is running, but the Scheduler failed to initialize. " & _
+                                    cSPI.SPIMsgBox("The scheduler service on " & row.Computer & " is running, but the Scheduler failed to initialize. " & _
                                     "Please check the Windows Event Log for details. ")
                                 End If
                             End If
@@ -566,7 +566,7 @@ Partial Friend Class FSPIDesktop
                             ' over without any message.
                             If Date.UtcNow < TimeOut Then
                                 ReloadScheds = True ' Wait for the internal scheduler to fail or connect
-                                cMELRADEX.MELRADEX_Sleep(500)
+                                cSPI.SPI_Sleep(500)
                             End If
 
                         Case Else 'ServiceControllerStatus.StopPending, ServiceControllerStatus.Stopped or error
@@ -581,7 +581,7 @@ Partial Friend Class FSPIDesktop
                                 Catch UpdateException
                                     ' On a concurrency conflict the row's local change is reverted
                                     ' and the check goes on with the next row.
-                                    MELRADEX_AssertErrAttach(UpdateException)
+                                    SPI_AssertErrAttach(UpdateException)
                                     row.RejectChanges()
                                 Catch
                                     ' Any other failure propagates to the outer Catch and ends the
@@ -607,7 +607,7 @@ Partial Friend Class FSPIDesktop
         Catch ex As Exception
             AssertDebugNotify(ex)
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(iRoutine)
+            cSPI.SPI_RoutinePop(iRoutine)
         End Try
     End Function
 End Class

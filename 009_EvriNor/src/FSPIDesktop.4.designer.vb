@@ -147,7 +147,7 @@ Partial Class FSPIDesktop
         '
         'SqlSelectCommand16
         '
-        Me.SqlSelectCommand16.CommandText = "SELECT     MELRADEX_Control.*" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "FROM         MELRADEX_Control"
+        Me.SqlSelectCommand16.CommandText = "SELECT     SPI_Control.*" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "FROM         SPI_Control"
         Me.SqlSelectCommand16.Connection = Me.SqlConnection
         '
         'SqlInsertCommand16
@@ -164,7 +164,7 @@ Partial Class FSPIDesktop
         '
         'SqlDeleteCommand16
         '
-        Me.SqlDeleteCommand16.CommandText = "DELETE FROM MELRADEX_Control" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "WHERE     (ItemName = @Original_ItemName)"
+        Me.SqlDeleteCommand16.CommandText = "DELETE FROM SPI_Control" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "WHERE     (ItemName = @Original_ItemName)"
         Me.SqlDeleteCommand16.Connection = Me.SqlConnection
         Me.SqlDeleteCommand16.Parameters.AddRange(New System.Data.SqlClient.SqlParameter() {New System.Data.SqlClient.SqlParameter("@Original_ItemName", System.Data.SqlDbType.NVarChar, 254, System.Data.ParameterDirection.Input, False, CType(0, Byte), CType(0, Byte), "ItemName", System.Data.DataRowVersion.Original, Nothing)})
         '
@@ -173,7 +173,7 @@ Partial Class FSPIDesktop
         Me.FdaSQLSPI_Control.DeleteCommand = Me.SqlDeleteCommand16
         Me.FdaSQLSPI_Control.InsertCommand = Me.SqlInsertCommand16
         Me.FdaSQLSPI_Control.SelectCommand = Me.SqlSelectCommand16
-        Me.FdaSQLSPI_Control.TableMappings.AddRange(New System.Data.Common.DataTableMapping() {New System.Data.Common.DataTableMapping("Table", "MELRADEX_Control", New System.Data.Common.DataColumnMapping() {New System.Data.Common.DataColumnMapping("CurrencyValue", "CurrencyValue"), New System.Data.Common.DataColumnMapping("DateValue", "DateValue"), New System.Data.Common.DataColumnMapping("FloatValue", "FloatValue"), New System.Data.Common.DataColumnMapping("IntegerValue", "IntegerValue"), New System.Data.Common.DataColumnMapping("ItemDescription", "ItemDescription"), New System.Data.Common.DataColumnMapping("ItemName", "ItemName"), New System.Data.Common.DataColumnMapping("LastAltered", "LastAltered"), New System.Data.Common.DataColumnMapping("LastUser", "LastUser"), New System.Data.Common.DataColumnMapping("StringValue", "StringValue")})})
+        Me.FdaSQLSPI_Control.TableMappings.AddRange(New System.Data.Common.DataTableMapping() {New System.Data.Common.DataTableMapping("Table", "SPI_Control", New System.Data.Common.DataColumnMapping() {New System.Data.Common.DataColumnMapping("CurrencyValue", "CurrencyValue"), New System.Data.Common.DataColumnMapping("DateValue", "DateValue"), New System.Data.Common.DataColumnMapping("FloatValue", "FloatValue"), New System.Data.Common.DataColumnMapping("IntegerValue", "IntegerValue"), New System.Data.Common.DataColumnMapping("ItemDescription", "ItemDescription"), New System.Data.Common.DataColumnMapping("ItemName", "ItemName"), New System.Data.Common.DataColumnMapping("LastAltered", "LastAltered"), New System.Data.Common.DataColumnMapping("LastUser", "LastUser"), New System.Data.Common.DataColumnMapping("StringValue", "StringValue")})})
         Me.FdaSQLSPI_Control.UpdateCommand = Me.SqlUpdateCommand16
         '
         'FdaSQLPriorityDefinitions

@@ -23,7 +23,7 @@ Friend Class FSPISplash
     Dim FnRet As Integer
     Dim splashFile As String
     Try
-      FnRet = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".FSPISplash_Load", -2) 'Puts the RoutineID on the stack
+      FnRet = cSPI.SPI_RoutinePush(ModuleName & ".FSPISplash_Load", -2) 'Puts the RoutineID on the stack
       Me.Icon = CType(MSPIDesktop.ResourceMgr.GetObject("EvriNorIcon"), System.Drawing.Icon)
 
       ' Row 0 must exist; an empty OEMInfo table throws, and the version and status lines are then
@@ -35,7 +35,7 @@ Friend Class FSPISplash
         Me.BackgroundImage = New Bitmap(AppPath & splashFile)
       End If
 
-      Version.Text = "Version " & MELRADEX_ProductVersion()
+      Version.Text = "Version " & SPI_ProductVersion()
 
       ' Changed default status to "" for locales other than en-US
       LoadStatus.Text = ""
@@ -46,7 +46,7 @@ Friend Class FSPISplash
     End Try
 
     ' Runs outside the Try so the routine is popped even after an error.
-    cMELRADEX.MELRADEX_RoutinePop(FnRet)
+    cSPI.SPI_RoutinePop(FnRet)
   End Sub
 
   Private Sub FSPISplash_Closed(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Closed

@@ -43,9 +43,9 @@ Friend Class FSyncWizard
         ' Setting False only stores the flag and keeps the current label.
         If PropClass.PropType <> SyncAsyncMsgs.PropertyPageTypes.OpenSchedule And _
         PropClass.PropType <> SyncAsyncMsgs.PropertyPageTypes.Sync Then
-          cmdNext.Text = MELRADEX_Msg(MELRADEXMsgAPI.giMELRADEX_MSG_WIZ_FINISH)
+          cmdNext.Text = SPI_Msg(SPIMsgAPI.giSPI_MSG_WIZ_FINISH)
         Else
-          cmdNext.Text = MELRADEX_Msg(MELRADEXMsgAPI.giMELRADEX_MSG_WIZ_RUN)
+          cmdNext.Text = SPI_Msg(SPIMsgAPI.giSPI_MSG_WIZ_RUN)
         End If
       End If
     End Set
@@ -64,7 +64,7 @@ Friend Class FSyncWizard
   Private Sub cmdCancel_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdCancel.Click
     Try
       Dim lErrNum As Integer
-      lErrNum = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("FSyncWizard.cmdCancel_Click", -2)
+      lErrNum = SPIMsgManager.cSPI.SPI_RoutinePush("FSyncWizard.cmdCancel_Click", -2)
       ' Close below raises Closed, which rolls back and rejects changes again, so on Cancel this
       ' runs twice.
       MSPIDesktop.cAdoNet.RollbackTransaction(True)
@@ -73,7 +73,7 @@ Friend Class FSyncWizard
       ' Set before Close so code reacting to the close already sees the cancel.
       UserCancel = True
       Me.Close()
-      MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(lErrNum)
+      SPIMsgManager.cSPI.SPI_RoutinePop(lErrNum)
     Catch ex As System.Exception
       MSPIDesktop.AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
     End Try
@@ -92,7 +92,7 @@ Friend Class FSyncWizard
   Private Sub FSyncWizard_Closed(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Closed
     Dim lErrNum As Integer
     Try
-      lErrNum = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("FSyncWizard.FSyncWizard_Closed", -2)
+      lErrNum = SPIMsgManager.cSPI.SPI_RoutinePush("FSyncWizard.FSyncWizard_Closed", -2)
       ' Runs on every close path, so unsaved changes are discarded even without the Cancel button.
       MSPIDesktop.cAdoNet.RollbackTransaction(True)
       'the RejectChanges() command reverts the contents of the xml file to it's previous state
@@ -121,19 +121,19 @@ Friend Class FSyncWizard
       MSPIDesktop.AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
     End Try
     ' The pop sits outside the Try so it runs even when the cleanup above throws.
-    MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(lErrNum)
+    SPIMsgManager.cSPI.SPI_RoutinePop(lErrNum)
   End Sub
 #End Region
 #Region "Class Specific Routines"
   Public Sub Initialize(ByRef CallingClass As _StdPropClass, ByRef ParentClass As SyncProperties)
     Try
       Dim lErrNum As Integer
-      lErrNum = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("FSyncWizard.Initialize", -2)
+      lErrNum = SPIMsgManager.cSPI.SPI_RoutinePush("FSyncWizard.Initialize", -2)
 
       PropClass = CallingClass
       PropParent = ParentClass
 
-      MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(lErrNum)
+      SPIMsgManager.cSPI.SPI_RoutinePop(lErrNum)
     Catch ex As System.Exception
       MSPIDesktop.AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
     End Try
@@ -142,7 +142,7 @@ Friend Class FSyncWizard
   Private Sub FSyncWizard_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
     Try
       Dim lErrNum As Integer
-      lErrNum = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("FSyncWizard.FSyncWizard_Load", -2)
+      lErrNum = SPIMsgManager.cSPI.SPI_RoutinePush("FSyncWizard.FSyncWizard_Load", -2)
 
       Me.Icon = MSPIDesktop.fDesktop.Icon
 
@@ -153,7 +153,7 @@ Friend Class FSyncWizard
         Me.framePropContainer.ContentAreaAppearance.BackGradientStyle = Infragistics.Win.GradientStyle.None
         Me.framePropContainer.ContentAreaAppearance.BackColor = Me.BackColor
       End If
-      MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(lErrNum)
+      SPIMsgManager.cSPI.SPI_RoutinePop(lErrNum)
     Catch ex As System.Exception
       MSPIDesktop.AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
     End Try

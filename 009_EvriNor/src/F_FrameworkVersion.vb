@@ -8,14 +8,14 @@ Friend Class F_FrameworkVersion
     Private Sub F_FrameworkVersion_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Texts 1 and 2 are joined with no separator, then a blank line, then texts 3, 4 and 5
         ' each on its own line.
-        txtFrameworkMessage.Text = MELRADEXMsgManager.MELRADEX_Msg(MELRADEXMsgManager.eMELRADEXMsgs.MsgFrameworkVersionText1) & _
-                                   MELRADEXMsgManager.MELRADEX_Msg(MELRADEXMsgManager.eMELRADEXMsgs.MsgFrameworkVersionText2) & _
+        txtFrameworkMessage.Text = SPIMsgManager.SPI_Msg(SPIMsgManager.eSPIMsgs.MsgFrameworkVersionText1) & _
+                                   SPIMsgManager.SPI_Msg(SPIMsgManager.eSPIMsgs.MsgFrameworkVersionText2) & _
                                    ControlChars.NewLine & ControlChars.NewLine & _
-                                   MELRADEXMsgManager.MELRADEX_Msg(MELRADEXMsgManager.eMELRADEXMsgs.MsgFrameworkVersionText3) & _
+                                   SPIMsgManager.SPI_Msg(SPIMsgManager.eSPIMsgs.MsgFrameworkVersionText3) & _
                                    ControlChars.NewLine & _
-                                   MELRADEXMsgManager.MELRADEX_Msg(MELRADEXMsgManager.eMELRADEXMsgs.MsgFrameworkVersionText4) & _
+                                   SPIMsgManager.SPI_Msg(SPIMsgManager.eSPIMsgs.MsgFrameworkVersionText4) & _
                                    ControlChars.NewLine & _
-                                   MELRADEXMsgManager.MELRADEX_Msg(MELRADEXMsgManager.eMELRADEXMsgs.MsgFrameworkVersionText5)
+                                   SPIMsgManager.SPI_Msg(SPIMsgManager.eSPIMsgs.MsgFrameworkVersionText5)
     End Sub
 
     ''' <summary>

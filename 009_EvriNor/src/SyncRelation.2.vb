@@ -12,14 +12,14 @@ Imports Infragistics.Win.UltraWinEditors
 Imports Infragistics.Win.UltraWinStatusBar
 Imports Infragistics
 
-Imports MELRADEXCommonLib
-Imports MELRADEXCommonLib.MELRADEXCommon
+Imports SPICommonLib
+Imports SPICommonLib.SPICommon
 Imports SPIDBLib
-Imports SPIDBLib.MELRADEXAdoNet
-Imports MELRADEXAgentSetLib
-Imports MELRADEXAgentSetLib.MELRADEXAgent
+Imports SPIDBLib.SPIAdoNet
+Imports SPIAgentSetLib
+Imports SPIAgentSetLib.SPIAgent
 Imports ObteLix
-Imports ObteLix.MELRADEXUtils
+Imports ObteLix.SPIUtils
 Imports SyncDBLib
 Imports SyncOptionsLib
 Imports SyncOptionsLib.SyncOptions
@@ -98,7 +98,7 @@ Partial Friend Class SyncRelation
                 ' counts as changed.
                 If Not StdPropClass_ValidProperties(hWnd, True) Then Exit Try
                 If .RowState = DataRowState.Modified Then
-                    VerifyRowChanged(cMELRADEX, cSyncDBAccess.Tables.RelationRoots, RelationRow)
+                    VerifyRowChanged(cSPI, cSyncDBAccess.Tables.RelationRoots, RelationRow)
                 End If
                 ' The row counts as changed if it is still Added, Deleted or Modified after
                 ' VerifyRowChanged.
@@ -140,7 +140,7 @@ Partial Friend Class SyncRelation
         If pSkipEvents Then Exit Function
 
         Try
-            SaveSource = cMELRADEX.MELRADEX_RoutinePush("SyncRelation.ValidProperties")
+            SaveSource = cSPI.SPI_RoutinePush("SyncRelation.ValidProperties")
             pSkipEvents = True
 
             ' The desktop name box is checked on a full validation (hWnd zero) or when that box is
@@ -148,7 +148,7 @@ Partial Friend Class SyncRelation
             If Not m_AsWizard AndAlso (hWnd = IntPtr.Zero Or hWnd = fDesktop.txtObjectName.Handle) Then
                 If Len(Trim(fDesktop.txtObjectName.Text)) = 0 Then
                     If Not Quiet Then
-                        cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(1251), MsgBoxStyle.OkOnly)
+                        cSPI.SPIMsgBox(SPI_Msg(1251), MsgBoxStyle.OkOnly)
                         fDesktop.txtObjectName.Focus()
                     End If
                     Exit Try
@@ -189,7 +189,7 @@ Partial Friend Class SyncRelation
             ' This is reset in Finally so an exception cannot leave MonitorFormChange and
             ' ValidProperties permanently suppressed.
             pSkipEvents = False
-            cMELRADEX.MELRADEX_RoutinePop(SaveSource)
+            cSPI.SPI_RoutinePop(SaveSource)
         End Try
     End Function
     ''' <summary>
@@ -203,7 +203,7 @@ Partial Friend Class SyncRelation
             .RelationDesc = Trim(mtxtDescription.Text)
             If hWnd = IntPtr.Zero AndAlso Len(.RelationName) = 0 Then
                 If Not Quiet Then
-                    cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(1251), MsgBoxStyle.OkOnly)
+                    cSPI.SPIMsgBox(SPI_Msg(1251), MsgBoxStyle.OkOnly)
                     txtName.Focus()
                 End If
                 RowErr = True
@@ -240,7 +240,7 @@ Partial Friend Class SyncRelation
                         ' Only a No answer blocks.
                         If Not IsRestoreRel AndAlso _
                             Not (Quiet Or RowErr) Then
-                            MsgResult = cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(1252, OverlapString), MsgBoxStyle.YesNo)
+                            MsgResult = cSPI.SPIMsgBox(SPI_Msg(1252, OverlapString), MsgBoxStyle.YesNo)
                             If MsgResult = MsgBoxResult.No Then
                                 listPaths.Focus()
                                 RowErr = True
@@ -252,19 +252,19 @@ Partial Friend Class SyncRelation
                 ' message.
                 If listSourcePath.Items.Count = 0 And Not RowErr Then
                     If Not Quiet Then
-                        If cMELRADEX.MELRADEX_ProductId <> MELRADEXCommon.ProductIds.DataProtector Then
-                            cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(2715), MsgBoxStyle.OkOnly)
+                        If cSPI.SPI_ProductId <> SPICommon.ProductIds.DataProtector Then
+                            cSPI.SPIMsgBox(SPI_Msg(2715), MsgBoxStyle.OkOnly)
                         Else
-                            cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(4087), MsgBoxStyle.OkOnly)
+                            cSPI.SPIMsgBox(SPI_Msg(4087), MsgBoxStyle.OkOnly)
                         End If
                     End If
                     RowErr = True
                 ElseIf listSourcePath.Items.Count > 1 And Not RowErr Then
                     If Not Quiet Then
-                        If cMELRADEX.MELRADEX_ProductId <> MELRADEXCommon.ProductIds.DataProtector Then
-                            cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(2716), MsgBoxStyle.OkOnly)
+                        If cSPI.SPI_ProductId <> SPICommon.ProductIds.DataProtector Then
+                            cSPI.SPIMsgBox(SPI_Msg(2716), MsgBoxStyle.OkOnly)
                         Else
-                            cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(4088), MsgBoxStyle.OkOnly)
+                            cSPI.SPIMsgBox(SPI_Msg(4088), MsgBoxStyle.OkOnly)
                         End If
                     End If
                     RowErr = True
@@ -279,7 +279,7 @@ Partial Friend Class SyncRelation
         If RestSourceRootRow Is Nothing Then
             If listSourcePath.Items.Count > 0 Then
                 RestSourceRootRow = CType(listSourcePath.Items(0).Tag, DBTables.RootPathsRow)
-                If cMELRADEX.MELRADEX_ProductId <> MELRADEXCommon.ProductIds.DataProtector Then
+                If cSPI.SPI_ProductId <> SPICommon.ProductIds.DataProtector Then
                     RestSourceRootRow.Flags = RestSourceRootRow.Flags Or SyncOptionsLib.SyncOptions.RootFlags.ArchivePath
                 End If
                 RestSourcePathId = RestSourceRootRow.RootNumber
@@ -312,7 +312,7 @@ Partial Friend Class SyncRelation
                         End If
                         If Not IsRestoreRel AndAlso _
                             Not Quiet AndAlso Not RowErr Then
-                            MsgResult = cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(1252, OverlapString), MsgBoxStyle.YesNo)
+                            MsgResult = cSPI.SPIMsgBox(SPI_Msg(1252, OverlapString), MsgBoxStyle.YesNo)
                             If MsgResult = MsgBoxResult.No Then
                                 listPaths.Focus()
                                 RowErr = True
@@ -333,7 +333,7 @@ Partial Friend Class SyncRelation
                     ' This is a warning only. It does not set RowErr.
                     If cSyncLicense.StandAloneArchiveSync AndAlso _
                             Not m_HasArchivePaths AndAlso Not Quiet Then
-                        cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(2974) & vbCrLf & MELRADEX_Msg(2975))
+                        cSPI.SPIMsgBox(SPI_Msg(2974) & vbCrLf & SPI_Msg(2975))
                     End If
                 End If
                 If Not RowErr Then
@@ -346,7 +346,7 @@ Partial Friend Class SyncRelation
                     Next
                     If GoodPathCount = 0 Then
                         If Not Quiet Then
-                            cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(1253), MsgBoxStyle.OkOnly)
+                            cSPI.SPIMsgBox(SPI_Msg(1253), MsgBoxStyle.OkOnly)
                         End If
                         RowErr = True
                     End If
@@ -365,7 +365,7 @@ Partial Friend Class SyncRelation
     ''' with roots of other relations that keep history.
     ''' </summary>
     Private Function OverlappingRoots() As String
-        Dim Agent1, Agent2 As MELRADEXAgentItem
+        Dim Agent1, Agent2 As SPIAgentItem
         Dim PathIdx1, PathIdx2, ProcessCmd As Integer
         Dim Path1, Path2, QueryString As String
         Dim RootList As String = ""
@@ -374,12 +374,12 @@ Partial Friend Class SyncRelation
         Dim CheckRelationId As Integer
         Dim Source As Integer
         Dim CheckArchives As Boolean
-        Dim PartsPath1 As MELRADEXPathParts = Nothing
-        Dim PartsPath2 As MELRADEXPathParts = Nothing
+        Dim PartsPath1 As SPIPathParts = Nothing
+        Dim PartsPath2 As SPIPathParts = Nothing
         Dim Result As String = ""
 
         Try
-            Source = cMELRADEX.MELRADEX_RoutinePush("SyncRelation.OverlappingRoots")
+            Source = cSPI.SPI_RoutinePush("SyncRelation.OverlappingRoots")
             Agent1 = Nothing
             Agent2 = Nothing
 
@@ -391,30 +391,30 @@ Partial Friend Class SyncRelation
                     ' backslash, so matching ignores case and respects folder boundaries. For
                     ' example "C:\DATA2\" Like "C:\DATA\*" is False, while "C:\DATA\SUB\" Like
                     ' "C:\DATA\*" is True.
-                    Agent1.MELRADEXAgent_ParsePath(Path1, PartsPath1, False, True, RootPathsRows(PathIdx1).AgentId = 0)
-                    Path1 = cMELRADEX.MELRADEX_BackslashAtEnd(UCase(PartsPath1.Path), "\")
+                    Agent1.SPIAgent_ParsePath(Path1, PartsPath1, False, True, RootPathsRows(PathIdx1).AgentId = 0)
+                    Path1 = cSPI.SPI_BackslashAtEnd(UCase(PartsPath1.Path), "\")
                     ' Starting at PathIdx1 + 1 tests each pair once and never compares a root with
                     ' itself.
                     For PathIdx2 = PathIdx1 + 1 To RootPathsRows.Length - 1
                         If (RootPathsRows(PathIdx2).Flags And SyncOptionsLib.SyncOptions.RootFlags.Disabled) = 0 Then
                             Agent2 = AgentSet.LocalAgent
                             Path2 = RootPathsRows(PathIdx2).RootPath
-                            Agent2.MELRADEXAgent_ParsePath(Path2, PartsPath2, False, True, RootPathsRows(PathIdx2).AgentId = 0)
-                            Path2 = cMELRADEX.MELRADEX_BackslashAtEnd(UCase(PartsPath2.Path), "\")
+                            Agent2.SPIAgent_ParsePath(Path2, PartsPath2, False, True, RootPathsRows(PathIdx2).AgentId = 0)
+                            Path2 = cSPI.SPI_BackslashAtEnd(UCase(PartsPath2.Path), "\")
                             If Path1 Like Path2 & "*" OrElse _
                                     Path2 Like Path1 & "*" Then
                                 ' On different agents, matching paths count only when Path1 is a
                                 ' UNC or ftp path. Those name the same location from either agent.
                                 If RootPathsRows(PathIdx1).AgentId = RootPathsRows(PathIdx2).AgentId Then
-                                    Select Case cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(1254) & vbCrLf & vbCrLf & _
-                                        MELRADEX_Msg(1255) & MELRADEX_Msg(1177) & vbCrLf & vbCrLf & _
-                                        MELRADEX_Msg(1178), MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.Critical, _
-                                         MELRADEX_Msg(1256))
+                                    Select Case cSPI.SPIMsgBox(SPI_Msg(1254) & vbCrLf & vbCrLf & _
+                                        SPI_Msg(1255) & SPI_Msg(1177) & vbCrLf & vbCrLf & _
+                                        SPI_Msg(1178), MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.Critical, _
+                                         SPI_Msg(1256))
                                         Case MsgBoxResult.Yes
                                             'Allow user to ignore this problem on the desktop
                                         Case Else
                                             'Give error message on service
-                                            RootList &= MELRADEX_Msg(1257)
+                                            RootList &= SPI_Msg(1257)
                                     End Select
                                     ' Only the first overlapping pair is handled. The remaining
                                     ' pairs are not checked.
@@ -422,15 +422,15 @@ Partial Friend Class SyncRelation
                                 ElseIf Left(Path1, 2) = "\\" OrElse _
                                         StrComp(Left(Path1, 4), "ftp:", CompareMethod.Text) = 0 Then
                                     '2506-1: Check Destination Path with wrong Agent 
-                                    Select Case cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(1254) & vbCrLf & vbCrLf & _
-                                        MELRADEX_Msg(1255) & MELRADEX_Msg(1177) & vbCrLf & vbCrLf & _
-                                        MELRADEX_Msg(1178), MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.Critical, _
-                                         MELRADEX_Msg(1256))
+                                    Select Case cSPI.SPIMsgBox(SPI_Msg(1254) & vbCrLf & vbCrLf & _
+                                        SPI_Msg(1255) & SPI_Msg(1177) & vbCrLf & vbCrLf & _
+                                        SPI_Msg(1178), MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.Critical, _
+                                         SPI_Msg(1256))
                                         Case MsgBoxResult.Yes
                                             'Allow user to ignore this problem on the desktop
                                         Case Else
                                             'Give error message on service
-                                            RootList &= MELRADEX_Msg(1257)
+                                            RootList &= SPI_Msg(1257)
                                     End Select
                                     GoTo CheckRules
                                 End If
@@ -479,10 +479,10 @@ CheckRules:
 
             cAdoNet.FillDataTable(QueryString, RootPathDataTable, CommandType.Text, 600, Nothing, Nothing, False, Nothing, 0, Nothing, Nothing, False)
             For Each dRow As DataRow In RootPathDataTable.Rows
-                Path1 = cMELRADEX.MELRADEX_BackslashAtEnd(UCase(CStr(dRow.Item("RootPath"))), "\")
+                Path1 = cSPI.SPI_BackslashAtEnd(UCase(CStr(dRow.Item("RootPath"))), "\")
                 Agent1 = AgentSet.LocalAgent
-                Agent1.MELRADEXAgent_ParsePath(Path1, PartsPath1, False, True, CInt(dRow.Item("AgentId")) = 0)
-                Path1 = cMELRADEX.MELRADEX_BackslashAtEnd(UCase(PartsPath1.Path), "\")
+                Agent1.SPIAgent_ParsePath(Path1, PartsPath1, False, True, CInt(dRow.Item("AgentId")) = 0)
+                Path1 = cSPI.SPI_BackslashAtEnd(UCase(PartsPath1.Path), "\")
 
                 For Each RootRow In RootPathsRows
                     If (RootRow.Flags And SyncOptionsLib.SyncOptions.RootFlags.Disabled) = 0 Then
@@ -497,10 +497,10 @@ CheckRules:
                         ' rows are skipped, so each name appears once.
                         If Not CInt(dRow.Item("RelationId")) = CheckRelationId AndAlso _
                                 Not CInt(dRow.Item("RelationId")) = RelationRow.RelationId Then
-                            Path2 = cMELRADEX.MELRADEX_BackslashAtEnd(UCase(RootRow.RootPath), "\")
+                            Path2 = cSPI.SPI_BackslashAtEnd(UCase(RootRow.RootPath), "\")
                             Agent2 = AgentSet.LocalAgent
-                            Agent2.MELRADEXAgent_ParsePath(Path2, PartsPath2, False, True, RootRow.AgentId = 0)
-                            Path2 = cMELRADEX.MELRADEX_BackslashAtEnd(UCase(PartsPath2.Path), "\")
+                            Agent2.SPIAgent_ParsePath(Path2, PartsPath2, False, True, RootRow.AgentId = 0)
+                            Path2 = cSPI.SPI_BackslashAtEnd(UCase(PartsPath2.Path), "\")
                             If Path1 Like Path2 & "*" OrElse _
                                     Path2 Like Path1 & "*" Then
                                 If RootRow.AgentId = CInt(dRow.Item("AgentId")) Then
@@ -526,7 +526,7 @@ CheckRules:
         Catch Excpt As Exception
             AssertDebugNotify(Excpt)
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(Source)
+            cSPI.SPI_RoutinePop(Source)
         End Try
 
         Return Result
@@ -554,12 +554,12 @@ CheckRules:
                     If Len(OverlapString) > 0 Then
                         ' A result equal to message 1258 blocks without asking. Any other overlap
                         ' asks unless the relation is a restore or the run is quiet.
-                        If OverlapString = MELRADEX_Msg(1258) Then
+                        If OverlapString = SPI_Msg(1258) Then
                             listGenPaths.Focus()
                             RowErr = True
                         ElseIf Not IsRestoreRel AndAlso _
                                 Not Quiet Then
-                            MsgResult = cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(1259, OverlapString), MsgBoxStyle.YesNo)
+                            MsgResult = cSPI.SPIMsgBox(SPI_Msg(1259, OverlapString), MsgBoxStyle.YesNo)
                             If MsgResult = MsgBoxResult.No Then
                                 listGenPaths.Focus()
                                 RowErr = True
@@ -585,7 +585,7 @@ CheckRules:
 
                                 Case Else
                                     If Not Quiet Then
-                                        cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(3680) & MELRADEX_Msg(2976))
+                                        cSPI.SPIMsgBox(SPI_Msg(3680) & SPI_Msg(2976))
                                     End If
                                     listPaths.Focus()
                                     RowErr = True
@@ -604,7 +604,7 @@ CheckRules:
                     Next
                     If GoodPathCount = 0 Then
                         If Not Quiet Then
-                            cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(1253), MsgBoxStyle.OkOnly)
+                            cSPI.SPIMsgBox(SPI_Msg(1253), MsgBoxStyle.OkOnly)
                         End If
                         RowErr = True
                     End If

@@ -9,12 +9,12 @@ Imports SyncDBLib.SqlDBUtil
 Imports SyncOptionsLib.SyncOptions
 Imports SyncAsyncMsgsLib.FRealTimeMsgs
 Imports SyncAsyncMsgsLib.EventMsgs
-Imports MELRADEXCommonLib.MELRADEXStringLib
+Imports SPICommonLib.SPIStringLib
 Imports SyncObjSecurityLib.ObjectSecurity
 Imports SPIDBLib.SPIDBUtil
-Imports ObteLix.MELRADEXForm
-Imports MELRADEXLicenseLib.MelradexLicenseManagerUtil
-Imports MELRADEXLicenseLib
+Imports ObteLix.SPIForm
+Imports SPILicenseLib.MelradexLicenseManagerUtil
+Imports SPILicenseLib
 Imports ObteLix
 
 Partial Friend Class SyncSchedule
@@ -174,7 +174,7 @@ Partial Friend Class SyncSchedule
 			
 			If m_AsWizard Then
 				With frmWizard
-					.framePropContainer.Text = MELRADEXMsgManager.MELRADEX_Msg(2945)
+					.framePropContainer.Text = SPIMsgManager.SPI_Msg(2945)
 					If (NewSchedRec.SchedByWeekday) Then
 						' Focus goes to whichever list is active. When neither flag is set, it
 						' falls to the week list.
@@ -259,7 +259,7 @@ Partial Friend Class SyncSchedule
 			
 			If m_AsWizard Then
 				With frmWizard
-					.framePropContainer.Text = MELRADEXMsgManager.MELRADEX_Msg(2946)
+					.framePropContainer.Text = SPIMsgManager.SPI_Msg(2946)
 					.cmdNext.Enabled = True
 					.Finish = False
 				End With
@@ -338,7 +338,7 @@ Partial Friend Class SyncSchedule
 			
 			If m_AsWizard Then
 				With frmWizard
-					.framePropContainer.Text = MELRADEXMsgManager.MELRADEX_Msg(2947)
+					.framePropContainer.Text = SPIMsgManager.SPI_Msg(2947)
 					.cmdNext.Enabled = True
 					.Finish = False
 				End With

@@ -2,8 +2,8 @@
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports Rebex
-Imports MELRADEXAgentSetLib
-Imports MELRADEXCommonLib
+Imports SPIAgentSetLib
+Imports SPICommonLib
 Imports SyncAsyncMsgsLib
 Imports SyncCommonLib
 
@@ -71,14 +71,14 @@ Partial Public Class FileTask
 		Dim lErr As Integer
 
 		Dim lResult As Boolean
-		Dim leRecType As MELRADEXCommon.EventCategory
-		Dim leCategory As MELRADEXCommon.EventCategory
+		Dim leRecType As SPICommon.EventCategory
+		Dim leCategory As SPICommon.EventCategory
 		Dim ex As Exception
 
 		lResult = False
 		Try
 
-			lErr = cMELRADEX.MELRADEX_RoutinePush("FileTask.CloseFile " & AgentSet.Agents(m_CurActionPath.AgentIdx).DisplayName(True) & m_TaskRequest.ActionPaths(m_CurActionPath.IdxPath, True), -2)
+			lErr = cSPI.SPI_RoutinePush("FileTask.CloseFile " & AgentSet.Agents(m_CurActionPath.AgentIdx).DisplayName(True) & m_TaskRequest.ActionPaths(m_CurActionPath.IdxPath, True), -2)
 
 			If 0 = FileSetIdx Then
 				'Default to internal thread-worker global
@@ -107,30 +107,30 @@ Partial Public Class FileTask
 				End If
 
 			Else
-				If Not m_AgentSet.Agents(m_CurActionPath.AgentIdx).MELRADEXAgent_CloseFile(
+				If Not m_AgentSet.Agents(m_CurActionPath.AgentIdx).SPIAgent_CloseFile(
 						m_CurActionPath.IdxPath, Delete, DropFileIO, BlocksRead, BytesRead, BlocksWritten,
 						BytesWritten, DeltaBlocks, DataBlocks, DeltaReSyncs, DeltaBytes, DataBytes, BytesFromLocal,
 						FileSetIdx, CloseSuccess, leRecType) Then
 
-					If cMELRADEX.MELRADEXErr_LastException IsNot Nothing Then
-						leCategory = MELRADEXCommon.EventCategory.OpenFileAccess
+					If cSPI.SPIErr_LastException IsNot Nothing Then
+						leCategory = SPICommon.EventCategory.OpenFileAccess
 						' A record type of 0 falls back to OpenFileAccess.
 						If 0 <> leRecType Then
 							leCategory = leRecType
 						End If
 
-						If cMELRADEX.MELRADEXErr_Number = 5 Then
-							cMELRADEX.MELRADEXErr_Description &= " The file may in use by another process or you may lack permissions to access the file. "
+						If cSPI.SPIErr_Number = 5 Then
+							cSPI.SPIErr_Description &= " The file may in use by another process or you may lack permissions to access the file. "
 						End If
 
-						CreatePathEvent(m_CurActionPath, MELRADEXCommon.EventSeverity.Error, leCategory, "", cMELRADEX.MELRADEXErr_LastException)
+						CreatePathEvent(m_CurActionPath, SPICommon.EventSeverity.Error, leCategory, "", cSPI.SPIErr_LastException)
 					Else
-						If cMELRADEX.MELRADEXErr_Number = 5 Then
-							cMELRADEX.MELRADEXErr_Description &= " The file may in use by another process or you may lack permissions to access the file. "
+						If cSPI.SPIErr_Number = 5 Then
+							cSPI.SPIErr_Description &= " The file may in use by another process or you may lack permissions to access the file. "
 						End If
 
 
-						CreatePathEvent(m_CurActionPath, MELRADEXCommon.EventSeverity.Failure, leRecType, String.Format(MELRADEX_Msg(4322), Me.FullPath(m_CurActionPath, False)), Nothing)
+						CreatePathEvent(m_CurActionPath, SPICommon.EventSeverity.Failure, leRecType, String.Format(SPI_Msg(4322), Me.FullPath(m_CurActionPath, False)), Nothing)
 					End If
 
 					' Leaves the result False after the event is logged.
@@ -142,9 +142,9 @@ Partial Public Class FileTask
 			lResult = True
 
 		Catch ex
-			CreatePathEvent(m_CurActionPath, MELRADEXCommon.EventSeverity.Failure, MELRADEXCommon.EventCategory.OpenFileAccess, "", ex)
+			CreatePathEvent(m_CurActionPath, SPICommon.EventSeverity.Failure, SPICommon.EventCategory.OpenFileAccess, "", ex)
 		Finally
-			cMELRADEX.MELRADEX_RoutinePop(lErr)
+			cSPI.SPI_RoutinePop(lErr)
 		End Try
 
 		Return lResult
@@ -162,7 +162,7 @@ Partial Public Class FileTask
 		Dim lResult As Boolean = False
 
 		Try
-			lErr = cMELRADEX.MELRADEX_RoutinePush("FileTask.ReadFileData", -2)
+			lErr = cSPI.SPI_RoutinePush("FileTask.ReadFileData", -2)
 
 			' A FileSetIdx of 0 always means the worker's m_FileSetIdx, so set 0 cannot be
 			' requested explicitly.
@@ -178,7 +178,7 @@ Partial Public Class FileTask
 
 			If m_CurActionPath.IsFTP Then
 				If m_ftpIOStreams.Length = 0 OrElse m_ftpIOStreams(m_CurActionPath.IdxPath) Is Nothing Then
-					CreatePathEvent(m_CurActionPath, MELRADEXCommon.EventSeverity.Error, MELRADEXCommon.EventCategory.FtpConnection, String.Format(MELRADEX_Msg(4323), m_CurActionPath.FtpProperties.HostName), Nothing)
+					CreatePathEvent(m_CurActionPath, SPICommon.EventSeverity.Error, SPICommon.EventCategory.FtpConnection, String.Format(SPI_Msg(4323), m_CurActionPath.FtpProperties.HostName), Nothing)
 					Exit Try
 				Else
 					If Buffer = IntPtr.Zero Then
@@ -242,17 +242,17 @@ Partial Public Class FileTask
 						If Buffer <> IntPtr.Zero Then
 							' Buffer is ByRef and may be freed and replaced here, so the caller
 							' must keep using the returned pointer.
-							cMELRADEX.MELRADEX_MemoryFree(Buffer)
-							Buffer = cMELRADEX.MELRADEX_MemoryAllocate(m_AgentSet.Agents(m_CurActionPath.AgentIdx).ReqBlk_BufferLen)
+							cSPI.SPI_MemoryFree(Buffer)
+							Buffer = cSPI.SPI_MemoryAllocate(m_AgentSet.Agents(m_CurActionPath.AgentIdx).ReqBlk_BufferLen)
 						Else
-							Buffer = cMELRADEX.MELRADEX_MemoryAllocate(m_AgentSet.Agents(m_CurActionPath.AgentIdx).ReqBlk_BufferLen)
+							Buffer = cSPI.SPI_MemoryAllocate(m_AgentSet.Agents(m_CurActionPath.AgentIdx).ReqBlk_BufferLen)
 						End If
 					End If
 
 					' BufferSize now records the length just copied, which can be less than the
 					' allocation.
 					BufferSize = m_AgentSet.Agents(m_CurActionPath.AgentIdx).ReqBlk_BufferLen
-					cMELRADEX.cMELRADEXLog.InsertMsg("Disk I/O: New BufferSize = " & BufferSize, True, True)
+					cSPI.cSPILog.InsertMsg("Disk I/O: New BufferSize = " & BufferSize, True, True)
 
 					CopyMemory(Buffer, m_AgentSet.Agents(m_CurActionPath.AgentIdx).ReqBlk_ptrBuffer, m_AgentSet.Agents(m_CurActionPath.AgentIdx).ReqBlk_BufferLen)
 				End If
@@ -284,9 +284,9 @@ Partial Public Class FileTask
 			CurFilePosition += DataBytes    ' Starting location for next write.
 
 		Catch ex As Exception
-			CreatePathEvent(m_CurActionPath, MELRADEXCommon.EventSeverity.Failure, MELRADEXCommon.EventCategory.OpenFileAccess, "", ex)
+			CreatePathEvent(m_CurActionPath, SPICommon.EventSeverity.Failure, SPICommon.EventCategory.OpenFileAccess, "", ex)
 		Finally
-			cMELRADEX.MELRADEX_RoutinePop(lErr)
+			cSPI.SPI_RoutinePop(lErr)
 		End Try
 
 		Return lResult
@@ -302,7 +302,7 @@ Partial Public Class FileTask
 		Dim ex As Exception
 
 		Try
-			lErr = cMELRADEX.MELRADEX_RoutinePush("FileTask.CalculateFileCRC", -2)
+			lErr = cSPI.SPI_RoutinePush("FileTask.CalculateFileCRC", -2)
 
 			If 0 = FilesetIdx Then
 				'Default to internal thread-worker global
@@ -315,7 +315,7 @@ Partial Public Class FileTask
 			Else
 
 				'Recalc the file at the end of the copy. 
-				CRCValue = m_AgentSet.Agents(m_CurActionPath.AgentIdx).MELRADEXAgent_RecomputeCRC(m_CurActionPath.IdxPath, lReturnValue, FilesetIdx)
+				CRCValue = m_AgentSet.Agents(m_CurActionPath.AgentIdx).SPIAgent_RecomputeCRC(m_CurActionPath.IdxPath, lReturnValue, FilesetIdx)
 
 				Select Case lReturnValue
 					' Return codes 0 and 38 both count as success; any other code logs a failure
@@ -324,17 +324,17 @@ Partial Public Class FileTask
 						lResult = True
 					Case Else
 						'Attach the grief from the agent.
-						cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, lReturnValue, False)
-						CreatePathEvent(m_CurActionPath, MELRADEXCommon.EventSeverity.Failure, MELRADEXCommon.EventCategory.OpenFileAccess, "", cMELRADEX.MELRADEXErr_LastException)
+						cSPI.SPI_ErrAttach(0, "", True, False, lReturnValue, False)
+						CreatePathEvent(m_CurActionPath, SPICommon.EventSeverity.Failure, SPICommon.EventCategory.OpenFileAccess, "", cSPI.SPIErr_LastException)
 						CRCValue = -1
 				End Select
 			End If
 
 		Catch ex
 			CRCValue = -1
-			CreatePathEvent(m_CurActionPath, MELRADEXCommon.EventSeverity.Failure, MELRADEXCommon.EventCategory.OpenFileAccess, "", ex)
+			CreatePathEvent(m_CurActionPath, SPICommon.EventSeverity.Failure, SPICommon.EventCategory.OpenFileAccess, "", ex)
 		Finally
-			cMELRADEX.MELRADEX_RoutinePop(lErr)
+			cSPI.SPI_RoutinePop(lErr)
 		End Try
 
 		Return lResult
@@ -348,11 +348,11 @@ Partial Public Class FileTask
 		Dim lErr As Integer
 		Dim OriginalActionPath As FileTaskRequest.ActionPath = Nothing
 		Dim lResult As Boolean = False
-		Dim newFindData As MELRADEXAgentItem.MELRADEX_FIND_DATA_MEMBER
+		Dim newFindData As SPIAgentItem.SPI_FIND_DATA_MEMBER
 		Dim ex As Exception
 
 		Try
-			lErr = cMELRADEX.MELRADEX_RoutinePush("FileTask.FileCopyValidateSource", -2)
+			lErr = cSPI.SPI_RoutinePush("FileTask.FileCopyValidateSource", -2)
 
 			' m_CurActionPath is swapped so that GetFileFindData and CreatePathEvent act on
 			' ActionPath. It is restored in Finally only when a path was current on entry.
@@ -372,7 +372,7 @@ Partial Public Class FileTask
 				If CompareFileTimes(newFindData.ftLastWriteTime, m_CurActionPath.SuperOpenParams.CurLastWriteTime, True) = 0 Then
 					' Size is ignored while processing an archive. Attributes are compared with
 					' the defaults, so archive and compression changes do not count.
-					If (m_ProcessingArchive OrElse MELRADEXCommon.MELRADEX_IntegersToLong(newFindData.nFileSizeHigh, newFindData.nFileSizeLow) = m_CurActionPath.SuperOpenParams.CurFileSize) AndAlso
+					If (m_ProcessingArchive OrElse SPICommon.SPI_IntegersToLong(newFindData.nFileSizeHigh, newFindData.nFileSizeLow) = m_CurActionPath.SuperOpenParams.CurFileSize) AndAlso
 					 (CompareAttr(AttrCombine(newFindData.dwFileAttributes, newFindData.dwExtAttributes), AttrCombine(m_CurActionPath.SuperOpenParams.CurAttributes, m_CurActionPath.SuperOpenParams.CurExtAttributes)) = 0) Then
 						lResult = True
 						Exit Try 'no change; everything is fine.
@@ -385,12 +385,12 @@ Partial Public Class FileTask
 			End If
 
 		Catch ex
-			CreatePathEvent(m_CurActionPath, MELRADEXCommon.EventSeverity.Failure, MELRADEXCommon.EventCategory.OpenFileAccess, "", ex)
+			CreatePathEvent(m_CurActionPath, SPICommon.EventSeverity.Failure, SPICommon.EventCategory.OpenFileAccess, "", ex)
 		Finally
 			If OriginalActionPath IsNot Nothing Then
 				m_CurActionPath = OriginalActionPath
 			End If
-			cMELRADEX.MELRADEX_RoutinePop(lErr)
+			cSPI.SPI_RoutinePop(lErr)
 		End Try
 
 		Return lResult
@@ -598,7 +598,7 @@ Partial Public Class FileTask
 		If lDiff >= 0 AndAlso lDiff <= 20000000L Then
 			CompareFileTimes = 0
 		ElseIf lDiff >= 35980000000L AndAlso lDiff <= 36000000000L Then
-			'Check within one hour (actually up to two seconds less than one hour, since the cMELRADEX download may not have 
+			'Check within one hour (actually up to two seconds less than one hour, since the cSPI download may not have 
 			' download the exact file time. 
 			If OneHourIsEqual Then
 				CompareFileTimes = 0
@@ -606,7 +606,7 @@ Partial Public Class FileTask
 				CompareFileTimes = Date1.CompareTo(Date2)
 			End If
 		ElseIf lDiff >= 36000000000L AndAlso lDiff <= 36020000000L Then
-			'Check within one hour (so the cMELRADEX download may be off by up to 2 seconds.
+			'Check within one hour (so the cSPI download may be off by up to 2 seconds.
 			If OneHourIsEqual Then
 				CompareFileTimes = 0
 			Else
@@ -624,7 +624,7 @@ Partial Public Class FileTask
 	Private Sub MarkAllBusyPathsAction(ByVal withAction As FileTaskRequest.ActionResults)
 		Dim p As FileTaskRequest.ActionPath
 		Dim lErr As Integer
-		lErr = cMELRADEX.MELRADEX_RoutinePush("FileTask.MarkAllBusyPathsAction", -2)
+		lErr = cSPI.SPI_RoutinePush("FileTask.MarkAllBusyPathsAction", -2)
 
 		For Each p In m_TaskRequest.ActionPaths
 			' Only Busy paths are changed; all other results are kept.
@@ -633,7 +633,7 @@ Partial Public Class FileTask
 			End If
 		Next
 
-		cMELRADEX.MELRADEX_RoutinePop(lErr)
+		cSPI.SPI_RoutinePop(lErr)
 	End Sub
 
 #End Region
@@ -643,12 +643,12 @@ Partial Public Class FileTask
 	''' Code to terminate a FileTask with Busy status. 
 	''' Raised from outside this class w/o lock or in lock by entity within. 
 	''' </summary>
-	''' <param name="clsMELRADEX"></param>
-	Public Sub CancelAction(ByVal clsMELRADEX As MELRADEXCommon)
+	''' <param name="clsSPI"></param>
+	Public Sub CancelAction(ByVal clsSPI As SPICommon)
 		Dim errNum As Integer
 		Dim p As FileTaskRequest.ActionPath
 		Try
-			errNum = clsMELRADEX.MELRADEX_RoutinePush("FileTask.CancelAction", -2)
+			errNum = clsSPI.SPI_RoutinePush("FileTask.CancelAction", -2)
 
 			' A Mutex can be re-entered by the thread that owns it, so this also works when called
 			' from inside the lock. Each WaitOne here is matched by the ReleaseMutex in Finally.
@@ -658,8 +658,8 @@ Partial Public Class FileTask
 				' Only a thread that is running or blocked is cancelled; other states are left
 				' alone.
 				If m_Thread.ThreadState = Threading.ThreadState.Running OrElse (m_Thread.ThreadState And Threading.ThreadState.WaitSleepJoin) <> 0 Then
-					If cMELRADEX.cMELRADEXLog.LogIsActive Then
-						cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Terminating ThreadId={0}, Name={1}.", m_Thread.ManagedThreadId, m_Thread.Name), True, True)
+					If cSPI.cSPILog.LogIsActive Then
+						cSPI.cSPILog.InsertMsg(String.Format("Terminating ThreadId={0}, Name={1}.", m_Thread.ManagedThreadId, m_Thread.Name), True, True)
 					End If
 
 					' The flag is set before the transfers are aborted so the worker can see the
@@ -674,13 +674,13 @@ Partial Public Class FileTask
 								For Each p In m_TaskRequest.ActionPaths
 									If p.IsSourcePath Then
 										If m_AgentSet.Agents(p.AgentIdx).LoggedOntoAgent Then
-											If clsMELRADEX.cMELRADEXLog.LogIsActive Then
-												clsMELRADEX.cMELRADEXLog.InsertMsg("Aborting agent file copy", True, True)
+											If clsSPI.cSPILog.LogIsActive Then
+												clsSPI.cSPILog.InsertMsg("Aborting agent file copy", True, True)
 											End If
 											' When logged on, closing the file set ends the agent
 											' copy; otherwise the pending agent operation is
 											' aborted.
-											m_AgentSet.Agents(p.AgentIdx).MELRADEXAgent_CloseFiles(Me.m_FileSetIdx)
+											m_AgentSet.Agents(p.AgentIdx).SPIAgent_CloseFiles(Me.m_FileSetIdx)
 										Else
 											m_AgentSet.Agents(p.AgentIdx).AbortOperation()
 										End If
@@ -689,8 +689,8 @@ Partial Public Class FileTask
 							Else
 								For Each p In m_TaskRequest.ActionPaths
 									If p.IsFTP Then
-										If clsMELRADEX.cMELRADEXLog.LogIsActive Then
-											clsMELRADEX.cMELRADEXLog.InsertMsg("Aborting ftp file copy", True, True)
+										If clsSPI.cSPILog.LogIsActive Then
+											clsSPI.cSPILog.InsertMsg("Aborting ftp file copy", True, True)
 										End If
 										' Clients are indexed by the path's IdxPath, the same slot
 										' used when the file is opened and closed.
@@ -715,25 +715,25 @@ Partial Public Class FileTask
 			End If
 
 		Catch ex As Exception
-			clsMELRADEX.MELRADEX_ErrAttach(, , True, False, -1, False, , , ex)
+			clsSPI.SPI_ErrAttach(, , True, False, -1, False, , , ex)
 			Throw
 		Finally
 			If m_LockThreadTerm IsNot Nothing Then m_LockThreadTerm.ReleaseMutex()
-			clsMELRADEX.MELRADEX_RoutinePop(errNum)
+			clsSPI.SPI_RoutinePop(errNum)
 		End Try
 
 	End Sub
 
-	Public Function TerminateThread(ByVal clsMELRADEX As MELRADEXCommon) As Boolean
+	Public Function TerminateThread(ByVal clsSPI As SPICommon) As Boolean
 		Dim errNum As Integer
 		Dim lLockReleased As Boolean = False
 		Dim lExitState As Boolean
 
 		Try
-			errNum = clsMELRADEX.MELRADEX_RoutinePush("FileTask.TerminateThread", -2)
+			errNum = clsSPI.SPI_RoutinePush("FileTask.TerminateThread", -2)
 
 			'Cancel this action if thread is actively being processed. 
-			Me.CancelAction(clsMELRADEX)
+			Me.CancelAction(clsSPI)
 
 			m_LockThreadTerm.WaitOne()
 			lLockReleased = True
@@ -755,31 +755,31 @@ Partial Public Class FileTask
 					' the thread is left running.
 					If Not m_Thread.Join(5 * 60 * 1000) Then
 						'Report this error
-						cMELRADEX.cMELRADEXLog.InsertMsg("Thread failed to terminate.", True, True)
+						cSPI.cSPILog.InsertMsg("Thread failed to terminate.", True, True)
 						lExitState = False
 					End If
 				End If
 			End If
 
 		Catch ex As Exception
-			clsMELRADEX.MELRADEX_ErrAttach(, , True, False, -1, False, , , ex)
+			clsSPI.SPI_ErrAttach(, , True, False, -1, False, , , ex)
 			Throw
 		Finally
 			If lLockReleased Then m_LockThreadTerm.ReleaseMutex()
 
-			clsMELRADEX.MELRADEX_RoutinePop(errNum)
+			clsSPI.SPI_RoutinePop(errNum)
 		End Try
 
 		Return lExitState
 	End Function
 
-	Private Sub m_AgentSet_AgentConnectionLost(ByVal Agent As MELRADEXAgentSetLib.MELRADEXAgentItem) Handles m_AgentSet.AgentConnectionLost
+	Private Sub m_AgentSet_AgentConnectionLost(ByVal Agent As SPIAgentSetLib.SPIAgentItem) Handles m_AgentSet.AgentConnectionLost
 		Dim lErr As Integer
 		Dim p As FileTaskRequest.ActionPath
 		Dim ex As Exception
 
 		Try
-			lErr = cMELRADEX.MELRADEX_RoutinePush("FileTask.m_AgentSet_AgentConnectionLost", -2)
+			lErr = cSPI.SPI_RoutinePush("FileTask.m_AgentSet_AgentConnectionLost", -2)
 
 			For Each p In Me.m_TaskRequest.ActionPaths
 				If p.AgentIdx = Agent.AgentIndex Then
@@ -793,16 +793,16 @@ Partial Public Class FileTask
 		Catch ex
 			CreateTaskException(ex)
 		Finally
-			cMELRADEX.MELRADEX_RoutinePop(lErr)
+			cSPI.SPI_RoutinePop(lErr)
 		End Try
 
 	End Sub
 
-	Private Sub m_AgentSet_AgentSet_LogEvent(ByVal EventSeverity As MELRADEXCommon.EventSeverity, ByVal EventCategory As MELRADEXCommon.EventCategory, ByVal EventDesc As String, ByVal FileName As String, ByVal ForceEntry As Boolean, ByVal AgentName As String, ByVal MELRADEXException As MELRADEXException) Handles m_AgentSet.AgentSet_LogEvent
+	Private Sub m_AgentSet_AgentSet_LogEvent(ByVal EventSeverity As SPICommon.EventSeverity, ByVal EventCategory As SPICommon.EventCategory, ByVal EventDesc As String, ByVal FileName As String, ByVal ForceEntry As Boolean, ByVal AgentName As String, ByVal SPIException As SPIException) Handles m_AgentSet.AgentSet_LogEvent
 		Dim lErr As Integer
 
 		Try
-			lErr = cMELRADEX.MELRADEX_RoutinePush("FileTask.m_AgentSet_AgentSet_LogEvent", -2)
+			lErr = cSPI.SPI_RoutinePush("FileTask.m_AgentSet_AgentSet_LogEvent", -2)
 
 			' Events need a current path; the exception is passed to CreateTaskException instead
 			' of back to the agent set.
@@ -810,12 +810,12 @@ Partial Public Class FileTask
 				Throw New ApplicationException("Event signaled and path is not set. ")
 			End If
 
-			Me.CreatePathEvent(m_CurActionPath, EventSeverity, EventCategory, EventDesc, MELRADEXException)
+			Me.CreatePathEvent(m_CurActionPath, EventSeverity, EventCategory, EventDesc, SPIException)
 
 		Catch ex As Exception
 			CreateTaskException(ex)
 		Finally
-			cMELRADEX.MELRADEX_RoutinePop(lErr)
+			cSPI.SPI_RoutinePop(lErr)
 		End Try
 
 	End Sub
@@ -840,7 +840,7 @@ Partial Public Class FileTask
 			' event is raised and the loop stops without a free name.
 			If m_CurActionPath.ArchiveVersion = NewVersionNum Then
 				'snapshot overlap detected (9999 overlaps a 1 since NewVersion is not incremented.). 
-				CreatePathEvent(m_CurActionPath, MELRADEXCommon.EventSeverity.Failure, MELRADEXCommon.EventCategory.UserInput, MELRADEX_Msg(2473, CShort(9999).ToString()), Nothing)
+				CreatePathEvent(m_CurActionPath, SPICommon.EventSeverity.Failure, SPICommon.EventCategory.UserInput, SPI_Msg(2473, CShort(9999).ToString()), Nothing)
 				Exit Do
 			End If
 
@@ -848,7 +848,7 @@ Partial Public Class FileTask
 			lResult = Me.ArchiveBuildName(SourcePath, NewVersionNum, ArchiveType)
 
 			'Check for the existence of the archive name.
-			If Not m_AgentSet.Agents(m_CurActionPath.AgentIdx).MELRADEXAgent_FileExists(lResult) Then
+			If Not m_AgentSet.Agents(m_CurActionPath.AgentIdx).SPIAgent_FileExists(lResult) Then
 				' NewVersionNum is ByRef, so the caller receives the version number of the
 				' returned name.
 				Exit Do

@@ -1,5 +1,5 @@
-Imports MELRADEXCommonLib
-Imports MELRADEXAgentSetLib
+Imports SPICommonLib
+Imports SPIAgentSetLib
 Imports SyncAsyncMsgsLib
 Imports Rebex.Net
 Imports System.IO
@@ -9,7 +9,7 @@ Imports System.Text
 
 ''' <summary>
 ''' One sync task for one item across several storage paths. ActionPaths holds one entry per
-''' path. Clone and Dispose go through the shared MELRADEXMsgManager.cMELRADEX, and each
+''' path. Clone and Dispose go through the shared SPIMsgManager.cSPI, and each
 ''' SecurityDescriptor buffer is owned by the request holding it and freed by its Dispose.
 ''' </summary>
 Public Class FileTaskRequest : Implements IDisposable
@@ -34,7 +34,7 @@ Public Class FileTaskRequest : Implements IDisposable
    Public OpenRetriesAllowed As Integer
    Public OpenRetriesAttempted As Integer
    Public OpenRetryDelay As Integer
-   Public ex As MELRADEXException
+   Public ex As SPIException
    Public JrnlStartTime As DateTime
    Public TaskQueueTime As DateTime
    Public TaskStartTime As DateTime
@@ -82,9 +82,9 @@ Public Class FileTaskRequest : Implements IDisposable
    Public FileId As Integer
    Public RuleNum As Integer
    Public FileActnFlags As FileActionsFlags
-   Public ChangeEvent As MELRADEXAgentItem.MonitorChangeEvents
-   Public MonReason As MELRADEXAgentItem.USN_ReasonCodes
-   Public RetryReason As MELRADEXCommon.EventCategory
+   Public ChangeEvent As SPIAgentItem.MonitorChangeEvents
+   Public MonReason As SPIAgentItem.USN_ReasonCodes
+   Public RetryReason As SPICommon.EventCategory
    Public TriggerPathIdx As Integer
    Public MonFileId As Long
    Public QID As Guid
@@ -104,10 +104,10 @@ Public Class FileTaskRequest : Implements IDisposable
    End Property
    Private m_WhenCreated As Date
 
-   Public Sub New(ByVal clsMELRADEX As MELRADEXCommon, ByVal NumPaths As Integer)
+   Public Sub New(ByVal clsSPI As SPICommon, ByVal NumPaths As Integer)
       ' Every new request, clones included, replaces the shared instance that Clone and Dispose
       ' use.
-      MELRADEXMsgManager.cMELRADEX = clsMELRADEX
+      SPIMsgManager.cSPI = clsSPI
       m_WhenCreated = Date.UtcNow
       ' -1 means no source or trigger path has been chosen yet.
       SourcePathIdx = -1
@@ -248,7 +248,7 @@ Public Class FileTaskRequest : Implements IDisposable
    ''' </summary>
    Public Function Clone(Optional ByVal ForRetry As Boolean = False, Optional ByVal KeepActionResults As Boolean = False) As FileTaskRequest
 
-      Dim FTR As New FileTaskRequest(MELRADEXMsgManager.cMELRADEX, ActionPaths.Length)
+      Dim FTR As New FileTaskRequest(SPIMsgManager.cSPI, ActionPaths.Length)
       Dim i As Integer, j As Integer
 
       With FTR
@@ -369,7 +369,7 @@ Public Class FileTaskRequest : Implements IDisposable
                If ActionPaths(j).SecurityDescriptor <> IntPtr.Zero Then
                   ' LenSecurity in SuperOpenParams must match the size of the source
                   ' descriptor, since it sizes both the allocation and the copy.
-                  .SecurityDescriptor = MELRADEXMsgManager.cMELRADEX.MELRADEX_MemoryAllocate(ActionPaths(j).SuperOpenParams.LenSecurity)
+                  .SecurityDescriptor = SPIMsgManager.cSPI.SPI_MemoryAllocate(ActionPaths(j).SuperOpenParams.LenSecurity)
                   CopyMemory(.SecurityDescriptor, ActionPaths(j).SecurityDescriptor, ActionPaths(j).SuperOpenParams.LenSecurity)
                End If
                .ServerName = ActionPaths(j).ServerName
@@ -427,12 +427,12 @@ Public Class FileTaskRequest : Implements IDisposable
          If disposing Then
             ' Logged before the paths are cleared, while NodeItemId and PrimaryFileName are
             ' still readable.
-            If MELRADEXMsgManager.cMELRADEX.cMELRADEXLog.LogIsActive Then MELRADEXMsgManager.cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("FileTaskRequest Disposing JrnlItemNumber={0}, IdxRel={1}, QID={2}, Path={3}", JrnlItemNumber, IdxRel, QID.ToString, NodeItemId & PrimaryFileName), True, True)
+            If SPIMsgManager.cSPI.cSPILog.LogIsActive Then SPIMsgManager.cSPI.cSPILog.InsertMsg(String.Format("FileTaskRequest Disposing JrnlItemNumber={0}, IdxRel={1}, QID={2}, Path={3}", JrnlItemNumber, IdxRel, QID.ToString, NodeItemId & PrimaryFileName), True, True)
             For Each ap As ActionPath In ActionPaths
                With ap
                   .ResultEx = Nothing
                   .FtpProperties = Nothing
-                  If .SecurityDescriptor <> IntPtr.Zero Then MELRADEXMsgManager.cMELRADEX.MELRADEX_MemoryFree(ap.SecurityDescriptor)
+                  If .SecurityDescriptor <> IntPtr.Zero Then SPIMsgManager.cSPI.SPI_MemoryFree(ap.SecurityDescriptor)
                End With
             Next
             ' After this, ToString skips the paths and FullPath returns "".
@@ -452,7 +452,7 @@ Public Class FileTaskRequest : Implements IDisposable
       Public IsSourcePath As Boolean
       Public IsFTP As Boolean
       Public DestinationTypeFlag As DestinationTypeFlags
-      Public ResultEx As MELRADEXException
+      Public ResultEx As SPIException
       Public AgentIdx As Integer
       Public ServerName As String
       Public RootPath As String
@@ -462,9 +462,9 @@ Public Class FileTaskRequest : Implements IDisposable
       Public Flags As ActionPathFlags
       Public SecurityDescriptor As IntPtr
       Public FileHistFlags As FileHistoryFlags
-      Public CopySecurityFlags As MELRADEXAgentItem.CopySecFlags
-      Public OpenFlags As MELRADEXAgentItem.MELRADEX_File_Request_Flags
-      Public SuperOpenParams As MELRADEXAgentItem.MELRADEX_FILE_REQUEST2
+      Public CopySecurityFlags As SPIAgentItem.CopySecFlags
+      Public OpenFlags As SPIAgentItem.SPI_File_Request_Flags
+      Public SuperOpenParams As SPIAgentItem.SPI_FILE_REQUEST2
       Public BytesCopied As Long
       Public BytesDeleted As Long
       Public BlocksCopied As Integer
@@ -475,7 +475,7 @@ Public Class FileTaskRequest : Implements IDisposable
       Public DataBytes As Long
       Public BytesFromLocal As Long
       Public AgentTimeDiff As TimeSpan
-      Public FtpProperties As MELRADEXFtpProperties
+      Public FtpProperties As SPIFtpProperties
       Public IdxDirRec As Integer
       Public RootIndex As Integer
       Private _VolumeKey As String

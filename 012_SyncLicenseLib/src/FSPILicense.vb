@@ -1,7 +1,7 @@
 Imports Microsoft.VisualBasic
 Imports System.Windows.Forms
-Imports MELRADEXCommonLib.MELRADEXCommon
-Imports MELRADEXLicenseLib.MELRADEXLicense
+Imports SPICommonLib.SPICommon
+Imports SPILicenseLib.SPILicense
 Imports System.ComponentModel
 Imports QuaroTo
 Imports System.Resources
@@ -50,11 +50,11 @@ Friend Class FSPILicense
 
             MachineList = New System.Text.StringBuilder(512)
             MachineList.Append(m_cSyncLicense.MachineList(ProductId, True, True))
-            sTitle = String.Format(MELRADEX_Msg(3831), cMELRADEX.MELRADEX_ProductNameAndVersionFromId(ProductId)) & vbCrLf
+            sTitle = String.Format(SPI_Msg(3831), cSPI.SPI_ProductNameAndVersionFromId(ProductId)) & vbCrLf
             ' An empty machine list is replaced by a message, so the box never shows only a title.
-            If MachineList.Length = 0 Then MachineList.Append(MELRADEX_Msg(3832))
+            If MachineList.Length = 0 Then MachineList.Append(SPI_Msg(3832))
 
-            cMELRADEX.MELRADEXMsgBox(sTitle & MachineList.ToString, MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
+            cSPI.SPIMsgBox(sTitle & MachineList.ToString, MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
         Catch ex As Exception
             SyncLicense.cSyncCommon.DebugNotify(ex, "", MsgBoxStyle.Critical)
         Finally
@@ -66,29 +66,29 @@ Friend Class FSPILicense
     End Sub
     Public Sub DisplayLicenses6(ByVal clsSyncLicense As SyncLicense, ByVal LicMsg As String, ByVal ParentForm As System.Windows.Forms.Form)
         Dim RoutineId As Integer
-        Dim LocalServerSet As QuaroTo.MELRADEXServerSet
-        Dim pair As KeyValuePair(Of ProductIds, MELRADEX_LicenseSummary)
+        Dim LocalServerSet As QuaroTo.SPIServerSet
+        Dim pair As KeyValuePair(Of ProductIds, SPI_LicenseSummary)
 
 
         Try
             '   Update the sid for each of the licenses
-            RoutineId = cMELRADEX.MELRADEX_RoutinePush("FSPILicense.DisplayLicenses6", -2)
+            RoutineId = cSPI.SPI_RoutinePush("FSPILicense.DisplayLicenses6", -2)
 
             ' This must be set before LoadLicenseDisplay and before any button or list handler
             ' runs, since they all read m_cSyncLicense.
             m_cSyncLicense = clsSyncLicense
-            Dim Resources As New ResourceManager(System.Reflection.Assembly.GetExecutingAssembly.GetName.Name & "." & "MELRADEXResources", System.Reflection.Assembly.GetExecutingAssembly)
+            Dim Resources As New ResourceManager(System.Reflection.Assembly.GetExecutingAssembly.GetName.Name & "." & "SPIResources", System.Reflection.Assembly.GetExecutingAssembly)
 
-            If m_cSyncLicense.cMELRADEXLicense.PrimaryProductId = ProductIds.SureMigratePlus Then
+            If m_cSyncLicense.cSPILicense.PrimaryProductId = ProductIds.SureMigratePlus Then
                 Me.Icon = DirectCast(Resources.GetObject("MigrateProIcon"), System.Drawing.Icon)
             Else
                 Me.Icon = DirectCast(Resources.GetObject("EvriNorIcon"), System.Drawing.Icon)
             End If
 
             LocalServerSet = Nothing
-            For Each pair In m_cSyncLicense.cMELRADEXLicense.LicenseSummaries
+            For Each pair In m_cSyncLicense.cSPILicense.LicenseSummaries
                 If pair.Value.ActiveMachines Is Nothing Then Continue For
-                For Each mpair As KeyValuePair(Of String, MELRADEX_ActiveMachine) In pair.Value.ActiveMachines
+                For Each mpair As KeyValuePair(Of String, SPI_ActiveMachine) In pair.Value.ActiveMachines
                     ' Only machines without a SID are looked up. UpdatePending is set only when
                     ' the lookup actually filled one in.
                     If Len(mpair.Value.SID) = 0 Then
@@ -124,7 +124,7 @@ Friend Class FSPILicense
         Finally
         End Try
         ' This sits outside the Try so it runs after the Catch as well.
-        cMELRADEX.MELRADEX_RoutinePop(RoutineId)
+        cSPI.SPI_RoutinePop(RoutineId)
     End Sub
 
 
@@ -132,7 +132,7 @@ Friend Class FSPILicense
 
         Dim cLV As ListView.ColumnHeaderCollection
         Dim hc, hcMachineId, ServersCol, hcWrksta, hcLimit1, hcVersion, hcLatest, TrialServers, TrialWorkstations, UndeterminedProduction As ColumnHeader
-        Dim cwtop As ObteLix.MELRADEXForms
+        Dim cwtop As ObteLix.SPIForms
         Dim ProductName As String = ""
         Dim LicenseMsg As String
         Dim item As ListViewItem
@@ -144,10 +144,10 @@ Friend Class FSPILicense
 
 
         Try
-            RoutineId = cMELRADEX.MELRADEX_RoutinePush("FSPILicense.LoadLicenseDisplay", -2)
+            RoutineId = cSPI.SPI_RoutinePush("FSPILicense.LoadLicenseDisplay", -2)
 
             Dim Expired As Boolean
-            Dim pair As KeyValuePair(Of ProductIds, MELRADEX_LicenseSummary)
+            Dim pair As KeyValuePair(Of ProductIds, SPI_LicenseSummary)
             ' An empty message reloads the licences through GetLicenses. A caller-supplied message
             ' skips the reload and shows the existing summaries.
             If Len(LicMsg) = 0 Then
@@ -158,36 +158,36 @@ Friend Class FSPILicense
                 ' Add column headers
                 .Clear()
                 cLV = .Columns
-                hc = cLV.Add(MELRADEX_Msg(3208))
+                hc = cLV.Add(SPI_Msg(3208))
                 hc.Width = 100
                 hc.TextAlign = HorizontalAlignment.Left
-                hcVersion = cLV.Add(MELRADEX_Msg(3209))
+                hcVersion = cLV.Add(SPI_Msg(3209))
                 hcVersion.Width = 0
                 hcVersion.TextAlign = HorizontalAlignment.Right
-                ServersCol = cLV.Add(MELRADEX_Msg(3210))
+                ServersCol = cLV.Add(SPI_Msg(3210))
                 ServersCol.Width = 30
                 ServersCol.TextAlign = HorizontalAlignment.Right
-                TrialServers = cLV.Add(MELRADEX_Msg(3211))
+                TrialServers = cLV.Add(SPI_Msg(3211))
                 TrialServers.Width = 30
                 TrialServers.TextAlign = HorizontalAlignment.Right
-                hcMachineId = cLV.Add(MELRADEX_Msg(3212) & "*")              'asterisk indicates could be migration manager
+                hcMachineId = cLV.Add(SPI_Msg(3212) & "*")              'asterisk indicates could be migration manager
                 hcMachineId.Width = 30
                 hcMachineId.TextAlign = HorizontalAlignment.Right
-                hcWrksta = cLV.Add(MELRADEX_Msg(3213))
+                hcWrksta = cLV.Add(SPI_Msg(3213))
                 hcWrksta.Width = 30
                 hcWrksta.TextAlign = HorizontalAlignment.Right
-                TrialWorkstations = cLV.Add(MELRADEX_Msg(3214))
+                TrialWorkstations = cLV.Add(SPI_Msg(3214))
                 TrialWorkstations.Width = 30
                 TrialWorkstations.TextAlign = HorizontalAlignment.Right
-                UndeterminedProduction = cLV.Add(MELRADEX_Msg(3215))
+                UndeterminedProduction = cLV.Add(SPI_Msg(3215))
                 UndeterminedProduction.Width = 30
                 UndeterminedProduction.TextAlign = HorizontalAlignment.Right
 
-                hcLimit1 = cLV.Add(MELRADEX_Msg(3889))
+                hcLimit1 = cLV.Add(SPI_Msg(3889))
                 hcLimit1.Width = 30
                 hcLimit1.TextAlign = HorizontalAlignment.Right
 
-                hcLatest = cLV.Add(MELRADEX_Msg(4178))
+                hcLatest = cLV.Add(SPI_Msg(4178))
                 hcLatest.Width = 30
                 hcLatest.TextAlign = HorizontalAlignment.Right
 
@@ -198,16 +198,16 @@ Friend Class FSPILicense
             txtOrgId.Text = m_cSyncLicense.LicensedOrgId
 
             'Verify that licenses are valid
-            If m_cSyncLicense.cMELRADEXLicense.PrimaryProductId = ProductIds.MigrateProfessional Then
-                With m_cSyncLicense.cMELRADEXLicense.LicenseSummary(ProductIds.SureMigrate)
+            If m_cSyncLicense.cSPILicense.PrimaryProductId = ProductIds.MigrateProfessional Then
+                With m_cSyncLicense.cSPILicense.LicenseSummary(ProductIds.SureMigrate)
 
                     .Servers += 0
                 End With
-                With m_cSyncLicense.cMELRADEXLicense.LicenseSummary(ProductIds.SureMigrateMailClient)
+                With m_cSyncLicense.cSPILicense.LicenseSummary(ProductIds.SureMigrateMailClient)
 
                     .Servers += 0
                 End With
-                With m_cSyncLicense.cMELRADEXLicense.LicenseSummary(ProductIds.SMCConnector)
+                With m_cSyncLicense.cSPILicense.LicenseSummary(ProductIds.SMCConnector)
 
                     .Servers += 0
                 End With
@@ -216,8 +216,8 @@ Friend Class FSPILicense
 
             '   Create warning message regarding
             LicenseMsg = ""
-            For Each pair In m_cSyncLicense.cMELRADEXLicense.LicenseSummaries
-                Dim Summary As MELRADEX_LicenseSummary
+            For Each pair In m_cSyncLicense.cSPILicense.LicenseSummaries
+                Dim Summary As SPI_LicenseSummary
 
                 Summary = pair.Value
                 Dim bShowProduct As Boolean = False
@@ -227,7 +227,7 @@ Friend Class FSPILicense
                 ' nonzero.
                 Select Case pair.Key
                     Case ProductIds.SureMigrate, ProductIds.SureMigrateMailClient, ProductIds.SMCConnector
-                        bShowProduct = m_cSyncLicense.cMELRADEXLicense.PrimaryProductId = ProductIds.MigrateProfessional
+                        bShowProduct = m_cSyncLicense.cSPILicense.PrimaryProductId = ProductIds.MigrateProfessional
                 End Select
 
                 If bShowProduct OrElse Summary.UsedWrksta > 0 _
@@ -235,7 +235,7 @@ Friend Class FSPILicense
                     OrElse Summary.Workstations > 0 OrElse Summary.Servers > 0 Then
 
                     '   Add to display and message string
-                    ProductName = cMELRADEX.MELRADEX_ProductNameAndVersionFromId(pair.Key)
+                    ProductName = cSPI.SPI_ProductNameAndVersionFromId(pair.Key)
                     item = listLicenses.Items.Add(ProductName)
                     ' The ProductIds key is stored here and read back by the double-click handler.
                     item.Tag = pair.Key
@@ -288,9 +288,9 @@ Friend Class FSPILicense
                     ' Current 4 GB shows 6 GB.
                     If Summary.Limit1Total <> 0 Then
                         If Summary.Limit1TotalCurrent >= Summary.Limit1Total Then
-                            item.SubItems.Add(MELRADEX_Msg(4137))
+                            item.SubItems.Add(SPI_Msg(4137))
                         Else
-                            item.SubItems.Add(cMELRADEX.MELRADEX_ByteCountToString(Summary.Limit1Total - Summary.Limit1TotalCurrent))
+                            item.SubItems.Add(cSPI.SPI_ByteCountToString(Summary.Limit1Total - Summary.Limit1TotalCurrent))
                         End If
                     Else
                         item.SubItems.Add("")
@@ -302,12 +302,12 @@ Friend Class FSPILicense
                     ' used servers raise no warning.
                     If Summary.UsedServers > Summary.Servers Then
                         If Summary.Servers > 0 Then
-                            LicenseMsg = LicenseMsg & String.Format(MELRADEX_Msg(3216), ProductName, Summary.UsedServers - Summary.Servers) & vbCrLf
+                            LicenseMsg = LicenseMsg & String.Format(SPI_Msg(3216), ProductName, Summary.UsedServers - Summary.Servers) & vbCrLf
                             item.ImageIndex = 0
                             item.BackColor = Color.Linen
                         ElseIf Summary.UsedServers > 2 Then
                             ' MMail pro 4.0 didn't require server protection until 2 or more servers
-                            LicenseMsg = LicenseMsg & String.Format(MELRADEX_Msg(3216), ProductName, Summary.UsedServers - 2) & vbCrLf
+                            LicenseMsg = LicenseMsg & String.Format(SPI_Msg(3216), ProductName, Summary.UsedServers - 2) & vbCrLf
                             item.ImageIndex = 0
                             item.BackColor = Color.Linen
 
@@ -318,7 +318,7 @@ Friend Class FSPILicense
                         ' MigrateProfessional raises workstation over-use only when it has no
                         ' server licence. Every other product always raises it.
                         If pair.Key <> ProductIds.MigrateProfessional OrElse Summary.Servers = 0 Then
-                            LicenseMsg = LicenseMsg & String.Format(MELRADEX_Msg(3217), ProductName, Summary.UsedWrksta - Summary.Workstations) & vbCrLf
+                            LicenseMsg = LicenseMsg & String.Format(SPI_Msg(3217), ProductName, Summary.UsedWrksta - Summary.Workstations) & vbCrLf
                             item.ImageIndex = 0
                             item.BackColor = Color.Linen
                         End If
@@ -338,9 +338,9 @@ Friend Class FSPILicense
                         ' below-20 branch and uses the short-notice message.
                         l = DateDiff(DateInterval.Day, Today, Summary.Expiration)
                         If l < 20 Then
-                            LicenseMsg = LicenseMsg & String.Format(MELRADEX_Msg(3218), ProductName, l.ToString, Summary.Expiration.ToShortDateString) & vbCrLf
+                            LicenseMsg = LicenseMsg & String.Format(SPI_Msg(3218), ProductName, l.ToString, Summary.Expiration.ToShortDateString) & vbCrLf
                         Else
-                            LicenseMsg = LicenseMsg & String.Format(MELRADEX_Msg(3219), ProductName, Summary.Expiration.ToShortDateString) & vbCrLf
+                            LicenseMsg = LicenseMsg & String.Format(SPI_Msg(3219), ProductName, Summary.Expiration.ToShortDateString) & vbCrLf
                         End If
                     End If
 
@@ -351,9 +351,9 @@ Friend Class FSPILicense
                         item.ImageIndex = 0
                         l = DateDiff(DateInterval.Day, Today, Summary.Expiration)
                         If l < 20 Then
-                            LicenseMsg = LicenseMsg & String.Format(MELRADEX_Msg(3220), ProductName, l.ToString, Summary.Expiration.ToShortDateString) & vbCrLf
+                            LicenseMsg = LicenseMsg & String.Format(SPI_Msg(3220), ProductName, l.ToString, Summary.Expiration.ToShortDateString) & vbCrLf
                         Else
-                            LicenseMsg = LicenseMsg & String.Format(MELRADEX_Msg(3221), ProductName, Summary.Expiration.ToShortDateString) & vbCrLf
+                            LicenseMsg = LicenseMsg & String.Format(SPI_Msg(3221), ProductName, Summary.Expiration.ToShortDateString) & vbCrLf
                         End If
                     End If
 
@@ -362,28 +362,28 @@ Friend Class FSPILicense
 
             ' The fallback message is used only when no warning was produced and the primary
             ' product has no servers or workstations.
-            If m_cSyncLicense.cMELRADEXLicense.PrimaryProductId = ProductIds.SureMigrate Then
-                With m_cSyncLicense.cMELRADEXLicense.LicenseSummary(ProductIds.SureMigrate)
+            If m_cSyncLicense.cSPILicense.PrimaryProductId = ProductIds.SureMigrate Then
+                With m_cSyncLicense.cSPILicense.LicenseSummary(ProductIds.SureMigrate)
                     If Len(LicenseMsg) = 0 AndAlso (.Servers + .Workstations) = 0 Then  'Licensed but expired
-                        LicenseMsg = MELRADEX_Msg(3249)
+                        LicenseMsg = SPI_Msg(3249)
                     End If
                 End With
-            ElseIf m_cSyncLicense.cMELRADEXLicense.PrimaryProductId = ProductIds.SureMigratePlus Then
-                With m_cSyncLicense.cMELRADEXLicense.LicenseSummary(ProductIds.SureMigratePlus)
+            ElseIf m_cSyncLicense.cSPILicense.PrimaryProductId = ProductIds.SureMigratePlus Then
+                With m_cSyncLicense.cSPILicense.LicenseSummary(ProductIds.SureMigratePlus)
                     If Len(LicenseMsg) = 0 AndAlso (.Servers + .Workstations) = 0 Then  'Licensed but expired
-                        LicenseMsg = MELRADEX_Msg(3991)
+                        LicenseMsg = SPI_Msg(3991)
                     End If
                 End With
 
             Else
-                With m_cSyncLicense.cMELRADEXLicense.LicenseSummary(ProductIds.MigrateProfessional)
+                With m_cSyncLicense.cSPILicense.LicenseSummary(ProductIds.MigrateProfessional)
                     If Len(LicenseMsg) = 0 AndAlso (.Servers + .Workstations) = 0 Then  'Licensed but expired
-                        LicenseMsg = MELRADEX_Msg(4167)
+                        LicenseMsg = SPI_Msg(4167)
                     End If
                 End With
             End If
             ' The header line is always prepended, so LicenseMsg is never empty after this point.
-            LicenseMsg = MELRADEX_Msg(4168) & vbCrLf & LicenseMsg
+            LicenseMsg = SPI_Msg(4168) & vbCrLf & LicenseMsg
 
             If Len(LicenseMsg) > 0 OrElse Len(LicMsg) > 0 Then
 
@@ -398,19 +398,19 @@ Friend Class FSPILicense
 
             End If
 
-            Me.Text = cMELRADEX.ProductName & MELRADEX_Msg(3222)
+            Me.Text = cSPI.ProductName & SPI_Msg(3222)
 
-            cwtop = New ObteLix.MELRADEXForms(cMELRADEX)
+            cwtop = New ObteLix.SPIForms(cSPI)
             cwtop.lvwAutoSizeColumns(listLicenses, True, False, Nothing)
             ' Both numbers shown come from NumActivated: its return value and act.
-            myMachineId = m_cSyncLicense.NumActivated(m_cSyncLicense.cMELRADEXLicense.PrimaryProductId, act)
-            Me.lblActivations.Text = String.Format(MELRADEX_Msg(4165) & vbCrLf & MELRADEX_Msg(4166), myMachineId, act)
+            myMachineId = m_cSyncLicense.NumActivated(m_cSyncLicense.cSPILicense.PrimaryProductId, act)
+            Me.lblActivations.Text = String.Format(SPI_Msg(4165) & vbCrLf & SPI_Msg(4166), myMachineId, act)
 
 
         Catch ex As Exception
-            MELRADEX_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
+            SPI_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(RoutineId)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
 
     End Sub
@@ -420,14 +420,14 @@ Friend Class FSPILicense
         Dim RoutineId As Integer
 
         Try
-            RoutineId = cMELRADEX.MELRADEX_RoutinePush("FSPILicense.cmdActivations_Click", -2)
+            RoutineId = cSPI.SPI_RoutinePush("FSPILicense.cmdActivations_Click", -2)
             ' The form stays disabled while the child dialog runs. Finally re-enables it even if
             ' the dialog or the reload throws.
             Me.Enabled = False
             Me.UseWaitCursor = True
-            Dim f As MELRADEXActivateServer
+            Dim f As SPIActivateServer
 
-            f = New MELRADEXActivateServer()
+            f = New SPIActivateServer()
             f.DisplayActivations(Me, m_cSyncLicense)
 
             f.Dispose()
@@ -442,7 +442,7 @@ Friend Class FSPILicense
         Finally
             Me.Enabled = True
             Me.UseWaitCursor = False
-            cMELRADEX.MELRADEX_RoutinePop(RoutineId)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
 
     End Sub
@@ -451,7 +451,7 @@ Friend Class FSPILicense
         Dim RoutineId As Integer
 
         Try
-            RoutineId = cMELRADEX.MELRADEX_RoutinePush("FSPILicense.cmdImportLicense_Click", -2)
+            RoutineId = cSPI.SPI_RoutinePush("FSPILicense.cmdImportLicense_Click", -2)
             Me.Enabled = False
             Me.UseWaitCursor = True
             Dim f As FImportLicense
@@ -468,38 +468,38 @@ Friend Class FSPILicense
             ' LoadLicenseDisplay.
             LoadLicenseDisplay(LicMsg)
         Catch ex As Exception
-            MELRADEX_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
+            SPI_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
         Finally
             Me.Enabled = True
             Me.UseWaitCursor = False
-            cMELRADEX.MELRADEX_RoutinePop(RoutineId)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
 
     End Sub
 
     Private Sub FSPILicense_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
-        Dim cwtop As New ObteLix.MELRADEXForms(cMELRADEX)
+        Dim cwtop As New ObteLix.SPIForms(cSPI)
         cwtop.lvwAutoSizeColumns(listLicenses, True, False, Nothing)
     End Sub
 
-    Private Sub UpdateSID(ByVal Machine As MELRADEX_ActiveMachine, ByRef LocalServerSet As QuaroTo.MELRADEXServerSet)
+    Private Sub UpdateSID(ByVal Machine As SPI_ActiveMachine, ByRef LocalServerSet As QuaroTo.SPIServerSet)
         Dim RoutineId As Integer
-        Dim srvItem As QuaroTo.MELRADEXServerItem
+        Dim srvItem As QuaroTo.SPIServerItem
 
         Try
-            RoutineId = cMELRADEX.MELRADEX_RoutinePush("FSPILicense.UpdateSID", -2)
+            RoutineId = cSPI.SPI_RoutinePush("FSPILicense.UpdateSID", -2)
 
             If Len(Machine.SID) > 0 Then Exit Sub
 
             ' The server set is built and initialised on the first machine that needs it. Later
             ' calls reuse the caller's instance.
             If LocalServerSet Is Nothing Then
-                LocalServerSet = New QuaroTo.MELRADEXServerSet(cMELRADEX, SyncLicense.AgentSet, SyncLicense.cAdoNet)
+                LocalServerSet = New QuaroTo.SPIServerSet(cSPI, SyncLicense.AgentSet, SyncLicense.cAdoNet)
                 LocalServerSet.Initialize(Nothing)
             End If
             srvItem = LocalServerSet.FindServer(Machine.ComputerName, "", "")
             If srvItem Is Nothing Then
-                cMELRADEX.cMELRADEXLog.InsertMsg("Failed to find MELRADEXServerItem for computer=" & Machine.ComputerName, True, True)
+                cSPI.cSPILog.InsertMsg("Failed to find SPIServerItem for computer=" & Machine.ComputerName, True, True)
             Else
                 If Len(srvItem.SID) > 0 Then
                     ' An empty server SID leaves the machine unchanged, so the caller does not
@@ -509,14 +509,14 @@ Friend Class FSPILicense
             End If
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
 
             ' The rethrow ends the SID loop in DisplayLicenses6. Its catch then skips the database
             ' update, the display load and the dialog.
             Throw
 
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(RoutineId)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 End Class

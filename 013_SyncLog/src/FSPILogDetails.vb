@@ -3,8 +3,8 @@ Option Explicit On
 
 Imports SyncLog.MSPISyncJobLog
 Imports SPIDBLib
-Imports MELRADEXCommonLib
-Imports MELRADEXMsgManager
+Imports SPICommonLib
+Imports SPIMsgManager
 Imports SyncCommonLib
 Imports SyncDBLib
 Friend Class FSPILogDetails
@@ -22,7 +22,7 @@ Friend Class FSPILogDetails
         Try
             ' The pop in Finally pairs with this push, so it runs even when an exception is
             ' swallowed.
-            PushedRoutine = cMELRADEX.MELRADEX_RoutinePush(CurrentModule & "." & RoutineName, -2)
+            PushedRoutine = cSPI.SPI_RoutinePush(CurrentModule & "." & RoutineName, -2)
             Me.Icon = MainLogForm.Icon
 
             ' RefreshDisplay calls AbleButtons only at its end, so an exception partway through
@@ -33,7 +33,7 @@ Friend Class FSPILogDetails
         Catch ex As Exception
 
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(PushedRoutine)
+            cSPI.SPI_RoutinePop(PushedRoutine)
         End Try
     End Sub
 
@@ -74,15 +74,15 @@ Friend Class FSPILogDetails
         Dim schedule As DBTables.SchedulesRow
         Dim relation As DBTables.RelationRootsRow
         Try
-            PushedRoutine = cMELRADEX.MELRADEX_RoutinePush(CurrentModule & "." & RoutineName, -2)
+            PushedRoutine = cSPI.SPI_RoutinePush(CurrentModule & "." & RoutineName, -2)
             joblog = CType(m_JobLogCache.RetrieveRow(m_JobLogRowIndex), DBTables.JobLogRow)
 
             'If there are no job logs then joblog will equal nothing
             If Not (joblog Is Nothing) Then
                 If joblog.ExecId = 0 Then ' jobstart event
-                    Me.Text = MELRADEX_Msg(138)
+                    Me.Text = SPI_Msg(138)
                 Else
-                    Me.Text = MELRADEX_Msg(139, CStr(joblog.ExecId), CStr(joblog.EventNum))
+                    Me.Text = SPI_Msg(139, CStr(joblog.ExecId), CStr(joblog.EventNum))
                 End If
             End If
             ' The "F" format gives the full long date and long time. ToLocalTime treats a value of
@@ -146,14 +146,14 @@ Friend Class FSPILogDetails
         Catch ex As Exception
 
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(PushedRoutine)
+            cSPI.SPI_RoutinePop(PushedRoutine)
         End Try
     End Sub
 
     Private Sub AbleButtons()
         Const RoutineName As String = "AbleButtons"
         Dim PushedRoutine As Integer
-        PushedRoutine = cMELRADEX.MELRADEX_RoutinePush(CurrentModule & "." & RoutineName, -2)
+        PushedRoutine = cSPI.SPI_RoutinePush(CurrentModule & "." & RoutineName, -2)
         ' Index 0 is the first entry, and index RowCount - 1 is the last. With 5 rows, index 4
         ' disables Last and Next. With a single row, all four buttons are disabled.
         If m_JobLogRowIndex = 0 Then 'first event
@@ -171,7 +171,7 @@ Friend Class FSPILogDetails
             btnLast.Enabled = True
             btnNext.Enabled = True
         End If
-        cMELRADEX.MELRADEX_RoutinePop(PushedRoutine)
+        cSPI.SPI_RoutinePop(PushedRoutine)
     End Sub
 
 #End Region
@@ -180,7 +180,7 @@ Friend Class FSPILogDetails
     Private Sub btnFirst_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFirst.Click
         Const RoutineName As String = "btnFirst_Click"
         Dim PushedRoutine As Integer
-        PushedRoutine = cMELRADEX.MELRADEX_RoutinePush(CurrentModule & "." & RoutineName, -2)
+        PushedRoutine = cSPI.SPI_RoutinePush(CurrentModule & "." & RoutineName, -2)
 
         'set form to current row
         m_JobLogRowIndex = 0
@@ -192,13 +192,13 @@ Friend Class FSPILogDetails
         MainLogForm.ugLogList.ActiveRow = MainLogForm.ugLogList.Rows(m_JobLogRowIndex)
         RefreshDisplay()
 
-        cMELRADEX.MELRADEX_RoutinePop(PushedRoutine)
+        cSPI.SPI_RoutinePop(PushedRoutine)
     End Sub
 
     Private Sub btnPrev_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPrev.Click
         Const RoutineName As String = "btnPrev_Click"
         Dim PushedRoutine As Integer
-        PushedRoutine = cMELRADEX.MELRADEX_RoutinePush(CurrentModule & "." & RoutineName, -2)
+        PushedRoutine = cSPI.SPI_RoutinePush(CurrentModule & "." & RoutineName, -2)
 
         'set form to current row
         If m_JobLogRowIndex > 0 Then
@@ -208,13 +208,13 @@ Friend Class FSPILogDetails
         MainLogForm.ugLogList.ActiveRow = MainLogForm.ugLogList.Rows(m_JobLogRowIndex)
         RefreshDisplay()
 
-        cMELRADEX.MELRADEX_RoutinePop(PushedRoutine)
+        cSPI.SPI_RoutinePop(PushedRoutine)
     End Sub
 
     Private Sub btnNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNext.Click
         Const RoutineName As String = "btnNext_Click"
         Dim PushedRoutine As Integer
-        PushedRoutine = cMELRADEX.MELRADEX_RoutinePush(CurrentModule & "." & RoutineName, -2)
+        PushedRoutine = cSPI.SPI_RoutinePush(CurrentModule & "." & RoutineName, -2)
 
         'set form to current row
         If m_JobLogRowIndex < (m_TotalJobLogRows - 1) Then
@@ -224,13 +224,13 @@ Friend Class FSPILogDetails
         MainLogForm.ugLogList.ActiveRow = MainLogForm.ugLogList.Rows(m_JobLogRowIndex)
         RefreshDisplay()
 
-        cMELRADEX.MELRADEX_RoutinePop(PushedRoutine)
+        cSPI.SPI_RoutinePop(PushedRoutine)
     End Sub
 
     Private Sub btnLast_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLast.Click
         Const RoutineName As String = "btnLast_Click"
         Dim PushedRoutine As Integer
-        PushedRoutine = cMELRADEX.MELRADEX_RoutinePush(CurrentModule & "." & RoutineName, -2)
+        PushedRoutine = cSPI.SPI_RoutinePush(CurrentModule & "." & RoutineName, -2)
 
         'set form to current row
         m_JobLogRowIndex = m_TotalJobLogRows - 1
@@ -238,7 +238,7 @@ Friend Class FSPILogDetails
         MainLogForm.ugLogList.ActiveRow = MainLogForm.ugLogList.Rows(m_JobLogRowIndex)
         RefreshDisplay()
 
-        cMELRADEX.MELRADEX_RoutinePop(PushedRoutine)
+        cSPI.SPI_RoutinePop(PushedRoutine)
     End Sub
 #End Region
 

@@ -201,7 +201,7 @@ Partial Class FSyncOptions
         '
         'SqlSelectCommand3
         '
-        Me.SqlSelectCommand3.CommandText = "SELECT    * " & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "FROM         MELRADEX_Control"
+        Me.SqlSelectCommand3.CommandText = "SELECT    * " & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "FROM         SPI_Control"
         Me.SqlSelectCommand3.Connection = Me.SqlConnection2
         '
         'SqlConnection2
@@ -214,12 +214,12 @@ Partial Class FSyncOptions
         Me.FdaSQLSPI_Control.DeleteCommand = Me.SqlDeleteCommand
         Me.FdaSQLSPI_Control.InsertCommand = Me.SqlInsertCommand
         Me.FdaSQLSPI_Control.SelectCommand = Me.SqlSelectCommand3
-        Me.FdaSQLSPI_Control.TableMappings.AddRange(New System.Data.Common.DataTableMapping() {New System.Data.Common.DataTableMapping("Table", "MELRADEX_Control", New System.Data.Common.DataColumnMapping() {New System.Data.Common.DataColumnMapping("CurrencyValue", "CurrencyValue"), New System.Data.Common.DataColumnMapping("DateValue", "DateValue"), New System.Data.Common.DataColumnMapping("FloatValue", "FloatValue"), New System.Data.Common.DataColumnMapping("IntegerValue", "IntegerValue"), New System.Data.Common.DataColumnMapping("ItemDescription", "ItemDescription"), New System.Data.Common.DataColumnMapping("ItemName", "ItemName"), New System.Data.Common.DataColumnMapping("LastAltered", "LastAltered"), New System.Data.Common.DataColumnMapping("LastUser", "LastUser"), New System.Data.Common.DataColumnMapping("StringValue", "StringValue")})})
+        Me.FdaSQLSPI_Control.TableMappings.AddRange(New System.Data.Common.DataTableMapping() {New System.Data.Common.DataTableMapping("Table", "SPI_Control", New System.Data.Common.DataColumnMapping() {New System.Data.Common.DataColumnMapping("CurrencyValue", "CurrencyValue"), New System.Data.Common.DataColumnMapping("DateValue", "DateValue"), New System.Data.Common.DataColumnMapping("FloatValue", "FloatValue"), New System.Data.Common.DataColumnMapping("IntegerValue", "IntegerValue"), New System.Data.Common.DataColumnMapping("ItemDescription", "ItemDescription"), New System.Data.Common.DataColumnMapping("ItemName", "ItemName"), New System.Data.Common.DataColumnMapping("LastAltered", "LastAltered"), New System.Data.Common.DataColumnMapping("LastUser", "LastUser"), New System.Data.Common.DataColumnMapping("StringValue", "StringValue")})})
         Me.FdaSQLSPI_Control.UpdateCommand = Me.SqlUpdateCommand
         '
         'SqlDeleteCommand
         '
-        Me.SqlDeleteCommand.CommandText = "DELETE FROM MELRADEX_Control" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "WHERE     (ItemName = @Original_ItemName)"
+        Me.SqlDeleteCommand.CommandText = "DELETE FROM SPI_Control" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "WHERE     (ItemName = @Original_ItemName)"
         Me.SqlDeleteCommand.Connection = Me.SqlConnection2
         Me.SqlDeleteCommand.Parameters.AddRange(New System.Data.SqlClient.SqlParameter() {New System.Data.SqlClient.SqlParameter("@Original_ItemName", System.Data.SqlDbType.NVarChar, 254, System.Data.ParameterDirection.Input, False, CType(0, Byte), CType(0, Byte), "ItemName", System.Data.DataRowVersion.Original, Nothing)})
         '

@@ -29,7 +29,7 @@ Friend Class FSyncOptions
         ' An enabled Apply button is treated as the sign of unsaved changes.
         If (cmdApply.Enabled) And (SyncOptions.cSyncCommon.optConfirmCancel) Then
 
-            intRtnVal = MsgBox(MELRADEX_Msg(807) & MELRADEX_Msg(808), MsgBoxStyle.YesNoCancel)
+            intRtnVal = MsgBox(SPI_Msg(807) & SPI_Msg(808), MsgBoxStyle.YesNoCancel)
 
             If intRtnVal = MsgBoxResult.Yes Then
                 ' A failed save keeps the form open so the edits are not lost; answering No closes
@@ -52,23 +52,23 @@ Friend Class FSyncOptions
         ' fails.
         Try
             'Set load tracking variable
-            PI = cMELRADEX.MELRADEX_RoutinePush(ModuleName & "." & "FSyncOptions_Load", -2)
+            PI = cSPI.SPI_RoutinePush(ModuleName & "." & "FSyncOptions_Load", -2)
 
-            Dim rm As New System.Resources.ResourceManager(Reflection.Assembly.GetExecutingAssembly().GetName().Name & ".MELRADEXResources", Reflection.Assembly.GetExecutingAssembly())
+            Dim rm As New System.Resources.ResourceManager(Reflection.Assembly.GetExecutingAssembly().GetName().Name & ".SPIResources", Reflection.Assembly.GetExecutingAssembly())
 
-            If cMELRADEX.MELRADEX_ProductId = MELRADEXCommonLib.MELRADEXCommon.ProductIds.MigratePro Then
+            If cSPI.SPI_ProductId = SPICommonLib.SPICommon.ProductIds.MigratePro Then
                 Me.Icon = CType(rm.GetObject("MigratePro_Icon"), System.Drawing.Icon)
             Else
                 Me.Icon = CType(rm.GetObject("EvriNorIcon"), System.Drawing.Icon)
             End If
 
-            Me.Text = String.Format(MELRADEX_Msg(3997), cMELRADEX.ProductName)
+            Me.Text = String.Format(SPI_Msg(3997), cSPI.ProductName)
 
         Catch ex As Exception
-            MELRADEX_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
+            SPI_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
         Finally
             'Clean up
-            cMELRADEX.MELRADEX_RoutinePop(PI)
+            cSPI.SPI_RoutinePop(PI)
         End Try
 		
 	End Sub

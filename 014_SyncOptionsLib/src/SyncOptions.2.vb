@@ -14,11 +14,11 @@ Imports Infragistics.Win.UltraWinTabControl
 Imports Infragistics.Win.UltraWinEditors
 Imports Infragistics.Win.Misc
 
-Imports MELRADEXCommonLib.MELRADEXConstants
+Imports SPICommonLib.SPIConstants
 Imports SyncCommonLib.SyncCommon
 Imports SyncFileTaskLib
-Imports MELRADEXCommonLib
-Imports MELRADEXLicenseLib.MELRADEXCrypto
+Imports SPICommonLib
+Imports SPILicenseLib.SPICrypto
 Imports SPIDBLib
 Imports SyncDBLib
 Imports SyncOptionsLib.FSyncOptions
@@ -66,7 +66,7 @@ Partial Public Class SyncOptions
                Dim EncryptedPassword As String
                Dim PlainPassword As String
 
-               RoutineIndex = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("SyncOptions.ValidProperties", -2)
+               RoutineIndex = SPIMsgManager.cSPI.SPI_RoutinePush("SyncOptions.ValidProperties", -2)
                If SkipEvents Then
                    Exit Function
                End If
@@ -87,7 +87,7 @@ Partial Public Class SyncOptions
                        If hWnd = IntPtr.Zero OrElse hWnd = comboReportingLevel.Handle Then
                            If comboReportingLevel.SelectedIndex = -1 Then
                                If Not Quiet Then
-                                   MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox(MELRADEXMsgManager.MELRADEX_Msg(1671), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
+                                   SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(1671), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                                    comboReportingLevel.Focus()
                                End If
                                Exit Function
@@ -97,7 +97,7 @@ Partial Public Class SyncOptions
                        If hWnd = IntPtr.Zero OrElse hWnd = comboWinLogLevel.Handle Then
                            If comboWinLogLevel.SelectedIndex = -1 Then
                                If Not Quiet Then
-                                   MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox(MELRADEXMsgManager.MELRADEX_Msg(3341), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
+                                   SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3341), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                                    comboWinLogLevel.Focus()
                                End If
                                Exit Function
@@ -115,7 +115,7 @@ Partial Public Class SyncOptions
                        If hWnd = IntPtr.Zero OrElse hWnd = txtUITraceFolder.Handle Then
                            If Len(Trim(txtUITraceFolder.Text)) > 0 And Not Directory.Exists(txtUITraceFolder.Text) Then
                                If Not Quiet Then
-                                   MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox(MELRADEXMsgManager.MELRADEX_Msg(3760), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
+                                   SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3760), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                                    txtUITraceFolder.Focus()
                                End If
                                Exit Function
@@ -126,7 +126,7 @@ Partial Public Class SyncOptions
                    Case SyncOptions.PropGroups.PropGroupAlerts
                        If comboAlertName.SelectedIndex <> -1 Then
                            NewAlertName = comboAlertName.Text
-                           If NewAlertName = MELRADEXMsgManager.MELRADEX_Msg(171) Then
+                           If NewAlertName = SPIMsgManager.SPI_Msg(171) Then
                                NewAlertName = ""
                            End If
                        Else
@@ -216,7 +216,7 @@ Partial Public Class SyncOptions
                                End If
                            End If
                            If hWnd = IntPtr.Zero AndAlso NewDefaultPriorityID <= 0 Then
-                               MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox(MELRADEXMsgManager.MELRADEX_Msg(1683), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
+                               SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(1683), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                                PropForm.TabStrip.SelectedTab = PropForm.TabStrip.Tabs(LastPropGroup)
                                Exit Function
                            End If
@@ -241,7 +241,7 @@ Partial Public Class SyncOptions
                                End If
                            End If
                            If hWnd = IntPtr.Zero AndAlso PriorityRow.RowState <> DataRowState.Unchanged Then
-                               PriorityRow.LastAlterUser = MELRADEXMsgManager.cMELRADEX.MELRADEX_GetLogonId()
+                               PriorityRow.LastAlterUser = SPIMsgManager.cSPI.SPI_GetLogonId()
                                PriorityRow.LastAlterDate = DateTime.UtcNow
                            End If
                        End If
@@ -349,7 +349,7 @@ Partial Public Class SyncOptions
                                    FtpRow.RejectChanges()
                                Else
                                    FtpRow.LastAlterDate = DateTime.UtcNow
-                                   FtpRow.LastAlterUser = MELRADEXMsgManager.cMELRADEX.MELRADEX_GetLogonId()
+                                   FtpRow.LastAlterUser = SPIMsgManager.cSPI.SPI_GetLogonId()
                                End If
                            End If
                        End If
@@ -358,7 +358,7 @@ Partial Public Class SyncOptions
            Catch ex As Exception
                AssertDebugNotify(Nothing, "", MsgBoxStyle.Critical)
            Finally
-               MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(RoutineIndex)
+               SPIMsgManager.cSPI.SPI_RoutinePop(RoutineIndex)
            End Try
        End Function
 #End Region

@@ -58,14 +58,14 @@ Partial Public Class SyncOptions
         Dim RetCode As Integer
 
         Try
-            RetCode = cMELRADEX.MELRADEX_RoutinePush(cProcName, -2)
+            RetCode = cSPI.SPI_RoutinePush(cProcName, -2)
 
             'If required, connect and do this in a transaction (so that record locks updates happen
             cAdoNet.OpenDatabase("", False, True)
 
             cSyncDBAccess.DataAdapterFree(cSyncDBAccess.Tables.PriorityDefinitions)
             cSyncDBAccess.DataAdapterFree(cSyncDBAccess.Tables.FtpProfiles)
-            cSyncDBAccess.DataAdapterFree(cSyncDBAccess.Tables.MELRADEX_Control)
+            cSyncDBAccess.DataAdapterFree(cSyncDBAccess.Tables.SPI_Control)
 
             'Use the DataAdapters from the form
             If cSyncDBAccess.daSQLPriorityDefinitions Is Nothing Then
@@ -83,7 +83,7 @@ Partial Public Class SyncOptions
             'Now init, just in case the connection changed
             cSyncDBAccess.DataAdapterInit(cSyncDBAccess.Tables.PriorityDefinitions, True, False, "")
             cSyncDBAccess.DataAdapterInit(cSyncDBAccess.Tables.FtpProfiles, True, False, "")
-            cSyncDBAccess.DataAdapterInit(cSyncDBAccess.Tables.MELRADEX_Control, True, False, "")
+            cSyncDBAccess.DataAdapterInit(cSyncDBAccess.Tables.SPI_Control, True, False, "")
 
 
             'If the connection has changed, change the OleDB adapters, too
@@ -142,9 +142,9 @@ Partial Public Class SyncOptions
                     End With
                 End If
 
-                If cSyncDBAccess.daOleMELRADEX_Control Is Nothing Then
-                    cSyncDBAccess.daOleMELRADEX_Control = New OleDb.OleDbDataAdapter
-                    With cSyncDBAccess.daOleMELRADEX_Control
+                If cSyncDBAccess.daOleSPI_Control Is Nothing Then
+                    cSyncDBAccess.daOleSPI_Control = New OleDb.OleDbDataAdapter
+                    With cSyncDBAccess.daOleSPI_Control
                         cAdoNet.OleCmdFromSQLCmd(.SelectCommand, cSyncDBAccess.daSQLSPI_Control.SelectCommand)
                         cAdoNet.OleCmdFromSQLCmd(.UpdateCommand, cSyncDBAccess.daSQLSPI_Control.UpdateCommand)
                         cAdoNet.OleCmdFromSQLCmd(.InsertCommand, cSyncDBAccess.daSQLSPI_Control.InsertCommand)
@@ -172,8 +172,8 @@ Partial Public Class SyncOptions
                     End With
                 End If
 
-                If Not Object.Equals(cSyncDBAccess.daOleMELRADEX_Control.UpdateCommand.Connection, cAdoNet.OleDBConnection) Then
-                    With cSyncDBAccess.daOleMELRADEX_Control
+                If Not Object.Equals(cSyncDBAccess.daOleSPI_Control.UpdateCommand.Connection, cAdoNet.OleDBConnection) Then
+                    With cSyncDBAccess.daOleSPI_Control
                         .SelectCommand.Connection = cAdoNet.OleDBConnection
                         .UpdateCommand.Connection = cAdoNet.OleDBConnection
                         .InsertCommand.Connection = cAdoNet.OleDBConnection
@@ -186,7 +186,7 @@ Partial Public Class SyncOptions
             ' through that connection.
             cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.PriorityDefinitions, False, 0)
             cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.FtpProfiles, False, 0)
-            cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.MELRADEX_Control, False, 0)
+            cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.SPI_Control, False, 0)
 
             cAdoNet.CloseDB(False)
 
@@ -217,7 +217,7 @@ Partial Public Class SyncOptions
             ' The text is empty when no table row carries an error.
             AssertDebugNotify(Exception, sb.ToString)
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(RetCode)
+            cSPI.SPI_RoutinePop(RetCode)
         End Try
     End Sub
 
@@ -230,7 +230,7 @@ Partial Public Class SyncOptions
         Dim RetCode As Integer
 
         Try
-            RetCode = cMELRADEX.MELRADEX_RoutinePush(cProcName, -2)
+            RetCode = cSPI.SPI_RoutinePush(cProcName, -2)
 
             If cSyncDBAccess.Tables.HasErrors Then
             End If
@@ -247,17 +247,17 @@ Partial Public Class SyncOptions
             ' profiles, control.
             cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.PriorityDefinitions)
             cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.FtpProfiles)
-            cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.MELRADEX_Control)
+            cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.SPI_Control)
 
             'Commit transaction, close DB
             cAdoNet.CommitTransaction(False)
             cAdoNet.CloseDB(False)
 
         Catch DataExcept As DBConcurrencyException
-            cMELRADEX.cMELRADEXLog.InsertMsg(DataExcept.ToString, True, True)
+            cSPI.cSPILog.InsertMsg(DataExcept.ToString, True, True)
             ' Restores the row's original values so the rejected edit is not sent again.
             DataExcept.Row.RejectChanges()
-            MsgBox(MELRADEXMsgManager.MELRADEX_Msg(2845) & MELRADEXMsgManager.MELRADEX_Msg(2846))
+            MsgBox(SPIMsgManager.SPI_Msg(2845) & SPIMsgManager.SPI_Msg(2846))
             ' Reloads the tables so the form shows what is now stored in the database.
             LoadDBTables()
             cAdoNet.CommitTransaction(False)
@@ -292,7 +292,7 @@ Partial Public Class SyncOptions
 
         ' Outside Finally, yet reached after Exit Try and after either handler, since neither
         ' handler rethrows.
-        cMELRADEX.MELRADEX_RoutinePop(RetCode)
+        cSPI.SPI_RoutinePop(RetCode)
     End Sub
 
 
@@ -312,7 +312,7 @@ Partial Public Class SyncOptions
         Dim ResetCountServ As Integer
 
         Try
-            RetCode = cMELRADEX.MELRADEX_RoutinePush(cProcName, -2)
+            RetCode = cSPI.SPI_RoutinePush(cProcName, -2)
 
             'clear the check boxes
             chkTraceJobs.Checked = False
@@ -374,12 +374,12 @@ Partial Public Class SyncOptions
 
             ' Message 4209 takes the schedules count as argument 0 and the servers count as
             ' argument 1, so the order of these arguments must match the message text.
-            cMELRADEX.MELRADEXMsgBox(String.Format(MELRADEXMsgManager.MELRADEX_Msg(4209), ResetCountSched, ResetCountServ), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
+            cSPI.SPIMsgBox(String.Format(SPIMsgManager.SPI_Msg(4209), ResetCountSched, ResetCountServ), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
 
         Catch Exception As Exception
-            MELRADEXMsgManager.MELRADEX_AssertNotify(Exception, "", "", MsgBoxStyle.Critical)
+            SPIMsgManager.SPI_AssertNotify(Exception, "", "", MsgBoxStyle.Critical)
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(RetCode)
+            cSPI.SPI_RoutinePop(RetCode)
         End Try
     End Sub
 
@@ -413,7 +413,7 @@ Partial Public Class SyncOptions
             ' other type gets port 22.
             If CInt(comboFTPConnectionType.Value) = 1 Then
                 'the port is preset to Active FTP on loading
-                gbFTPSettings.Text = MELRADEXMsgManager.MELRADEX_Msg(4208)
+                gbFTPSettings.Text = SPIMsgManager.SPI_Msg(4208)
                 nudFTPPort.Value = 21
                 comboProxyType.Value = 0
                 comboSecurity.Value = 0
@@ -427,7 +427,7 @@ Partial Public Class SyncOptions
                 ckbUsePassive.Checked = True
             Else
                 'always default to SFTP on port 22 since no security and proxy SFTP is not an option
-                gbFTPSettings.Text = MELRADEXMsgManager.MELRADEX_Msg(4210)
+                gbFTPSettings.Text = SPIMsgManager.SPI_Msg(4210)
                 nudFTPPort.Value = 22
                 comboProxyType.Value = 0
                 'don't default Security
@@ -441,7 +441,7 @@ Partial Public Class SyncOptions
             gbFTPSettings.Visible = True
             gbProxySettings.Visible = True
         Catch Exception As Exception
-            MELRADEXMsgManager.MELRADEX_AssertNotify(Exception, "", "", MsgBoxStyle.Critical)
+            SPIMsgManager.SPI_AssertNotify(Exception, "", "", MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -459,7 +459,7 @@ Partial Public Class SyncOptions
             EnableFTPProxyControls()
 
         Catch Exception As Exception
-            MELRADEXMsgManager.MELRADEX_AssertNotify(Exception, "", "", MsgBoxStyle.Critical)
+            SPIMsgManager.SPI_AssertNotify(Exception, "", "", MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -555,7 +555,7 @@ Partial Public Class SyncOptions
             Dim RetCode As Integer
             Const cProcName As String = "SyncOptions.Dispose"
 
-            RetCode = cMELRADEX.MELRADEX_RoutinePush(cProcName, -2)
+            RetCode = cSPI.SPI_RoutinePush(cProcName, -2)
 
             cSyncDBAccess.DataAdapterFree(cSyncDBAccess.Tables.PriorityDefinitions)
             cSyncDBAccess.DataAdapterFree(cSyncDBAccess.Tables.FtpProfiles)
@@ -566,11 +566,11 @@ Partial Public Class SyncOptions
                 PropForm = Nothing
             End If
 
-            cMELRADEX.MELRADEX_RoutinePop(RetCode)
+            cSPI.SPI_RoutinePop(RetCode)
 
         Catch Exception As Exception
-            MELRADEXMsgManager.MELRADEX_AssertErrAttach(Exception, "", "")
-            cMELRADEX.MELRADEX_DebugNotify("", MsgBoxStyle.Critical, False)
+            SPIMsgManager.SPI_AssertErrAttach(Exception, "", "")
+            cSPI.SPI_DebugNotify("", MsgBoxStyle.Critical, False)
         End Try
 
     End Sub

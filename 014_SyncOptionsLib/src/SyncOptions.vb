@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports Infragistics.Win.UltraWinEditors
-Imports SPIDBLib.MELRADEXConstants
+Imports SPIDBLib.SPIConstants
 Imports SyncCommonLib.SyncCommon
 Imports SyncCommonLib.CoreIOCrypto
 Imports SyncCommonLib.SyncFileTask
@@ -17,7 +17,7 @@ Partial Public Class SyncOptions
 
     Friend Shared cSyncCommon As SyncCommonLib.SyncCommon
     Friend Shared cSyncDBAccess As SyncDBLib.SyncDBAccess
-    Friend Shared cAdoNet As SPIDBLib.MELRADEXAdoNet
+    Friend Shared cAdoNet As SPIDBLib.SPIAdoNet
     ''' <summary>
     ''' Shared, so every instance sees the same current group.
     ''' </summary>
@@ -268,13 +268,13 @@ Partial Public Class SyncOptions
                     ' The current folder when the Browse folder dialog box opens will be the saved trace folder
                     FolderBrowse.SelectedPath = NewUITraceFolder
                     FolderBrowse.ShowNewFolderButton = True
-                    FolderBrowse.Description = MELRADEX_Msg(msgId:=3759)
+                    FolderBrowse.Description = SPI_Msg(msgId:=3759)
                     ' The dialog result is not checked. The path text alone decides, and an empty
                     ' path falls back to the saved UI trace folder.
                     FolderBrowse.ShowDialog()
                     If Len(Trim(FolderBrowse.SelectedPath)) > 0 Then
                         ' The chosen folder is trimmed and stored with a trailing backslash.
-                        txtUITraceFolder.Text = cMELRADEX.MELRADEX_BackslashAtEnd(Trim(FolderBrowse.SelectedPath), "\")
+                        txtUITraceFolder.Text = cSPI.SPI_BackslashAtEnd(Trim(FolderBrowse.SelectedPath), "\")
                     Else
                         ' An empty or cancelled selection restores the saved folder rather than
                         ' blanking the box.
@@ -294,8 +294,8 @@ Partial Public Class SyncOptions
                     TaskArg = " "
                     TaskPath = AppPath & "DorriLix.Exe"
 
-                    If Len(cMELRADEX.cMELRADEXLog.LogFolder) > 0 Then
-                        TaskArg = TaskArg & " /P""" & cMELRADEX.cMELRADEXLog.LogFolder & """"
+                    If Len(cSPI.cSPILog.LogFolder) > 0 Then
+                        TaskArg = TaskArg & " /P""" & cSPI.cSPILog.LogFolder & """"
                     End If
 
                     If cSyncCommon.OptTraceUserInterface Then
@@ -320,7 +320,7 @@ Partial Public Class SyncOptions
                         ' caught, so it is re-enabled either way.
                         i = Shell((TaskPath & TaskArg), AppWinStyle.NormalFocus, True, -1)
                     Catch Ex
-                        AssertDebugNotify(Ex, MELRADEX_Msg(msgId:=1056) & MELRADEX_Msg(msgId:=3335) &
+                        AssertDebugNotify(Ex, SPI_Msg(msgId:=1056) & SPI_Msg(msgId:=3335) &
                            TaskPath, vbCritical)
                     End Try
 
@@ -346,17 +346,17 @@ Partial Public Class SyncOptions
 
                     If TempPriorityRow Is Nothing Then
                         ' Shown when no removable priority is selected.
-                        cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(msgId:=3336),,, MsgBoxResult.Cancel
+                        cSPI.SPIMsgBox(SPI_Msg(msgId:=3336),,, MsgBoxResult.Cancel
                         )
                         comboPriorityList.Focus()
                     Else
                         If NewConfirmDelete Then
-                            Btn = CInt(cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(442,
+                            Btn = CInt(cSPI.SPIMsgBox(SPI_Msg(442,
                                                               New String() _
                                                                    {TempPriorityRow.PriorityName _
                                                                     }),
                                                                    vbYesNo,
-                                                                   MELRADEX_Msg(msgId:=468),
+                                                                   SPI_Msg(msgId:=468),
                                                                    MsgBoxResult.Cancel
                                                                    )
                                              )
@@ -403,15 +403,15 @@ Partial Public Class SyncOptions
 
                     If TempFtpProfilesRow Is Nothing Then
                         ' Shown when no removable FTP profile is selected.
-                        cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(msgId:=3337),
+                        cSPI.SPIMsgBox(SPI_Msg(msgId:=3337),
                             , , MsgBoxResult.Cancel
                             )
                         comboFTPProfile.Focus()
                     Else
                         If NewConfirmDelete Then
-                            Btn = CInt(cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(477, New String() {TempFtpProfilesRow.ProfileName}),
+                            Btn = CInt(cSPI.SPIMsgBox(SPI_Msg(477, New String() {TempFtpProfilesRow.ProfileName}),
                                                                               vbYesNo,
-                                                                              MELRADEX_Msg(478),
+                                                                              SPI_Msg(478),
                                                                               MsgBoxResult.Cancel
                                                                               )
                                              )
@@ -443,7 +443,7 @@ Partial Public Class SyncOptions
         ' An empty string is returned when the user cancels or an error occurs.
         BrowseComputer = "" 'ensure a valid return value if exit on error
         Try
-            RoutinePopVar = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".BrowseComputer", -2)
+            RoutinePopVar = cSPI.SPI_RoutinePush(ModuleName & ".BrowseComputer", -2)
 
             BrowseInfo.pidlRoot = 0
             ' The shell fills pidlRoot with the root item for the browse dialog.
@@ -457,12 +457,12 @@ Partial Public Class SyncOptions
 
             Rtn = SHBrowseForFolder(BrowseInfo)
             ' A nonzero return means an item was chosen. Zero leaves the empty result.
-            If Rtn Then BrowseComputer = MELRADEXCommonLib.MELRADEXCommon.MELRADEX_CstrToVBstr(BrowseInfo.pszDisplayName)
+            If Rtn Then BrowseComputer = SPICommonLib.SPICommon.SPI_CstrToVBstr(BrowseInfo.pszDisplayName)
         Catch ex As Exception
             AssertDebugNotify(Nothing, "", vbCritical)
         Finally
             ' Each RoutinePush is paired with this Pop even when an exception occurs.
-            cMELRADEX.MELRADEX_RoutinePop(RoutinePopVar)
+            cSPI.SPI_RoutinePop(RoutinePopVar)
         End Try
     End Function
 

@@ -1,5 +1,5 @@
 Imports SyncDBLib.DBTables
-Imports MELRADEXCommonLib.MELRADEXCommon
+Imports SPICommonLib.SPICommon
 Imports SyncCommonLib.SyncCommon
 
 Partial Friend Class FSyncPreview
@@ -36,7 +36,7 @@ Partial Friend Class FSyncPreview
 
         ' Every push needs the pop at the end; the GoTo exits below jump to LOverrideFileEnd
         ' so that they still reach it.
-        CurrentRoutine = cMELRADEX.MELRADEX_RoutinePush(RoutineName, -2)
+        CurrentRoutine = cSPI.SPI_RoutinePush(RoutineName, -2)
 
         'Get the source file, destination file, and action of the incoming file
         IsFolder = Not ((FileActionsRow.Flags And FileActionsFlag.cIsAdsZeroBit) = 0)
@@ -51,10 +51,10 @@ Partial Friend Class FSyncPreview
             'Let's find which tree node and file is being overridden.  The path and filename in Results and CollectResults
             'must match the path and filename in the treeview, and we didn't know what the path was back when the collection
             'was run.  So now we have to use the treeview to determine what it is.
-            ParentPath = cMELRADEX.MELRADEX_BackslashAtEnd(Mid(ChildNode.FullPath, 1 + ChildNode.RootNode.Text.Length), "\")
+            ParentPath = cSPI.SPI_BackslashAtEnd(Mid(ChildNode.FullPath, 1 + ChildNode.RootNode.Text.Length), "\")
         Else
             'This file's node was deleted from the tree.  So, the path doesn't matter anymore, since we won't be syncing it this time.
-            Throw (New Exception(MELRADEX_Msg(3576)))
+            Throw (New Exception(SPI_Msg(3576)))
         End If
 
         ' Nesting depth 1 is the row the user picked and deeper levels are children reached by
@@ -69,7 +69,7 @@ Partial Friend Class FSyncPreview
             DestString = DestString & CStr(Destinations(CollectionReference)) & ","
         Next
 
-        cMELRADEX.cMELRADEXLog.InsertMsg("Overriding '" & ParentPath & ChildFileName & "' with Action=" & [Action].ToString, True, True)
+        cSPI.cSPILog.InsertMsg("Overriding '" & ParentPath & ChildFileName & "' with Action=" & [Action].ToString, True, True)
 
         If IsFolder Then
             ' Only nested folders prompt; the children of the folder the user picked always
@@ -175,7 +175,7 @@ Partial Friend Class FSyncPreview
                     ' version dialog closes with OK. While it is True, later calls skip the
                     ' destination and counter updates.
                     CancelOverrides = True
-                    cMELRADEX.MELRADEX_DebugNotify(MELRADEX_Msg(3577) & FileActionsRow.RelationId & ", FileId=" & FileActionsRow.FileId & ", RootNumber=" & Source, MsgBoxStyle.Critical, True)
+                    cSPI.SPI_DebugNotify(SPI_Msg(3577) & FileActionsRow.RelationId & ", FileId=" & FileActionsRow.FileId & ", RootNumber=" & Source, MsgBoxStyle.Critical, True)
                 Else
                     'There is possibly a version that was selected by the user. 
                     'Let's store the NewCreateDate, NewAlterDate, FileSize, NewAttr, and Version from the frmVersion form into the fields above
@@ -255,7 +255,7 @@ Partial Friend Class FSyncPreview
                             Call UpdateDestinationFileAction(ThisHistRec, Action, ArchiveSource, IsFolder, AllFilesSkipped, ((Not SourceHistRec Is Nothing) AndAlso (SourceHistRec.AlterDate <> 0)))
                         Else
                             AllFilesSkipped = True
-                            cMELRADEX.MELRADEX_DebugNotify(MELRADEX_Msg(3579) & FileActionsRow.RelationId & ", FileId=" & FileActionsRow.FileId & ", RootNumber=" & Source, MsgBoxStyle.Critical, True)
+                            cSPI.SPI_DebugNotify(SPI_Msg(3579) & FileActionsRow.RelationId & ", FileId=" & FileActionsRow.FileId & ", RootNumber=" & Source, MsgBoxStyle.Critical, True)
                         End If
                     End If
                     If AllFilesSkipped = True Then Exit For
@@ -418,12 +418,12 @@ Partial Friend Class FSyncPreview
                 End If
             End If
         Catch ex As Exception
-            cSyncCommon.DebugNotify(ex, MELRADEX_Msg(3580), MsgBoxStyle.Critical)
+            cSyncCommon.DebugNotify(ex, SPI_Msg(3580), MsgBoxStyle.Critical)
         End Try
 LOverrideFileEnd:
         OverrideNesting -= 1
 
-        cMELRADEX.MELRADEX_RoutinePop(CurrentRoutine)
+        cSPI.SPI_RoutinePop(CurrentRoutine)
     End Sub
 
     ''' <summary>
@@ -436,10 +436,10 @@ LOverrideFileEnd:
         Dim CurrentRoutine As Integer
 
         Try
-            CurrentRoutine = cMELRADEX.MELRADEX_RoutinePush(RoutineName, -2)
+            CurrentRoutine = cSPI.SPI_RoutinePush(RoutineName, -2)
             ' When the program is terminating, the form closes and the record is left as it
             ' is.
-            If cMELRADEX.MELRADEX_TerminateProgram Then Close() : Exit Try
+            If cSPI.SPI_TerminateProgram Then Close() : Exit Try
 
             Select Case OverrideMethod
                 Case OverrideMethods.cUndoOverride
@@ -539,7 +539,7 @@ LOverrideFileEnd:
         Catch ex As Exception
             cSyncCommon.DebugNotify(ex, "", MsgBoxStyle.Critical)
         End Try
-        cMELRADEX.MELRADEX_RoutinePop(CurrentRoutine)
+        cSPI.SPI_RoutinePop(CurrentRoutine)
     End Sub
 
     ''' <summary>
@@ -554,7 +554,7 @@ LOverrideFileEnd:
         Dim CurrentRoutine As Integer
 
         Try
-            CurrentRoutine = cMELRADEX.MELRADEX_RoutinePush(RoutineName, -2)
+            CurrentRoutine = cSPI.SPI_RoutinePush(RoutineName, -2)
 
             ' Delete never shows the dialog, because the subfolders are processed anyway.
             If SubMethod = SubFolderMethods.cSubMethodUnknown Then
@@ -577,13 +577,13 @@ LOverrideFileEnd:
                 Case SubFolderMethods.cSubMethodAskUser
                     Select Case Action
                         Case OverrideMethods.cSkip
-                            Answer = CInt(cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(1714, CurrDir, CurrFile), MsgBoxStyle.Question + MsgBoxStyle.YesNoCancel, MELRADEX_Msg(1715), MsgBoxResult.Cancel))
+                            Answer = CInt(cSPI.SPIMsgBox(SPI_Msg(1714, CurrDir, CurrFile), MsgBoxStyle.Question + MsgBoxStyle.YesNoCancel, SPI_Msg(1715), MsgBoxResult.Cancel))
                         Case OverrideMethods.cUndoOverride
-                            Answer = CInt(cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(1716, CurrDir, CurrFile), MsgBoxStyle.Question + MsgBoxStyle.YesNoCancel, MELRADEX_Msg(1715), MsgBoxResult.Cancel))
+                            Answer = CInt(cSPI.SPIMsgBox(SPI_Msg(1716, CurrDir, CurrFile), MsgBoxStyle.Question + MsgBoxStyle.YesNoCancel, SPI_Msg(1715), MsgBoxResult.Cancel))
                         Case OverrideMethods.cCompare
-                            Answer = CInt(cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(2194) & vbCrLf & vbCrLf & CurrDir & CurrFile, MsgBoxStyle.Question + MsgBoxStyle.YesNoCancel, MELRADEX_Msg(1715), MsgBoxResult.Cancel))
+                            Answer = CInt(cSPI.SPIMsgBox(SPI_Msg(2194) & vbCrLf & vbCrLf & CurrDir & CurrFile, MsgBoxStyle.Question + MsgBoxStyle.YesNoCancel, SPI_Msg(1715), MsgBoxResult.Cancel))
                         Case Else
-                            Answer = CInt(cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(1717, CurrDir, CurrFile), MsgBoxStyle.Question + MsgBoxStyle.YesNoCancel, MELRADEX_Msg(1715), MsgBoxResult.Cancel))
+                            Answer = CInt(cSPI.SPIMsgBox(SPI_Msg(1717, CurrDir, CurrFile), MsgBoxStyle.Question + MsgBoxStyle.YesNoCancel, SPI_Msg(1715), MsgBoxResult.Cancel))
                     End Select
                     If Answer = MsgBoxResult.Cancel Then SubMethod = SubFolderMethods.cSubMethodDontProcess
                     AskAboutSubdirectories = (Answer = MsgBoxResult.Yes)
@@ -594,7 +594,7 @@ LOverrideFileEnd:
         Catch ex As Exception
             cSyncCommon.DebugNotify(ex, "", MsgBoxStyle.Critical)
         End Try
-        cMELRADEX.MELRADEX_RoutinePop(CurrentRoutine)
+        cSPI.SPI_RoutinePop(CurrentRoutine)
     End Function
 
     ''' <summary>

@@ -1,13 +1,13 @@
 Imports Microsoft.VisualBasic.Constants
 Imports System.IO
 Imports System.Runtime.Serialization.Formatters.Binary
-Imports SPIDBLib.MELRADEXCore_DBData
+Imports SPIDBLib.SPICore_DBData
 Imports Infragistics.Win
 
 Partial Friend Class FSyncPreview
     Inherits System.Windows.Forms.Form
 
-    Delegate Sub ProcessAsyncMsgDelegate(Agent As MELRADEXAgentSetLib.MELRADEXAgentItem,
+    Delegate Sub ProcessAsyncMsgDelegate(Agent As SPIAgentSetLib.SPIAgentItem,
                                          BlkPrefix As SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsgBlockPrefix,
                                          RecPrefix As SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsgRecordPrefix,
                                          ptrRec As IntPtr)
@@ -119,7 +119,7 @@ Partial Friend Class FSyncPreview
         Dim GridItem As Object
 
         Try
-            Index = cMELRADEX.MELRADEX_RoutinePush("FSyncPreview.FileGrid_MouseDown")
+            Index = cSPI.SPI_RoutinePush("FSyncPreview.FileGrid_MouseDown")
 
             Select Case e.Button
                 Case Windows.Forms.MouseButtons.Right
@@ -157,7 +157,7 @@ Partial Friend Class FSyncPreview
             cSyncCommon.DebugNotify(ex, , vbCritical)
         End Try
 
-        cMELRADEX.MELRADEX_RoutinePop(Index)
+        cSPI.SPI_RoutinePop(Index)
     End Sub
 
     ''' <summary>
@@ -235,7 +235,7 @@ Partial Friend Class FSyncPreview
         Dim Node As UltraWinTree.UltraTreeNode
 
         Try
-            Index = cMELRADEX.MELRADEX_RoutinePush("FSyncPreview.FolderTree_MouseDown")
+            Index = cSPI.SPI_RoutinePush("FSyncPreview.FolderTree_MouseDown")
 
             Select Case e.Button
                 Case Windows.Forms.MouseButtons.Right
@@ -252,7 +252,7 @@ Partial Friend Class FSyncPreview
             cSyncCommon.DebugNotify(ex, , vbCritical)
         End Try
 
-        cMELRADEX.MELRADEX_RoutinePop(Index)
+        cSPI.SPI_RoutinePop(Index)
     End Sub
 
     Private Sub FileGridSetReferences()
@@ -263,7 +263,7 @@ Partial Friend Class FSyncPreview
         If FileGrid_Actions_Band Is Nothing = False Then Exit Sub
 
         Try
-            Index = cMELRADEX.MELRADEX_RoutinePush("FSyncPreview.FileGridSetReferences")
+            Index = cSPI.SPI_RoutinePush("FSyncPreview.FileGridSetReferences")
 
             FileGrid_Actions_Band = FileGrid.DisplayLayout.Bands("FileActions")
             FileGrid_Actions_Column_IsFolder = FileGrid_Actions_Band.Columns("IsFolder")
@@ -291,7 +291,7 @@ Partial Friend Class FSyncPreview
             cSyncCommon.DebugNotify(ex, , vbCritical)
         End Try
 
-        cMELRADEX.MELRADEX_RoutinePop(Index)
+        cSPI.SPI_RoutinePop(Index)
     End Sub
 
     Private Sub FileGridFileActionResize()
@@ -305,7 +305,7 @@ Partial Friend Class FSyncPreview
         If NeedFileActionsColumnSizing = False Then Exit Sub
         SaveCursor = Cursor
         Try
-            Index = cMELRADEX.MELRADEX_RoutinePush("FSyncPreview.FileGridFileActionResize")
+            Index = cSPI.SPI_RoutinePush("FSyncPreview.FileGridFileActionResize")
 
             ' The previous Enabled value is restored rather than True, so a form that was already
             ' disabled stays disabled.
@@ -329,7 +329,7 @@ Partial Friend Class FSyncPreview
             NeedFileActionsColumnSizing = False
             Cursor = SaveCursor
             Enabled = SaveEnabled
-            cMELRADEX.MELRADEX_RoutinePop(Index)
+            cSPI.SPI_RoutinePop(Index)
         End Try
     End Sub
 
@@ -366,7 +366,7 @@ Partial Friend Class FSyncPreview
         Dim Index As Integer
 
         Try
-            Index = cMELRADEX.MELRADEX_RoutinePush("FSyncPreview.FileGrid_AfterRowExpanded")
+            Index = cSPI.SPI_RoutinePush("FSyncPreview.FileGrid_AfterRowExpanded")
 
             ' History columns are sized the first time a row is expanded after a reload sets
             ' NeedHistColumnSizing.
@@ -374,7 +374,7 @@ Partial Friend Class FSyncPreview
         Catch ex As Exception
             cSyncCommon.DebugNotify(ex)
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(Index)
+            cSPI.SPI_RoutinePop(Index)
         End Try
     End Sub
 
@@ -382,7 +382,7 @@ Partial Friend Class FSyncPreview
         Dim Index As Integer
 
         Try
-            Index = cMELRADEX.MELRADEX_RoutinePush("FSyncPreview.FSyncPreview_FormClosed")
+            Index = cSPI.SPI_RoutinePush("FSyncPreview.FSyncPreview_FormClosed")
 
             ' Set first, so that handlers fired during the teardown below can tell the form is
             ' closing.
@@ -404,10 +404,10 @@ Partial Friend Class FSyncPreview
 
             ' Set before the agents are closed, so code watching this flag sees that the program
             ' is ending.
-            cMELRADEX.MELRADEX_TerminateProgram = True
+            cSPI.SPI_TerminateProgram = True
 
             If AgentSet Is Nothing = False Then
-                AgentSet.LocalAgent.MELRADEXAgent_CloseAll()
+                AgentSet.LocalAgent.SPIAgent_CloseAll()
                 AgentSet.Dispose()
                 AgentSet = Nothing
             End If
@@ -426,9 +426,9 @@ Partial Friend Class FSyncPreview
             ' Clears the shared form reference that Load set.
             frmSyncPreview = Nothing
 
-            cMELRADEX.MELRADEX_RoutinePop(Index)
+            cSPI.SPI_RoutinePop(Index)
 
-            cMELRADEX.cMELRADEXLog.LogStop()
+            cSPI.cSPILog.LogStop()
 
         Catch ex As Exception
             cSyncCommon.DebugNotify(ex)
@@ -451,7 +451,7 @@ Partial Friend Class FSyncPreview
         Dim Node As UltraWinTree.UltraTreeNode
 
         Try
-            Index = cMELRADEX.MELRADEX_RoutinePush("FSyncPreview.FileGrid_DoubleClickRow")
+            Index = cSPI.SPI_RoutinePush("FSyncPreview.FileGrid_DoubleClickRow")
 
             If e.Row.Band.Key = "FileActions" Then
                 ' Only on the first tab does a folder row move the tree. Elsewhere, and for file
@@ -495,14 +495,14 @@ Partial Friend Class FSyncPreview
             cSyncCommon.DebugNotify(ex)
         End Try
 
-        cMELRADEX.MELRADEX_RoutinePop(Index)
+        cSPI.SPI_RoutinePop(Index)
     End Sub
 
     Private Sub FolderTree_BeforeExpand(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinTree.CancelableNodeEventArgs) Handles FolderTree.BeforeExpand
         Dim Index As Integer
 
         Try
-            Index = cMELRADEX.MELRADEX_RoutinePush("FSyncPreview.FolderTree_BeforeExpand")
+            Index = cSPI.SPI_RoutinePush("FSyncPreview.FolderTree_BeforeExpand")
             ' A node whose children are not loaded yet carries exactly one child with empty text.
             ' That placeholder is swapped for the real subfolders on first expand, so each node
             ' loads only once.
@@ -514,7 +514,7 @@ Partial Friend Class FSyncPreview
             cSyncCommon.DebugNotify(ex)
         End Try
 
-        cMELRADEX.MELRADEX_RoutinePop(Index)
+        cSPI.SPI_RoutinePop(Index)
     End Sub
 
     Private Sub FSyncPreview_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -523,24 +523,24 @@ Partial Friend Class FSyncPreview
         Try
             ' This object is created before anything else because routine tracking, logging and
             ' product naming all go through it.
-            cMELRADEX = New MELRADEXCommonLib.MELRADEXCommon("EvriNor",
-                                              MELRADEXCommonLib.MELRADEXCommon.ProductIds.cProdSSPreview, MELRADEX_ProductVersion(), MELRADEX_AssemblyVersion(), True,
-                                              MELRADEXCommonLib.MELRADEXCommon.AgentPgmIDs.cMELRADEXAgentDummy)
+            cSPI = New SPICommonLib.SPICommon("EvriNor",
+                                              SPICommonLib.SPICommon.ProductIds.cProdSSPreview, SPI_ProductVersion(), SPI_AssemblyVersion(), True,
+                                              SPICommonLib.SPICommon.AgentPgmIDs.cSPIAgentDummy)
             ' When the alternate executable sits in AppPath, the product name and ID switch, and
             ' they then drive the window title and the About caption.
             If File.Exists(AppPath & "MigratePro.exe") Then
-                cMELRADEX.ProductName = "MigratePro"
-                cMELRADEX.MELRADEX_ProductId = MELRADEXCommonLib.MELRADEXCommon.ProductIds.cProdMProPreview
+                cSPI.ProductName = "MigratePro"
+                cSPI.SPI_ProductId = SPICommonLib.SPICommon.ProductIds.cProdMProPreview
             End If
             ' The process and thread ID in the prefix keep the log files of separate instances
             ' apart.
-            cMELRADEX.cMELRADEXLog.LogFileNamePrefix = cMELRADEX.ProcessAndThreadId() & " SyncPreview"
+            cSPI.cSPILog.LogFileNamePrefix = cSPI.ProcessAndThreadId() & " SyncPreview"
 
             '-----------------------------------------------------------------------------------------------------------
             'REV #4.1 Request the form icon be assigned from the resource file.
             '-----------------------------------------------------------------------------------------------------------
             frmSyncPreview = Me
-            Dim RM As New Resources.ResourceManager(Reflection.Assembly.GetExecutingAssembly().GetName().Name & ".MELRADEXResources",
+            Dim RM As New Resources.ResourceManager(Reflection.Assembly.GetExecutingAssembly().GetName().Name & ".SPIResources",
                                                     System.Reflection.Assembly.GetExecutingAssembly)
             Icon = DirectCast(RM.GetObject("SyncPreview"), Icon)
 
@@ -553,14 +553,14 @@ Partial Friend Class FSyncPreview
             End If
             AppInit = Nothing
 
-            Index = cMELRADEX.MELRADEX_RoutinePush("FSyncPreview.FSyncPreview_Load")
+            Index = cSPI.SPI_RoutinePush("FSyncPreview.FSyncPreview_Load")
 
             Unloading = False
             SkipEvents = True
             SyncFired = False
             Initialized = False
 
-            menuAbout.Tools("HelpAbout").SharedProps.Caption = String.Format(MELRADEX_Msg(3604), cMELRADEX.ProductName)
+            menuAbout.Tools("HelpAbout").SharedProps.Caption = String.Format(SPI_Msg(3604), cSPI.ProductName)
             lblPleaseWait.Visible = True
 
             RegistryValuesGet()
@@ -598,17 +598,17 @@ Partial Friend Class FSyncPreview
             ' The title shows the schedule name when there is one, and otherwise the relation
             ' name.
             If ScheduleName.Length > 0 Then
-                Text = cMELRADEX.ProductName & " - " & ScheduleName
+                Text = cSPI.ProductName & " - " & ScheduleName
             Else
-                Text = cMELRADEX.ProductName & " - " & RelationName
+                Text = cSPI.ProductName & " - " & RelationName
             End If
 
-            StatusBar.Panels("Status").Text = MELRADEX_Msg(658)
+            StatusBar.Panels("Status").Text = SPI_Msg(658)
 
         Catch ex As Exception
             cSyncCommon.DebugNotify(ex)
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(Index)
+            cSPI.SPI_RoutinePop(Index)
         End Try
     End Sub
 

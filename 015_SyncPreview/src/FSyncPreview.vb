@@ -7,8 +7,8 @@ Imports System.Math
 Imports System.Drawing
 Imports QuaroTo
 Imports SPIDBLib
-Imports MELRADEXCommonLib
-Imports MELRADEXAgentSetLib
+Imports SPICommonLib
+Imports SPIAgentSetLib
 Imports SyncAsyncMsgsLib
 Imports SyncCommonLib
 Imports SyncDBLib
@@ -63,7 +63,7 @@ Partial Class FSyncPreview
     Private ContextMenuFromGrid As Boolean
 
     Private OnlyActionsAndErrorsAvailable As Boolean
-    Private SyncFilesAgent As MELRADEXAgentItem = Nothing
+    Private SyncFilesAgent As SPIAgentItem = Nothing
 
     Private frmVersion As FSelectVersion
 
@@ -190,7 +190,7 @@ Partial Class FSyncPreview
     ''' pointer to an unmanaged copy of it. Length should not exceed that copy's size, which
     ''' Marshal.SizeOf gives, and the destination must already hold at least Length bytes.
     ''' </summary>
-    Private Declare Ansi Sub CopyMemoryMELRADEXAsyncInfo Lib "kernel32" Alias "RtlMoveMemory" (ByVal DestinationAddr As IntPtr, ByRef Source As MELRADEXAgentItem.MELRADEXAsyncInfo, ByVal Length As Integer)
+    Private Declare Ansi Sub CopyMemorySPIAsyncInfo Lib "kernel32" Alias "RtlMoveMemory" (ByVal DestinationAddr As IntPtr, ByRef Source As SPIAgentItem.SPIAsyncInfo, ByVal Length As Integer)
     Private Declare Ansi Sub CopyMemoryAgentMsgBlockPrefix Lib "kernel32" Alias "RtlMoveMemory" (ByVal DestinationAddr As IntPtr, ByRef Source As SyncAsyncMsgs.AgentMsgBlockPrefix, ByVal Length As Integer)
     Private Declare Ansi Sub CopyMemoryAgentMsgRecordPrefix Lib "kernel32" Alias "RtlMoveMemory" (ByVal DestinationAddr As IntPtr, ByRef Source As SyncAsyncMsgs.AgentMsgRecordPrefix, ByVal Length As Integer)
     Private Declare Ansi Sub CopyMemoryAgentMsgRequestVersions Lib "kernel32" Alias "RtlMoveMemory" (ByVal DestinationAddr As IntPtr, ByRef Source As SyncAsyncMsgs.AgentMsg_RequestVersions, ByVal Length As Integer)

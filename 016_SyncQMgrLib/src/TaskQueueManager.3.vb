@@ -1,8 +1,8 @@
 Imports System.Text
 Imports System.Threading
-Imports MELRADEXCommonLib.MELRADEXMsgManager
+Imports SPICommonLib.SPIMsgManager
 Imports SyncAsyncMsgsLib.SyncAsyncMsgs
-Imports MELRADEXAgentSetLib.MELRADEXAgentItem
+Imports SPIAgentSetLib.SPIAgentItem
 Imports SyncFileTaskLib
 
 Partial Public Class TaskQueueManager
@@ -66,7 +66,7 @@ Partial Public Class TaskQueueManager
              USN_ReasonCodes.USN_REASON_RENAME_NEW_NAME
 
             m_LockQueues.WaitOne()
-            FoundID = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.GetJrnlWork", -2)
+            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.GetJrnlWork", -2)
 
             ' 1/1/1900 marks "not set". The test on the m_JrnlWorkQueue head treats it as
             ' replaceable, and it is what gets logged when nothing is queued.
@@ -134,8 +134,8 @@ Partial Public Class TaskQueueManager
 
                         'FoundLock is a result of an active lock that's likely to be remvoed momentarily
                         If FoundLock Then
-                            If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                                cMELRADEX.cMELRADEXLog.InsertMsg( _
+                            If cSPI.cSPILog.LogIsActive Then
+                                cSPI.cSPILog.InsertMsg( _
                                  String.Format("Active lock found triggering lock release for JrnlItemNumber={0}, Path={1}", _
                                  .JrnlItemNumber, .FullPath(.TriggerPathIdx, False)), True, True)
                             End If
@@ -150,8 +150,8 @@ Partial Public Class TaskQueueManager
                             ' order. For example, 10:00:01 and 10:00:04 differ by 3 seconds and
                             ' trigger a release, while a 6 second gap does not.
                             If Math.Abs((.WhenCreated - RenameOldRequest.WhenCreated).TotalSeconds) < 5 Then
-                                If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                                    cMELRADEX.cMELRADEXLog.InsertMsg( _
+                                If cSPI.cSPILog.LogIsActive Then
+                                    cSPI.cSPILog.InsertMsg( _
                                      String.Format("Rename found triggering lock release for JrnlItemNumber={0}, Path={1}", _
                                      .JrnlItemNumber, .FullPath(.TriggerPathIdx, False)), True, True)
                                 End If
@@ -175,8 +175,8 @@ Partial Public Class TaskQueueManager
                         'Items found triggered by lock release that occur within five seconds of each other
                         If (.Flags And JrnlFlags.JrnlCloseState_Pending) AndAlso Not RenameOldRequest Is Nothing Then
                             If Math.Abs((.WhenCreated - RenameOldRequest.WhenCreated).TotalSeconds) < 5 Then
-                                If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                                    cMELRADEX.cMELRADEXLog.InsertMsg( _
+                                If cSPI.cSPILog.LogIsActive Then
+                                    cSPI.cSPILog.InsertMsg( _
                                      String.Format("Rename found triggering lock release for JrnlItemNumber={0}, Path={1}", _
                                      .JrnlItemNumber, .FullPath(.TriggerPathIdx, False)), True, True)
                                 End If
@@ -195,8 +195,8 @@ Partial Public Class TaskQueueManager
                     'If we terminate early and subsequently reactivate processing the temp file, the journal item has to resolve the 
                     'entries where create processing failed back to what was detected in the Journal.
 
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg( _
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg( _
                          String.Format("Expediting lock close request for JrnlItemNumber={0}, Path={1}", _
                          .JrnlItemNumber, .FullPath(.TriggerPathIdx, False)), True, True)
                     End If
@@ -284,26 +284,26 @@ Partial Public Class TaskQueueManager
                 'No work queued so clear work available event, unless other processors exist and are processing work.
                 If m_JrnlWorkQueueIndexes.Count <> 0 AndAlso m_CompletedJrnlWork.Count = 0 AndAlso m_ExpediteJrnlQueue.Count = 0 _
                     AndAlso m_JrnlWorkQueue.Count = 0 Then
-                    cMELRADEX.cMELRADEXLog.InsertMsg("JrnlWorkQueueIndexes exist when no Journal entries exist. ", True, True)
+                    cSPI.cSPILog.InsertMsg("JrnlWorkQueueIndexes exist when no Journal entries exist. ", True, True)
                     For Each KVP In m_JrnlWorkQueueIndexes
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Key={0}, TaskCount={1}, JrnlItemNumber={2}", KVP.Key, KVP.Value.Count, KVP.Value(0).JrnlItemNumber), True, True)
+                        cSPI.cSPILog.InsertMsg(String.Format("Key={0}, TaskCount={1}, JrnlItemNumber={2}", KVP.Key, KVP.Value.Count, KVP.Value(0).JrnlItemNumber), True, True)
                     Next
                 End If
                 m_JrnlWorkQueued.Reset()
                 ftRequest = Nothing
             End If
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            If cMELRADEX.cMELRADEXLog.LogIsActive Then
+            If cSPI.cSPILog.LogIsActive Then
                 If Not ftRequest Is Nothing Then
-                    cMELRADEX.cMELRADEXLog.InsertMsg("Returning JrnlItemNumber=" & ftRequest.JrnlItemNumber, True, True)
+                    cSPI.cSPILog.InsertMsg("Returning JrnlItemNumber=" & ftRequest.JrnlItemNumber, True, True)
                 Else
-                    cMELRADEX.cMELRADEXLog.InsertMsg("NextAvailTime.ToLocalTime=" & NextAvailTime.ToLocalTime, True, True)
+                    cSPI.cSPILog.InsertMsg("NextAvailTime.ToLocalTime=" & NextAvailTime.ToLocalTime, True, True)
                 End If
             End If
-            cMELRADEX.MELRADEX_RoutinePop(FoundID)
+            cSPI.SPI_RoutinePop(FoundID)
             m_LockQueues.ReleaseMutex()
         End Try
 
@@ -321,11 +321,11 @@ Partial Public Class TaskQueueManager
         Try
             m_LockQueues.WaitOne()
 
-            FoundID = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.ReleaseJrnlWorkItem", -2)
+            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.ReleaseJrnlWorkItem", -2)
             ' ActionPaths of Nothing is taken to mean already disposed. The item is reported as
             ' released so callers move on.
             If JrnlWorkItem.ActionPaths Is Nothing Then
-                cMELRADEX.cMELRADEXLog.InsertMsg("JrnlWorkItem already disposed. " & vbCrLf & JrnlWorkItem.ToString, True, True)
+                cSPI.cSPILog.InsertMsg("JrnlWorkItem already disposed. " & vbCrLf & JrnlWorkItem.ToString, True, True)
                 JrnlWorkItem.Dispose()
                 Return True
             End If
@@ -359,10 +359,10 @@ Partial Public Class TaskQueueManager
             JrnlWorkItem.Dispose()
             Return True
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(FoundID)
+            cSPI.SPI_RoutinePop(FoundID)
             m_LockQueues.ReleaseMutex()
         End Try
 
@@ -380,10 +380,10 @@ Partial Public Class TaskQueueManager
         Dim JrnlItemNumStr As String
 
         Try
-            FoundID = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.ReleaseJrnlWorkItem", -2)
+            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.ReleaseJrnlWorkItem", -2)
 
             If JrnlWorkItem.ActionPaths Is Nothing Then
-                cMELRADEX.cMELRADEXLog.InsertMsg("JrnlWorkItem already disposed. " & vbCrLf & JrnlWorkItem.ToString, True, True)
+                cSPI.cSPILog.InsertMsg("JrnlWorkItem already disposed. " & vbCrLf & JrnlWorkItem.ToString, True, True)
                 JrnlWorkItem.Dispose()
                 Return True
             End If
@@ -404,8 +404,8 @@ Partial Public Class TaskQueueManager
                     OrElse Not JrnlWorkItem.IsFolder Then
                     If QIDInUse(JrnlWorkItem) Then
                         'This lock is still needed. Leave it and refresh it in the reference queue with the current jrnlitem
-                        If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                            cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("JrnlItemNumber={0}, QID={1} not released. Placed in CompletedJrnlWork. ", _
+                        If cSPI.cSPILog.LogIsActive Then
+                            cSPI.cSPILog.InsertMsg(String.Format("JrnlItemNumber={0}, QID={1} not released. Placed in CompletedJrnlWork. ", _
                              JrnlWorkItem.JrnlItemNumber, JrnlWorkItem.QID.ToString), True, True)
                         End If
                         m_CompletedJrnlWork.AddLast(JrnlWorkItem)
@@ -463,10 +463,10 @@ Partial Public Class TaskQueueManager
             End With
             Return True
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(FoundID)
+            cSPI.SPI_RoutinePop(FoundID)
         End Try
     End Function
 
@@ -492,15 +492,15 @@ Partial Public Class TaskQueueManager
         Dim FoundTaskRequests() As FileTaskRequest = Nothing
         m_JrnlWorkQueueIndexes.TryGetValue(Key, FoundTaskRequests)
         If FoundTaskRequests Is Nothing Then
-            If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                cMELRADEX.cMELRADEXLog.InsertMsg( _
+            If cSPI.cSPILog.LogIsActive Then
+                cSPI.cSPILog.InsertMsg( _
                  String.Format("RemoveJrnlReferenceInIndex failed to find JrnlWorkQueueIndexes for JrnlItemNumber={0}, Key={1}", _
                  JrnlItemNumber, Key), True, True)
             End If
         ElseIf FoundTaskRequests.Length = 1 Then
             m_JrnlWorkQueueIndexes.Remove(Key)
-            If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                cMELRADEX.cMELRADEXLog.InsertMsg( _
+            If cSPI.cSPILog.LogIsActive Then
+                cSPI.cSPILog.InsertMsg( _
                  String.Format("JrnlWorkQueueIndexes deleted for JrnlItemNumber={0}, Key={1}", _
                  JrnlItemNumber, Key), True, True)
             End If
@@ -531,8 +531,8 @@ Partial Public Class TaskQueueManager
             ' A new array replaces the old one rather than editing it, so anything still holding
             ' the old array keeps seeing the removed request.
             m_JrnlWorkQueueIndexes.Item(Key) = NewTaskRequests
-            If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                cMELRADEX.cMELRADEXLog.InsertMsg( _
+            If cSPI.cSPILog.LogIsActive Then
+                cSPI.cSPILog.InsertMsg( _
                 String.Format("JrnlWorkQueueIndexes single item removed for JrnlItemNumber={0}, Key={1}", _
                 JrnlItemNumber, Key), True, True)
             End If
@@ -550,7 +550,7 @@ Partial Public Class TaskQueueManager
         Dim FoundID As Integer
         Try
             m_LockQueues.WaitOne()
-            FoundID = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.JrnlWorkHasOlderUSN", -2)
+            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.JrnlWorkHasOlderUSN", -2)
             ' A Return inside the loops still runs the Finally, so the mutex is released on every
             ' exit.
             JrnlWorkHasOlderUSN = False
@@ -564,7 +564,7 @@ Partial Public Class TaskQueueManager
                         ' A disposed request in any of these collections is treated as corrupt
                         ' state and throws.
                         If .ActionPaths Is Nothing Then
-                            cMELRADEX.cMELRADEXLog.InsertMsg("Disposed request found in JrnlWorkQueue. " & vbCrLf & .ToString, True, True)
+                            cSPI.cSPILog.InsertMsg("Disposed request found in JrnlWorkQueue. " & vbCrLf & .ToString, True, True)
                             Throw New ApplicationException("Disposed request found in JrnlWorkQueue. ")
                         End If
                         For Each Entry In .ActionPaths
@@ -587,7 +587,7 @@ Partial Public Class TaskQueueManager
                 With JrnlWork.Value
                     If .IdxRel = RelationIdx Then
                         If .ActionPaths Is Nothing Then
-                            cMELRADEX.cMELRADEXLog.InsertMsg("Disposed request found in m_ExpediteJrnlQueue. " & vbCrLf & .ToString, True, True)
+                            cSPI.cSPILog.InsertMsg("Disposed request found in m_ExpediteJrnlQueue. " & vbCrLf & .ToString, True, True)
                             Throw New ApplicationException("Disposed request found in m_ExpediteJrnlQueue. ")
                         End If
                         For Each Entry In .ActionPaths
@@ -610,7 +610,7 @@ Partial Public Class TaskQueueManager
                 With JrnlWork
                     If .IdxRel = RelationIdx Then
                         If .ActionPaths Is Nothing Then
-                            cMELRADEX.cMELRADEXLog.InsertMsg("Disposed request found in JrnlWorkQueue. " & vbCrLf & .ToString, True, True)
+                            cSPI.cSPILog.InsertMsg("Disposed request found in JrnlWorkQueue. " & vbCrLf & .ToString, True, True)
                             Throw New ApplicationException("Disposed request found in JrnlWorkQueue. ")
                         End If
                         For Each Entry In .ActionPaths
@@ -627,10 +627,10 @@ Partial Public Class TaskQueueManager
                 End With
             Next
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(FoundID)
+            cSPI.SPI_RoutinePop(FoundID)
             m_LockQueues.ReleaseMutex()
         End Try
 
@@ -656,8 +656,8 @@ Partial Public Class TaskQueueManager
             End If
         End If
 
-        If cMELRADEX.cMELRADEXLog.LogIsActive Then
-            cMELRADEX.cMELRADEXLog.InsertMsg( _
+        If cSPI.cSPILog.LogIsActive Then
+            cSPI.cSPILog.InsertMsg( _
             String.Format("JrnlWorkQueue.Count={0}, ExpediteJrnlQueue.Count={1}, CompletedJrnlWork.Count={2}, BusyFolderDeletes.Count={3} ", _
             m_JrnlWorkQueue.Count, m_ExpediteJrnlQueue.Count, m_CompletedJrnlWork.Count, m_BusyFolderDeletes.Count) & vbCrLf & _
             String.Format("PendingLockCloses={0}, RequestQueue.Count={1}, DelayedRequestQueue.Count={2}, CompletedRequestQueue.Count={3}", _
@@ -679,14 +679,14 @@ Partial Public Class TaskQueueManager
         Try
             JrnlPurgeForFolder = 0
             m_LockQueues.WaitOne()
-            FoundID = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.JrnlPurgeForFolder", -2)
+            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.JrnlPurgeForFolder", -2)
 
             Dim SearchPath As String
             ' A trailing "*" means a folder-wide request. Entries of the same relation whose
             ' upper-cased Subfolder matches the pattern are purged. Otherwise, non-wildcard
             ' entries with the same NodeItemId are purged.
             If ftRequest.PrimaryFileName.EndsWith("*") Then
-                SearchPath = cMELRADEX.MELRADEX_RemoveLikeCharacters(ftRequest.Subfolder).ToUpper & "*"
+                SearchPath = cSPI.SPI_RemoveLikeCharacters(ftRequest.Subfolder).ToUpper & "*"
                 ' The loop walks backward so RemoveAt does not shift entries still to be visited.
                 For ThisIndex As Integer = m_JrnlWorkQueue.Count - 1 To 0 Step -1
                     With m_JrnlWorkQueue.Values(ThisIndex)
@@ -720,10 +720,10 @@ Partial Public Class TaskQueueManager
                 Next
             End If
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(FoundID)
+            cSPI.SPI_RoutinePop(FoundID)
             m_LockQueues.ReleaseMutex()
         End Try
 
@@ -736,11 +736,11 @@ Partial Public Class TaskQueueManager
         Try
             JrnlPurgeSubfolders = 0
             m_LockQueues.WaitOne()
-            FoundID = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.JrnlPurgeSubfolders", -2)
+            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.JrnlPurgeSubfolders", -2)
             ' The pattern is the relation index, "|", the upper-cased folder, then "*". NodeItemId
             ' values of this relation that start with that text are purged from m_JrnlWorkQueue
             ' only.
-            Dim SearchPath As String = IdxRel.ToString & "|" & cMELRADEX.MELRADEX_RemoveLikeCharacters(cMELRADEX.MELRADEX_BackslashAtEnd(Subfolder, "\")).ToUpper & "*"
+            Dim SearchPath As String = IdxRel.ToString & "|" & cSPI.SPI_RemoveLikeCharacters(cSPI.SPI_BackslashAtEnd(Subfolder, "\")).ToUpper & "*"
 
             For ThisIndex As Integer = m_JrnlWorkQueue.Count - 1 To 0 Step -1
                 With m_JrnlWorkQueue.Values(ThisIndex)
@@ -754,10 +754,10 @@ Partial Public Class TaskQueueManager
                 End With
             Next
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(FoundID)
+            cSPI.SPI_RoutinePop(FoundID)
             m_LockQueues.ReleaseMutex()
         End Try
     End Function

@@ -1,7 +1,7 @@
 Imports System.Collections
 Imports System.Threading
-Imports MELRADEXCommonLib
-Imports MELRADEXAgentSetLib.MELRADEXAgentSet
+Imports SPICommonLib
+Imports SPIAgentSetLib.SPIAgentSet
 Imports SyncAsyncMsgsLib.SyncAsyncMsgs
 Imports SyncFileTaskLib
 Imports SyncFileTaskLib.FileTask
@@ -23,7 +23,7 @@ Partial Public Class TaskQueueManager
    Private Function ChildItemInUse(Request As FileTaskRequest) As Boolean
 		Dim RtnCode As Integer
 		Try
-			RtnCode = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.ChildItemInUse", -2)
+			RtnCode = SPIMsgManager.cSPI.SPI_RoutinePush("TaskQueueManager.ChildItemInUse", -2)
 			'If the NodeItemId is in use, check that this request is not for a child.
 			Dim NodeItemId As String = Request.NodeItemId & Request.PrimaryFileName.ToUpper & "\"
 			' The prefix ends in "\", so for NodeItemId "\A\" and file "b" it is "\A\B\". Only
@@ -31,7 +31,7 @@ Partial Public Class TaskQueueManager
 			' no lock of its own.
 			For Each qdRequest As FileTaskRequest In m_RequestQueue.Values
 				If qdRequest.NodeItemId.StartsWith(NodeItemId) Then
-					If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Child request in queue: " & qdRequest.FileAction.ToString &
+					If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("Child request in queue: " & qdRequest.FileAction.ToString &
 																									 " for " & qdRequest.NodeItemId & qdRequest.PrimaryFileName &
 																									 vbCrLf & "New request: " & Request.FileAction.ToString & " for " & NodeItemId, True, True)
 					Return True
@@ -42,7 +42,7 @@ Partial Public Class TaskQueueManager
 				' When called from RequeueDelayedRequests the request sits in this queue, so it is
 				' excluded by reference.
 				If Not qdRequest Is Request AndAlso qdRequest.NodeItemId.StartsWith(NodeItemId) Then
-					If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("DelayedRequestQueue item in use: " & qdRequest.FileAction.ToString &
+					If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("DelayedRequestQueue item in use: " & qdRequest.FileAction.ToString &
 																									 " for " & qdRequest.NodeItemId & qdRequest.PrimaryFileName &
 																									 vbCrLf & "New request: " & Request.FileAction.ToString & " for " & NodeItemId, True, True)
 					Return True
@@ -53,7 +53,7 @@ Partial Public Class TaskQueueManager
 				If Not ftTask.CurrentFileTaskRequest Is Nothing Then
 					With ftTask.CurrentFileTaskRequest
 						If .NodeItemId.StartsWith(NodeItemId) Then
-							If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("FileTaskPool item in use: " & .FileAction.ToString &
+							If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("FileTaskPool item in use: " & .FileAction.ToString &
 																											" for " & .NodeItemId & .PrimaryFileName &
 																											vbCrLf & "New request: " & Request.FileAction.ToString & " for " & NodeItemId, True, True)
 							Return True
@@ -66,7 +66,7 @@ Partial Public Class TaskQueueManager
 			' the completed queue.
 			For Each cFTR As FileTaskRequest In m_CompletedRequestQueue
 				If cFTR.NodeItemId.StartsWith(NodeItemId) Then
-					If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(" CompletedRequestQueue item in use: " & cFTR.FileAction.ToString &
+					If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(" CompletedRequestQueue item in use: " & cFTR.FileAction.ToString &
 																									" for " & cFTR.NodeItemId & cFTR.PrimaryFileName &
 																									vbCrLf & "New request: " & Request.FileAction.ToString & " for " & NodeItemId, True, True)
 					Return True
@@ -75,11 +75,11 @@ Partial Public Class TaskQueueManager
 
 			Return False
 		Catch exError As Exception
-			MELRADEXMsgManager.MELRADEX_AssertErrAttach(exError, "", "")
+			SPIMsgManager.SPI_AssertErrAttach(exError, "", "")
 			Throw
 
 		Finally
-			cMELRADEX.MELRADEX_RoutinePop(RtnCode)
+			cSPI.SPI_RoutinePop(RtnCode)
 		End Try
 	End Function
 
@@ -90,20 +90,20 @@ Partial Public Class TaskQueueManager
 		Dim RtnCode As Integer
 		Try
 			m_LockQueues.WaitOne()
-			RtnCode = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.NodeInUse", -2)
+			RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.NodeInUse", -2)
 			' An exact match in m_QueueIndexes is enough. The queues below are matched by prefix,
 			' so anything at or below NodeItemId counts. The result stays False when nothing
 			' matches.
 			NodeInUse = m_QueueIndexes.ContainsKey(NodeItemId)
 			If NodeInUse Then
-				If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("NodeInUse=True on QueueIndexes for " & NodeItemId, True, True)
+				If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("NodeInUse=True on QueueIndexes for " & NodeItemId, True, True)
 				' Exit Function still runs Finally, which releases the mutex.
 				Exit Function
 			End If
 
 			For Each qdRequest As FileTaskRequest In m_RequestQueue.Values
 				If qdRequest.NodeItemId.StartsWith(NodeItemId) Then
-					If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("RequestQueue item in use: " & qdRequest.NodeItemId &
+					If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("RequestQueue item in use: " & qdRequest.NodeItemId &
 																									 vbCrLf & "For NodeItemId=" & NodeItemId, True, True)
 					NodeInUse = True
 					Exit Function
@@ -112,7 +112,7 @@ Partial Public Class TaskQueueManager
 
 			For Each qdRequest As FileTaskRequest In m_DelayedRequestQueue
 				If qdRequest.NodeItemId.StartsWith(NodeItemId) Then
-					If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("DelayedRequestQueue item in use: " & qdRequest.NodeItemId &
+					If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("DelayedRequestQueue item in use: " & qdRequest.NodeItemId &
 																									 vbCrLf & "For NodeItemId=" & NodeItemId, True, True)
 					NodeInUse = True
 					Exit Function
@@ -123,7 +123,7 @@ Partial Public Class TaskQueueManager
 				If Not ftTask.CurrentFileTaskRequest Is Nothing Then
 					With ftTask.CurrentFileTaskRequest
 						If .NodeItemId.StartsWith(NodeItemId) Then
-							If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("FileTaskPool item in use: " & .NodeItemId &
+							If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("FileTaskPool item in use: " & .NodeItemId &
 																											vbCrLf & "For NodeItemId=" & NodeItemId, True, True)
 							NodeInUse = True
 							Exit Function
@@ -134,7 +134,7 @@ Partial Public Class TaskQueueManager
 
 			For Each cFTR As FileTaskRequest In m_CompletedRequestQueue
 				If cFTR.NodeItemId.StartsWith(NodeItemId) Then
-					If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("CompletedRequestQueue item in use: " & cFTR.NodeItemId &
+					If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("CompletedRequestQueue item in use: " & cFTR.NodeItemId &
 																									vbCrLf & "For NodeItemId=" & NodeItemId, True, True)
 					NodeInUse = True
 					Exit Function
@@ -142,11 +142,11 @@ Partial Public Class TaskQueueManager
 			Next
 
 		Catch exError As Exception
-			MELRADEXMsgManager.MELRADEX_AssertErrAttach(exError, "", "")
+			SPIMsgManager.SPI_AssertErrAttach(exError, "", "")
 			Throw
 
 		Finally
-			cMELRADEX.MELRADEX_RoutinePop(RtnCode)
+			cSPI.SPI_RoutinePop(RtnCode)
 			m_LockQueues.ReleaseMutex()
 		End Try
 
@@ -158,10 +158,10 @@ Partial Public Class TaskQueueManager
 	Private Sub RequeueDelayedRequests()
 		Dim RtnCode As Integer
 		Try
-			RtnCode = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.RequeueDelayedRequests", -2)
+			RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.RequeueDelayedRequests", -2)
 
 			If m_DelayedRequestQueue.Count > 0 Then
-				If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("DelayedRequestQueue.Count={0:n0}", m_DelayedRequestQueue.Count), True, True)
+				If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("DelayedRequestQueue.Count={0:n0}", m_DelayedRequestQueue.Count), True, True)
 			End If
 
 			' Walking backwards lets items be removed inside the loop without skipping ones not
@@ -189,24 +189,24 @@ Partial Public Class TaskQueueManager
 					' share a WhenToProcess.
 					m_RequestQueue.Add(.WhenToProcess.ToString("o") & Suffix.ToString("0000000000"), ftRequest)
 					m_RequestQueued.Set()
-					If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Re-Queued to RequestQueue: FileAction={0}, WhenToProcess.ToLocalTime={1}, Path={2}",
+					If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("Re-Queued to RequestQueue: FileAction={0}, WhenToProcess.ToLocalTime={1}, Path={2}",
 																								 .FileAction.ToString, .WhenToProcess.ToLocalTime, .NodeItemId & .PrimaryFileName), True, True)
 				End With
 			Next
 
 		Catch exError As Exception
-			MELRADEXMsgManager.MELRADEX_AssertErrAttach(exError, "", "")
+			SPIMsgManager.SPI_AssertErrAttach(exError, "", "")
 			Throw
 
 		Finally
-			cMELRADEX.MELRADEX_RoutinePop(RtnCode)
+			cSPI.SPI_RoutinePop(RtnCode)
 		End Try
 	End Sub
 
    Public Sub CancelJob(CancelRelationOnly As Boolean)
       Dim RtnCode As Integer
       Try
-         RtnCode = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.CancelJob", -2)
+         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.CancelJob", -2)
          If CancelRelationOnly Then
             m_TerminatingRelation = True
          Else
@@ -231,9 +231,9 @@ Partial Public Class TaskQueueManager
             ' Set again on each pass so a worker that is still waiting is woken before it is
             ' stopped.
             m_RequestQueued.Set()
-            If Not FTTask.TerminateThread(cMELRADEX) Then
-               cMELRADEX.cMELRADEXLog.InsertMsg("*** Failed to terminate MELRADEXFileTask", True, True)
-               cMELRADEX.cMELRADEXLog.DumpWrapTrace(False)
+            If Not FTTask.TerminateThread(cSPI) Then
+               cSPI.cSPILog.InsertMsg("*** Failed to terminate SPIFileTask", True, True)
+               cSPI.cSPILog.DumpWrapTrace(False)
                ' Tasks that would not stop are kept in m_DeadFileTasks instead of being dropped.
                m_DeadFileTasks.Add(FTTask)
             End If
@@ -244,11 +244,11 @@ Partial Public Class TaskQueueManager
          m_TerminatingRelation = False
 
       Catch exError As Exception
-         MELRADEXMsgManager.MELRADEX_AssertErrAttach(exError, "", "")
+         SPIMsgManager.SPI_AssertErrAttach(exError, "", "")
          Throw
 
       Finally
-         cMELRADEX.MELRADEX_RoutinePop(RtnCode)
+         cSPI.SPI_RoutinePop(RtnCode)
       End Try
    End Sub
 
@@ -258,7 +258,7 @@ Partial Public Class TaskQueueManager
    Public Sub AgentDropped(IdxAgent As Integer)
       Dim RtnCode As Integer
       Try
-         RtnCode = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.AgentDropped", -2)
+         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.AgentDropped", -2)
          m_RequestQueued.Set()
          Do
             Dim ftTask As FileTask = Nothing
@@ -291,16 +291,16 @@ Partial Public Class TaskQueueManager
             m_LockQueues.ReleaseMutex()
             If ftTask Is Nothing Then Exit Sub
             m_RequestQueued.Set()
-            ftTask.TerminateThread(cMELRADEX)
+            ftTask.TerminateThread(cSPI)
 
          Loop
 
       Catch exError As Exception
-         MELRADEXMsgManager.MELRADEX_AssertErrAttach(exError, "", "")
+         SPIMsgManager.SPI_AssertErrAttach(exError, "", "")
          Throw
 
       Finally
-         cMELRADEX.MELRADEX_RoutinePop(RtnCode)
+         cSPI.SPI_RoutinePop(RtnCode)
       End Try
    End Sub
 
@@ -312,7 +312,7 @@ Partial Public Class TaskQueueManager
       Dim RtnCode As Integer
       Try
          m_LockQueues.WaitOne()
-         RtnCode = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.ClearQueues", -2)
+         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.ClearQueues", -2)
 
          ' ClearJrnlQueue takes m_LockQueues again. A Mutex can be re-acquired by the thread that
          ' owns it, and each WaitOne there is matched by its own ReleaseMutex.
@@ -326,11 +326,11 @@ Partial Public Class TaskQueueManager
          m_RequestQueued.Set()
 
       Catch exError As Exception
-         MELRADEXMsgManager.MELRADEX_AssertErrAttach(exError, "", "")
+         SPIMsgManager.SPI_AssertErrAttach(exError, "", "")
          Throw
 
       Finally
-         cMELRADEX.MELRADEX_RoutinePop(RtnCode)
+         cSPI.SPI_RoutinePop(RtnCode)
          m_LockQueues.ReleaseMutex()
       End Try
    End Sub
@@ -339,7 +339,7 @@ Partial Public Class TaskQueueManager
       Dim RtnCode As Integer
       Try
          m_LockQueues.WaitOne()
-         RtnCode = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.ClearJrnlQueue", -2)
+         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.ClearJrnlQueue", -2)
 
          For Each ftrItem In m_JrnlWorkQueue
             ' Only items for which ReleaseJrnlWorkItem returns True have their target lock
@@ -362,11 +362,11 @@ Partial Public Class TaskQueueManager
          JrnlWorkQueued.Reset()
 
       Catch exError As Exception
-         MELRADEXMsgManager.MELRADEX_AssertErrAttach(exError, "", "")
+         SPIMsgManager.SPI_AssertErrAttach(exError, "", "")
          Throw
 
       Finally
-         cMELRADEX.MELRADEX_RoutinePop(RtnCode)
+         cSPI.SPI_RoutinePop(RtnCode)
          m_LockQueues.ReleaseMutex()
       End Try
    End Sub
@@ -375,7 +375,7 @@ Partial Public Class TaskQueueManager
       Dim RtnCode As Integer
       Try
          m_LockQueues.WaitOne()
-         RtnCode = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.ClearFutureJrnlItems", -2)
+         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.ClearFutureJrnlItems", -2)
          ' Items due within the next 5 seconds are kept. Only m_JrnlWorkQueue is trimmed, not the
          ' expedite queue.
          Dim WhenFuture As Date = Date.UtcNow.AddSeconds(5)
@@ -396,11 +396,11 @@ Partial Public Class TaskQueueManager
          Loop While DeleteItem
 
       Catch exError As Exception
-         MELRADEXMsgManager.MELRADEX_AssertErrAttach(exError, "", "")
+         SPIMsgManager.SPI_AssertErrAttach(exError, "", "")
          Throw
 
       Finally
-         cMELRADEX.MELRADEX_RoutinePop(RtnCode)
+         cSPI.SPI_RoutinePop(RtnCode)
          m_LockQueues.ReleaseMutex()
       End Try
    End Sub
@@ -412,7 +412,7 @@ Partial Public Class TaskQueueManager
       Dim RtnCode As Integer
       Try
          m_LockQueues.WaitOne()
-         RtnCode = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.QIDInUse QID=" & ftRequest.QID.ToString, -2)
+         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.QIDInUse QID=" & ftRequest.QID.ToString, -2)
 
          ' An empty QID never conflicts, even while terminating.
          If ftRequest.QID = Guid.Empty Then
@@ -421,7 +421,7 @@ Partial Public Class TaskQueueManager
 
          ' While terminating, every non-empty QID reports in use.
          If m_Terminating Then
-            If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Terminating, so QIDInUse forced True.", True, True)
+            If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("Terminating, so QIDInUse forced True.", True, True)
             Return True
          End If
 
@@ -430,35 +430,35 @@ Partial Public Class TaskQueueManager
                ' The request itself is skipped by reference, so a request that is already queued
                ' does not block itself.
                If ftRqst.QID = ftRequest.QID AndAlso ftRqst IsNot ftRequest Then
-                  If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("QID in use in JrnlWorkQueue. ", True, True)
+                  If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("QID in use in JrnlWorkQueue. ", True, True)
                   Return True
                End If
             Next
 
             For Each ftRqst In m_ExpediteJrnlQueue.Values
                If ftRqst.QID = ftRequest.QID AndAlso ftRqst IsNot ftRequest Then
-                  If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("QID in use in ExpediteJrnlQueue. ", True, True)
+                  If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("QID in use in ExpediteJrnlQueue. ", True, True)
                   Return True
                End If
             Next
 
             For Each ftRqst In m_RequestQueue.Values
                If ftRqst.QID = ftRequest.QID AndAlso ftRqst IsNot ftRequest Then
-                  If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("QID in use in RequestQueue. ", True, True)
+                  If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("QID in use in RequestQueue. ", True, True)
                   Return True
                End If
             Next
 
             For Each ftRqst In m_DelayedRequestQueue
                If ftRqst.QID = ftRequest.QID AndAlso ftRqst IsNot ftRequest Then
-                  If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("QID in use in DelayedRequestQueue. ", True, True)
+                  If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("QID in use in DelayedRequestQueue. ", True, True)
                   Return True
                End If
             Next
 
             For Each CompletedRequest In m_CompletedRequestQueue
                If CompletedRequest.QID = ftRequest.QID AndAlso CompletedRequest IsNot ftRequest Then
-                  If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("QID in use in CompletedRequestQueue. ", True, True)
+                  If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("QID in use in CompletedRequestQueue. ", True, True)
                   Return True
                End If
             Next
@@ -469,7 +469,7 @@ Partial Public Class TaskQueueManager
                      ' Active tasks are not skipped by reference, so if ftRequest is a task's
                      ' current request it counts as in use.
                      If .QID = ftRequest.QID Then
-                        If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("QID in use in active FileTask. ", True, True)
+                        If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("QID in use in active FileTask. ", True, True)
                         Return True
                      End If
                   End With
@@ -479,11 +479,11 @@ Partial Public Class TaskQueueManager
          End With
 
       Catch exError As Exception
-         MELRADEXMsgManager.MELRADEX_AssertErrAttach(exError, "", "")
+         SPIMsgManager.SPI_AssertErrAttach(exError, "", "")
          Throw
 
       Finally
-         cMELRADEX.MELRADEX_RoutinePop(RtnCode)
+         cSPI.SPI_RoutinePop(RtnCode)
          m_LockQueues.ReleaseMutex()
       End Try
 

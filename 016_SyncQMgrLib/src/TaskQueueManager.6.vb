@@ -2,12 +2,12 @@ Option Strict On
 
 Imports System.Text
 Imports SyncFileTaskLib
-Imports MELRADEXAgentSetLib
-Imports MELRADEXCommonLib
-Imports MELRADEXCommonLib.MELRADEXCommon
-Imports MELRADEXAgentSetLib.AgentSetConfig
+Imports SPIAgentSetLib
+Imports SPICommonLib
+Imports SPICommonLib.SPICommon
+Imports SPIAgentSetLib.AgentSetConfig
 Imports SyncAsyncMsgsLib
-Imports MELRADEXCommonLib.MELRADEXMsgs
+Imports SPICommonLib.SPIMsgs
 
 Partial Public Class TaskQueueManager
 
@@ -27,7 +27,7 @@ Partial Public Class TaskQueueManager
 
         Try
             m_LockQueues.WaitOne()
-            iToken = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.QIDInUse QID=" & QID.ToString, -2)
+            iToken = cSPI.SPI_RoutinePush("TaskQueueManager.QIDInUse QID=" & QID.ToString, -2)
 
             ' Guid.Empty marks a change with no journal record, so it never blocks an
             ' acknowledgement.
@@ -36,15 +36,15 @@ Partial Public Class TaskQueueManager
             ' During termination no journal record is reported as finished, so none gets
             ' acknowledged.
             If m_Terminating Then
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Terminating, so QIDInUse forced True.", True, True)
+                If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("Terminating, so QIDInUse forced True.", True, True)
                 Return True
             End If
 
             Dim Request As FileTaskRequest
             For Each Request In m_JrnlWorkQueue.Values
                 If Request.QID = QID Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg("QID in use in JrnlWorkQueue. ", True, True)
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg("QID in use in JrnlWorkQueue. ", True, True)
                     End If
                     Return True
                 End If
@@ -52,8 +52,8 @@ Partial Public Class TaskQueueManager
 
             For Each Request In m_ExpediteJrnlQueue.Values
                 If Request.QID = QID Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg("QID in use in ExpediteJrnlQueue. ", True, True)
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg("QID in use in ExpediteJrnlQueue. ", True, True)
                     End If
                     Return True
                 End If
@@ -61,8 +61,8 @@ Partial Public Class TaskQueueManager
 
             For Each Request In m_RequestQueue.Values
                 If Request.QID = QID Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg("QID in use in RequestQueue. ", True, True)
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg("QID in use in RequestQueue. ", True, True)
                     End If
                     Return True
                 End If
@@ -70,8 +70,8 @@ Partial Public Class TaskQueueManager
 
             For Each Request In m_DelayedRequestQueue
                 If Request.QID = QID Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg("QID in use in DelayedRequestQueue. ", True, True)
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg("QID in use in DelayedRequestQueue. ", True, True)
                     End If
                     Return True
                 End If
@@ -81,8 +81,8 @@ Partial Public Class TaskQueueManager
             ' queues. Skipping these two lists would let a record be acknowledged too early.
             For Each Request In m_CompletedJrnlWork
                 If Request.QID = QID Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg("QID in use in CompletedJrnlWork. ", True, True)
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg("QID in use in CompletedJrnlWork. ", True, True)
                     End If
                     Return True
                 End If
@@ -90,8 +90,8 @@ Partial Public Class TaskQueueManager
 
             For Each Request In m_CompletedRequestQueue
                 If Request.QID = QID Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg("QID in use in CompletedRequestQueue. ", True, True)
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg("QID in use in CompletedRequestQueue. ", True, True)
                     End If
                     Return True
                 End If
@@ -104,8 +104,8 @@ Partial Public Class TaskQueueManager
                 If FileTask.CurrentFileTaskRequest IsNot Nothing Then
                     With FileTask.CurrentFileTaskRequest
                         If .QID = QID Then
-                            If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                                cMELRADEX.cMELRADEXLog.InsertMsg("QID in use in active FileTask. ", True, True)
+                            If cSPI.cSPILog.LogIsActive Then
+                                cSPI.cSPILog.InsertMsg("QID in use in active FileTask. ", True, True)
                             End If
                             Return True
                         End If
@@ -114,10 +114,10 @@ Partial Public Class TaskQueueManager
             Next
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(iToken)
+            cSPI.SPI_RoutinePop(iToken)
             ' Runs on every early Return too, so each exit path releases the mutex once.
             m_LockQueues.ReleaseMutex()
         End Try
@@ -134,20 +134,20 @@ Partial Public Class TaskQueueManager
         Dim sbQueueIndex As StringBuilder
         Try
             m_LockQueues.WaitOne()
-            iToken = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.AllRequestsComplete", -2)
+            iToken = cSPI.SPI_RoutinePush("TaskQueueManager.AllRequestsComplete", -2)
 
             If m_Terminating Then
                 ' Passing False to ClearQueues empties the pending work so shutdown is not
                 ' held up by it.
                 ClearQueues(False)
                 AllRequestsComplete = True
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Forcing AllRequestsComplete=True because Terminating=True", True, True)
+                If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("Forcing AllRequestsComplete=True because Terminating=True", True, True)
             Else
                 ' File requests are checked before journal work. Either kind being outstanding
                 ' leaves the result False, which is the function's default.
                 If m_QueueIndexes.Count > 0 Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("QueueIndexes={0}, JrnlWorkQueueIndexes={1}, JrnlWorkQueue={2}, ExpediteJrnlQueue={3}, CompletedJrnlWork={4}",
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg(String.Format("QueueIndexes={0}, JrnlWorkQueueIndexes={1}, JrnlWorkQueue={2}, ExpediteJrnlQueue={3}, CompletedJrnlWork={4}",
                                m_QueueIndexes.Count, m_JrnlWorkQueueIndexes.Count, m_JrnlWorkQueue.Count, m_ExpediteJrnlQueue.Count, m_CompletedJrnlWork.Count) _
                              & vbCrLf & String.Format("FileTaskPool={0}, DelayedRequestQueue={1}, RequestQueue={2}, CompletedRequestQueue={3}",
                                m_FileTaskPool.Count, m_DelayedRequestQueue.Count, m_RequestQueue.Count, m_CompletedRequestQueue.Count), True, True)
@@ -163,12 +163,12 @@ Partial Public Class TaskQueueManager
                             Next
                         End With
                         If sbQueueIndex.Length > 0 Then
-                            cMELRADEX.cMELRADEXLog.InsertMsg(sbQueueIndex.ToString, True, True)
+                            cSPI.cSPILog.InsertMsg(sbQueueIndex.ToString, True, True)
                         End If
                     End If
                 ElseIf m_JrnlWorkQueueIndexes.Count > 0 Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("JrnlWorkQueue.Count={0}, ExpediteJrnlQueue.Count={1}, CompletedJrnlWork.Count={2} ",
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg(String.Format("JrnlWorkQueue.Count={0}, ExpediteJrnlQueue.Count={1}, CompletedJrnlWork.Count={2} ",
                             m_JrnlWorkQueue.Count, m_ExpediteJrnlQueue.Count, m_CompletedJrnlWork.Count), True, True)
                     End If
                 Else
@@ -179,10 +179,10 @@ Partial Public Class TaskQueueManager
 
             End If
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(iToken)
+            cSPI.SPI_RoutinePop(iToken)
             m_LockQueues.ReleaseMutex()
         End Try
     End Function
@@ -197,7 +197,7 @@ Partial Public Class TaskQueueManager
         Dim iToken As Integer
 
         Try
-            iToken = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.FindRequest", -2)
+            iToken = cSPI.SPI_RoutinePush("TaskQueueManager.FindRequest", -2)
 
             For Each Request As FileTaskRequest In m_RequestQueue.Values
                 If Request.NodeItemId = NodeItemId AndAlso Request.PrimaryFileName.Equals(FileName, StringComparison.InvariantCultureIgnoreCase) Then
@@ -213,10 +213,10 @@ Partial Public Class TaskQueueManager
 
         Catch ex As Exception
 
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(iToken)
+            cSPI.SPI_RoutinePop(iToken)
         End Try
     End Function
 
@@ -232,7 +232,7 @@ Partial Public Class TaskQueueManager
         Dim foundRequest As FileTaskRequest
 
         Try
-            iToken = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.MergeRequestActions", -2)
+            iToken = cSPI.SPI_RoutinePush("TaskQueueManager.MergeRequestActions", -2)
             ' look for same Request in Queues or active FileTasks
             foundRequest = FindRequest(ftRequest.NodeItemId, ftRequest.PrimaryFileName)
             ' The search order is queued or delayed requests, then running FileTasks, then
@@ -251,8 +251,8 @@ Partial Public Class TaskQueueManager
                                 ' check to see if merging is possible.
                                 If ftRequest.FileAction <> .FileAction OrElse
                                         ftRequest.SourcePathIdx <> .SourcePathIdx Then
-                                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Unable to merge Requests because Action or Source is different. " _
+                                    If cSPI.cSPILog.LogIsActive Then
+                                        cSPI.cSPILog.InsertMsg(String.Format("Unable to merge Requests because Action or Source is different. " _
                                           & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
                                     End If
                                     Return False
@@ -279,8 +279,8 @@ Partial Public Class TaskQueueManager
                                                     .SuperOpenParams.NewLastWriteTime <> FileTask.CurrentFileTaskRequest.ActionPaths(.IdxPath).SuperOpenParams.NewLastWriteTime OrElse
                                                     .SuperOpenParams.CurLastWriteTime <> FileTask.CurrentFileTaskRequest.ActionPaths(.IdxPath).SuperOpenParams.CurLastWriteTime)) OrElse
                                                 .SuperOpenParams.NewAttributes <> FileTask.CurrentFileTaskRequest.ActionPaths(.IdxPath).SuperOpenParams.NewAttributes Then
-                                                If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                                                    cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Unable to merge Requests because path action is different. " _
+                                                If cSPI.cSPILog.LogIsActive Then
+                                                    cSPI.cSPILog.InsertMsg(String.Format("Unable to merge Requests because path action is different. " _
                                                       & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
                                                 End If
                                                 Return False
@@ -295,8 +295,8 @@ Partial Public Class TaskQueueManager
                                     FileTask.CurrentFileTaskRequest.Flags = FileTask.CurrentFileTaskRequest.Flags Or FileTaskRequest.RequestFlags.CopyEventNotSupported
                                 End If
 
-                                If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                                    cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Request merged into Busy request. " & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
+                                If cSPI.cSPILog.LogIsActive Then
+                                    cSPI.cSPILog.InsertMsg(String.Format("Request merged into Busy request. " & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
                                 End If
                                 Return True
 
@@ -312,8 +312,8 @@ Partial Public Class TaskQueueManager
                         ' check to see if merging is possible.
                         If ftRequest.FileAction <> Request.FileAction OrElse
                                 ftRequest.SourcePathIdx <> Request.SourcePathIdx Then
-                            If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                                cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Unable to merge Requests because Action or SOurce is different. " _
+                            If cSPI.cSPILog.LogIsActive Then
+                                cSPI.cSPILog.InsertMsg(String.Format("Unable to merge Requests because Action or SOurce is different. " _
                                   & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
                             End If
                             Return False
@@ -332,8 +332,8 @@ Partial Public Class TaskQueueManager
                                         (Not Request.IsFolder AndAlso
                                             (.SuperOpenParams.NewFileSize <> Request.ActionPaths(.IdxPath).SuperOpenParams.NewFileSize OrElse
                                             .SuperOpenParams.NewLastWriteTime <> Request.ActionPaths(.IdxPath).SuperOpenParams.NewLastWriteTime)) Then
-                                        If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                                            cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Unable to merge Requests because path action is different. " _
+                                        If cSPI.cSPILog.LogIsActive Then
+                                            cSPI.cSPILog.InsertMsg(String.Format("Unable to merge Requests because path action is different. " _
                                               & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
                                         End If
                                         Return False
@@ -346,21 +346,21 @@ Partial Public Class TaskQueueManager
                             Request.Flags = Request.Flags Or FileTaskRequest.RequestFlags.CopyEventNotSupported
                         End If
 
-                        If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                            cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Request merged into Completed request. " & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
+                        If cSPI.cSPILog.LogIsActive Then
+                            cSPI.cSPILog.InsertMsg(String.Format("Request merged into Completed request. " & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
                         End If
                         Return True
 
                     End If
                 Next
-                cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Failed to find duplicate Request. " & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
+                cSPI.cSPILog.InsertMsg(String.Format("Failed to find duplicate Request. " & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
             Else
                 ' special case is update or create request selected to run and it completes as a failure
                 ' and import becomes the appropriate request.
                 If ftRequest.FileAction <> foundRequest.FileAction OrElse
                         ftRequest.SourcePathIdx <> foundRequest.SourcePathIdx Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Unable to merge Requests because Action or Source is different. " _
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg(String.Format("Unable to merge Requests because Action or Source is different. " _
                           & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
                     End If
                     Return False
@@ -370,16 +370,16 @@ Partial Public Class TaskQueueManager
                 ' it is the new or the queued one.
                 If ftRequest.AgentCompressLevel <> 0 OrElse (ftRequest.Flags And FileTaskRequest.RequestFlags.DoEncryption) <> 0 _
                     OrElse foundRequest.AgentCompressLevel <> 0 OrElse (foundRequest.Flags And FileTaskRequest.RequestFlags.DoEncryption) <> 0 Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Unable to merge Requests due to Agent compression or encryption. " & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg(String.Format("Unable to merge Requests due to Agent compression or encryption. " & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
                     End If
                     Return False
                 End If
 
                 ' FTP action paths on either side also block merging.
                 If ftRequest.HasFtpActionPath OrElse foundRequest.HasFtpActionPath Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Unable to merge Requests due to Ftp Action Path. " & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg(String.Format("Unable to merge Requests due to Ftp Action Path. " & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
                     End If
                     Return False
                 End If
@@ -405,17 +405,17 @@ Partial Public Class TaskQueueManager
                     foundRequest.Flags = foundRequest.Flags Or FileTaskRequest.RequestFlags.CopyEventNotSupported
                 End If
 
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                    cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Request merged into queued request. " & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
+                If cSPI.cSPILog.LogIsActive Then
+                    cSPI.cSPILog.InsertMsg(String.Format("Request merged into queued request. " & "NodeItemId={0}, FileName={1}. ", ftRequest.NodeItemId, ftRequest.PrimaryFileName), True, True)
                 End If
                 Return True
             End If
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(iToken)
+            cSPI.SPI_RoutinePop(iToken)
         End Try
     End Function
 
@@ -475,13 +475,13 @@ Partial Public Class TaskQueueManager
                     ElseIf PCR > 50 AndAlso MaxThreadPoolSize > 4 Then
                         MaxThreadPoolSize = 4
                     End If
-                    If cMELRADEX.cMELRADEXLog.LogIsActive AndAlso MaxThreadPoolSize <> m_MaxThreadPoolSize Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("MaxThreadPoolSize limited to {0} due to CPU utilization of {1:0}%", MaxThreadPoolSize, PCR), True, True)
+                    If cSPI.cSPILog.LogIsActive AndAlso MaxThreadPoolSize <> m_MaxThreadPoolSize Then
+                        cSPI.cSPILog.InsertMsg(String.Format("MaxThreadPoolSize limited to {0} due to CPU utilization of {1:0}%", MaxThreadPoolSize, PCR), True, True)
                     End If
                 Catch ex As Exception
                     ' Counter failures are recorded and not rethrown. The read then returns
                     ' the configured value unthrottled.
-                    cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, Nothing, Nothing, ex, "")
+                    cSPI.SPI_ErrAttach(0, "", True, False, -1, False, Nothing, Nothing, ex, "")
                 End Try
             End If
         End Get

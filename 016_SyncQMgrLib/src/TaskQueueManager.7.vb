@@ -2,9 +2,9 @@ Imports System.Runtime.InteropServices
 Imports System.Threading
 Imports System.Text
 Imports SyncAsyncMsgsLib.SyncAsyncMsgs
-Imports MELRADEXCommonLib
+Imports SPICommonLib
 Imports SyncFileTaskLib
-Imports MELRADEXAgentSetLib
+Imports SPIAgentSetLib
 
 
 Partial Public Class TaskQueueManager
@@ -22,7 +22,7 @@ Partial Public Class TaskQueueManager
 		Try
 			m_LockQueues.WaitOne()
 			_LockObtained = True
-			_StackPtr = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.GetActiveFileCopyStatus", MELRADEXErrType.Ignore)
+			_StackPtr = cSPI.SPI_RoutinePush("TaskQueueManager.GetActiveFileCopyStatus", SPIErrType.Ignore)
 
 			Dim _AgentRequestList As New Dictionary(Of Integer, AgentToQuery)
 			Dim _NextRecFlags As AgentMsgRecordPrefix_Flags = AgentMsgRecordPrefix_Flags.IsFirstRecord
@@ -70,7 +70,7 @@ Partial Public Class TaskQueueManager
 
 					If .SourcePathIdx >= 0 AndAlso
 							Not .HasFtpActionPath Then
-						Dim _AgentItem As MELRADEXAgentItem
+						Dim _AgentItem As SPIAgentItem
 						_AgentItem = _FileTask.AgentSet(.ActionPaths(.SourcePathIdx).AgentIdx)
 						If _AgentItem IsNot Nothing Then
 							_SourceFilePath = _AgentItem.DisplayName(True) & .FullPath(.SourcePathIdx, True)
@@ -90,7 +90,7 @@ Partial Public Class TaskQueueManager
 									End If
 									' FTP destinations are listed without an agent display name.
 									If Not _FileTask.CurrentFileTaskRequest.HasFtpActionPath Then
-										Dim _DestAgent As MELRADEXAgentItem
+										Dim _DestAgent As SPIAgentItem
 										_DestAgent = _FileTask.AgentSet(.AgentIdx)
 										_DestinationFilePaths.Append(_DestAgent.DisplayName(True))
 									End If
@@ -150,7 +150,7 @@ Partial Public Class TaskQueueManager
 					_MsgStatus.offDestPaths = _MsgStatus.offSrcPath + _LenSrcFilePath
 					_MsgStatus.StructLen = _MsgStatus.offDestPaths + _LenDestMsg
 
-					Dim _ptr As IntPtr = cMELRADEX.MELRADEX_MemoryAllocate(_MsgStatus.StructLen)
+					Dim _ptr As IntPtr = cSPI.SPI_MemoryAllocate(_MsgStatus.StructLen)
 					Marshal.StructureToPtr(_MsgStatus, _ptr, False)
 					Dim _ptr2 As IntPtr = New IntPtr(_ptr.ToInt64 + _MsgStatus.offSrcPath)
 					CopyMemoryString(_ptr2, _SourceFilePath, _LenSrcFilePath)
@@ -166,8 +166,8 @@ Partial Public Class TaskQueueManager
 					_NextRecFlags = CType(0, AgentMsgRecordPrefix_Flags)
 					_StatusRec.ptrRecord = _ptr
 
-					If cMELRADEX.cMELRADEXLog.LogIsActive Then
-						cMELRADEX.cMELRADEXLog.InsertMsg(_MsgStatus.ToString & "SourcePath=" & _SourceFilePath &
+					If cSPI.cSPILog.LogIsActive Then
+						cSPI.cSPILog.InsertMsg(_MsgStatus.ToString & "SourcePath=" & _SourceFilePath &
 								vbCrLf & "Destination Paths=" & _DestinationFilePaths.ToString, True, True)
 					End If
 
@@ -186,11 +186,11 @@ Partial Public Class TaskQueueManager
 
 			'-- Now issue the requests for status...
 			For Each _KVP As KeyValuePair(Of Integer, AgentToQuery) In _AgentRequestList
-				Dim _Agent As MELRADEXAgentItem = _KVP.Value.Agent
+				Dim _Agent As SPIAgentItem = _KVP.Value.Agent
 				'-- Get any Status
 
 				Dim _SessionRequests As SortedDictionary(Of Guid, FileTask)
-				Dim _MinSessionInfo As MELRADEXAgentItem.TargetID
+				Dim _MinSessionInfo As SPIAgentItem.TargetID
 
 				' Tasks on a detached agent keep the locally built figures.
 				If Not _Agent.Attached Then
@@ -217,18 +217,18 @@ Partial Public Class TaskQueueManager
 
 					Dim _StatusPtr As IntPtr
 					Dim _Incomplete As Boolean = False
-					_StatusPtr = _Agent.MELRADEXAgent_GetActiveFileCopyStatus(_MinSessionInfo, _Incomplete)
+					_StatusPtr = _Agent.SPIAgent_GetActiveFileCopyStatus(_MinSessionInfo, _Incomplete)
 					If _StatusPtr = IntPtr.Zero Then
 						'-- This can happen if a session closed after the GetActiveFileCopyStatus
 						'-- was issued.
 						Exit For
 					End If
 
-					Dim _StatusHeader As MELRADEXAgentItem.StatusHeader
+					Dim _StatusHeader As SPIAgentItem.StatusHeader
 					_StatusHeader = CType(Marshal.PtrToStructure(_StatusPtr,
-							GetType(MELRADEXAgentItem.StatusHeader)), MELRADEXAgentItem.StatusHeader)
-					If cMELRADEX.cMELRADEXLog.LogIsActive Then
-						cMELRADEX.cMELRADEXLog.InsertMsg(_StatusHeader.ToString & vbCrLf &
+							GetType(SPIAgentItem.StatusHeader)), SPIAgentItem.StatusHeader)
+					If cSPI.cSPILog.LogIsActive Then
+						cSPI.cSPILog.InsertMsg(_StatusHeader.ToString & vbCrLf &
 								"Incomplete=" & _Incomplete & ", Requested SessionId=" & _MinSessionInfo.ToString, True, True)
 					End If
 
@@ -239,9 +239,9 @@ Partial Public Class TaskQueueManager
 					Dim _MaxPosn As New IntPtr(_StatusPtr.ToInt64 + _StatusHeader.TotDataLen)
 					Dim _NextPosn As New IntPtr(_StatusPtr.ToInt64 + Marshal.SizeOf(_StatusHeader))
 					While _NextPosn.ToInt64 < _MaxPosn.ToInt64
-						Dim _StatusFileSet As MELRADEXAgentItem.StatusFileSet
+						Dim _StatusFileSet As SPIAgentItem.StatusFileSet
 						_StatusFileSet = CType(Marshal.PtrToStructure(_NextPosn,
-								GetType(MELRADEXAgentItem.StatusFileSet)), MELRADEXAgentItem.StatusFileSet)
+								GetType(SPIAgentItem.StatusFileSet)), SPIAgentItem.StatusFileSet)
 						' When the file sets move on to another requested session, the previous
 						' session's entry is set to Nothing. Later file sets for that session are
 						' then skipped as already processed.
@@ -265,8 +265,8 @@ Partial Public Class TaskQueueManager
 							' File sets for sessions not in this agent's request list are stepped
 							' over without producing a record.
 							If Not _SessionRequests.Keys.Contains(_StatusFileSet.SessionID.TargetGUID) Then
-								If cMELRADEX.cMELRADEXLog.LogIsActive Then
-									cMELRADEX.cMELRADEXLog.InsertMsg(_StatusFileSet.ToString & "Skipped because event is not for a requested session. ", True, True)
+								If cSPI.cSPILog.LogIsActive Then
+									cSPI.cSPILog.InsertMsg(_StatusFileSet.ToString & "Skipped because event is not for a requested session. ", True, True)
 								End If
 
 								'-- Skip this event.
@@ -275,8 +275,8 @@ Partial Public Class TaskQueueManager
 
 								'-- If we got an event for a session that we are not "reporting" we should
 							ElseIf _SessionRequests(_StatusFileSet.SessionID.TargetGUID) Is Nothing Then
-								If cMELRADEX.cMELRADEXLog.LogIsActive Then
-									cMELRADEX.cMELRADEXLog.InsertMsg(_StatusFileSet.ToString & "Skipped because event is for a session already processed. ", True, True)
+								If cSPI.cSPILog.LogIsActive Then
+									cSPI.cSPILog.InsertMsg(_StatusFileSet.ToString & "Skipped because event is for a session already processed. ", True, True)
 								End If
 
 								'-- Skip this event (assume multiple events for the same session, with a base event
@@ -312,7 +312,7 @@ Partial Public Class TaskQueueManager
 												If _DestinationFilePaths.Length > 0 Then
 													_DestinationFilePaths.Append(vbCrLf)
 												End If
-												Dim _DestAgent As MELRADEXAgentItem = _FileTask1.AgentSet(.AgentIdx)
+												Dim _DestAgent As SPIAgentItem = _FileTask1.AgentSet(.AgentIdx)
 												_DestinationFilePaths.Append(_DestAgent.DisplayName(True))
 												_DestinationFilePaths.Append(_FileTask1.CurrentFileTaskRequest.FullPath(_ActionPath.IdxPath, True))
 											End If
@@ -345,13 +345,13 @@ Partial Public Class TaskQueueManager
 									_MsgStatus.BytesTransmitted = _StatusFileSet.TotSrcBytesSent
 
 									Dim _ptr1 As New IntPtr
-									_ptr1 = cMELRADEX.MELRADEX_MemoryAllocate(_MsgStatus.StructLen)
+									_ptr1 = cSPI.SPI_MemoryAllocate(_MsgStatus.StructLen)
 									' The whole old record is copied, including the path strings
 									' after the fixed part, before the old buffer is freed. Only
 									' the fixed part is then overwritten, so the offsets and
 									' StructLen stay valid.
 									CopyMemory(_ptr1, _StatusRecFound.ptrRecord, _MsgStatus.StructLen)
-									cMELRADEX.MELRADEX_MemoryFree(_StatusRecFound.ptrRecord)
+									cSPI.SPI_MemoryFree(_StatusRecFound.ptrRecord)
 									Marshal.StructureToPtr(_MsgStatus, _ptr1, False)
 									_StatusRecFound.ptrRecord = _ptr1
 									StatusList.Remove(_SrcFileQueueTaskID)
@@ -359,8 +359,8 @@ Partial Public Class TaskQueueManager
 									' same key, so the list no longer refers to the freed buffer.
 									StatusList.Add(_SrcFileQueueTaskID, _StatusRecFound)
 
-									If cMELRADEX.cMELRADEXLog.LogIsActive Then
-										cMELRADEX.cMELRADEXLog.InsertMsg("Updated: " & _MsgStatus.ToString & "SourcePath=" & _SourceFilePath &
+									If cSPI.cSPILog.LogIsActive Then
+										cSPI.cSPILog.InsertMsg("Updated: " & _MsgStatus.ToString & "SourcePath=" & _SourceFilePath &
 												vbCrLf & "Destination Paths=" & _DestinationFilePaths.ToString, True, True)
 									End If
 
@@ -387,7 +387,7 @@ Partial Public Class TaskQueueManager
 									_MsgStatus.offDestPaths = _MsgStatus.offSrcPath + _LenSrcFilePath
 									_MsgStatus.StructLen = _MsgStatus.offDestPaths + _LenDestMsg
 
-									Dim _ptr2 As IntPtr = cMELRADEX.MELRADEX_MemoryAllocate(_MsgStatus.StructLen)
+									Dim _ptr2 As IntPtr = cSPI.SPI_MemoryAllocate(_MsgStatus.StructLen)
 									Marshal.StructureToPtr(_MsgStatus, _ptr2, False)
 									Dim _ptr3 As IntPtr = New IntPtr(_ptr2.ToInt64 + _MsgStatus.offSrcPath)
 									CopyMemoryString(_ptr3, _SourceFilePath, _LenSrcFilePath)
@@ -401,8 +401,8 @@ Partial Public Class TaskQueueManager
 									_NextRecFlags = CType(0, AgentMsgRecordPrefix_Flags)
 									_StatusRec.ptrRecord = _ptr2
 
-									If cMELRADEX.cMELRADEXLog.LogIsActive Then
-										cMELRADEX.cMELRADEXLog.InsertMsg(_StatusFileSet.ToString & "SourcePath=" & _SourceFilePath & vbCrLf &
+									If cSPI.cSPILog.LogIsActive Then
+										cSPI.cSPILog.InsertMsg(_StatusFileSet.ToString & "SourcePath=" & _SourceFilePath & vbCrLf &
 												"Destination Paths=" & _DestinationFilePaths.ToString, True, True)
 									End If
 
@@ -420,7 +420,7 @@ Partial Public Class TaskQueueManager
 					End While
 
 					'--- Always free memory allocated by the call to the agent.
-					cMELRADEX.MELRADEX_MemoryFree(_StatusPtr)
+					cSPI.SPI_MemoryFree(_StatusPtr)
 
 					' Another call is made only while the agent flags the result as incomplete.
 					If Not _Incomplete Then
@@ -436,7 +436,7 @@ Partial Public Class TaskQueueManager
 			' mutex on that path.
 			_LockObtained = False
 		Catch ex As Exception
-			MELRADEX_AssertErrAttach(ex, "", "")
+			SPI_AssertErrAttach(ex, "", "")
 			Throw
 
 		Finally
@@ -472,7 +472,7 @@ Partial Public Class TaskQueueManager
 				End If
 			End If
 
-			cMELRADEX.MELRADEX_RoutinePop(_StackPtr)
+			cSPI.SPI_RoutinePop(_StackPtr)
 			If _LockObtained Then
 				m_LockQueues.ReleaseMutex()
 			End If
@@ -483,7 +483,7 @@ Partial Public Class TaskQueueManager
 
 	Public Sub GetQueuedEventStatus(
 			ByRef StatusList As List(Of StatusRec),
-			ByVal AgentSet As MELRADEXAgentSetLib.MELRADEXAgentSet,
+			ByVal AgentSet As SPIAgentSetLib.SPIAgentSet,
 			ByRef LastQueueCount As Integer,
 			ByRef LastQueuedPath As String)
 
@@ -492,15 +492,15 @@ Partial Public Class TaskQueueManager
 		Try
 			'-- Get lock on the queues.
 			m_LockQueues.WaitOne()
-			_StackPtr = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.GetQueuedEventStatus", MELRADEXErrType.Ignore)
+			_StackPtr = cSPI.SPI_RoutinePush("TaskQueueManager.GetQueuedEventStatus", SPIErrType.Ignore)
 
 			' Requests for "~~EvriNor.tmp" are left out of this count and of the report.
 			Dim _ItemsToReportCount As Integer = (From _FileTaskRequest In m_RequestQueue.Values
 					Where _FileTaskRequest.PrimaryFileName <> "~~EvriNor.tmp"
 					Select _FileTaskRequest.TaskId).Count()
 
-			If cMELRADEX.cMELRADEXLog.LogIsActive Then
-				cMELRADEX.cMELRADEXLog.InsertMsg(
+			If cSPI.cSPILog.LogIsActive Then
+				cSPI.cSPILog.InsertMsg(
 						String.Format("RequestQueue.Count={0:n0}, CountToReport={1:n0}",
 							m_RequestQueue.Count, _ItemsToReportCount),
 						True, True)
@@ -547,7 +547,7 @@ Partial Public Class TaskQueueManager
 								_FileTaskRequest.FullPath(_FileTaskRequest.SourcePathIdx, True)
 
 
-						_EventMsg &= " (" & cMELRADEX.MELRADEX_ByteCountToString(_FileTaskRequest.ActionPaths(_FileTaskRequest.SourcePathIdx).SuperOpenParams.CurFileSize) & ")"
+						_EventMsg &= " (" & cSPI.SPI_ByteCountToString(_FileTaskRequest.ActionPaths(_FileTaskRequest.SourcePathIdx).SuperOpenParams.CurFileSize) & ")"
 					Else
 
 						' An out-of-range trigger index falls back to the subfolder and file name.
@@ -570,7 +570,7 @@ Partial Public Class TaskQueueManager
 					_MsgQueue.IdxRel = _FileTaskRequest.IdxRel
 					_MsgQueue.Reserved1 = 0
 					_MsgQueue.StructLen = Marshal.SizeOf(_MsgQueue) + _MsgQueue.LenMsg
-					_ptr = cMELRADEX.MELRADEX_MemoryAllocate(_MsgQueue.StructLen)
+					_ptr = cSPI.SPI_MemoryAllocate(_MsgQueue.StructLen)
 					Marshal.StructureToPtr(_MsgQueue, _ptr, False)
 					_ptr2 = New IntPtr(_ptr.ToInt64 + Marshal.SizeOf(_MsgQueue))
 					CopyMemoryString(_ptr2, _EventMsg, _MsgQueue.LenMsg)
@@ -582,8 +582,8 @@ Partial Public Class TaskQueueManager
 					_NextRecFlags = CType(0, AgentMsgRecordPrefix_Flags)
 					_StatusRec.ptrRecord = _ptr
 
-					If cMELRADEX.cMELRADEXLog.LogIsActive Then
-						cMELRADEX.cMELRADEXLog.InsertMsg(_MsgQueue.ToString & vbCrLf &
+					If cSPI.cSPILog.LogIsActive Then
+						cSPI.cSPILog.InsertMsg(_MsgQueue.ToString & vbCrLf &
 									"EventMsg=" & _EventMsg,
 									True, True)
 					End If
@@ -624,9 +624,9 @@ Partial Public Class TaskQueueManager
 		Catch ex As Exception
 			' Errors here are attached but not rethrown, so the caller gets whatever records were
 			' added before the failure, and the ByRef state is not updated.
-			MELRADEX_AssertErrAttach(ex, "", "")
+			SPI_AssertErrAttach(ex, "", "")
 		Finally
-			cMELRADEX.MELRADEX_RoutinePop(_StackPtr)
+			cSPI.SPI_RoutinePop(_StackPtr)
 			'-- Release mutex.
 			m_LockQueues.ReleaseMutex()
 		End Try

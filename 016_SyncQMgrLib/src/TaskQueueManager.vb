@@ -3,8 +3,8 @@ Option Explicit On
 Option Strict On
 
 Imports System.Threading
-Imports MELRADEXCommonLib
-Imports MELRADEXAgentSetLib
+Imports SPICommonLib
+Imports SPIAgentSetLib
 Imports SyncAsyncMsgsLib.SyncAsyncMsgs
 Imports SyncFileTaskLib
 
@@ -24,8 +24,8 @@ Partial Public Class TaskQueueManager
     Private m_MaxThreadPoolSize As Integer
     Private m_PrivateTracing As Boolean
 
-    Private m_PrimaryAgentSet As MELRADEXAgentSet
-    Private m_LocalAgentSet As MELRADEXAgentSet
+    Private m_PrimaryAgentSet As SPIAgentSet
+    Private m_LocalAgentSet As SPIAgentSet
 
     Private m_JrnlItemNumber As Integer 'SyncFile-only...
 
@@ -81,9 +81,9 @@ Partial Public Class TaskQueueManager
     ''' the delayed queue. Anything else is keyed by time and may start a worker thread.
     ''' </summary>
     Public Sub QueueFileTaskRequest(ByVal Request As FileTaskRequest)
-        Dim MELRADEX_LCS As Integer
+        Dim SPI_LCS As Integer
         Try
-            MELRADEX_LCS = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.QueueFileTaskRequest")
+            SPI_LCS = cSPI.SPI_RoutinePush("TaskQueueManager.QueueFileTaskRequest")
             m_LockQueues.WaitOne()
 
             Request.TaskQueueTime = Date.UtcNow
@@ -107,7 +107,7 @@ Partial Public Class TaskQueueManager
                         Request.Dispose()   ' Just dispose this request, everything is cool...
                         Exit Sub
                     Else
-                        If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Unable to merge duplicate request for FileKey={0}", FileKey))
+                        If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("Unable to merge duplicate request for FileKey={0}", FileKey))
                         ' Both counters rise even though this request goes to the completed
                         ' queue rather than the request queue.
                         m_QueueIndexes(FileKey) += 1
@@ -131,13 +131,13 @@ Partial Public Class TaskQueueManager
                     ' The NodeItemId entry counts requests across all file keys of that node
                     ' item.
                     m_QueueIndexes.Add(FileKey, 1)
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("QueueIndex created for FileKey={0}", FileKey))
+                    If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("QueueIndex created for FileKey={0}", FileKey))
                     If m_QueueIndexes.ContainsKey(.NodeItemId) Then
                         m_QueueIndexes(.NodeItemId) += 1
-                        If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("QueueIndex count incremented to {0} for NodeItemId={1}", m_QueueIndexes(.NodeItemId), .NodeItemId))
+                        If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("QueueIndex count incremented to {0} for NodeItemId={1}", m_QueueIndexes(.NodeItemId), .NodeItemId))
                     Else
                         m_QueueIndexes.Add(.NodeItemId, 1)   'Use to index the RequestQueue
-                        If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("QueueIndex created for NodeItemId={0}", .NodeItemId))
+                        If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("QueueIndex created for NodeItemId={0}", .NodeItemId))
                     End If
                 End If
             End With
@@ -154,8 +154,8 @@ Partial Public Class TaskQueueManager
             If BusyFolder Then
                 ' Add file to the DelayedRequestQueue
                 m_DelayedRequestQueue.AddLast(Request)
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                    cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("DelayedRequestQueue.Count={0}, QID={1}" & vbCrLf &
+                If cSPI.cSPILog.LogIsActive Then
+                    cSPI.cSPILog.InsertMsg(String.Format("DelayedRequestQueue.Count={0}, QID={1}" & vbCrLf &
                                                          "FileAction={2} for {3}",
                                                          m_DelayedRequestQueue.Count, Request.QID,
                                                          Request.FileAction.ToString(), Request.NodeItemId & Request.PrimaryFileName))
@@ -174,7 +174,7 @@ Partial Public Class TaskQueueManager
                 ' This guarentees that a folder entry comes before a containing file object.  This is 
                 ' required for some folder related functions like a folder move operation!
                 m_RequestQueued.[Set]()
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg( _
+                If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg( _
                     String.Format("RequestQueue.Count={0:n0}, DelayedRequestQueue={1:n0} FileTaskPool.Count={2:n0}, MaxThreadPoolSize={3:n0}, MaxNetLoad={4}" & vbCrLf &
                      "FileAction={5} for {6}" & vbCrLf &
                      "QID={7}, WhenToProcess={8}",
@@ -194,22 +194,22 @@ Partial Public Class TaskQueueManager
                         End If
                     Next
                     If Not Available Then ' Create a new Task thread...
-                        Dim FileTask As New FileTask(cMELRADEX, m_PrimaryAgentSet, m_PrivateTracing)
+                        Dim FileTask As New FileTask(cSPI, m_PrimaryAgentSet, m_PrivateTracing)
                         m_FileTaskPool.Add(FileTask)    ' Add the new FileTask object to the Pool/Array...
-                        FileTask.StartFileTaskThread(cMELRADEX, AddressOf GetNextFileTaskRequest, AddressOf FileTaskRequestComplete)
+                        FileTask.StartFileTaskThread(cSPI, AddressOf GetNextFileTaskRequest, AddressOf FileTaskRequestComplete)
                         ' Create the FileAction object, bind an outstanding Request to it, send to ThreadPool to process
                     End If
                 End If
             End If
 
         Catch ex As Exception
-            MELRADEXMsgManager.MELRADEX_AssertErrAttach(ex)
+            SPIMsgManager.SPI_AssertErrAttach(ex)
             Throw
         Finally
             ' Finally also runs after the early Exit Sub paths, so the mutex is released on
             ' every path. A Mutex must be released by the thread that acquired it.
             m_LockQueues.ReleaseMutex() ' Atomically accessing SortedList object
-            cMELRADEX.MELRADEX_RoutinePop(MELRADEX_LCS)
+            cSPI.SPI_RoutinePop(SPI_LCS)
         End Try
     End Sub
 
@@ -218,10 +218,10 @@ Partial Public Class TaskQueueManager
     ''' the workers.
     ''' </summary>
     Public Sub PathRestored()
-        Dim MELRADEX_LCS As Integer
+        Dim SPI_LCS As Integer
         Try
             m_LockQueues.WaitOne() ' Atomically accessing SortedList object
-            MELRADEX_LCS = cMELRADEX.MELRADEX_RoutinePush("TaskQueueManager.PathRestored")
+            SPI_LCS = cSPI.SPI_RoutinePush("TaskQueueManager.PathRestored")
             ' ****************** Handle items in the RequestQueue --- Files waiting to be processed
             Dim ItemsRemoved As New List(Of FileTaskRequest)
             For I As Integer = m_RequestQueue.Count - 1 To 0 Step -1
@@ -240,15 +240,15 @@ Partial Public Class TaskQueueManager
                 Request.WhenToProcess = Date.UtcNow
                 Dim Suffix As Integer = Interlocked.Increment(m_FileTaskRequestSuffix)
                 m_RequestQueue.Add(Request.WhenToProcess.ToString("o") & Suffix.ToString("0000000000"), Request)
-                cMELRADEX.cMELRADEXLog.InsertMsg("Re-queued " & Request.ToString())
+                cSPI.cSPILog.InsertMsg("Re-queued " & Request.ToString())
             Next
             m_RequestQueued.[Set]()
 
         Catch ex As Exception
-            MELRADEXMsgManager.MELRADEX_AssertErrAttach(ex)
+            SPIMsgManager.SPI_AssertErrAttach(ex)
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(MELRADEX_LCS)
+            cSPI.SPI_RoutinePop(SPI_LCS)
             m_LockQueues.ReleaseMutex() ' Atomically accessing SortedList object
         End Try
         Exit Sub

@@ -1,5 +1,5 @@
 Imports System.Windows.Media.Imaging
-Imports MELRADEXMsgManager = MELRADEXCommonLib.MELRADEXCommon.SPII.RegisterSPII
+Imports SPIMsgManager = SPICommonLib.SPICommon.SPII.RegisterSPII
 
 ''' <summary>
 ''' Dialog that sends a start or stop trace request to the job identified by
@@ -27,7 +27,7 @@ Public Class TraceOptions
 
       Try
          ' Must be paired with the RoutinePop in Finally on every exit path.
-         MethodIndex = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush(MethodName, -2)
+         MethodIndex = SPIMsgManager.cSPI.SPI_RoutinePush(MethodName, -2)
          ' In VB an If on a Nullable(Of Boolean) that is Nothing counts as False, so an
          ' indeterminate box is treated as unchecked.
          If chkTraceJob.IsChecked Then
@@ -49,22 +49,22 @@ Public Class TraceOptions
          ' never added to TraceValue, so ticking it alone is not enough. The dialog stays open so
          ' the operator can correct the selection, and the Finally block still pops the routine.
          If TraceValue = 0 Then
-            MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox("You must specify at least one type of trace to start. ", MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
+            SPIMsgManager.cSPI.SPIMsgBox("You must specify at least one type of trace to start. ", MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
             Exit Sub
          End If
          StatusCom = New StatusCommunication
          ' Wrap is passed separately from the type flags.
          If StatusCom.StartTrace(MSyncStatusD.JobAgentGUID, TraceValue, chkTraceWrap.IsChecked) Then
-            MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox("A Start Trace request has been sent to the job. ", MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
+            SPIMsgManager.cSPI.SPIMsgBox("A Start Trace request has been sent to the job. ", MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
          Else
-            MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox("An error occurred while trying to send your trace request to the job. ", MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
+            SPIMsgManager.cSPI.SPIMsgBox("An error occurred while trying to send your trace request to the job. ", MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
          End If
          ' This is skipped when an exception occurs, which leaves the dialog open.
          Me.Close()
       Catch ex As Exception
-         MELRADEXMsgManager.MELRADEX_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
+         SPIMsgManager.SPI_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
       Finally
-         MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(MethodIndex)
+         SPIMsgManager.cSPI.SPI_RoutinePop(MethodIndex)
       End Try
 
    End Sub
@@ -77,19 +77,19 @@ Public Class TraceOptions
       Dim StatusCom As StatusCommunication
 
       Try
-         MethodIndex = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush(MethodName, -2)
+         MethodIndex = SPIMsgManager.cSPI.SPI_RoutinePush(MethodName, -2)
          StatusCom = New StatusCommunication
          ' No flags are sent, so all tracing stops whatever boxes are ticked.
          If StatusCom.StopTrace(MSyncStatusD.JobAgentGUID) Then
-            MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox("A Stop Trace request has been sent to the job to stop all tracing. ", MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
+            SPIMsgManager.cSPI.SPIMsgBox("A Stop Trace request has been sent to the job to stop all tracing. ", MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
          Else
-            MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox("An error occurred while trying to send your stop trace request to the job. ", MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
+            SPIMsgManager.cSPI.SPIMsgBox("An error occurred while trying to send your stop trace request to the job. ", MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
          End If
          Me.Close()
       Catch ex As Exception
-         MELRADEXMsgManager.MELRADEX_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
+         SPIMsgManager.SPI_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
       Finally
-         MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(MethodIndex)
+         SPIMsgManager.cSPI.SPI_RoutinePop(MethodIndex)
       End Try
 
    End Sub
@@ -104,20 +104,20 @@ Public Class TraceOptions
       Dim MyIcon As BitmapFrame
 
       Try
-         MethodIndex = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush(MethodName, -2)
+         MethodIndex = SPIMsgManager.cSPI.SPI_RoutinePush(MethodName, -2)
 
          ' The icon is only replaced for this product. Otherwise the window keeps its default
          ' icon.
-         If MELRADEXMsgManager.cMELRADEX.MELRADEX_ProductId = MELRADEXCommonLib.MELRADEXCommon.ProductIds.MProSyncStatD Then
+         If SPIMsgManager.cSPI.SPI_ProductId = SPICommonLib.SPICommon.ProductIds.MProSyncStatD Then
             IconUri = New Uri("pack://application:,,,/SyncStatusD;component/Resources/MProSyncStatusD.ico", UriKind.RelativeOrAbsolute)
             MyIcon = BitmapFrame.Create(IconUri)
             Icon = MyIcon
          End If
 
       Catch ex As Exception
-         MELRADEXMsgManager.MELRADEX_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
+         SPIMsgManager.SPI_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
       Finally
-         MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(MethodIndex)
+         SPIMsgManager.cSPI.SPI_RoutinePop(MethodIndex)
       End Try
 
    End Sub

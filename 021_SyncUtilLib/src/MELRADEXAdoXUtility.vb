@@ -7,10 +7,10 @@ Imports VB = Microsoft.VisualBasic
 ''' one current table, one pending index and one pending key, so builds of the same kind cannot be
 ''' interleaved on one instance.
 ''' </summary>
-Friend Class MELRADEXAdoXUtility
+Friend Class SPIAdoXUtility
      Implements IDisposable
     '- ADOX 2.8 MODULE ===============================================================
-    '- MODULE_NAME: MELRADEXAdoXUtility
+    '- MODULE_NAME: SPIAdoXUtility
     '- RTNS:
     '-  CreateTableStart, CreateColumn, CreateTableFinish, SetColumnProp, SetColumnDesc
     '-  CreateIndexStart, CreateIndexColumn, CreateIndexFinish,
@@ -19,11 +19,11 @@ Friend Class MELRADEXAdoXUtility
     '-- These procedures are designed to provide for easy access to ADOX functions
     '-- and use.
     '================================================================================
-    Private Const ModuleName As String = "MELRADEXAdoXUtility"
+    Private Const ModuleName As String = "SPIAdoXUtility"
 
     '- Object variables required for ADOX access
     '- In addition, a reference to ADOX is required in the project References (Visual Basic Editors -> Tools)
-    Public clsAdoNet As SPIDBLib.MELRADEXAdoNet
+    Public clsAdoNet As SPIDBLib.SPIAdoNet
     ''' <summary>
     ''' The catalog is created and connected lazily by SetADOXCatalog. Dispose detaches it.
     ''' </summary>
@@ -55,7 +55,7 @@ Friend Class MELRADEXAdoXUtility
     '  Owner (Optional) - will be set to "dbo." if not supplied
     '-------------------------------------------------------------------------------
     Public Sub CreateTableStart(ByRef TableName As String, Optional ByVal Owner As String = "dbo.")
-        Dim nRc As Integer = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".CreateTableStart", -2)
+        Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".CreateTableStart", -2)
 
         CurTableName = TableName
         If clsAdoNet.IsSqlServer = False Then
@@ -76,7 +76,7 @@ Friend Class MELRADEXAdoXUtility
         DBTable.ParentCatalog = DBCatalog
 
 RoutineExit:
-        cMELRADEX.MELRADEX_RoutinePop(nRc)
+        cSPI.SPI_RoutinePop(nRc)
     End Sub
 
     '-------------------------------------------------------------------------------
@@ -89,7 +89,7 @@ RoutineExit:
     '  TableName	  -	Name of table to open for reference, or create new definition
     '-------------------------------------------------------------------------------
     Public Function TableReference(ByRef TableName As String) As ADOX.Table
-        Dim nRc As Integer = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".TableReference", -2)
+        Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".TableReference", -2)
 
         CurTableName = TableName
         SetADOXCatalog()
@@ -101,7 +101,7 @@ RoutineExit:
         TableReference = DBTable
 
 RoutineExit:
-        cMELRADEX.MELRADEX_RoutinePop(nRc)
+        cSPI.SPI_RoutinePop(nRc)
     End Function
 
     '-------------------------------------------------------------------------------
@@ -129,7 +129,7 @@ RoutineExit:
                             Optional ByRef AutoIncrement As Boolean = False, _
                             Optional ByRef CompressUnicode As Boolean = True)
 
-        Dim nRc As Integer = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".CreateColumn", -2)
+        Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".CreateColumn", -2)
         Dim DBColumn As ADOX.Column
 
         'Map any unmapped iSRC datatypes
@@ -168,7 +168,7 @@ RoutineExit:
         End If
 
 RoutineExit:
-        cMELRADEX.MELRADEX_RoutinePop(nRc)
+        cSPI.SPI_RoutinePop(nRc)
     End Sub
 
     '-------------------------------------------------------------------------------
@@ -182,7 +182,7 @@ RoutineExit:
     '  None
     '-------------------------------------------------------------------------------
     Public Sub CreateTableFinish()
-        Dim nRc As Integer = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".CreateTableFinish", -2)
+        Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".CreateTableFinish", -2)
 
         DBCatalog.Tables.Append(DBTable)
         DBCatalog.Tables.Refresh()
@@ -192,7 +192,7 @@ RoutineExit:
         DBTable = DBCatalog.Tables(CurTableName)
 
 RoutineExit:
-        cMELRADEX.MELRADEX_RoutinePop(nRc)
+        cSPI.SPI_RoutinePop(nRc)
     End Sub
 
     '-------------------------------------------------------------------------------
@@ -237,7 +237,7 @@ RoutineExit:
                              ByRef PropName As String, _
                              ByVal PropValue As String)
 
-        Dim nRc As Integer = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".SetColumnProp", -2)
+        Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".SetColumnProp", -2)
 
         Dim SQLCmd As String
 
@@ -399,7 +399,7 @@ ExitJetColumnProp:
             End If
         End If
 RoutineExit:
-        cMELRADEX.MELRADEX_RoutinePop(nRc)
+        cSPI.SPI_RoutinePop(nRc)
     End Sub
 
     '-------------------------------------------------------------------------------
@@ -419,7 +419,7 @@ RoutineExit:
                              ByRef ColumnName As String, _
                              ByRef Description As String)
 
-        Dim nRc As Integer = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".SetColumnDesc", -2)
+        Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".SetColumnDesc", -2)
         ' Nothing is written when SetComments is False or the description is empty. Len of Nothing
         ' is 0.
         If SetComments And VB.Len(Description) > 0 Then
@@ -442,7 +442,7 @@ RoutineExit:
         End If
 
 RoutineExit:
-        cMELRADEX.MELRADEX_RoutinePop(nRc)
+        cSPI.SPI_RoutinePop(nRc)
     End Sub
 
     '-------------------------------------------------------------------------------
@@ -460,7 +460,7 @@ RoutineExit:
                                 ByRef PrimaryKey As Boolean, ByRef IndexNulls As Integer, _
                                 ByRef Unique As Boolean, ByRef Clustered As Boolean)
 
-        Dim nRc As Integer = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".CreateIndexStart", -2)
+        Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".CreateIndexStart", -2)
 
         SetADOXCatalog()
 
@@ -489,7 +489,7 @@ RoutineExit:
         End With
 
 RoutineExit:
-        cMELRADEX.MELRADEX_RoutinePop(nRc)
+        cSPI.SPI_RoutinePop(nRc)
     End Sub
 
     '-------------------------------------------------------------------------------
@@ -506,13 +506,13 @@ RoutineExit:
     Public Sub CreateIndexColumn(ByRef ColumnName As String)
         ' CreateIndexStart must run first, or DBIndex is Nothing. The order of calls sets the
         ' order of the index key columns.
-        Dim nRc As Integer = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".CreateIndexColumn", -2)
+        Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".CreateIndexColumn", -2)
 
         ' Default col datatype is string
         DBIndex.Columns.Append(ColumnName, ADOX.DataTypeEnum.adVarWChar, 0)
 
 RoutineExit:
-        cMELRADEX.MELRADEX_RoutinePop(nRc)
+        cSPI.SPI_RoutinePop(nRc)
     End Sub
 
     '-------------------------------------------------------------------------------
@@ -525,7 +525,7 @@ RoutineExit:
     'None
     '-------------------------------------------------------------------------------
     Public Sub CreateIndexFinish()
-        Dim nRc As Integer = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".CreateIndexColumn", -2)
+        Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".CreateIndexColumn", -2)
 
         '''' Dimension Variables that will loop throught columns
         Dim i As Integer
@@ -586,7 +586,7 @@ RoutineExit:
         DBIndex = Nothing
 
 RoutineExit:
-        cMELRADEX.MELRADEX_RoutinePop(nRc)
+        cSPI.SPI_RoutinePop(nRc)
 
     End Sub
 
@@ -615,7 +615,7 @@ RoutineExit:
                                        ByRef UpdateRule As Integer, _
                                        ByRef DeleteRule As Integer)
 
-        Dim nRc As Integer = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".CreateRelationshipStart", -2)
+        Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".CreateRelationshipStart", -2)
 
         SetADOXCatalog()
 
@@ -649,7 +649,7 @@ RoutineExit:
         End With
 
 RoutineExit:
-        cMELRADEX.MELRADEX_RoutinePop(nRc)
+        cSPI.SPI_RoutinePop(nRc)
     End Sub
 
     '-------------------------------------------------------------------------------
@@ -668,7 +668,7 @@ RoutineExit:
     Public Sub CreateRelationshipColumn(ByRef ColumnName As String, _
                                         ByRef RelatedColumn As String)
 
-        Dim nRc As Integer = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".CreateRelationshipColumn", -2)
+        Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".CreateRelationshipColumn", -2)
 
         ' The column must be appended before it can be looked up to set RelatedColumn. The call
         ' order pairs local and related columns by position.
@@ -676,7 +676,7 @@ RoutineExit:
         DBKey.Columns(ColumnName).RelatedColumn = RelatedColumn
 
 RoutineExit:
-        cMELRADEX.MELRADEX_RoutinePop(nRc)
+        cSPI.SPI_RoutinePop(nRc)
     End Sub
 
     '-------------------------------------------------------------------------------
@@ -690,7 +690,7 @@ RoutineExit:
     '  None
     '-------------------------------------------------------------------------------
     Public Sub CreateRelationshipFinish()
-        Dim nRc As Integer = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".CreateRelationshipFinish", -2)
+        Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".CreateRelationshipFinish", -2)
 
         ' Dimension Variables
         Dim FieldList As String = ""
@@ -757,7 +757,7 @@ RoutineExit:
         DBKey = Nothing
 
 RoutineExit:
-        cMELRADEX.MELRADEX_RoutinePop(nRc)
+        cSPI.SPI_RoutinePop(nRc)
     End Sub
 
     '-------------------------------------------------------------------------------
@@ -793,16 +793,16 @@ RoutineExit:
             ' released only on an explicit Dispose.
             If FromFinalize Then Exit Sub
 
-            Dim nRc As Integer = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".Dispose", -2)
+            Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".Dispose", -2)
             If Not DBCatalog Is Nothing Then
                 DBCatalog.ActiveConnection = Nothing
                 DBCatalog = Nothing
             End If
 
-            cMELRADEX.MELRADEX_RoutinePop(nRc)
+            cSPI.SPI_RoutinePop(nRc)
         Catch ex As Exception
-            MELRADEXMsgManager.MELRADEX_AssertErrAttach(ex, "", "")
-            cMELRADEX.MELRADEX_DebugNotify("", MsgBoxStyle.Critical, False)
+            SPIMsgManager.SPI_AssertErrAttach(ex, "", "")
+            cSPI.SPI_DebugNotify("", MsgBoxStyle.Critical, False)
         End Try
     End Sub
 

@@ -6,11 +6,11 @@ Imports ADOX
 Imports Infragistics.Win.UltraWinEditors
 Imports Infragistics.Win.Misc
 
-Imports MELRADEXCommonLib.MELRADEXConvert
-Imports MELRADEXCommonLib.MsgManager
-Imports MELRADEXCommonLib.MELRADEXAgent_Constants
-Imports MELRADEXCommonLib.MELRADEXServer_Constants
-Imports MELRADEXCommonLib.SPIUI
+Imports SPICommonLib.SPIConvert
+Imports SPICommonLib.MsgManager
+Imports SPICommonLib.SPIAgent_Constants
+Imports SPICommonLib.SPIServer_Constants
+Imports SPICommonLib.SPIUI
 
 Imports SPIDBLib
 
@@ -26,7 +26,7 @@ Imports SyncCommonLib.SyncUtil_MDI
 Imports SyncCommonLib.SyncUtil_Constants
 
 
-Partial Public Class MELRADEXSyncUtil
+Partial Public Class SPISyncUtil
 
 #Region " ConvertDatabases - Call conversion routine for appropriate changes "
 
@@ -36,15 +36,15 @@ Partial Public Class MELRADEXSyncUtil
 	''' unchanged in that case.
 	''' </summary>
 	Private Function ConvertDatabase31to32() As Boolean
-		Dim ADOXUtility As MELRADEXAdoXUtility
+		Dim ADOXUtility As SPIAdoXUtility
 		Dim OldProc As Integer
 
 		On Error GoTo ErrorHandler        ' Turn on error trap
 
-		OldProc = cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.ConvertDatabase31To32", -2)
+		OldProc = cSPI.SPI_RoutinePush("SPISyncUtil.ConvertDatabase31To32", -2)
 		CancelRequested = False
 
-		ADOXUtility = New MELRADEXAdoXUtility
+		ADOXUtility = New SPIAdoXUtility
 		ADOXUtility.clsAdoNet = cAdoNet
 		ADOXUtility.SetADOXCatalog()
 
@@ -54,7 +54,7 @@ Partial Public Class MELRADEXSyncUtil
 		Dim strSQL As String
 		Dim bOKRet As Boolean
 
-		MELRADEX_CreateDBStatus(MELRADEX_Msg(2125, "RootPaths"))
+		SPI_CreateDBStatus(SPI_Msg(2125, "RootPaths"))
 
 		strSQL = "Alter Table RootPaths "
 		' Not Null with Default 0 lets the column be added to a table that already has rows.
@@ -69,7 +69,7 @@ Partial Public Class MELRADEXSyncUtil
 
 		Copy_TestCancel()
 
-		MELRADEX_CreateDBStatus(MELRADEX_Msg(2125, "FtpProfiles"))
+		SPI_CreateDBStatus(SPI_Msg(2125, "FtpProfiles"))
 
 		ADOXUtility.CreateTableStart("FtpProfiles", "dbo.")
 		ADOXUtility.CreateColumn("AccessMethod", DataTypeEnum.adInteger, 0, 1, 0, 10, False, False)
@@ -144,13 +144,13 @@ Partial Public Class MELRADEXSyncUtil
 L0:
 		' Start local error trap
 		On Error Resume Next
-		cMELRADEX.MELRADEX_RoutinePop(OldProc)
+		cSPI.SPI_RoutinePop(OldProc)
 		Exit Function
 
 ErrorHandler:
 		' Error number 1001 is not reported to the user. The function still returns False.
-		If Not cMELRADEX.MELRADEXErr_Number = 1001 Then
-			cMELRADEX.MELRADEX_DebugNotify("", MsgBoxStyle.Critical, True)
+		If Not cSPI.SPIErr_Number = 1001 Then
+			cSPI.SPI_DebugNotify("", MsgBoxStyle.Critical, True)
 		End If
 		Resume L0
 	End Function    ' ConvertDatabase31To32()
@@ -168,7 +168,7 @@ ErrorHandler:
 			Dim strSQL As String
 			Dim bOK As Boolean
 
-			OldProc = cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.ConvertDatabase60to62", -2)
+			OldProc = cSPI.SPI_RoutinePush("SPISyncUtil.ConvertDatabase60to62", -2)
 			CancelRequested = False
 
 			If UpgradeFrom = 60 Then
@@ -235,10 +235,10 @@ ErrorHandler:
 			ConvertDatabase6xtoCurrent = True
 
 		Catch e As Exception
-			cMELRADEX.MELRADEX_DebugNotify("", MsgBoxStyle.Critical, True)
+			cSPI.SPI_DebugNotify("", MsgBoxStyle.Critical, True)
 
 		Finally
-			cMELRADEX.MELRADEX_RoutinePop(OldProc)
+			cSPI.SPI_RoutinePop(OldProc)
 		End Try
 
 	End Function
@@ -247,7 +247,7 @@ ErrorHandler:
 		Dim OldProc As Integer
 
 		Try
-			OldProc = cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.ConvertDatabase5xToCurrent", -2)
+			OldProc = cSPI.SPI_RoutinePush("SPISyncUtil.ConvertDatabase5xToCurrent", -2)
 
 			' Builds the target database. All of the table copies below write into it.
 			CopyDatabasePrepare("~~New.mdb", NewSQLDatabase, NewSQLServer, NewDataSource)
@@ -278,7 +278,7 @@ ErrorHandler:
 			CreateDefaultSecurity()
 
 			CopyDatabaseFinish()
-			WelcomeForm.WelcomeMsg.Text = MELRADEX_Msg(944)
+			WelcomeForm.WelcomeMsg.Text = SPI_Msg(944)
 
 			Copy_ResetCounter()
 			' Cached adapters and tables are discarded before the database is reopened further
@@ -326,18 +326,18 @@ ErrorHandler:
 			cAdoNet.OpenDatabase("", False)
 			ConvertDatabase5xToCurrent = True
 
-			If CopyToExistingDB Then : cMELRADEX.MELRADEXMsgBox("Your target database has been populated with your data and is ready for use. ")
-			ElseIf NewDBFormat = "Jet" Then : cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(949) & String.Format(MELRADEX_Msg(3235), BackupDBPath, cMELRADEX.ProductName))
+			If CopyToExistingDB Then : cSPI.SPIMsgBox("Your target database has been populated with your data and is ready for use. ")
+			ElseIf NewDBFormat = "Jet" Then : cSPI.SPIMsgBox(SPI_Msg(949) & String.Format(SPI_Msg(3235), BackupDBPath, cSPI.ProductName))
 			Else
-				cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(949) & String.Format(MELRADEX_Msg(3253), BakDatabasePath, cMELRADEX.ProductName))
+				cSPI.SPIMsgBox(SPI_Msg(949) & String.Format(SPI_Msg(3253), BakDatabasePath, cSPI.ProductName))
 				' The SQL Server path drops the database named BackupDBPath with "_old" appended,
 				' after the user has been told where the backup is.
 				DropSQLDatabase(BackupDBPath & "_old", cAdoNet.SQLServerName)
 			End If
 
 		Catch e As System.Exception
-			MELRADEX_AssertErrAttach(e)
-			If Not cMELRADEX.MELRADEXErr_Number = 1001 Then : cMELRADEX.MELRADEX_DebugNotify("", MsgBoxStyle.Critical, False) : End If
+			SPI_AssertErrAttach(e)
+			If Not cSPI.SPIErr_Number = 1001 Then : cSPI.SPI_DebugNotify("", MsgBoxStyle.Critical, False) : End If
 		Finally
 			' The result is still False unless the success path was reached. The swap back to the
 			' old connection only happens while cOldAdoNet is still set, which means the failure
@@ -379,7 +379,7 @@ ErrorHandler:
 				cOldAdoNet = Nothing
 			End If
 
-			cMELRADEX.MELRADEX_RoutinePop(OldProc)
+			cSPI.SPI_RoutinePop(OldProc)
 		End Try
 
 	End Function

@@ -4,25 +4,25 @@ Imports System.IO
 Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports System.Data.SqlTypes
-Imports SPIDBLib.MELRADEXAdoNet
-Imports MELRADEXCommonLib.MELRADEXCommon
-Imports MELRADEXCommonLib.MELRADEXCommon.RolesEnum
-Imports MELRADEXLicenseLib
-Imports MELRADEXLicenseLib.MELRADEXCrypto.Symmetric
+Imports SPIDBLib.SPIAdoNet
+Imports SPICommonLib.SPICommon
+Imports SPICommonLib.SPICommon.RolesEnum
+Imports SPILicenseLib
+Imports SPILicenseLib.SPICrypto.Symmetric
 Imports SyncCommonLib.SyncCommon
 Imports SyncCommonLib.SyncCommon.ServerTypeEnum
 Imports SyncCommonLib.SyncCommon.Schedule_ConstantsEnum
 Imports SyncDBLib.SyncDBAccess
 Imports SyncDBLib.SyncDB
 Imports SyncDBLib.SyncSafeLogDB
-Imports QuaroTo.MELRADEXServerSet
-Imports MELRADEXAgentSetLib.MELRADEXAgentSet
+Imports QuaroTo.SPIServerSet
+Imports SPIAgentSetLib.SPIAgentSet
 Imports System.Transactions
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports System.Data.SqlTypes.SqlDateTime
 Imports SyncObjSecurityLib.SyncObjSecurity
 
-Partial Public Class MELRADEXSyncUtil : Implements IDisposable
+Partial Public Class SPISyncUtil : Implements IDisposable
 
   ''' <summary>
   ''' Copies the old RelationRoots rows into the new RelationRoots table. Columns the source version
@@ -56,9 +56,9 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
     'Copy RelationRoots Table
     '+++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
     Try
-      SrcMethod = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.CopyRelationRootsTable", -2)
+      SrcMethod = SPIMsgManager.cSPI.SPI_RoutinePush("SPISyncUtil.CopyRelationRootsTable", -2)
 
-      WelcomeForm.WelcomeMsg.Text = MELRADEXMsgManager.MELRADEX_Msg(967)
+      WelcomeForm.WelcomeMsg.Text = SPIMsgManager.SPI_Msg(967)
 
       Copy_ResetCounter()
       cSyncDBAccess.Tables.RelationRoots.Clear()
@@ -204,11 +204,11 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
             Row.NextNodeId = 1
             Row.NextFileId = 1
             Row.LastCompleted = #01/01/1900#
-            ' Pre-5.0 sources store durations as date values. MELRADEX_DBDuration turns them into
+            ' Pre-5.0 sources store durations as date values. SPI_DBDuration turns them into
             ' the Double the new column holds.
-            Row.LastDuration = MELRADEXMsgManager.cMELRADEX.MELRADEX_DBDuration(.GetDateTime(LastDurationPOS))
-            Row.RetryFileWait = MELRADEXMsgManager.cMELRADEX.MELRADEX_DBDuration(.GetDateTime(RetryFileWaitPOS))
-            Row.LastExecuted = MELRADEX_UseDBDateZero(.GetValue(LastExecutedPOS))
+            Row.LastDuration = SPIMsgManager.cSPI.SPI_DBDuration(.GetDateTime(LastDurationPOS))
+            Row.RetryFileWait = SPIMsgManager.cSPI.SPI_DBDuration(.GetDateTime(RetryFileWaitPOS))
+            Row.LastExecuted = SPI_UseDBDateZero(.GetValue(LastExecutedPOS))
             ' There is no source column for ScanSecurDate, so it takes the converted LastExecuted
             ' value.
             Row.ScanSecurDate = Row.LastExecuted
@@ -251,7 +251,7 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
       Throw
     Finally
       If Rdr IsNot Nothing Then Rdr.Close() : Rdr = Nothing
-      MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(SrcMethod)
+      SPIMsgManager.cSPI.SPI_RoutinePop(SrcMethod)
     End Try
   End Sub
 
@@ -273,9 +273,9 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
     'Copy old RelationAgents table To New RelationAgents table
 
     Try
-      SrcMethod = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.CopyRelationAgentsTable", -2)
+      SrcMethod = SPIMsgManager.cSPI.SPI_RoutinePush("SPISyncUtil.CopyRelationAgentsTable", -2)
 
-      WelcomeForm.WelcomeMsg.Text = MELRADEXMsgManager.MELRADEX_Msg(968)
+      WelcomeForm.WelcomeMsg.Text = SPIMsgManager.SPI_Msg(968)
 
       Copy_ResetCounter()
       cSyncDBAccess.Tables.RelationAgents.Clear()
@@ -343,7 +343,7 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
             End If
           Else
             ' Skipped assignments are only logged; the copy continues.
-            MELRADEXMsgManager.cMELRADEX.cMELRADEXLog.InsertMsg("RelationAgent record skipped RelationID = " & .GetInt32(RelationIdPOS) & " AgentId = " & .GetInt32(AgentIdPOS), , True)
+            SPIMsgManager.cSPI.cSPILog.InsertMsg("RelationAgent record skipped RelationID = " & .GetInt32(RelationIdPOS) & " AgentId = " & .GetInt32(AgentIdPOS), , True)
           End If
         Loop
       End With
@@ -356,7 +356,7 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
       Throw
     End Try
 
-    MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(SrcMethod)
+    SPIMsgManager.cSPI.SPI_RoutinePop(SrcMethod)
   End Sub
 
   ''' <summary>
@@ -378,9 +378,9 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
 
     'Copy old RootPaths table To New RootPaths table
     Try
-      SrcMethod = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.CopyRootPathsTable", -2)
+      SrcMethod = SPIMsgManager.cSPI.SPI_RoutinePush("SPISyncUtil.CopyRootPathsTable", -2)
 
-      WelcomeForm.WelcomeMsg.Text = MELRADEXMsgManager.MELRADEX_Msg(969)
+      WelcomeForm.WelcomeMsg.Text = SPIMsgManager.SPI_Msg(969)
 
       Copy_ResetCounter()
       cSyncDBAccess.Tables.RootPaths.Clear()
@@ -401,7 +401,7 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
           OleDbCmd = New OleDb.OleDbCommand("Delete * from RootPaths where RelationId not in (Select RelationId from RelationRoots)", OldDB_OleConnection)
           WorkCount = OleDbCmd.ExecuteNonQuery
         End If
-        If WorkCount > 0 Then MELRADEXMsgManager.cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Deleted {0:n0} orphaned RootPaths records.", WorkCount), , True)
+        If WorkCount > 0 Then SPIMsgManager.cSPI.cSPILog.InsertMsg(String.Format("Deleted {0:n0} orphaned RootPaths records.", WorkCount), , True)
       End If
 
       'Copy old RootPaths table to new table
@@ -456,7 +456,7 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
           Else
             Row.AgentId = .GetInt32(AgentIdPOS)
             ' The raw value, which may be DBNull, is passed rather than read with GetDateTime.
-            Row.DateChecked = MELRADEX_UseDBDateZero(.GetValue(DateCheckedPOS))
+            Row.DateChecked = SPI_UseDBDateZero(.GetValue(DateCheckedPOS))
             Row.ServerId = .GetInt32(ServerIdPOS)
           End If
           Row.LastVolumeSerial = .GetInt32(LastVolumeSerialPOS)
@@ -492,7 +492,7 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
       Throw
     Finally
       If Rdr IsNot Nothing Then Rdr.Close() : Rdr = Nothing
-      MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(SrcMethod)
+      SPIMsgManager.cSPI.SPI_RoutinePop(SrcMethod)
     End Try
   End Sub
 
@@ -502,14 +502,14 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
   ''' one row, because the added row is found by later calls.
   ''' </summary>
   Private Function RootPathServerId(ByRef RelationId As Integer, ByRef RootNumber As Short, ByRef RootPath As String) As Integer
-    Dim ServerId As Integer, PathInfo As MELRADEXPathParts
+    Dim ServerId As Integer, PathInfo As SPIPathParts
     Dim ServerRow As SyncDBLib.DBTables.ServersRow, ServerRows() As SyncDBLib.DBTables.ServersRow
     Dim ServerFlags As Integer
 
     Try
       ' A trailing backslash is ensured before parsing, so a bare server path parses the same as
       ' one ending in "\".
-      cAgentSet.LocalAgent.MELRADEXAgent_ParsePath(MELRADEXMsgManager.cMELRADEX.MELRADEX_BackslashAtEnd(RootPath, "\"), PathInfo, True, True)
+      cAgentSet.LocalAgent.SPIAgent_ParsePath(SPIMsgManager.cSPI.SPI_BackslashAtEnd(RootPath, "\"), PathInfo, True, True)
 
       'Find or create the server row
       ServerRows = cSyncDBAccess.Tables.Servers.Select("ServerName='" & Replace(PathInfo.ServerName, "'", "''") & "'")
@@ -543,8 +543,8 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
       End If
       ' Both security values are recomputed for found rows and new rows alike. Security2 depends
       ' on the id, type, date and flag fields, so it must follow their assignment.
-      ServerRow.Security = MELRADEXLicenseLib.MELRADEXCrypto.Symmetric.TranslateTo(ServerRow.ServerName, 3)
-      ServerRow.Security2 = QuaroTo.MELRADEXServerSet.Servers_Security2_Calc(ServerRow.ServerId, ServerRow.NetType, ServerRow.NetSubType, ServerRow.DateChecked, ServerRow.Flags, ServerRow.VersionMajor, ServerRow.VersionMinor, ServerRow.SV_Type, ServerRow.SV_Flags)
+      ServerRow.Security = SPILicenseLib.SPICrypto.Symmetric.TranslateTo(ServerRow.ServerName, 3)
+      ServerRow.Security2 = QuaroTo.SPIServerSet.Servers_Security2_Calc(ServerRow.ServerId, ServerRow.NetType, ServerRow.NetSubType, ServerRow.DateChecked, ServerRow.Flags, ServerRow.VersionMajor, ServerRow.VersionMinor, ServerRow.SV_Type, ServerRow.SV_Flags)
       ' Only a new, still detached row is added. Rows found by Select are already in the table.
       If ServerRow.RowState = DataRowState.Detached Then cSyncDBAccess.Tables.Servers.AddServersRow(ServerRow)
 

@@ -23,16 +23,16 @@ Imports System.Runtime.Remoting.Messaging
 Imports System.Web
 
 Imports SPIDBLib
-Imports MELRADEXCommonLib
-Imports MELRADEXAgentSetLib
+Imports SPICommonLib
+Imports SPIAgentSetLib
 Imports QuaroTo
-Imports MELRADEXLicenseLib
+Imports SPILicenseLib
 
 Imports SyncCommonLib
 Imports SyncDBLib
 Imports SyncObjSecurityLib
 
-Partial Public Class MELRADEXSyncUtil
+Partial Public Class SPISyncUtil
 	Implements IDisposable
 
 
@@ -41,8 +41,8 @@ Partial Public Class MELRADEXSyncUtil
 
         Dim nRoutine As Integer
         Try
-            nRoutine = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.CopySecurityTable", -2)
-            WelcomeForm.WelcomeMsg.Text = MELRADEXMsgManager.MELRADEX_Msg(3263)
+            nRoutine = SPIMsgManager.cSPI.SPI_RoutinePush("SPISyncUtil.CopySecurityTable", -2)
+            WelcomeForm.WelcomeMsg.Text = SPIMsgManager.SPI_Msg(3263)
 
             Copy_ResetCounter()
             cSyncDBAccess.Tables.Security.Clear()
@@ -130,7 +130,7 @@ Partial Public Class MELRADEXSyncUtil
                 Reader.Close()
                 Reader = Nothing
             End If
-            cMELRADEX.MELRADEX_RoutinePop(nRoutine)
+            cSPI.SPI_RoutinePop(nRoutine)
         End Try
 
     End Sub
@@ -140,11 +140,11 @@ Partial Public Class MELRADEXSyncUtil
 
         Dim nRoutine As Integer
         Try
-            nRoutine = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.CopyLicensesTable", -2)
+            nRoutine = SPIMsgManager.cSPI.SPI_RoutinePush("SPISyncUtil.CopyLicensesTable", -2)
             ' Licenses are copied only when upgrading from 60 or later. Exit Try jumps past End
             ' Try, so RoutinePop below still runs for this early exit.
             If UpgradeFrom < 60 Then Exit Try
-            WelcomeForm.WelcomeMsg.Text = MELRADEXMsgManager.MELRADEX_Msg(3264)
+            WelcomeForm.WelcomeMsg.Text = SPIMsgManager.SPI_Msg(3264)
 
             Copy_ResetCounter()
             cSyncDBAccess.Tables.Licenses.Clear()
@@ -207,7 +207,7 @@ Partial Public Class MELRADEXSyncUtil
             Throw
 
         End Try
-        cMELRADEX.MELRADEX_RoutinePop(nRoutine)
+        cSPI.SPI_RoutinePop(nRoutine)
 
     End Sub
 
@@ -216,8 +216,8 @@ Partial Public Class MELRADEXSyncUtil
 
         Dim nRoutine As Integer
         Try
-            nRoutine = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.CopyJobDefinitionsTable", -2)
-            WelcomeForm.WelcomeMsg.Text = MELRADEXMsgManager.MELRADEX_Msg(973)
+            nRoutine = SPIMsgManager.cSPI.SPI_RoutinePush("SPISyncUtil.CopyJobDefinitionsTable", -2)
+            WelcomeForm.WelcomeMsg.Text = SPIMsgManager.SPI_Msg(973)
 
             Copy_ResetCounter()
             cSyncDBAccess.Tables.JobDefinitions.Clear()
@@ -241,7 +241,7 @@ Partial Public Class MELRADEXSyncUtil
                     Dim OldCommand As New OleDbCommand("Delete * from JobDefinitions where RelationId not in (Select RelationId from RelationRoots)", OldDB_OleConnection)
                     Count = OldCommand.ExecuteNonQuery
                 End If
-                If Count > 0 Then MELRADEXMsgManager.cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Deleted {0:n0} orphaned JobDefinitions records due to RelationId.", Count), True, True)
+                If Count > 0 Then SPIMsgManager.cSPI.cSPILog.InsertMsg(String.Format("Deleted {0:n0} orphaned JobDefinitions records due to RelationId.", Count), True, True)
 
                 ' Check for orphaned job definitions - should have scheduleId but does not
                 If cOldAdoNet.IsSqlServer Then
@@ -253,7 +253,7 @@ Partial Public Class MELRADEXSyncUtil
                 End If
                 ' Count is reused from the RelationId delete. Each message reports only its own
                 ' delete, because Count is reassigned first.
-                If Count > 0 Then MELRADEXMsgManager.cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Deleted {0:n0} orphaned JobDefinitions records due to ScheduleId.", Count), True, True)
+                If Count > 0 Then SPIMsgManager.cSPI.cSPILog.InsertMsg(String.Format("Deleted {0:n0} orphaned JobDefinitions records due to ScheduleId.", Count), True, True)
 
             End If
 
@@ -323,7 +323,7 @@ Partial Public Class MELRADEXSyncUtil
             Throw
 
         End Try
-        cMELRADEX.MELRADEX_RoutinePop(nRoutine)
+        cSPI.SPI_RoutinePop(nRoutine)
 
     End Sub
 
@@ -338,8 +338,8 @@ Partial Public Class MELRADEXSyncUtil
 
         Dim nRoutine As Integer
         Try
-            nRoutine = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.CopyRelationRulesTable", -2)
-            WelcomeForm.WelcomeMsg.Text = MELRADEXMsgManager.MELRADEX_Msg(951)
+            nRoutine = SPIMsgManager.cSPI.SPI_RoutinePush("SPISyncUtil.CopyRelationRulesTable", -2)
+            WelcomeForm.WelcomeMsg.Text = SPIMsgManager.SPI_Msg(951)
 
             Copy_ResetCounter()
             ' SeqCount counts rule rows and path rows together. A flush happens only after a rule
@@ -361,7 +361,7 @@ Partial Public Class MELRADEXSyncUtil
                     Dim OldCommand As New OleDbCommand("Delete * from RelationRules where RelationId not in (Select RelationId from RelationRoots)", OldDB_OleConnection)
                     Count = OldCommand.ExecuteNonQuery
                 End If
-                If Count > 0 Then MELRADEXMsgManager.cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Deleted {0:n0} orphaned RelationRules records due to RelationId.", Count), True, True)
+                If Count > 0 Then SPIMsgManager.cSPI.cSPILog.InsertMsg(String.Format("Deleted {0:n0} orphaned RelationRules records due to RelationId.", Count), True, True)
             End If
 
             ' Ask if the user wants to add a filter rule to exclude "INCLUDE H,S" attributes
@@ -369,7 +369,7 @@ Partial Public Class MELRADEXSyncUtil
             ' The question is asked only when upgrading from before 60. Any answer other than Yes
             ' leaves bUpdateDefaultRules False, and later versions are never converted.
             If UpgradeFrom < 60 Then
-                bUpdateDefaultRules = MELRADEXMsgManager.cMELRADEX.MELRADEXMsgBox("The default rule processing for file attributes has changed. In your old version, files were selected if they had the 'System' or 'Hidden' attribute set. The new default is to exclude files with the 'System' or 'Hidden' attribute since these files are rarely needed or desired. Copying system files, such as Thumbs.db, cause unnecessary locking and copying. " & vbCrLf & vbCrLf & _
+                bUpdateDefaultRules = SPIMsgManager.cSPI.SPIMsgBox("The default rule processing for file attributes has changed. In your old version, files were selected if they had the 'System' or 'Hidden' attribute set. The new default is to exclude files with the 'System' or 'Hidden' attribute since these files are rarely needed or desired. Copying system files, such as Thumbs.db, cause unnecessary locking and copying. " & vbCrLf & vbCrLf & _
                                             "If you replicate roaming profiles we recommend adding a rule for your profile folders that selects Hidden and System files instead of excluding them. " & vbCrLf & vbCrLf & _
                                             "Would to like to automatically convert your existing rules to the new standard? ", MsgBoxStyle.YesNo, "", MsgBoxResult.Cancel) = MsgBoxResult.Yes
             End If
@@ -493,7 +493,7 @@ Partial Public Class MELRADEXSyncUtil
                         NewRecord.RestoreDate = #1/1/1900#
                     Else
                         NewRecord.ArchiveRuleId = .GetInt32(OrdArchiveRuleId)
-                        NewRecord.RestoreDate = MELRADEX_UseDBDateZero(.GetValue(OrdRestoreDate), False)
+                        NewRecord.RestoreDate = SPI_UseDBDateZero(.GetValue(OrdRestoreDate), False)
                     End If
 
                     If UpgradeFrom >= 50 Then
@@ -506,7 +506,7 @@ Partial Public Class MELRADEXSyncUtil
                         If .IsDBNull(OrdDateLow) Then
                             NewRecord.DateLow = #1/1/1900#
                         Else
-                            NewRecord.DateLow = MELRADEX_UseDBDateZero(.GetValue(OrdDateLow), False)
+                            NewRecord.DateLow = SPI_UseDBDateZero(.GetValue(OrdDateLow), False)
                             ' Old dates later than 12/31/2099 are capped. A stored 2150 date
                             ' becomes 12/31/2099, and DateHigh is handled the same way.
                             If NewRecord.DateLow > #12/31/2099# Then
@@ -516,14 +516,14 @@ Partial Public Class MELRADEXSyncUtil
                         If .IsDBNull(OrdDateHigh) Then
                             NewRecord.DateHigh = #1/1/1900#
                         Else
-                            NewRecord.DateHigh = MELRADEX_UseDBDateZero(.GetValue(OrdDateHigh), False)
+                            NewRecord.DateHigh = SPI_UseDBDateZero(.GetValue(OrdDateHigh), False)
                             If NewRecord.DateHigh > #12/31/2099# Then
                                 NewRecord.DateHigh = #12/31/2099#
                             End If
                         End If
-                        ' Before 50, RetryBusyWait was stored as a date/time. MELRADEX_DBDuration
+                        ' Before 50, RetryBusyWait was stored as a date/time. SPI_DBDuration
                         ' turns it into the Double the new column holds.
-                        NewRecord.RetryBusyWait = MELRADEXMsgManager.cMELRADEX.MELRADEX_DBDuration(.GetDateTime(OrdRetryBusyWait))
+                        NewRecord.RetryBusyWait = SPIMsgManager.cSPI.SPI_DBDuration(.GetDateTime(OrdRetryBusyWait))
                     End If
                     ' Flags2 and the migration names exist only from 55 on. Older rules get 0 and
                     ' empty strings.
@@ -598,7 +598,7 @@ Partial Public Class MELRADEXSyncUtil
                             ' other pre-50 rows.
                             If UpgradeFrom >= 50 Then
                                 NewRootPath.LastAlterUser = .GetString(OrdPathLastAlterUser)
-                                NewRootPath.LastAlterDate = MELRADEX_UseDBDateZero(.GetValue(OrdPathLastAlterDate), False)
+                                NewRootPath.LastAlterDate = SPI_UseDBDateZero(.GetValue(OrdPathLastAlterDate), False)
                             Else
                                 NewRootPath.LastAlterUser = "Upgrade"
                                 NewRootPath.LastAlterDate = DateTime.UtcNow
@@ -683,7 +683,7 @@ Partial Public Class MELRADEXSyncUtil
                 ReaderSql = Nothing
             End If
 
-            cMELRADEX.MELRADEX_RoutinePop(nRoutine)
+            cSPI.SPI_RoutinePop(nRoutine)
         End Try
 
     End Sub

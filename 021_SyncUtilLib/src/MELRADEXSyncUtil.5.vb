@@ -3,28 +3,28 @@ Option Explicit On
 Option Strict On
 
 
-Imports MELRADEXCommonLib.MELRADEXErrCodes
-Imports MELRADEXCommonLib.MELRADEXMsgManager
-Imports MELRADEXCommonLib.MELRADEXUserMsg
+Imports SPICommonLib.SPIErrCodes
+Imports SPICommonLib.SPIMsgManager
+Imports SPICommonLib.SPIUserMsg
 Imports SyncCommonLib.Constants
 Imports SyncCommonLib.SyncConstants
 Imports SyncCommonLib.SyncDatastoreConst
 Imports SyncDBLib.DBTables
 #End Region
 
-Partial Public Class MELRADEXSyncUtil
+Partial Public Class SPISyncUtil
     Implements IDisposable
 
-#Region "MELRADEXSyncUtil - Declarations"
+#Region "SPISyncUtil - Declarations"
     '=========================================================================================================================
-#Region "MELRADEXSyncUtil - Declares"
+#Region "SPISyncUtil - Declares"
 
     ' INUSE 
 
 
 #End Region
 
-#Region "MELRADEXSyncUtil - Utility Procedures"
+#Region "SPISyncUtil - Utility Procedures"
     '=========================================================================================================================
 
 
@@ -64,8 +64,8 @@ Partial Public Class MELRADEXSyncUtil
         Dim liUseQOS As Integer
 
         Try
-            liOldTab = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.CopyPriorityDefinitionsTable", -2)
-            WelcomeForm.WelcomeMsg.Text = MELRADEXMsgManager.MELRADEX_Msg(977)
+            liOldTab = SPIMsgManager.cSPI.SPI_RoutinePush("SPISyncUtil.CopyPriorityDefinitionsTable", -2)
+            WelcomeForm.WelcomeMsg.Text = SPIMsgManager.SPI_Msg(977)
             Copy_ResetCounter()
 
             ' _____________________________________________________
@@ -166,17 +166,17 @@ Partial Public Class MELRADEXSyncUtil
                         End If
                     End If
                     ' Versions 32 and below 50 store EventDelay and LastAlter as date values, and
-                    ' MELRADEX_DBDuration converts the delay to seconds. From version 50 on, the
+                    ' SPI_DBDuration converts the delay to seconds. From version 50 on, the
                     ' delay is already a double.
                     If UpgradeFrom = 32 Then
                         tmpPriorityDefinitionsTable.LastAlterDate = .GetDateTime(liLastAlter)
-                        tmpPriorityDefinitionsTable.EventDelay = MELRADEXMsgManager.cMELRADEX.MELRADEX_DBDuration(.GetDateTime(liEventDelay))
+                        tmpPriorityDefinitionsTable.EventDelay = SPIMsgManager.cSPI.SPI_DBDuration(.GetDateTime(liEventDelay))
                     ElseIf UpgradeFrom >= 50 Then
                         tmpPriorityDefinitionsTable.LastAlterDate = .GetDateTime(liLastAlterDate)
                         tmpPriorityDefinitionsTable.EventDelay = .GetDouble(liEventDelay)
                     Else ' seconds
                         tmpPriorityDefinitionsTable.LastAlterDate = .GetDateTime(liLastAlter)
-                        tmpPriorityDefinitionsTable.EventDelay = MELRADEXMsgManager.cMELRADEX.MELRADEX_DBDuration(.GetDateTime(liEventDelay))
+                        tmpPriorityDefinitionsTable.EventDelay = SPIMsgManager.cSPI.SPI_DBDuration(.GetDateTime(liEventDelay))
                     End If
                     ' The QOS fields get fixed defaults for every source version. Of the columns
                     ' located above, only NumThreads, MaxSduSize and PeakBandwidth are copied, and
@@ -237,7 +237,7 @@ Partial Public Class MELRADEXSyncUtil
         End Try
 
 
-        MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(liOldTab)
+        SPIMsgManager.cSPI.SPI_RoutinePop(liOldTab)
     End Sub
 
     ''' <summary>
@@ -270,8 +270,8 @@ Partial Public Class MELRADEXSyncUtil
 
         Try
 
-            liOldTab = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.CopyMonitorIntervalsTable", -2)
-            WelcomeForm.WelcomeMsg.Text = MELRADEXMsgManager.MELRADEX_Msg(978)
+            liOldTab = SPIMsgManager.cSPI.SPI_RoutinePush("SPISyncUtil.CopyMonitorIntervalsTable", -2)
+            WelcomeForm.WelcomeMsg.Text = SPIMsgManager.SPI_Msg(978)
             Copy_ResetCounter()
 
             ' This deletes rows in the old database itself, not in the copy. Access needs "Delete
@@ -289,7 +289,7 @@ Partial Public Class MELRADEXSyncUtil
 
                 ' The log entry is only written when orphaned rows were actually removed.
                 If (liInstCnt > 0) Then
-                    MELRADEXMsgManager.cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Deleted {0:n0} orphaned MonitorIntervals records due to ScheduleId.", liInstCnt), True, True)
+                    SPIMsgManager.cSPI.cSPILog.InsertMsg(String.Format("Deleted {0:n0} orphaned MonitorIntervals records due to ScheduleId.", liInstCnt), True, True)
                 End If
             End If
 
@@ -349,8 +349,8 @@ Partial Public Class MELRADEXSyncUtil
                     Else
                         tmpMonitorIntervals.LastAlterDate = DateTime.UtcNow
                         tmpMonitorIntervals.LastAlterUser = "Upgrade"
-                        tmpMonitorIntervals.StartTime = MELRADEXMsgManager.cMELRADEX.MELRADEX_DBDuration(.GetDateTime(liStartTime)) 'seconds
-                        tmpMonitorIntervals.EndTime = MELRADEXMsgManager.cMELRADEX.MELRADEX_DBDuration(.GetDateTime(liIntervalEnd))
+                        tmpMonitorIntervals.StartTime = SPIMsgManager.cSPI.SPI_DBDuration(.GetDateTime(liStartTime)) 'seconds
+                        tmpMonitorIntervals.EndTime = SPIMsgManager.cSPI.SPI_DBDuration(.GetDateTime(liIntervalEnd))
                     End If
                     cSyncDBAccess.Tables.MonitorIntervals.AddMonitorIntervalsRow(tmpMonitorIntervals)
 
@@ -388,7 +388,7 @@ Partial Public Class MELRADEXSyncUtil
                 rdrMonitorIntervals.Close()
                 rdrMonitorIntervals = Nothing
             End If
-            MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(liOldTab)
+            SPIMsgManager.cSPI.SPI_RoutinePop(liOldTab)
         End Try
 
     End Sub
@@ -421,8 +421,8 @@ Partial Public Class MELRADEXSyncUtil
 
         Try
 
-            liOldTab = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.CopyArchiveRulesTable", -2)
-            WelcomeForm.WelcomeMsg.Text = MELRADEXMsgManager.MELRADEX_Msg(978)
+            liOldTab = SPIMsgManager.cSPI.SPI_RoutinePush("SPISyncUtil.CopyArchiveRulesTable", -2)
+            WelcomeForm.WelcomeMsg.Text = SPIMsgManager.SPI_Msg(978)
             Copy_ResetCounter()
 
             ' _____________________________________________________
@@ -476,7 +476,7 @@ Partial Public Class MELRADEXSyncUtil
                         tmpArchiveRulesTable.LastAlterUser = .GetString(liLastAlterUser)
                         tmpArchiveRulesTable.IntervalEnd = .GetDouble(liIntervalEnd)
                     Else
-                        tmpArchiveRulesTable.IntervalEnd = MELRADEXMsgManager.cMELRADEX.MELRADEX_DBDuration(.GetDateTime(liIntervalEnd))
+                        tmpArchiveRulesTable.IntervalEnd = SPIMsgManager.cSPI.SPI_DBDuration(.GetDateTime(liIntervalEnd))
                         ' Old rule end times are capped at the number of seconds between the two
                         ' date literals, so an oversized legacy value cannot overflow what the new
                         ' IntervalEnd holds.
@@ -540,7 +540,7 @@ Partial Public Class MELRADEXSyncUtil
                 rdrArchiveRules.Close()
                 rdrArchiveRules = Nothing
             End If
-            MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(liOldTab)
+            SPIMsgManager.cSPI.SPI_RoutinePop(liOldTab)
         End Try
 
     End Sub
@@ -559,8 +559,8 @@ Partial Public Class MELRADEXSyncUtil
         Dim liOldTab As Integer
 
         Try
-            liOldTab = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.CopyDesktopFoldersTable", -2)
-            WelcomeForm.WelcomeMsg.Text = MELRADEXMsgManager.MELRADEX_Msg(3265)  'DesktopFolders
+            liOldTab = SPIMsgManager.cSPI.SPI_RoutinePush("SPISyncUtil.CopyDesktopFoldersTable", -2)
+            WelcomeForm.WelcomeMsg.Text = SPIMsgManager.SPI_Msg(3265)  'DesktopFolders
             Copy_ResetCounter()
 
             ' _____________________________________________________
@@ -636,7 +636,7 @@ Partial Public Class MELRADEXSyncUtil
                 rdrDesktopFolders.Close()
                 rdrDesktopFolders = Nothing
             End If
-            MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(liOldTab)
+            SPIMsgManager.cSPI.SPI_RoutinePop(liOldTab)
         End Try
 
     End Sub
@@ -650,14 +650,14 @@ Partial Public Class MELRADEXSyncUtil
         Dim toDesktopFoldersRow As DesktopFoldersRow
 
         Try
-            liOldTab = MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePush("MELRADEXSyncUtil.CreateDesktopFoldersTable", -2)
+            liOldTab = SPIMsgManager.cSPI.SPI_RoutinePush("SPISyncUtil.CreateDesktopFoldersTable", -2)
 
             ' The root folder is only created when no desktop folder rows are present. This keeps
             ' any rows copied from the old database.
             If cSyncDBAccess.Tables.DesktopFolders.Rows.Count <= 0 Then
                 ' WelcomeForm is checked because this routine can run without the form.
                 If WelcomeForm IsNot Nothing Then
-                    WelcomeForm.WelcomeMsg.Text = MELRADEXMsgManager.MELRADEX_Msg(3266)
+                    WelcomeForm.WelcomeMsg.Text = SPIMsgManager.SPI_Msg(3266)
                     Copy_ResetCounter()
                 End If
 
@@ -668,8 +668,8 @@ Partial Public Class MELRADEXSyncUtil
                 ' The root folder always has id 0, so the stored DesktopFolderId is 0.
                 ' NextSecurityId 1 leaves room for the one security folder.
                 toDesktopFoldersRow.DesktopFolderId = 0
-                toDesktopFoldersRow.FolderName = MELRADEXMsgManager.MELRADEX_Msg(3267)
-                toDesktopFoldersRow.FolderDescription = MELRADEXMsgManager.MELRADEX_Msg(3268)
+                toDesktopFoldersRow.FolderName = SPIMsgManager.SPI_Msg(3267)
+                toDesktopFoldersRow.FolderDescription = SPIMsgManager.SPI_Msg(3268)
                 toDesktopFoldersRow.NextSecurityId = 1 ' One security folder
                 toDesktopFoldersRow.LastAlterDate = Date.UtcNow
                 toDesktopFoldersRow.LastAlterUser = "Upgrade"
@@ -690,7 +690,7 @@ Partial Public Class MELRADEXSyncUtil
             Throw
         End Try
 
-        MELRADEXMsgManager.cMELRADEX.MELRADEX_RoutinePop(liOldTab)
+        SPIMsgManager.cSPI.SPI_RoutinePop(liOldTab)
 
     End Sub
 

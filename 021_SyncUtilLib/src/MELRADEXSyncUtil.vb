@@ -1,13 +1,13 @@
 Imports System.Transactions
 Imports SPIDBLib
-Imports QuaroTo.cMELRADEXServerSet
+Imports QuaroTo.cSPIServerSet
 Imports System.Data.SqlClient
 Imports SyncCommonLib.cCommon
 Imports Microsoft.VisualBasic.FileIO
 
-Partial Public Class MELRADEXSyncUtil : Implements IDisposable
+Partial Public Class SPISyncUtil : Implements IDisposable
 
-    Private Const ModuleName As String = "MELRADEXSyncUtil"
+    Private Const ModuleName As String = "SPISyncUtil"
 
 #Region " Variable Declarations "
 
@@ -35,7 +35,7 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
     ''' assigning another agent set moves those handlers to it, and setting it to Nothing detaches
     ''' them.
     ''' </summary>
-    Private WithEvents m_AgentSet As MELRADEXAgentSetLib.MELRADEXAgentSet
+    Private WithEvents m_AgentSet As SPIAgentSetLib.SPIAgentSet
 
 #End Region
 
@@ -45,9 +45,9 @@ Partial Public Class MELRADEXSyncUtil : Implements IDisposable
 
 #End Region
 
-    Public Sub New(ByVal clsMELRADEX As MELRADEXCommonLib.MELRADEXCommon)
+    Public Sub New(ByVal clsSPI As SPICommonLib.SPICommon)
         ' Each new instance replaces the value stored by any earlier instance.
-        MELRADEXMsgManager.cMELRADEX = clsMELRADEX
+        SPIMsgManager.cSPI = clsSPI
     End Sub
 
 End Class

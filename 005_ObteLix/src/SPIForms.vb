@@ -5,18 +5,18 @@ Imports System.Windows.Forms
 Imports System.Drawing
 Imports System.Runtime.InteropServices
 
-Public Class MELRADEXForms
+Public Class SPIForms
 
-  Private Const ModuleName As String = "MELRADEXForms"
+  Private Const ModuleName As String = "SPIForms"
 
   Public Const lvwAutoSize As Integer = -1
   Public Const lvwAutoSizeHdr As Integer = -2
 
-  Enum MELRADEXStatusBarEnum
-    MELRADEXStatusBarAdd
-    MELRADEXStatusBarRemove
-    MELRADEXStatusBarInit
-    MELRADEXStatusBarReplace
+  Enum SPIStatusBarEnum
+    SPIStatusBarAdd
+    SPIStatusBarRemove
+    SPIStatusBarInit
+    SPIStatusBarReplace
   End Enum
 
   Private Structure TPointAPI
@@ -48,7 +48,7 @@ Public Class MELRADEXForms
 #If NOT DEBUG Then
   <System.Diagnostics.DebuggerHidden()> _
 #End If
-  Public Function MELRADEX_EditCopyProc() As Boolean
+  Public Function SPI_EditCopyProc() As Boolean
 
     On Error GoTo ErrHandler
 
@@ -107,7 +107,7 @@ Public Class MELRADEXForms
 
     ' An empty text selection only beeps and still returns True. False comes only from a focused
     ' control of another type or an error, including when no form is active.
-    MELRADEX_EditCopyProc = True
+    SPI_EditCopyProc = True
 
     Exit Function
 
@@ -120,7 +120,7 @@ ErrHandler:
 #If NOT DEBUG Then
   <System.Diagnostics.DebuggerHidden()> _
 #End If
-  Public Function MELRADEX_EditCutProc() As Boolean
+  Public Function SPI_EditCutProc() As Boolean
 
     On Error GoTo ErrHandler
 
@@ -179,7 +179,7 @@ ErrHandler:
 
     End If
 
-    MELRADEX_EditCutProc = True
+    SPI_EditCutProc = True
 
     Exit Function
 
@@ -192,7 +192,7 @@ ErrHandler:
 #If NOT DEBUG Then
   <System.Diagnostics.DebuggerHidden()> _
 #End If
-  Public Function MELRADEX_EditPasteProc() As Boolean
+  Public Function SPI_EditPasteProc() As Boolean
 
     Try
 
@@ -207,7 +207,7 @@ ErrHandler:
 
         CB = Clipboard.GetDataObject()
         TextBox.SelectedText = CStr(CB.GetData(DataFormats.Text))
-        MELRADEX_EditPasteProc = True
+        SPI_EditPasteProc = True
 
       ElseIf TypeOf Form.ActiveForm.ActiveControl Is ComboBox Then
 
@@ -215,7 +215,7 @@ ErrHandler:
 
         CB = Clipboard.GetDataObject()
         ComboBox.SelectedText = CStr(CB.GetData(DataFormats.Text))
-        MELRADEX_EditPasteProc = True
+        SPI_EditPasteProc = True
 
       End If
 
@@ -227,7 +227,7 @@ ErrHandler:
 #If NOT DEBUG Then
   <System.Diagnostics.DebuggerHidden()> _
 #End If
-  Public Function MELRADEX_UpdateStatusBar(ByVal Action As MELRADEXStatusBarEnum, _
+  Public Function SPI_UpdateStatusBar(ByVal Action As SPIStatusBarEnum, _
                                       Optional ByVal StatusMsg As String = "", _
                                       Optional ByVal StatusIndex As Integer = -1, _
                                       Optional ByVal MousePointer As Cursor = Nothing, _
@@ -240,19 +240,19 @@ ErrHandler:
     Dim ThisRoutine As Integer
 
     Try
-      ThisRoutine = cMELRADEX.MELRADEX_RoutinePush("MELRADEXForms.MELRADEX_UpdateStatusBar", -2)
+      ThisRoutine = cSPI.SPI_RoutinePush("SPIForms.SPI_UpdateStatusBar", -2)
 
       ' First call only: slot 0 holds the default ready message and cursor, and entries 1 to the
       ' count are the pushed messages. Slot 0 is never removed, so the count can drop to 0 but
       ' never below.
       If Me.mNumStatusBarItems = 0 AndAlso Me.mStatusBar Is Nothing AndAlso Me.mStatusStrip Is Nothing Then
-        ' Set a default message and cursor, Message can be changed by calling for MELRADEXStatusBarInit only
+        ' Set a default message and cursor, Message can be changed by calling for SPIStatusBarInit only
         ' The cursor is restored when the message stack is empty by removing cursors one at a time from the cursor stack.
         ' The last message is restored by removing messages and restoring the form enabled state
         ReDim Me.mStatusBarMessageStack(5)
         ReDim Me.mStatusBarCursorStack(5)
         ReDim Me.mStatusBarEnabledStack(5)
-        Me.mStatusBarMessageStack(0) = MELRADEX_Msg(MsgEnum.MSPIStatusBarReady, New String() {})
+        Me.mStatusBarMessageStack(0) = SPI_Msg(MsgEnum.MSPIStatusBarReady, New String() {})
         Me.mStatusBarCursorStack(0) = System.Windows.Forms.Cursors.Default
         Me.mStatusBarEnabledStack(0) = True
       End If
@@ -273,19 +273,19 @@ ErrHandler:
         End If
       End If
 
-      If cMELRADEX.cMELRADEXLog.LogIsActive Then
-        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Action={0}, IgnoreIfOthers={1}, StatusIndex={2}, StatusMsg={3}", _
+      If cSPI.cSPILog.LogIsActive Then
+        cSPI.cSPILog.InsertMsg(String.Format("Action={0}, IgnoreIfOthers={1}, StatusIndex={2}, StatusMsg={3}", _
           Action.ToString, IgnoreIfOthers.ToString, StatusIndex, StatusMsg), True, True)
         If MousePointer IsNot Nothing Then
-          cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("MousePointer={0}", MousePointer.ToString), True, True)
+          cSPI.cSPILog.InsertMsg(String.Format("MousePointer={0}", MousePointer.ToString), True, True)
         End If
       End If
 
       Select Case Action
-        Case MELRADEXStatusBarEnum.MELRADEXStatusBarAdd
+        Case SPIStatusBarEnum.SPIStatusBarAdd
           ' With IgnoreIfOthers, an Add while any message is already stacked changes nothing.
           If IgnoreIfOthers AndAlso Me.mNumStatusBarItems > 0 Then
-            MELRADEX_UpdateStatusBar = 0
+            SPI_UpdateStatusBar = 0
             Exit Try
           End If
           ' Increase buffer size if needed
@@ -310,7 +310,7 @@ ErrHandler:
             End If
           End If
 
-        Case MELRADEXStatusBarEnum.MELRADEXStatusBarRemove
+        Case SPIStatusBarEnum.SPIStatusBarRemove
           ' Index 0 with no message is a no-op, so the default entry can't be removed.
           If StatusIndex = 0 AndAlso Len(StatusMsg) = 0 Then
             Exit Try
@@ -344,10 +344,10 @@ ErrHandler:
             Me.mNumStatusBarItems = StatusIndex - 1
           End If
 
-        Case MELRADEXStatusBarEnum.MELRADEXStatusBarInit
+        Case SPIStatusBarEnum.SPIStatusBarInit
           ' Leave current items alone and update cursor from specified control
 
-        Case MELRADEXStatusBarEnum.MELRADEXStatusBarReplace
+        Case SPIStatusBarEnum.SPIStatusBarReplace
           If StatusIndex <= Me.mNumStatusBarItems AndAlso StatusIndex > 0 Then
             ' Verify the index is in range of currently used items.
             If Not Me.mForm Is Nothing Then
@@ -395,18 +395,18 @@ ErrHandler:
 
       ' After an Add this is the index of the new entry, which a caller can later pass as
       ' StatusIndex to Remove or Replace. An ignored Add returns 0.
-      MELRADEX_UpdateStatusBar = Me.mNumStatusBarItems
-      cMELRADEX.cMELRADEXLog.InsertMsg("New NumStatusItems=" & CStr(Me.mNumStatusBarItems) & " (index value returned)", True, True)
+      SPI_UpdateStatusBar = Me.mNumStatusBarItems
+      cSPI.cSPILog.InsertMsg("New NumStatusItems=" & CStr(Me.mNumStatusBarItems) & " (index value returned)", True, True)
       ' Lets the new status text and cursor paint before the caller goes on with its work; other
       ' queued events can run here too.
       System.Windows.Forms.Application.DoEvents()
 
     Catch ex As Exception
-      MELRADEX_AssertErrAttach(ex, "", "")
+      SPI_AssertErrAttach(ex, "", "")
       Throw
     End Try
 
-    cMELRADEX.MELRADEX_RoutinePop(ThisRoutine)
+    cSPI.SPI_RoutinePop(ThisRoutine)
 
   End Function
 
@@ -447,7 +447,7 @@ ErrHandler:
   Public Function lvwSaveHeaderWidths(ByVal ListView As ListView, Optional ByVal AutoSize As Boolean = False) As Integer()
     Dim ColumnHeader As ColumnHeader
     Dim WidthsRtn() As Integer
-    Dim ThisRoutine As Integer = cMELRADEX.MELRADEX_RoutinePush("MELRADEXForms.lvwSaveHeaderWidths", -2)
+    Dim ThisRoutine As Integer = cSPI.SPI_RoutinePush("SPIForms.lvwSaveHeaderWidths", -2)
     Dim Widths() As Integer
 
     ' A list with no columns returns a zero-length array, not Nothing. Widths are stored by column
@@ -471,7 +471,7 @@ ErrHandler:
 
     End If
 
-    cMELRADEX.MELRADEX_RoutinePop(ThisRoutine)
+    cSPI.SPI_RoutinePop(ThisRoutine)
     Return WidthsRtn
 
   End Function
@@ -494,7 +494,7 @@ ErrHandler:
 
     Dim Visibility As Boolean
     Dim ThisRoutine As Integer
-    ThisRoutine = cMELRADEX.MELRADEX_RoutinePush("MELRADEXForms.lvwsetColumnWidth", -2)
+    ThisRoutine = cSPI.SPI_RoutinePush("SPIForms.lvwsetColumnWidth", -2)
     On Error GoTo ErrHandler
 
     Dim CurrentHdrWidth As Integer
@@ -563,7 +563,7 @@ ExitRoutine:
       End With
     End If
 
-    cMELRADEX.MELRADEX_RoutinePop(ThisRoutine)
+    cSPI.SPI_RoutinePop(ThisRoutine)
     Exit Sub
     Resume
 
@@ -571,7 +571,7 @@ ErrHandler:
 
     ' Any error is reported and then jumps to ExitRoutine, so the parent and left position are
     ' still restored.
-    cMELRADEX.MELRADEX_DebugNotify("", MsgBoxStyle.Critical, True)
+    cSPI.SPI_DebugNotify("", MsgBoxStyle.Critical, True)
     Resume ExitRoutine
 
   End Sub
@@ -598,7 +598,7 @@ ErrHandler:
     Dim Width As Integer
     Dim Column As ColumnHeader
     Dim ThisRoutine As Integer
-    ThisRoutine = cMELRADEX.MELRADEX_RoutinePush("MELRADEXForms.lvwAutoSizeColumns", -2)
+    ThisRoutine = cSPI.SPI_RoutinePush("SPIForms.lvwAutoSizeColumns", -2)
 
     On Error GoTo ErrHandler
 
@@ -624,23 +624,23 @@ ErrHandler:
 
 ExitRoutine:
 
-    cMELRADEX.MELRADEX_RoutinePop(ThisRoutine)
+    cSPI.SPI_RoutinePop(ThisRoutine)
     Exit Sub
 
 ErrHandler:
 
-    cMELRADEX.MELRADEX_DebugNotify("", MsgBoxStyle.Critical, True)
+    cSPI.SPI_DebugNotify("", MsgBoxStyle.Critical, True)
     Resume ExitRoutine
 
   End Sub
 
-#Region " New() - Initialize the MELRADEXForms Object "
+#Region " New() - Initialize the SPIForms Object "
 
 #If NOT DEBUG Then
   <System.Diagnostics.DebuggerHidden()> _
 #End If
-  Public Sub New(ByVal clsMELRADEX As MELRADEXCommonLib.MELRADEXCommon)
-    cMELRADEX = clsMELRADEX
+  Public Sub New(ByVal clsSPI As SPICommonLib.SPICommon)
+    cSPI = clsSPI
   End Sub
 
 #End Region

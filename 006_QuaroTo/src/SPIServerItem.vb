@@ -1,32 +1,32 @@
-Imports MELRADEXCommonLib.MELRADEXCommon
-Imports MELRADEXAgentSetLib
-Imports MELRADEXAgentSetLib.MELRADEXAgentItem
-Imports MELRADEXLicenseLib
-Imports SPIDBLib.MELRADEXAdoNet
+Imports SPICommonLib.SPICommon
+Imports SPIAgentSetLib
+Imports SPIAgentSetLib.SPIAgentItem
+Imports SPILicenseLib
+Imports SPIDBLib.SPIAdoNet
 Imports System.Runtime.InteropServices
 
-Partial Public Class MELRADEXServerItem
+Partial Public Class SPIServerItem
     Implements IDisposable
 
     ''' <summary>
     ''' One item per row of the servers table. Row values are read and written after KeepRowCurrent,
     ''' and m_SvrInfo holds what the agent reported or what the row holds.
     ''' </summary>
-    Private ModuleName As String = "MELRADEXServerItem"
-    Private m_ServerSet As MELRADEXServerSet
+    Private ModuleName As String = "SPIServerItem"
+    Private m_ServerSet As SPIServerSet
 
 #Region "Servers table definitions"
     Friend m_ServersRow As DBServers.ServersRow
 #End Region
 
     Private m_ServerId As Integer
-    Private m_SvrInfo As MELRADEX_SERVER_INFO
+    Private m_SvrInfo As SPI_SERVER_INFO
     Private m_ServerVoid As Boolean
     Private m_SIDsEnum As IntPtr = IntPtr.Zero
     ''' <summary>
     ''' One translation per source server, indexed by that server's ServerId. Entries come from the
-    ''' agent and are freed with MELRADEXAgentMemFree, while m_SIDsEnum is freed with
-    ''' MELRADEX_MemoryFree. Keep each pointer with its own free call.
+    ''' agent and are freed with SPIAgentMemFree, while m_SIDsEnum is freed with
+    ''' SPI_MemoryFree. Keep each pointer with its own free call.
     ''' </summary>
     Protected m_TransSIDsEnum() As IntPtr
     Private m_PathAgentReg1 As String
@@ -35,7 +35,7 @@ Partial Public Class MELRADEXServerItem
     Private m_ServerActivated As Boolean = True
     Private m_ActivationChecked As Boolean = True
 
-    Public Event GettingServerInfo(ByVal ServerItem As MELRADEXServerItem)
+    Public Event GettingServerInfo(ByVal ServerItem As SPIServerItem)
 
     ''' <summary>
     ''' Bits of the Flags column in the servers table. Valid* bits record licences, Uses* bits
@@ -173,18 +173,18 @@ Partial Public Class MELRADEXServerItem
         End Get
     End Property
 
-    Public Sub EnablePrivileges(ByVal Agent As MELRADEXAgentSetLib.MELRADEXAgentItem, Optional ByVal PathUserId As String = "")
+    Public Sub EnablePrivileges(ByVal Agent As SPIAgentSetLib.SPIAgentItem, Optional ByVal PathUserId As String = "")
         Static PreviousAgent As String = ""
         Static PreviousUser As String = ""
         Dim ErrorCode As Integer, Rtn As Integer
 
         Try
-            Rtn = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".EnablePrivileges", -2)
+            Rtn = cSPI.SPI_RoutinePush(ModuleName & ".EnablePrivileges", -2)
 
             ' Privileges are only adjusted for NT servers. For any other server nothing else here
             ' runs, SaveAgentVersion included.
             If Not Me.IsWinNT Then
-                cMELRADEX.cMELRADEXLog.InsertMsg("Not a Windows Server", True, True)
+                cSPI.cSPILog.InsertMsg("Not a Windows Server", True, True)
                 Exit Sub
             End If
 
@@ -193,7 +193,7 @@ Partial Public Class MELRADEXServerItem
             Dim UserName As String = PathUserId
             If Len(UserName) = 0 Then
                 UserName = Agent.LoggedOnUser
-                If Len(UserName) = 0 Then UserName = cMELRADEX.MELRADEX_GetLogonId
+                If Len(UserName) = 0 Then UserName = cSPI.SPI_GetLogonId
             End If
 
             ' Privileges are set again only when a needed bit is not yet enabled, when the agent
@@ -210,67 +210,67 @@ Partial Public Class MELRADEXServerItem
                 PrivilegesEnabled = PrivilegesNeeded
                 PreviousAgent = Agent.AgentName
                 PreviousUser = UserName
-                Agent.MELRADEXAgent_AdjustPrivileges(ServerName, PrivilegesEnabled, ErrorCode)
+                Agent.SPIAgent_AdjustPrivileges(ServerName, PrivilegesEnabled, ErrorCode)
                 ' Clears the VB Err object so no error left by the agent call reaches later Err
                 ' checks.
                 Err.Clear()
                 ' trace privileges
-                cMELRADEX.cMELRADEXLog.InsertMsg("Setting privileges. Attempted=" & PrivilegesNeeded & ", Set=" & Me.PrivilegesEnabled & ", ErrorCode=" & ErrorCode & ", Agent=" & Agent.AgentName & ", Server=" & ServerName, True, True)
+                cSPI.cSPILog.InsertMsg("Setting privileges. Attempted=" & PrivilegesNeeded & ", Set=" & Me.PrivilegesEnabled & ", ErrorCode=" & ErrorCode & ", Agent=" & Agent.AgentName & ", Server=" & ServerName, True, True)
                 If (PrivilegesEnabled And &H400000) <> (PrivilegesNeeded And &H400000) Then
-                    cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
+                    cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
-                                         MELRADEX_Msg(1995) & ServerName & _
-                                         MELRADEX_Msg(1997, ServerName, Agent.AgentName) & _
-                                         String.Format(MELRADEX_Msg(1998), MELRADEX_Msg(1999), UserName), "", False, "", True, Nothing)
+                                         SPI_Msg(1995) & ServerName & _
+                                         SPI_Msg(1997, ServerName, Agent.AgentName) & _
+                                         String.Format(SPI_Msg(1998), SPI_Msg(1999), UserName), "", False, "", True, Nothing)
                 End If
 
                 If (PrivilegesEnabled And &H8) <> (PrivilegesNeeded And &H8) Then
-                    cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
+                    cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
-                                         MELRADEX_Msg(1995) & ServerName & _
-                                         MELRADEX_Msg(1997, ServerName, Agent.AgentName) & _
-                                         String.Format(MELRADEX_Msg(1998), MELRADEX_Msg(2618), UserName), "", False, "", True, Nothing)
+                                         SPI_Msg(1995) & ServerName & _
+                                         SPI_Msg(1997, ServerName, Agent.AgentName) & _
+                                         String.Format(SPI_Msg(1998), SPI_Msg(2618), UserName), "", False, "", True, Nothing)
                 End If
 
                 If (PrivilegesEnabled And &H10000) <> (PrivilegesNeeded And &H10000) Then
-                    cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
+                    cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
-                                         MELRADEX_Msg(2002) & ServerName & _
-                                         MELRADEX_Msg(1997, ServerName, Agent.AgentName) & _
-                                         String.Format(MELRADEX_Msg(2003), MELRADEX_Msg(2621), UserName), "", False, "", True, Nothing)
+                                         SPI_Msg(2002) & ServerName & _
+                                         SPI_Msg(1997, ServerName, Agent.AgentName) & _
+                                         String.Format(SPI_Msg(2003), SPI_Msg(2621), UserName), "", False, "", True, Nothing)
                 End If
 
                 If (PrivilegesEnabled And &H200000) <> (PrivilegesNeeded And &H200000) Then
-                    cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
+                    cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
-                                         MELRADEX_Msg(2004) & ServerName & _
-                                         MELRADEX_Msg(1997, ServerName, Agent.AgentName) & _
-                                         String.Format(MELRADEX_Msg(2005), MELRADEX_Msg(2622), UserName), "", False, "", True, Nothing)
+                                         SPI_Msg(2004) & ServerName & _
+                                         SPI_Msg(1997, ServerName, Agent.AgentName) & _
+                                         String.Format(SPI_Msg(2005), SPI_Msg(2622), UserName), "", False, "", True, Nothing)
                 End If
 
                 If (PrivilegesEnabled And &H4) <> (PrivilegesNeeded And &H4) Then
-                    cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
+                    cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
-                                         MELRADEX_Msg(2006) & ServerName & _
-                                         MELRADEX_Msg(1997, ServerName, Agent.AgentName) & _
-                                         String.Format(MELRADEX_Msg(2007), MELRADEX_Msg(2619), UserName), "", False, "", True, Nothing)
+                                         SPI_Msg(2006) & ServerName & _
+                                         SPI_Msg(1997, ServerName, Agent.AgentName) & _
+                                         String.Format(SPI_Msg(2007), SPI_Msg(2619), UserName), "", False, "", True, Nothing)
                 End If
 
                 If (PrivilegesEnabled And &H8000) <> (PrivilegesNeeded And &H8000) Then
-                    cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
+                    cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
-                                         MELRADEX_Msg(2008) & ServerName & _
-                                         MELRADEX_Msg(1997, ServerName, Agent.AgentName) & _
-                                         String.Format(MELRADEX_Msg(2009), MELRADEX_Msg(2620), UserName), "", False, "", True, Nothing)
+                                         SPI_Msg(2008) & ServerName & _
+                                         SPI_Msg(1997, ServerName, Agent.AgentName) & _
+                                         String.Format(SPI_Msg(2009), SPI_Msg(2620), UserName), "", False, "", True, Nothing)
                 End If
             End If
             ' Runs whether or not privileges were set again.
             SaveAgentVersion(Agent)
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(Rtn)
+            cSPI.SPI_RoutinePop(Rtn)
         End Try
     End Sub
 
@@ -284,7 +284,7 @@ Partial Public Class MELRADEXServerItem
         Dim Rtn As Integer
 
         Try
-            Rtn = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".DeleteServer", -2)
+            Rtn = cSPI.SPI_RoutinePush(ModuleName & ".DeleteServer", -2)
 
             ' Delete only marks the row. A row that was never accepted is removed from the table
             ' at once by ADO.NET.
@@ -298,15 +298,15 @@ Partial Public Class MELRADEXServerItem
             End If
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(Rtn)
+            cSPI.SPI_RoutinePop(Rtn)
         End Try
     End Sub
 
     Public Sub TraceLicenses()
-        If cMELRADEX.cMELRADEXLog.LogIsActive Then
+        If cSPI.cSPILog.LogIsActive Then
             Dim str As New System.Text.StringBuilder(1024)
             str.Append(ServerName)
             If Flags And ServersFlags.Workstation Then
@@ -318,7 +318,7 @@ Partial Public Class MELRADEXServerItem
                 str.Append("EvriNor, ")
             End If
             If (Me.Flags And ServersFlags.ValidAgentLic) <> 0 Then
-                str.Append("MELRADEXAgent, ")
+                str.Append("SPIAgent, ")
             End If
             If (Me.Flags And ServersFlags.ValidArchiveLic) <> 0 Then
                 str.Append("Archive Source, ")
@@ -333,7 +333,7 @@ Partial Public Class MELRADEXServerItem
                 str.Append("Locking, ")
             End If
 
-            cMELRADEX.cMELRADEXLog.InsertMsg(str.ToString, True, True)
+            cSPI.cSPILog.InsertMsg(str.ToString, True, True)
         End If
     End Sub
 
@@ -341,7 +341,7 @@ Partial Public Class MELRADEXServerItem
         Dim Rtn As Integer
 
         Try
-            Rtn = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".KeepRowCurrent", 0)
+            Rtn = cSPI.SPI_RoutinePush(ModuleName & ".KeepRowCurrent", 0)
             ' StructVersion -5535 is set at the end of every load of m_SvrInfo. An attached row
             ' with that marker needs no reload, so any new path that fills m_SvrInfo must set it
             ' too.
@@ -351,7 +351,7 @@ Partial Public Class MELRADEXServerItem
                 ' removed by RejectChanges. If the table has no such row, the item cannot go on.
                 m_ServersRow = m_ServerSet.ServersTables.Servers.FindByServerId(m_ServerId)
                 If m_ServersRow Is Nothing Then
-                    Throw New Exception(MELRADEX_Msg(2879) & m_ServerId)
+                    Throw New Exception(SPI_Msg(2879) & m_ServerId)
                 End If
             End If
 
@@ -373,7 +373,7 @@ Partial Public Class MELRADEXServerItem
                 ' Security2 is a check value over these columns. If any of them changed outside
                 ' this class, or DateChecked was reset, the stored value no longer matches and the
                 ' server must be checked again.
-                If MELRADEXServerSet.Servers_Security2_Calc(.ServerId, .NetType, .NetSubType, .DateChecked, .Flags, .VersionMajor, .VersionMinor, .SV_Type, .SV_Flags) <> .Security2 Then
+                If SPIServerSet.Servers_Security2_Calc(.ServerId, .NetType, .NetSubType, .DateChecked, .Flags, .VersionMajor, .VersionMinor, .SV_Type, .SV_Flags) <> .Security2 Then
                     ' Date was reset, or Sentinel IDs have changed - server must be retested / wrong machine.
                     .DateChecked = #1/1/1900#
                     m_SvrInfo.SV_Type = 0    'Unknown type
@@ -384,7 +384,7 @@ Partial Public Class MELRADEXServerItem
                     ' Every licence bit and Workstation are cleared, so no licence survives until
                     ' the server is checked again.
                     .Flags = .Flags And Not (ServersFlags.ValidAllLicenses Or ServersFlags.Workstation)
-                ElseIf MELRADEXCrypto.Symmetric.TranslateFrom(.Security, 3) <> .ServerName Then
+                ElseIf SPICrypto.Symmetric.TranslateFrom(.Security, 3) <> .ServerName Then
                     ' Valid Sentinal IDs - Name Change - Probably just the name changing
                     ' The server class function will not allow such a change until it is handled
                     ' still we refuse to use this server unless it is taken care of.
@@ -407,36 +407,36 @@ Partial Public Class MELRADEXServerItem
         Catch ex As Exception
             Throw
         End Try
-        cMELRADEX.MELRADEX_RoutinePop(Rtn)
+        cSPI.SPI_RoutinePop(Rtn)
     End Sub
 
     Public Sub ForceNewServerInfo()
         Dim Rtn As Integer
 
         Try
-            Rtn = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".ForceNewServerInfo", -2)
+            Rtn = cSPI.SPI_RoutinePush(ModuleName & ".ForceNewServerInfo", -2)
 
             ' SV_Type 0 makes the next UseServer query the server again.
             m_SvrInfo.SV_Type = 0
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(Rtn)
+            cSPI.SPI_RoutinePop(Rtn)
         End Try
     End Sub
 
-    Public Function UseServer(ByVal Agent As MELRADEXAgentItem) As Boolean
+    Public Function UseServer(ByVal Agent As SPIAgentItem) As Boolean
         Dim Rtn As Integer
         Dim Changed As Boolean = False
 
         Try
-            Rtn = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".UseServer", -2)
+            Rtn = cSPI.SPI_RoutinePush(ModuleName & ".UseServer", -2)
             KeepRowCurrent()
 
             Dim dtToday As Date = Today
             Dim NeedCheck As Boolean = (m_SvrInfo.SV_Type = 0)
-            If Not NeedCheck AndAlso cMELRADEX.NoUserInterface Then
+            If Not NeedCheck AndAlso cSPI.NoUserInterface Then
                 ' In unattended runs a server is also rechecked when DateChecked is more than six
                 ' months old, for example checked on 1 January and used on 2 July.
                 ' ServerRecReChecks lives on the server set and counts every check made below.
@@ -469,7 +469,7 @@ Partial Public Class MELRADEXServerItem
                     RaiseEvent GettingServerInfo(Me)
                     m_SvrInfo.Comment = ServerName
                     Dim strServer As String = ServerName
-                    Agent.MELRADEXAgent_GetServerInfo(m_SvrInfo, False)
+                    Agent.SPIAgent_GetServerInfo(m_SvrInfo, False)
                     m_SvrInfo.StructVersion = -5535
                     ' Both early returns below skip the Workstation update and the Security2
                     ' recompute, and report no change.
@@ -499,7 +499,7 @@ Partial Public Class MELRADEXServerItem
 
                 With m_ServersRow
                     If m_SvrInfo.SV_Type <> 0 Then
-                        If (m_SvrInfo.SV_Flags And MELRADEX_Server_Info_Flags.SI_SERVER) <> 0 Then
+                        If (m_SvrInfo.SV_Flags And SPI_Server_Info_Flags.SI_SERVER) <> 0 Then
                             .Flags = .Flags And Not (ServersFlags.Workstation)
                         Else
                             .Flags = .Flags Or (ServersFlags.Workstation)
@@ -507,7 +507,7 @@ Partial Public Class MELRADEXServerItem
                     End If
                     ' Security2 is recomputed only after DateChecked and Flags have their final
                     ' values. Computed earlier, the row would fail the check in KeepRowCurrent.
-                    .Security2 = MELRADEXServerSet.Servers_Security2_Calc(.ServerId, .NetType, .NetSubType, .DateChecked, .Flags, .VersionMajor, .VersionMinor, .SV_Type, .SV_Flags)
+                    .Security2 = SPIServerSet.Servers_Security2_Calc(.ServerId, .NetType, .NetSubType, .DateChecked, .Flags, .VersionMajor, .VersionMinor, .SV_Type, .SV_Flags)
                     ' True when the server type, the SID or the row flags differ from before the
                     ' check.
                     Changed = (OldType <> m_SvrInfo.SV_Type) OrElse (OldSID <> m_SvrInfo.SID) OrElse (OldFlags <> m_ServersRow.Flags)
@@ -516,8 +516,8 @@ Partial Public Class MELRADEXServerItem
 
             SaveAgentVersion(Agent)
 
-            If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Domain={0}, ServerName={1}, AgentAccessName={2}, ServerVoid={3}", Domain, ServerName, AgentAccessName, m_ServerVoid) & vbCrLf & _
+            If cSPI.cSPILog.LogIsActive Then
+                cSPI.cSPILog.InsertMsg(String.Format("Domain={0}, ServerName={1}, AgentAccessName={2}, ServerVoid={3}", Domain, ServerName, AgentAccessName, m_ServerVoid) & vbCrLf & _
                     String.Format("PortNumber={0}, Comment={1}, Flags={2}", PortNumber, Comment, Flags.ToString) & vbCrLf & _
                     String.Format("NetType={0}, PlatformId={1}, Version={2}", m_SvrInfo.NetType.ToString, PlatformId, VersionMajor & "." & VersionMinor) & vbCrLf & _
                     String.Format("ServerType={0}, Provider={1}, ProviderVersion={2}", ServerType.ToString, Provider, ProviderVersion) & vbCrLf & _
@@ -526,12 +526,12 @@ Partial Public Class MELRADEXServerItem
                 TraceLicenses()
             End If
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             ' A failed check leaves the server voided.
             m_ServerVoid = True
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(Rtn)
+            cSPI.SPI_RoutinePop(Rtn)
         End Try
         Return Changed
     End Function
@@ -539,14 +539,14 @@ Partial Public Class MELRADEXServerItem
     Public ReadOnly Property IsWinNT() As Boolean
         Get
             ' Any non-zero result of the mask converts to True.
-            Dim boolVal As Boolean = m_SvrInfo.SV_Type And MELRADEX_Type_Flags.SV_TYPE_NT
+            Dim boolVal As Boolean = m_SvrInfo.SV_Type And SPI_Type_Flags.SV_TYPE_NT
             IsWinNT = boolVal
             Exit Property
         End Get
     End Property
     Public ReadOnly Property IsWin2K() As Boolean
         Get
-            Dim boolVal As Boolean = m_SvrInfo.SV_Type And MELRADEX_Type_Flags.SV_TYPE_NT
+            Dim boolVal As Boolean = m_SvrInfo.SV_Type And SPI_Type_Flags.SV_TYPE_NT
             ' The version checks are lower bounds: 5 and up is Win2K, 5.1 and up is XP, 5.2 and up
             ' is 2003, and 6 and up is Vista. A 5.2 server is therefore also IsWinXP and IsWin2K.
             If Not boolVal OrElse m_SvrInfo.VersionMajor < 5 Then
@@ -561,7 +561,7 @@ Partial Public Class MELRADEXServerItem
 
     Public ReadOnly Property IsWin2003() As Boolean
         Get
-            Dim boolVal As Boolean = m_SvrInfo.SV_Type And MELRADEX_Type_Flags.SV_TYPE_NT
+            Dim boolVal As Boolean = m_SvrInfo.SV_Type And SPI_Type_Flags.SV_TYPE_NT
             If Not boolVal OrElse m_SvrInfo.VersionMajor < 5 OrElse (m_SvrInfo.VersionMajor = 5 AndAlso m_SvrInfo.VersionMinor < 2) Then
                 boolVal = False
             Else
@@ -574,7 +574,7 @@ Partial Public Class MELRADEXServerItem
 
     Public ReadOnly Property IsVista() As Boolean
         Get
-            Dim boolVal As Boolean = m_SvrInfo.SV_Type And MELRADEX_Type_Flags.SV_TYPE_NT
+            Dim boolVal As Boolean = m_SvrInfo.SV_Type And SPI_Type_Flags.SV_TYPE_NT
             If Not boolVal OrElse m_SvrInfo.VersionMajor < 6 Then
                 boolVal = False
             Else
@@ -586,7 +586,7 @@ Partial Public Class MELRADEXServerItem
     End Property
     Public ReadOnly Property IsWinXP() As Boolean
         Get
-            Dim boolVal As Boolean = m_SvrInfo.SV_Type And MELRADEX_Type_Flags.SV_TYPE_NT
+            Dim boolVal As Boolean = m_SvrInfo.SV_Type And SPI_Type_Flags.SV_TYPE_NT
             If Not boolVal OrElse m_SvrInfo.VersionMajor < 5 OrElse (m_SvrInfo.VersionMajor = 5 AndAlso m_SvrInfo.VersionMinor < 1) Then
                 boolVal = False
             Else
@@ -599,7 +599,7 @@ Partial Public Class MELRADEXServerItem
 
     Public ReadOnly Property IsServer() As Boolean
         Get
-            Dim boolVal As Boolean = m_SvrInfo.SV_Flags And MELRADEX_Server_Info_Flags.SI_SERVER
+            Dim boolVal As Boolean = m_SvrInfo.SV_Flags And SPI_Server_Info_Flags.SI_SERVER
             IsServer = boolVal
             Exit Property
         End Get
@@ -785,11 +785,11 @@ Partial Public Class MELRADEXServerItem
                 ' The state is read again after VerifyRowChanged. Only a row that is still not
                 ' Unchanged counts as changed.
                 If m_ServersRow.RowState <> DataRowState.Unchanged Then
-                    VerifyRowChanged(cMELRADEX, m_ServerSet.ServersTables.Servers, m_ServersRow)
+                    VerifyRowChanged(cSPI, m_ServerSet.ServersTables.Servers, m_ServersRow)
                     If m_ServersRow.RowState <> DataRowState.Unchanged Then boolVal = True
                 End If
             Catch ex As Exception
-                MELRADEX_AssertErrAttach(ex, "", "")
+                SPI_AssertErrAttach(ex, "", "")
                 Throw
             End Try
             Return boolVal
@@ -801,7 +801,7 @@ Partial Public Class MELRADEXServerItem
         Dim AlreadyWritten As Boolean = False
 
         Try
-            Rtn = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".WriteServersRecord", 0)
+            Rtn = cSPI.SPI_RoutinePush(ModuleName & ".WriteServersRecord", 0)
 
             ' A missing or deleted row has nothing left to write.
             If m_ServersRow Is Nothing Then
@@ -828,22 +828,22 @@ Partial Public Class MELRADEXServerItem
             AlreadyWritten = True
             Return AlreadyWritten
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
             ' Resetting NumPswdChanges reopens the ten-change limit on AgentReg2.
             If AlreadyWritten Then
                 NumPswdChanges = 0
             End If
-            cMELRADEX.MELRADEX_RoutinePop(Rtn)
+            cSPI.SPI_RoutinePop(Rtn)
         End Try
     End Function
 
-    Public Property SvrInfo() As MELRADEX_SERVER_INFO
+    Public Property SvrInfo() As SPI_SERVER_INFO
         Get
             Return m_SvrInfo
         End Get
-        Set(ByVal NewValue As MELRADEX_SERVER_INFO)
+        Set(ByVal NewValue As SPI_SERVER_INFO)
             m_SvrInfo = NewValue
             ' Setting SvrInfo also copies it into the row.
             CopySvrInfoToRecord()
@@ -853,30 +853,30 @@ Partial Public Class MELRADEXServerItem
     Public Sub ClearSIDsEnum()
         Dim Rtn As Integer
         Try
-            Rtn = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".ClearSIDsEnum", -2)
+            Rtn = cSPI.SPI_RoutinePush(ModuleName & ".ClearSIDsEnum", -2)
 
             If m_SIDsEnum <> IntPtr.Zero Then
-                cMELRADEX.MELRADEX_MemoryFree(m_SIDsEnum)
+                cSPI.SPI_MemoryFree(m_SIDsEnum)
                 m_SIDsEnum = IntPtr.Zero
             End If
 
             ClearTransSIDsEnum()
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(Rtn)
+            cSPI.SPI_RoutinePop(Rtn)
         End Try
     End Sub
 
     Public Sub ClearTransSIDsEnum()
         Dim Rtn As Integer
         Try
-            Rtn = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".ClearTransSIDsEnum", -2)
+            Rtn = cSPI.SPI_RoutinePush(ModuleName & ".ClearTransSIDsEnum", -2)
 
             For i As Integer = 0 To m_TransSIDsEnum.Length - 1
                 If m_TransSIDsEnum(i) <> IntPtr.Zero Then
-                    MELRADEXAgentMemFree(m_TransSIDsEnum(i))
+                    SPIAgentMemFree(m_TransSIDsEnum(i))
                     m_TransSIDsEnum(i) = IntPtr.Zero
                 End If
             Next
@@ -891,7 +891,7 @@ Partial Public Class MELRADEXServerItem
                         ' from this server.
                         If Me.ServerId <= UBound(.m_TransSIDsEnum) Then
                             If .m_TransSIDsEnum(Me.ServerId) <> IntPtr.Zero Then
-                                MELRADEXAgentMemFree(.m_TransSIDsEnum(Me.ServerId))
+                                SPIAgentMemFree(.m_TransSIDsEnum(Me.ServerId))
                                 .m_TransSIDsEnum(Me.ServerId) = IntPtr.Zero
                             End If
                         End If
@@ -899,10 +899,10 @@ Partial Public Class MELRADEXServerItem
                 End If
             Next
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(Rtn)
+            cSPI.SPI_RoutinePop(Rtn)
         End Try
     End Sub
 
@@ -919,22 +919,22 @@ Partial Public Class MELRADEXServerItem
     ''' Add to the end of the Server's global SIDsEnum structure.
     ''' </summary>
     ''' <remarks>Used to add the root folder as an orphan to servers who are not directly reported by their parent root.</remarks>
-    Public Function AppendSPISIDName(ByVal newSPISIDName As MELRADEX_SIDName, ByVal newSID As IntPtr, ByVal newName As String) As Boolean
+    Public Function AppendSPISIDName(ByVal newSPISIDName As SPI_SIDName, ByVal newSID As IntPtr, ByVal newName As String) As Boolean
         Dim Rtn As Integer
         Dim Buffer As IntPtr = IntPtr.Zero
         Dim Success As Boolean = False
         Try
-            Rtn = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".AppendSPISIDName", -2)
+            Rtn = cSPI.SPI_RoutinePush(ModuleName & ".AppendSPISIDName", -2)
             ' If no list has been fetched yet, nothing is appended and False is returned. Call
             ' SIDsEnum first.
             If m_SIDsEnum <> IntPtr.Zero Then
                 'Create our EnumStruct
-                Dim EnumStruct As MELRADEX_ENUM_USER_SIDS = CType(Marshal.PtrToStructure(m_SIDsEnum, GetType(MELRADEX_ENUM_USER_SIDS)), MELRADEX_ENUM_USER_SIDS)
+                Dim EnumStruct As SPI_ENUM_USER_SIDS = CType(Marshal.PtrToStructure(m_SIDsEnum, GetType(SPI_ENUM_USER_SIDS)), SPI_ENUM_USER_SIDS)
 
                 ' Worked example: a list with SendSize 200 and an entry with StructSize 60 gives a
                 ' 260-byte buffer, and the new entry starts at offset 200.
                 Dim newBufferSize As Integer = EnumStruct.SendSize + newSPISIDName.StructSize
-                Buffer = cMELRADEX.MELRADEX_MemoryAllocate(newBufferSize)
+                Buffer = cSPI.SPI_MemoryAllocate(newBufferSize)
                 'Copy header 
                 CopyMemory(Buffer, m_SIDsEnum, EnumStruct.SendSize)
 
@@ -942,7 +942,7 @@ Partial Public Class MELRADEXServerItem
                 Marshal.StructureToPtr(newSPISIDName, CType(Buffer.ToInt64 + EnumStruct.SendSize, IntPtr), False)
                 'Do the copies
                 CopyMemory(CType(Buffer.ToInt64 + EnumStruct.SendSize + Marshal.SizeOf(newSPISIDName), IntPtr), newSID, newSPISIDName.SIDLength)
-                ' Entry layout after the old data: the MELRADEX_SIDName header, then SIDLength
+                ' Entry layout after the old data: the SPI_SIDName header, then SIDLength
                 ' bytes of SID, then the name. StructSize must cover all three, or the copies run
                 ' past the end of the new buffer.
                 Dim nameStartAddress As IntPtr = CType((Buffer.ToInt64 + EnumStruct.SendSize + Marshal.SizeOf(newSPISIDName) + newSPISIDName.SIDLength), IntPtr)
@@ -958,7 +958,7 @@ Partial Public Class MELRADEXServerItem
                 Marshal.StructureToPtr(EnumStruct, Buffer, False)
 
                 'Done with our original buffer
-                cMELRADEX.MELRADEX_MemoryFree(m_SIDsEnum)
+                cSPI.SPI_MemoryFree(m_SIDsEnum)
 
                 'And set the reference to point to our new buffer.
                 m_SIDsEnum = Buffer
@@ -968,35 +968,35 @@ Partial Public Class MELRADEXServerItem
                 Success = True
             End If
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
             ' On failure the new buffer is freed, and m_SIDsEnum still points at the untouched old
             ' list.
-            If ((Not Success) AndAlso (Buffer <> IntPtr.Zero)) Then cMELRADEX.MELRADEX_MemoryFree(Buffer)
-            cMELRADEX.MELRADEX_RoutinePop(Rtn)
+            If ((Not Success) AndAlso (Buffer <> IntPtr.Zero)) Then cSPI.SPI_MemoryFree(Buffer)
+            cSPI.SPI_RoutinePop(Rtn)
         End Try
         Return Success
     End Function
 
-    Public Function SIDsEnum(ByVal Agent As MELRADEXAgentItem) As IntPtr
+    Public Function SIDsEnum(ByVal Agent As SPIAgentItem) As IntPtr
         ' The list is fetched once and kept until ClearSIDsEnum or Dispose. A Nothing agent falls
         ' back to the local agent.
         If m_SIDsEnum = IntPtr.Zero Then
             If Agent Is Nothing Then Agent = m_ServerSet.AgentSet.LocalAgent
-            Agent.MELRADEXAgent_EnumUserSIDs(m_SIDsEnum, ServerName, True)
+            Agent.SPIAgent_EnumUserSIDs(m_SIDsEnum, ServerName, True)
         End If
         Return m_SIDsEnum
     End Function
 
-    Public Function TranslatedSIDs(ByVal Agent As MELRADEXAgentItem, _
-                                   ByVal SourceAgent As MELRADEXAgentItem, _
-                                   ByVal SourceServer As MELRADEXServerItem, _
+    Public Function TranslatedSIDs(ByVal Agent As SPIAgentItem, _
+                                   ByVal SourceAgent As SPIAgentItem, _
+                                   ByVal SourceServer As SPIServerItem, _
                                    ByVal UserNamePrefix As String, _
                                    ByVal UserNameSuffix As String, _
                                    ByVal GroupNamePrefix As String, _
                                    ByVal GroupNameSuffix As String, _
-                                   ByRef Flags As MELRADEXAgentSIDTransform_Flags _
+                                   ByRef Flags As SPIAgentSIDTransform_Flags _
                                    ) As IntPtr
         ' The array grows so that its upper bound is the source ServerId. For ServerId 7 it gets
         ' eight slots.
@@ -1010,7 +1010,7 @@ Partial Public Class MELRADEXServerItem
         End If
         ' The translation always runs on the local agent. Agent and SourceAgent are only used to
         ' fetch the two SID lists.
-        m_ServerSet.AgentSet.LocalAgent.MELRADEXAgent_SIDTransPrep( _
+        m_ServerSet.AgentSet.LocalAgent.SPIAgent_SIDTransPrep( _
             SourceServer.SIDsEnum(SourceAgent), _
             Me.SIDsEnum(Agent), _
             UserNamePrefix, UserNameSuffix, GroupNamePrefix, GroupNameSuffix, _
@@ -1053,14 +1053,14 @@ Partial Public Class MELRADEXServerItem
 
     Public RootRefCount As Integer
 
-    Public Sub SaveAgentVersion(ByVal Agent As MELRADEXAgentItem)
+    Public Sub SaveAgentVersion(ByVal Agent As SPIAgentItem)
         Dim Rtn As Integer
         If Agent Is Nothing OrElse m_ServersRow Is Nothing _
         OrElse Len(Agent.DLL_Version) = 0 Then
             Exit Sub
         End If
         Try
-            Rtn = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".SaveAgentVersion", -2)
+            Rtn = cSPI.SPI_RoutinePush(ModuleName & ".SaveAgentVersion", -2)
             Dim strArr() As String = Agent.DLL_Version.Split("."c)
             Dim iMajor As Short, iMinor As Short, iRelM As Short, iRelN As Short
             If strArr Is Nothing OrElse strArr.Length <> 4 _
@@ -1078,17 +1078,17 @@ Partial Public Class MELRADEXServerItem
                 .AgentRelMinor = iRelN
             End With
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(Rtn)
+            cSPI.SPI_RoutinePop(Rtn)
         End Try
     End Sub
 
-    Public Sub StartNeededTraces(ByVal clsAgent As MELRADEXAgentItem)
+    Public Sub StartNeededTraces(ByVal clsAgent As SPIAgentItem)
         Dim Rtn As Integer
         Try
-            Rtn = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".StartNeededTraces", -2)
+            Rtn = cSPI.SPI_RoutinePush(ModuleName & ".StartNeededTraces", -2)
             ' TraceWrap adds &H10000 to the value passed to every trace start. Each trace starts
             ' on its own flag.
             Dim WrapFlag As Integer = 0
@@ -1096,31 +1096,31 @@ Partial Public Class MELRADEXServerItem
                 WrapFlag = &H10000
             End If
             If Flags And ServersFlags.TraceControl Then
-                clsAgent.MELRADEXAgent_TraceCtlStart(WrapFlag)
+                clsAgent.SPIAgent_TraceCtlStart(WrapFlag)
             End If
             If Flags And ServersFlags.TraceSockets Then
-                clsAgent.MELRADEXAgent_TraceSocksStart(WrapFlag)
+                clsAgent.SPIAgent_TraceSocksStart(WrapFlag)
             End If
             If Flags And ServersFlags.TraceSession Then
-                clsAgent.MELRADEXAgent_TraceSessionStart(WrapFlag)
+                clsAgent.SPIAgent_TraceSessionStart(WrapFlag)
             End If
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(Rtn)
+            cSPI.SPI_RoutinePop(Rtn)
         End Try
     End Sub
 
-    Friend Sub New(ByVal ParentClass As MELRADEXServerSet, ByVal ServerName As String, ByVal AgentAccessName As String, _
-                   ByVal ServerId As Integer, ByVal ServersRow As DBServers.ServersRow, ByVal Agent As MELRADEXAgentItem, ByVal IsFTP As Boolean)
+    Friend Sub New(ByVal ParentClass As SPIServerSet, ByVal ServerName As String, ByVal AgentAccessName As String, _
+                   ByVal ServerId As Integer, ByVal ServersRow As DBServers.ServersRow, ByVal Agent As SPIAgentItem, ByVal IsFTP As Boolean)
         Dim Rtn As Integer
 
         Try
             m_ServerSet = ParentClass
             ' The access name is added so that log entries of servers sharing a name stay apart.
             ModuleName = ModuleName & "[" & AgentAccessName & "]"
-            Rtn = cMELRADEX.MELRADEX_RoutinePush(ModuleName & ".New", -2)
+            Rtn = cSPI.SPI_RoutinePush(ModuleName & ".New", -2)
             m_ServerId = ServerId
             ' ClearTransSIDsEnum reads Length without a Nothing check, so the array must exist
             ' from here on. An empty array has an upper bound of -1.
@@ -1176,7 +1176,7 @@ Partial Public Class MELRADEXServerItem
                         RaiseEvent GettingServerInfo(Me)
                         m_SvrInfo.Comment = ServerName
                         Dim strServer As String = Me.ServerName
-                        If Agent.MELRADEXAgent_GetServerInfo(m_SvrInfo, False) Then
+                        If Agent.SPIAgent_GetServerInfo(m_SvrInfo, False) Then
                             .DateChecked = Date.UtcNow
                         Else
                             m_SvrInfo.ServerName = strServer
@@ -1205,10 +1205,10 @@ Partial Public Class MELRADEXServerItem
             End If
             SaveAgentVersion(Agent)
         Catch ex As Exception
-            cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, Nothing, Nothing, ex, "")
+            cSPI.SPI_ErrAttach(0, "", True, False, -1, False, Nothing, Nothing, ex, "")
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(Rtn)
+            cSPI.SPI_RoutinePop(Rtn)
         End Try
     End Sub
 
@@ -1225,27 +1225,27 @@ Partial Public Class MELRADEXServerItem
     ''' </summary>
     Protected Overridable Overloads Sub Dispose(ByVal FromFinalize As Boolean)
         If FromFinalize Then
-            cMELRADEX.cMELRADEXLog.InsertMsg(ModuleName & ".Finalize called", True, True)
+            cSPI.cSPILog.InsertMsg(ModuleName & ".Finalize called", True, True)
             Exit Sub
         End If
         Dim i As Integer
         Try
             Volumes = Nothing
             If m_SIDsEnum <> IntPtr.Zero Then
-                cMELRADEX.MELRADEX_MemoryFree(m_SIDsEnum)
+                cSPI.SPI_MemoryFree(m_SIDsEnum)
                 m_SIDsEnum = IntPtr.Zero
             End If
             If m_TransSIDsEnum IsNot Nothing Then
                 For i = 0 To UBound(m_TransSIDsEnum)
                     If m_TransSIDsEnum(i) <> IntPtr.Zero Then
-                        MELRADEXAgentMemFree(m_TransSIDsEnum(i))
+                        SPIAgentMemFree(m_TransSIDsEnum(i))
                         m_TransSIDsEnum(i) = IntPtr.Zero
                     End If
                 Next i
             End If
             GC.SuppressFinalize(Me)
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         End Try
     End Sub

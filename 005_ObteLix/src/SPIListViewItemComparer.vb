@@ -5,10 +5,10 @@ Imports System
 Imports System.Collections
 Imports System.Windows.Forms
 
-Public Class MELRADEXListViewItemComparer
+Public Class SPIListViewItemComparer
   Implements IComparer
 
-  Private Const ModuleName As String = "MELRADEXListViewItemComparer"
+  Private Const ModuleName As String = "SPIListViewItemComparer"
 
   ''' <summary>
   ''' Sort keys in priority order. m_ColType must be at least as long as m_IdxCol, because Compare
@@ -28,11 +28,11 @@ Public Class MELRADEXListViewItemComparer
 #If NOT DEBUG Then
   <System.Diagnostics.DebuggerHidden()> _
 #End If
-  Public Sub New(ByVal clsMELRADEX As MELRADEXCommonLib.MELRADEXCommon, ByVal ColumnIndex As Integer, Optional ByVal DataType As DataTypes = DataTypes.Type_Text, Optional ByVal SortAscending As Boolean = True)
-    cMELRADEX = clsMELRADEX
+  Public Sub New(ByVal clsSPI As SPICommonLib.SPICommon, ByVal ColumnIndex As Integer, Optional ByVal DataType As DataTypes = DataTypes.Type_Text, Optional ByVal SortAscending As Boolean = True)
+    cSPI = clsSPI
     Dim ThisRoutine As Integer
     Try
-      ThisRoutine = cMELRADEX.MELRADEX_RoutinePush("MELRADEXListViewItemComparer.New", -2)
+      ThisRoutine = cSPI.SPI_RoutinePush("SPIListViewItemComparer.New", -2)
 
       ReDim m_IdxCol(0)
       ReDim m_ColType(0)
@@ -40,10 +40,10 @@ Public Class MELRADEXListViewItemComparer
       m_ColType(0) = DataType
       m_Ascending = SortAscending
     Catch ex As Exception
-      MELRADEX_AssertErrAttach(ex, "", "")
+      SPI_AssertErrAttach(ex, "", "")
       Throw
     Finally
-      cMELRADEX.MELRADEX_RoutinePop(ThisRoutine)
+      cSPI.SPI_RoutinePop(ThisRoutine)
     End Try
   End Sub
 
@@ -51,11 +51,11 @@ Public Class MELRADEXListViewItemComparer
 #If NOT DEBUG Then
   <System.Diagnostics.DebuggerHidden()> _
 #End If
-  Public Sub New(ByVal clsMELRADEX As MELRADEXCommonLib.MELRADEXCommon, ByVal ColumnIndexes As Integer(), ByVal DataTypes() As DataTypes, Optional ByVal SortAscending As Boolean = True)
-    cMELRADEX = clsMELRADEX
+  Public Sub New(ByVal clsSPI As SPICommonLib.SPICommon, ByVal ColumnIndexes As Integer(), ByVal DataTypes() As DataTypes, Optional ByVal SortAscending As Boolean = True)
+    cSPI = clsSPI
     Dim ThisRoutine As Integer
     Try
-      ThisRoutine = cMELRADEX.MELRADEX_RoutinePush("MELRADEXListViewItemComparer.New", -2)
+      ThisRoutine = cSPI.SPI_RoutinePush("SPIListViewItemComparer.New", -2)
 
       ' The key arrays are copied, so later changes to the caller's arrays don't affect sorting. A
       ' Nothing array throws here and the exception is rethrown.
@@ -65,10 +65,10 @@ Public Class MELRADEXListViewItemComparer
       Array.Copy(DataTypes, m_ColType, DataTypes.Length)
       m_Ascending = SortAscending
     Catch ex As Exception
-      MELRADEX_AssertErrAttach(ex, "", "")
+      SPI_AssertErrAttach(ex, "", "")
       Throw
     Finally
-      cMELRADEX.MELRADEX_RoutinePop(ThisRoutine)
+      cSPI.SPI_RoutinePop(ThisRoutine)
     End Try
   End Sub
 
@@ -79,7 +79,7 @@ Public Class MELRADEXListViewItemComparer
   Public Sub SetColumn(ByVal ColumnIndex As Integer, Optional ByVal DataType As DataTypes = DataTypes.Type_Text, Optional ByVal SortAscending As Boolean = True)
     Dim ThisRoutine As Integer
     Try
-      ThisRoutine = cMELRADEX.MELRADEX_RoutinePush("MELRADEXListViewItemComparer.SetColumn", -2)
+      ThisRoutine = cSPI.SPI_RoutinePush("SPIListViewItemComparer.SetColumn", -2)
 
       ReDim m_IdxCol(0)
       ReDim m_ColType(0)
@@ -87,10 +87,10 @@ Public Class MELRADEXListViewItemComparer
       m_ColType(0) = DataType
       m_Ascending = SortAscending
     Catch ex As Exception
-      MELRADEX_AssertErrAttach(ex, "", "")
+      SPI_AssertErrAttach(ex, "", "")
       Throw
     Finally
-      cMELRADEX.MELRADEX_RoutinePop(ThisRoutine)
+      cSPI.SPI_RoutinePop(ThisRoutine)
     End Try
   End Sub
 
@@ -101,7 +101,7 @@ Public Class MELRADEXListViewItemComparer
   Public Sub SetColumns(ByVal ColumnIndexes As Integer(), ByVal DataTypes() As DataTypes, Optional ByVal SortAscending As Boolean = True)
     Dim ThisRoutine As Integer
     Try
-      ThisRoutine = cMELRADEX.MELRADEX_RoutinePush("MELRADEXListViewItemComparer.SetColumns", -2)
+      ThisRoutine = cSPI.SPI_RoutinePush("SPIListViewItemComparer.SetColumns", -2)
 
       ReDim m_IdxCol(UBound(ColumnIndexes))
       Array.Copy(ColumnIndexes, m_IdxCol, ColumnIndexes.Length)
@@ -109,10 +109,10 @@ Public Class MELRADEXListViewItemComparer
       Array.Copy(DataTypes, m_ColType, DataTypes.Length)
       m_Ascending = SortAscending
     Catch ex As Exception
-      MELRADEX_AssertErrAttach(ex, "", "")
+      SPI_AssertErrAttach(ex, "", "")
       Throw
     Finally
-      cMELRADEX.MELRADEX_RoutinePop(ThisRoutine)
+      cSPI.SPI_RoutinePop(ThisRoutine)
     End Try
   End Sub
 
@@ -124,13 +124,13 @@ Public Class MELRADEXListViewItemComparer
     Set(ByVal Value As Boolean)
       Dim ThisRoutine As Integer
       Try
-        ThisRoutine = cMELRADEX.MELRADEX_RoutinePush("MELRADEXListViewItemComparerAscending.", -2)
+        ThisRoutine = cSPI.SPI_RoutinePush("SPIListViewItemComparerAscending.", -2)
         m_Ascending = Value
       Catch ex As Exception
-        MELRADEX_AssertErrAttach(ex, "", "")
+        SPI_AssertErrAttach(ex, "", "")
         Throw
       Finally
-        cMELRADEX.MELRADEX_RoutinePop(ThisRoutine)
+        cSPI.SPI_RoutinePop(ThisRoutine)
       End Try
     End Set
   End Property

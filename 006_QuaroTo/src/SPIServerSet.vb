@@ -1,21 +1,21 @@
 Imports SPIDBLib
-Imports MELRADEXCommonLib
-Imports MELRADEXCommonLib.MELRADEXMsgManager
+Imports SPICommonLib
+Imports SPICommonLib.SPIMsgManager
 Imports SPIDBDataset
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
 Imports SPIDBDataset.DBServersTableAdapters
-Imports MELRADEXAgentSetLib
-Imports MELRADEXLicenseLib.MELRADEXCrypto.Symmetric
+Imports SPIAgentSetLib
+Imports SPILicenseLib.SPICrypto.Symmetric
 
-Public Class MELRADEXServerSet
+Public Class SPIServerSet
     Implements IDisposable
-    Private Const ModuleName As String = "MELRADEXServerSet"
+    Private Const ModuleName As String = "SPIServerSet"
 
     ''' <summary>
     ''' Slot index equals ServerId. Slot 0 is never filled, and every loop starts at 1.
     ''' </summary>
-    Private m_Servers() As MELRADEXServerItem = {}               'Array for each server type element
+    Private m_Servers() As SPIServerItem = {}               'Array for each server type element
     ''' <summary>
     ''' Holds off automatic reloads from AddServer until ten seconds after creation or after the
     ''' last Initialize.
@@ -23,26 +23,26 @@ Public Class MELRADEXServerSet
     Private m_NextTableReload As Date = Date.UtcNow.AddSeconds(10)
     Private m_CmdSQLRootCountForAgent As SqlClient.SqlCommand
     Private m_CmdOleRootCountForAgent As OleDb.OleDbCommand
-    Private m_AgentSet As MELRADEXAgentSet
+    Private m_AgentSet As SPIAgentSet
     Private m_LocalAgentSet As Boolean
-    Private m_cAdoNet As MELRADEXAdoNet
+    Private m_cAdoNet As SPIAdoNet
     Private m_daSQLServers As SqlClient.SqlDataAdapter
     Private m_daOLEServers As OleDb.OleDbDataAdapter
-    Private m_LocalServer As MELRADEXServerItem
+    Private m_LocalServer As SPIServerItem
     Friend XMLDataset As Boolean               ' Whether updates go to XML dataset or db
     Friend ServersTables As New DBServers
 
-    Public Event ServerSet_LogEvent(ByVal EventSeverity As MELRADEXCommon.EventSeverity, _
-                                ByVal EventCategory As MELRADEXCommon.EventCategory, _
+    Public Event ServerSet_LogEvent(ByVal EventSeverity As SPICommon.EventSeverity, _
+                                ByVal EventCategory As SPICommon.EventCategory, _
                                 ByVal EventDesc As String, _
                                 ByVal FileName As String, _
                                 ByVal ForceEntry As Boolean, _
                                 ByVal AgentName As String, _
-                                ByVal MELRADEXException As MELRADEXException)
+                                ByVal SPIException As SPIException)
     Public Event GettingServerInfo(ByVal ServerName As String)
     Public ServerRecReChecks As Integer
 
-    Public ReadOnly Property LocalServer() As MELRADEXServerItem
+    Public ReadOnly Property LocalServer() As SPIServerItem
         Get
             LocalServer = m_LocalServer
         End Get
@@ -52,7 +52,7 @@ Public Class MELRADEXServerSet
         Dim s As Integer
         For s = 1 To UBound(m_Servers)
             If m_Servers(s) IsNot Nothing Then
-                m_Servers(s).PrivilegesEnabled = MELRADEXAgentItem.TokenPrivileges.None
+                m_Servers(s).PrivilegesEnabled = SPIAgentItem.TokenPrivileges.None
             End If
         Next
     End Sub
@@ -61,11 +61,11 @@ Public Class MELRADEXServerSet
         Dim IsOpen As Boolean
         Dim x As Integer
         Dim iReturn As Integer
-        Dim srv As MELRADEXServerItem
+        Dim srv As SPIServerItem
         Dim row As DataRow
 
         Try
-            iReturn = cMELRADEX.MELRADEX_RoutinePush("MELRADEXServerSet.Initialize")
+            iReturn = cSPI.SPI_RoutinePush("SPIServerSet.Initialize")
             ' With neither an XML dataset nor a database connection, nothing is loaded and no
             ' local server is created.
             If XMLData Is Nothing AndAlso cAdoNet Is Nothing Then Exit Sub
@@ -76,7 +76,7 @@ Public Class MELRADEXServerSet
                 For x = 0 To XMLData.Tables("Servers").Rows.Count - 1
                     row = XMLData.Tables("Servers").Rows(x)
                     srv = AddServer(CType(row("ServerName"), String), _
-                                    cMELRADEX.MELRADEX_StringFromObj(row("AgentAccessName")), _
+                                    cSPI.SPI_StringFromObj(row("AgentAccessName")), _
                                     "", _
                                     Nothing, _
                                     Nothing, _
@@ -86,8 +86,8 @@ Public Class MELRADEXServerSet
                     With srv
                         .AgentReg1 = ""
                         .AgentReg2 = ""
-                        .Flags = CType(row("Flags"), MELRADEXServerItem.ServersFlags)
-                        .Flags = .Flags Or MELRADEXServerItem.ServersFlags.AgentRunning
+                        .Flags = CType(row("Flags"), SPIServerItem.ServersFlags)
+                        .Flags = .Flags Or SPIServerItem.ServersFlags.AgentRunning
                         .PortNumber = CInt(row("PortNumber"))
                     End With
                 Next
@@ -160,7 +160,7 @@ Public Class MELRADEXServerSet
                 End If
             Next
             If m_LocalServer Is Nothing Then
-                m_LocalServer = AddServer(cMELRADEX.MELRADEX_GetComputerName(), "", "", Nothing, Nothing, False, 0, False)
+                m_LocalServer = AddServer(cSPI.SPI_GetComputerName(), "", "", Nothing, Nothing, False, 0, False)
             End If
             If XMLData Is Nothing Then
                 UpdateDatabase()
@@ -169,10 +169,10 @@ Public Class MELRADEXServerSet
             ' Agents still at ServerId 0 are then linked by name to a server found here.
             AgentSet.LocalAgent.ServerId = LocalServer.ServerId
             For x = 0 To AgentSet.Count() - 1
-                Dim ai As MELRADEXAgentItem = AgentSet.Item(x)
+                Dim ai As SPIAgentItem = AgentSet.Item(x)
                 If ai IsNot Nothing Then
                     If ai.ServerId = 0 Then
-                        Dim si As MELRADEXServerItem = FindServer(ai.AgentName, ai.AgentAccessName, "")
+                        Dim si As SPIServerItem = FindServer(ai.AgentName, ai.AgentAccessName, "")
                         If si IsNot Nothing Then
                             ai.ServerId = si.ServerId
                         End If
@@ -181,16 +181,16 @@ Public Class MELRADEXServerSet
             Next
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex)
+            SPI_AssertErrAttach(ex)
             Throw
         Finally
             ' Set in Finally, so even a failed load postpones the next automatic reload.
             m_NextTableReload = Date.UtcNow.AddSeconds(10)
-            cMELRADEX.MELRADEX_RoutinePop(iReturn)
+            cSPI.SPI_RoutinePop(iReturn)
         End Try
     End Sub
 
-    Default Public ReadOnly Property Item(ByVal ServerId As Integer) As MELRADEXServerItem
+    Default Public ReadOnly Property Item(ByVal ServerId As Integer) As SPIServerItem
         Get
             ' Id 0 is an alias for the local server, whichever slot it actually occupies.
             If ServerId = 0 Then
@@ -217,10 +217,10 @@ Public Class MELRADEXServerSet
         Try
             ' On the finalizer path this only logs the call stack and touches no fields.
             If FromFinalize Then
-                cMELRADEX.cMELRADEXLog.InsertMsg("MELRADEXServerSet.Finalize called", True, True) 'only get us the call stack
+                cSPI.cSPILog.InsertMsg("SPIServerSet.Finalize called", True, True) 'only get us the call stack
                 Exit Sub
             End If
-            Dim iReturn As Integer = cMELRADEX.MELRADEX_RoutinePush("MELRADEXServerSet.Dispose")
+            Dim iReturn As Integer = cSPI.SPI_RoutinePush("SPIServerSet.Dispose")
 
             If m_Servers IsNot Nothing Then
                 Dim x As Integer
@@ -241,24 +241,24 @@ Public Class MELRADEXServerSet
             m_LocalServer = Nothing
 
             GC.SuppressFinalize(Me)
-            cMELRADEX.MELRADEX_RoutinePop(iReturn)
+            cSPI.SPI_RoutinePop(iReturn)
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex)
+            SPI_AssertErrAttach(ex)
             '--- DO NOT SHOW ERROR --- notification -------------------------------------------
         End Try
     End Sub
 
     Public Function FindServer(ByVal ServerName As String, _
-                           ByVal AgentAccessName As String, ByVal SID As String) As MELRADEXServerItem
+                           ByVal AgentAccessName As String, ByVal SID As String) As SPIServerItem
         Dim x As Integer
-        Dim z As MELRADEXServerItem
-        Dim FirstMatchAAn, FirstMatchName As MELRADEXServerItem
+        Dim z As SPIServerItem
+        Dim FirstMatchAAn, FirstMatchName As SPIServerItem
 
         Dim iReturn As Integer
         Try
-            iReturn = cMELRADEX.MELRADEX_RoutinePush("MELRADEXServerSet.FindServer")
-            cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Requesting ServerName={0}, AgentAccessName={1}, SID={2}", _
+            iReturn = cSPI.SPI_RoutinePush("SPIServerSet.FindServer")
+            cSPI.cSPILog.InsertMsg(String.Format("Requesting ServerName={0}, AgentAccessName={1}, SID={2}", _
                                                  ServerName, AgentAccessName, SID), True, True)
 
             ' An empty AgentAccessName falls back to ServerName, so the empty check at the SID
@@ -278,7 +278,7 @@ Public Class MELRADEXServerSet
                     If Len(SID) <> 0 AndAlso z.SID.Equals(SID, StringComparison.InvariantCultureIgnoreCase) Then
                         If Len(ServerName) > 0 _
                                 AndAlso Not ServerName.ToUpper() = z.ServerName.ToUpper() Then
-                            cMELRADEX.cMELRADEXLog.InsertMsg( _
+                            cSPI.cSPILog.InsertMsg( _
                                       String.Format("SID={0} is for AgentAccessName={1}, ServerName={2}. " & _
                                                     "It does not match the target AgentAccessName={3}, ServerName={4}.", _
                                                     z.SID, z.AgentAccessName, z.ServerName, _
@@ -287,11 +287,11 @@ Public Class MELRADEXServerSet
                         End If
                         If z.AgentAccessName.Equals(AgentAccessName, StringComparison.InvariantCultureIgnoreCase) OrElse _
                             Len(AgentAccessName) = 0 Then
-                            cMELRADEX.cMELRADEXLog.InsertMsg("Matched on SID and maybe AgentAccesName", True, True)
+                            cSPI.cSPILog.InsertMsg("Matched on SID and maybe AgentAccesName", True, True)
                             FindServer = z
                             Exit Function
                         End If
-                        cMELRADEX.cMELRADEXLog.InsertMsg( _
+                        cSPI.cSPILog.InsertMsg( _
                                   String.Format("SID={0} is for AgentAccessName={1}, ServerName={2}. " & _
                                                 "It does not match the target AgentAccessName={3}, ServerName={4}.", _
                                                 z.SID, z.AgentAccessName, z.ServerName, _
@@ -299,11 +299,11 @@ Public Class MELRADEXServerSet
                     End If
                     If Len(AgentAccessName) > 0 AndAlso z.AgentAccessName.Equals(AgentAccessName, StringComparison.InvariantCultureIgnoreCase) Then
                         FirstMatchAAn = z
-                        cMELRADEX.cMELRADEXLog.InsertMsg("Matched on AgentAccesName", True, True)
+                        cSPI.cSPILog.InsertMsg("Matched on AgentAccesName", True, True)
                     End If
                     If Len(ServerName) > 0 AndAlso z.ServerName.Equals(ServerName, StringComparison.InvariantCultureIgnoreCase) Then
                         FirstMatchName = z
-                        cMELRADEX.cMELRADEXLog.InsertMsg("Matched on ServerName", True, True)
+                        cSPI.cSPILog.InsertMsg("Matched on ServerName", True, True)
                     End If
                 End If
             Next
@@ -314,26 +314,26 @@ Public Class MELRADEXServerSet
             End If
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex)
+            SPI_AssertErrAttach(ex)
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(iReturn)
+            cSPI.SPI_RoutinePop(iReturn)
         End Try
 
     End Function
 
     Public Function AddServer(ByVal ServerName As String, ByVal AgentAccessName As String, _
            ByVal SID As String, Optional ByVal ServersRow As DataRow = Nothing, _
-           Optional ByVal Agent As MELRADEXAgentItem = Nothing, _
+           Optional ByVal Agent As SPIAgentItem = Nothing, _
            Optional ByVal IsFTP As Boolean = False, _
            Optional ByVal ServerId As Integer = Nothing, _
-           Optional ByVal AllowReload As Boolean = True) As MELRADEXServerItem
+           Optional ByVal AllowReload As Boolean = True) As SPIServerItem
         Dim i As Integer
-        Dim xSI As MELRADEXServerItem = Nothing
+        Dim xSI As SPIServerItem = Nothing
 
         Dim iReturn As Integer
         Try
-            iReturn = cMELRADEX.MELRADEX_RoutinePush("MELRADEXServerSet.AddServer " & ServerName)
+            iReturn = cSPI.SPI_RoutinePush("SPIServerSet.AddServer " & ServerName)
             ServerName = AgentSet.MapToLocalMachine(ServerName)
             ' This branch casts ServersRow and writes to it, so a row must be supplied whenever it
             ' applies.
@@ -342,7 +342,7 @@ Public Class MELRADEXServerSet
                 ServerName = AgentAccessName
                 CType(ServersRow, DBServers.ServersRow).ServerName = ServerName
                 CType(ServersRow, DBServers.ServersRow).Security = _
-                    MELRADEXLicenseLib.MELRADEXCrypto.Symmetric.TranslateTo(ServerName, 3)
+                    SPILicenseLib.SPICrypto.Symmetric.TranslateTo(ServerName, 3)
             End If
 
             Dim FirstPass As Boolean = True
@@ -394,16 +394,16 @@ Public Class MELRADEXServerSet
                 AgentAccessName = ServerName
             End If
 
-            xSI = New MELRADEXServerItem(Me, ServerName, AgentAccessName, i, CType(ServersRow, DBServers.ServersRow), Agent, IsFTP)
+            xSI = New SPIServerItem(Me, ServerName, AgentAccessName, i, CType(ServersRow, DBServers.ServersRow), Agent, IsFTP)
             AddHandler xSI.GettingServerInfo, AddressOf m_Server_GettingServerInfo
             m_Servers(i) = xSI
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex)
+            SPI_AssertErrAttach(ex)
             Throw
         Finally
             AddServer = xSI
-            cMELRADEX.MELRADEX_RoutinePop(iReturn)
+            cSPI.SPI_RoutinePop(iReturn)
         End Try
     End Function
 
@@ -430,7 +430,7 @@ Public Class MELRADEXServerSet
         Dim bWritten As Boolean
         Dim iReturn As Integer
         Try
-            iReturn = cMELRADEX.MELRADEX_RoutinePush("MELRADEXServerSet.UpdateDatabase")
+            iReturn = cSPI.SPI_RoutinePush("SPIServerSet.UpdateDatabase")
             Dim x As Integer
             ' Each item first writes its state into its row. Only the resulting table changes
             ' decide whether anything is saved.
@@ -457,20 +457,20 @@ Public Class MELRADEXServerSet
             End If
 
         Catch ex As DBConcurrencyException
-            cMELRADEX.cMELRADEXLog.InsertMsg(ex.ToString(), True, True)
+            cSPI.cSPILog.InsertMsg(ex.ToString(), True, True)
             ex.Row.RejectChanges()
-            LogEvent(MELRADEXCommon.EventSeverity.Fatal, MELRADEXCommon.EventCategory.Database, _
-                     MELRADEX_Msg(2924) & vbNewLine & _
-                     MELRADEXException.MELRADEX_ExceptionMessage(ex), "", False)
-            If Not cMELRADEX.NoUserInterface Then
-                cMELRADEX.MELRADEXMsgBox(MELRADEX_Msg(2925) & _
-                               MELRADEX_Msg(2846))
+            LogEvent(SPICommon.EventSeverity.Fatal, SPICommon.EventCategory.Database, _
+                     SPI_Msg(2924) & vbNewLine & _
+                     SPIException.SPI_ExceptionMessage(ex), "", False)
+            If Not cSPI.NoUserInterface Then
+                cSPI.SPIMsgBox(SPI_Msg(2925) & _
+                               SPI_Msg(2846))
             End If
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex)
+            SPI_AssertErrAttach(ex)
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(iReturn)
+            cSPI.SPI_RoutinePop(iReturn)
         End Try
     End Function
 
@@ -480,7 +480,7 @@ Public Class MELRADEXServerSet
         Dim vCount As Object
         Dim iReturn As Integer
         Try
-            iReturn = cMELRADEX.MELRADEX_RoutinePush("MELRADEXServerSet.IsAgent")
+            iReturn = cSPI.SPI_RoutinePush("SPIServerSet.IsAgent")
             ' Always returns False for an XML dataset or when there is no database connection.
             If cAdoNet IsNot Nothing AndAlso Not XMLDataset Then
                 vCount = Nothing
@@ -502,14 +502,14 @@ Public Class MELRADEXServerSet
             End If
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex)
+            SPI_AssertErrAttach(ex)
             Throw
         End Try
-        cMELRADEX.MELRADEX_RoutinePop(iReturn)
+        cSPI.SPI_RoutinePop(iReturn)
     End Function
 
-    Public Sub ParsePath(ByVal Path As String, ByRef PathParts As MELRADEXCommon.MELRADEXPathParts, _
-                         ByVal AgentItem As MELRADEXAgentItem, Optional ByVal GetServerName As Boolean = False, _
+    Public Sub ParsePath(ByVal Path As String, ByRef PathParts As SPICommon.SPIPathParts, _
+                         ByVal AgentItem As SPIAgentItem, Optional ByVal GetServerName As Boolean = False, _
                          Optional ByVal SubVariables As Boolean = True, Optional ByVal ConvertToUNC As Boolean = False, _
                          Optional ByVal RequireAgent As Boolean = True)
         Dim p As Integer
@@ -517,7 +517,7 @@ Public Class MELRADEXServerSet
         Dim xGetSrvName As Boolean
         Dim iReturn As Integer
         Try
-            iReturn = cMELRADEX.MELRADEX_RoutinePush("MELRADEXServerSet.ParsePath")
+            iReturn = cSPI.SPI_RoutinePush("SPIServerSet.ParsePath")
             If AgentItem Is Nothing Then AgentItem = AgentSet.LocalAgent
             xGetSrvName = GetServerName
             ' For "\\srv\share\x", the backslash search from position 3 finds position 6, so
@@ -531,7 +531,7 @@ Public Class MELRADEXServerSet
                 server = Mid(Path, 3, p - 3)
             End If
             If Len(server) > 0 Then
-                Dim si As MELRADEXServerItem = FindServer(server, "", "")
+                Dim si As SPIServerItem = FindServer(server, "", "")
                 ' A known server makes the server-name lookup unnecessary. A non-zero SV_Type on a
                 ' server that is not Netware also means no agent is needed.
                 If si IsNot Nothing Then
@@ -556,9 +556,9 @@ Public Class MELRADEXServerSet
                 Next
             End If
             If RequireAgent Then
-                AgentItem.MELRADEXAgent_ParsePath(Path, PathParts, xGetSrvName)
+                AgentItem.SPIAgent_ParsePath(Path, PathParts, xGetSrvName)
             Else
-                cMELRADEX.MELRADEX_SplitPath(Path, PathParts)
+                cSPI.SPI_SplitPath(Path, PathParts)
             End If
             ' When the name was taken from the UNC path instead of being looked up, the caller
             ' still gets it.
@@ -567,10 +567,10 @@ Public Class MELRADEXServerSet
             End If
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex)
+            SPI_AssertErrAttach(ex)
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(iReturn)
+            cSPI.SPI_RoutinePop(iReturn)
         End Try
 
     End Sub
@@ -613,74 +613,74 @@ Public Class MELRADEXServerSet
             Servers_Security2_Calc = CInt(tNumber1 + 13 + (tNumber1 Mod 17))
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex)
+            SPI_AssertErrAttach(ex)
             Throw
         End Try
     End Function
 
     '--- Friends -------------------------------------------------------------------------
-    Friend Sub LogEvent(Optional ByVal EventSeverity As MELRADEXCommon.EventSeverity = 0, _
-                        Optional ByVal EventCategory As MELRADEXCommon.EventCategory = 0, _
+    Friend Sub LogEvent(Optional ByVal EventSeverity As SPICommon.EventSeverity = 0, _
+                        Optional ByVal EventCategory As SPICommon.EventCategory = 0, _
              Optional ByVal EventDesc As String = "", Optional ByVal FileName As String = "", _
              Optional ByVal ForceEntry As Boolean = False, _
              Optional ByVal AgentName As String = "", _
              Optional ByVal ForceErrUse As Boolean = False, _
-             Optional ByVal MELRADEXException As MELRADEXException = Nothing)
+             Optional ByVal SPIException As SPIException = Nothing)
         ' An error-level event with no exception picks up the last recorded one. The exception
         ' then fills in any severity or category left at 0.
-        If MELRADEXException Is Nothing Then
-            If EventSeverity >= MELRADEXCommon.EventSeverity.Error _
+        If SPIException Is Nothing Then
+            If EventSeverity >= SPICommon.EventSeverity.Error _
                     OrElse ForceErrUse Then
-                MELRADEXException = cMELRADEX.MELRADEXErr_LastException
+                SPIException = cSPI.SPIErr_LastException
             End If
         End If
-        If MELRADEXException IsNot Nothing Then
-            If EventSeverity = 0 Then EventSeverity = MELRADEXException.EventSeverity
-            If EventCategory = 0 Then EventCategory = MELRADEXException.EventCategory
+        If SPIException IsNot Nothing Then
+            If EventSeverity = 0 Then EventSeverity = SPIException.EventSeverity
+            If EventCategory = 0 Then EventCategory = SPIException.EventCategory
         End If
-        RaiseEvent ServerSet_LogEvent(EventSeverity, EventCategory, EventDesc, FileName, ForceEntry, AgentName, MELRADEXException)
+        RaiseEvent ServerSet_LogEvent(EventSeverity, EventCategory, EventDesc, FileName, ForceEntry, AgentName, SPIException)
     End Sub
 
     '--- Friends -------------------------------------------------------------------------
-    Friend ReadOnly Property AgentSet() As MELRADEXAgentSet
+    Friend ReadOnly Property AgentSet() As SPIAgentSet
         Get
             AgentSet = m_AgentSet
         End Get
     End Property
 
-    Friend ReadOnly Property cAdoNet() As MELRADEXAdoNet
+    Friend ReadOnly Property cAdoNet() As SPIAdoNet
         Get
             cAdoNet = m_cAdoNet
         End Get
     End Property
     '--- Private Sub new or re-assigned private module variables -------------------------
 
-    Public Sub New(ByVal clsMELRADEX As MELRADEXCommon, ByVal AgentSet As MELRADEXAgentSet, ByVal clsAdo As MELRADEXAdoNet)
+    Public Sub New(ByVal clsSPI As SPICommon, ByVal AgentSet As SPIAgentSet, ByVal clsAdo As SPIAdoNet)
         Dim iReturn As Integer
         ' Assigned before Try, because the routine stack push and the error handling both use
-        ' cMELRADEX.
-        cMELRADEX = clsMELRADEX
+        ' cSPI.
+        cSPI = clsSPI
         Try
-            iReturn = cMELRADEX.MELRADEX_RoutinePush("MELRADEXServerSet.New")
+            iReturn = cSPI.SPI_RoutinePush("SPIServerSet.New")
             m_cAdoNet = clsAdo
             m_AgentSet = AgentSet
             ' Without an agent set from the caller, this instance creates its own and owns it.
             If m_AgentSet Is Nothing Then
                 m_LocalAgentSet = True
-                m_AgentSet = New MELRADEXAgentSet(cMELRADEX, False, Nothing, , , , , , , , , False)
+                m_AgentSet = New SPIAgentSet(cSPI, False, Nothing, , , , , , , , , False)
             End If
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex)
+            SPI_AssertErrAttach(ex)
             Throw
         Finally
-            cMELRADEX.MELRADEX_RoutinePop(iReturn)
+            cSPI.SPI_RoutinePop(iReturn)
         End Try
     End Sub
 
     ''' <summary>
     ''' Forwards the display name rather than the item itself.
     ''' </summary>
-    Private Sub m_Server_GettingServerInfo(ByVal ServerItem As MELRADEXServerItem)
+    Private Sub m_Server_GettingServerInfo(ByVal ServerItem As SPIServerItem)
         RaiseEvent GettingServerInfo(ServerItem.DisplayName)
     End Sub
 
