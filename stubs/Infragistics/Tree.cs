@@ -1,0 +1,274 @@
+// Stand-in for the Infragistics UltraWin* control suite (Infragistics.Win.UltraWinTree): UltraTree on
+// the standard WinForms TreeView; each UltraTreeNode wraps one TreeNode.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Drawing;
+using System.Windows.Forms;
+
+namespace Infragistics.Win.UltraWinTree
+{
+    public enum NodePosition { First, Last, Next, Previous }
+    public enum NodeStyle { Default, Standard, CheckBox, CheckBoxTriState, OptionButton }
+    public enum SortType { Default, None, Ascending, Descending }
+    public enum SelectType { Default, None, Single, Extended }
+    public enum ViewStyle { Default, Standard, Grid, OutlookExpress }
+
+    public class Override
+    {
+        internal UltraTree Tree;
+        private NodeStyle nodeStyle;
+        private SortType sort;
+        public NodeStyle NodeStyle
+        {
+            get { return nodeStyle; }
+            set { nodeStyle = value; if (Tree != null && value == NodeStyle.CheckBox) Tree.CheckBoxes = true; }
+        }
+        public SortType Sort
+        {
+            get { return sort; }
+            set { sort = value; if (Tree != null && value == SortType.Ascending) Tree.Sorted = true; }
+        }
+        public SelectType SelectionType { get; set; }
+    }
+
+    public class UltraTreeNode : Infragistics.Shared.SubObjectBase
+    {
+        internal readonly TreeNode Node;
+        private TreeNodesCollection nodes;
+        private readonly Override nodeOverride = new Override();
+
+        public UltraTreeNode() : this(null, "") { }
+        public UltraTreeNode(string key, string text) { Node = new TreeNode(text); Node.Name = key ?? ""; Node.Tag = this; }
+
+        internal static UltraTreeNode From(TreeNode n) { return n == null ? null : (UltraTreeNode)n.Tag; }
+
+        public string Key { get { return Node.Name; } set { Node.Name = value; } }
+        public string Text { get { return Node.Text; } set { Node.Text = value; } }
+        public TreeNodesCollection Nodes { get { return nodes ?? (nodes = new TreeNodesCollection(Node.Nodes, this)); } }
+        public bool HasNodes { get { return Node.Nodes.Count > 0; } }
+        public UltraTreeNode Parent { get { return From(Node.Parent); } }
+        public UltraTree Control { get { return Node.TreeView as UltraTree; } }
+        public int Index { get { return Node.Index; } }
+        public int Level { get { return Node.Level; } }
+        public string FullPath { get { return Node.FullPath; } }
+        public Override Override { get { return nodeOverride; } }
+        public Rectangle Bounds { get { return Node.Bounds; } }
+        public bool IsInView { get { return Node.IsVisible; } }
+        public UltraTreeNode NextVisibleNode { get { return From(Node.NextVisibleNode); } }
+        public Infragistics.Win.Appearance Appearance { get; set; }
+
+        public bool Expanded
+        {
+            get { return Node.IsExpanded; }
+            set { if (value) Node.Expand(); else Node.Collapse(); }
+        }
+
+        public bool Selected
+        {
+            get { return Node.TreeView != null && Node.TreeView.SelectedNode == Node; }
+            set { if (Node.TreeView != null) { if (value) Node.TreeView.SelectedNode = Node; else if (Selected) Node.TreeView.SelectedNode = null; } }
+        }
+
+        public CheckState CheckedState
+        {
+            get { return Node.Checked ? CheckState.Checked : CheckState.Unchecked; }
+            set { Node.Checked = value == CheckState.Checked; }
+        }
+
+        public bool Visible
+        {
+            get { return Node.TreeView != null; }
+            set { }
+        }
+
+        public void BringIntoView() { Node.EnsureVisible(); }
+        public void Remove() { Node.Remove(); }
+        public void ExpandAll() { Node.ExpandAll(); }
+        public void CollapseAll() { Node.Collapse(false); }
+
+        public UltraTreeNode GetSibling(NodePosition position)
+        {
+            switch (position)
+            {
+                case NodePosition.Next: return From(Node.NextNode);
+                case NodePosition.Previous: return From(Node.PrevNode);
+                case NodePosition.First: return Node.Parent == null ? (Node.TreeView == null ? null : From(Node.TreeView.Nodes[0])) : From(Node.Parent.FirstNode);
+                default: return Node.Parent == null ? (Node.TreeView == null ? null : From(Node.TreeView.Nodes[Node.TreeView.Nodes.Count - 1])) : From(Node.Parent.LastNode);
+            }
+        }
+
+        internal void ApplyImage(ImageList list)
+        {
+            if (Appearance == null || Appearance.Image == null) return;
+            if (Appearance.Image is int) { Node.ImageIndex = Node.SelectedImageIndex = (int)Appearance.Image; }
+            else if (Appearance.Image is string) { Node.ImageKey = Node.SelectedImageKey = (string)Appearance.Image; }
+        }
+    }
+
+    /// <summary>The child nodes of a node or the root nodes of a tree.</summary>
+    public class TreeNodesCollection : IEnumerable
+    {
+        private readonly TreeNodeCollection inner;
+        internal TreeNodesCollection(TreeNodeCollection inner, UltraTreeNode parent) { this.inner = inner; ParentNode = parent; }
+
+        public UltraTreeNode ParentNode { get; private set; }
+        public int Count { get { return inner.Count; } }
+        public UltraTreeNode this[int index] { get { return UltraTreeNode.From(inner[index]); } }
+        public UltraTreeNode this[string key] { get { int i = inner.IndexOfKey(key); return i < 0 ? null : UltraTreeNode.From(inner[i]); } }
+
+        public UltraTreeNode Add(string key, string text) { return Add(new UltraTreeNode(key, text)); }
+        public UltraTreeNode Add(string key) { return Add(new UltraTreeNode(key, key)); }
+        public UltraTreeNode Add(UltraTreeNode node) { inner.Add(node.Node); Touch(node); return node; }
+        public void Insert(int index, UltraTreeNode node) { inner.Insert(index, node.Node); Touch(node); }
+        public void RemoveAt(int index) { inner.RemoveAt(index); }
+        public void Remove(UltraTreeNode node) { inner.Remove(node.Node); }
+        public void Clear() { inner.Clear(); }
+        public bool Exists(string key) { return inner.ContainsKey(key); }
+        public IEnumerator GetEnumerator() { foreach (TreeNode n in inner) yield return UltraTreeNode.From(n); }
+
+        private static void Touch(UltraTreeNode node)
+        {
+            UltraTree tree = node.Control;
+            if (tree != null) tree.Prepare(node);
+        }
+    }
+
+    public class SelectedNodesCollection : IEnumerable
+    {
+        private readonly List<UltraTreeNode> list = new List<UltraTreeNode>();
+        internal SelectedNodesCollection(UltraTreeNode node) { if (node != null) list.Add(node); }
+        public int Count { get { return list.Count; } }
+        public UltraTreeNode this[int index] { get { return list[index]; } }
+        public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
+    }
+
+    public class NodeEventArgs : EventArgs
+    {
+        public NodeEventArgs(UltraTreeNode node) { TreeNode = node; }
+        public UltraTreeNode TreeNode { get; private set; }
+    }
+
+    public class CancelableNodeEventArgs : CancelEventArgs
+    {
+        public CancelableNodeEventArgs(UltraTreeNode node) { TreeNode = node; }
+        public UltraTreeNode TreeNode { get; private set; }
+    }
+
+    public class SelectEventArgs : EventArgs
+    {
+        public SelectEventArgs(SelectedNodesCollection nodes) { NewSelections = nodes; }
+        public SelectedNodesCollection NewSelections { get; private set; }
+    }
+
+    public class BeforeSelectEventArgs : CancelEventArgs
+    {
+        public BeforeSelectEventArgs(SelectedNodesCollection nodes) { NewSelections = nodes; }
+        public SelectedNodesCollection NewSelections { get; private set; }
+    }
+
+    public delegate void BeforeNodeChangedEventHandler(object sender, CancelableNodeEventArgs e);
+    public delegate void AfterNodeChangedEventHandler(object sender, NodeEventArgs e);
+    public delegate void BeforeNodeSelectEventHandler(object sender, BeforeSelectEventArgs e);
+    public delegate void AfterNodeSelectEventHandler(object sender, SelectEventArgs e);
+
+    /// <summary>The tree: a TreeView whose nodes are UltraTreeNodes and whose events carry them.</summary>
+    public class UltraTree : TreeView, ISupportInitialize
+    {
+        private TreeNodesCollection nodes;
+        private readonly Override treeOverride = new Override();
+        private int updating;
+
+        public UltraTree() { treeOverride.Tree = this; HideSelection = false; }
+
+        public new event BeforeNodeChangedEventHandler BeforeExpand;
+        public new event AfterNodeChangedEventHandler AfterExpand;
+        public new event BeforeNodeSelectEventHandler BeforeSelect;
+        public new event AfterNodeSelectEventHandler AfterSelect;
+        public new event AfterNodeChangedEventHandler AfterCheck;
+
+        public new TreeNodesCollection Nodes { get { return nodes ?? (nodes = new TreeNodesCollection(base.Nodes, null)); } }
+        public Override Override { get { return treeOverride; } }
+        public ViewStyle ViewStyle { get; set; }
+        public string SettingsKey { get; set; }
+        public bool IsUpdating { get { return updating > 0; } }
+        public Infragistics.Win.Appearance Appearance { get; set; }
+
+        public UltraTreeNode ActiveNode
+        {
+            get { return UltraTreeNode.From(SelectedNode); }
+            set { SelectedNode = value == null ? null : value.Node; }
+        }
+
+        public SelectedNodesCollection SelectedNodes { get { return new SelectedNodesCollection(ActiveNode); } }
+
+        public new UltraTreeNode TopNode
+        {
+            get { return UltraTreeNode.From(base.TopNode); }
+            set { base.TopNode = value == null ? null : value.Node; }
+        }
+
+        public new void BeginUpdate() { updating++; base.BeginUpdate(); }
+        public new void EndUpdate() { if (updating > 0) updating--; base.EndUpdate(); }
+
+        public UltraTreeNode GetNodeFromPoint(Point p) { return UltraTreeNode.From(GetNodeAt(p)); }
+        public UltraTreeNode GetNodeFromPoint(int x, int y) { return UltraTreeNode.From(GetNodeAt(x, y)); }
+
+        public UltraTreeNode GetNodeByKey(string key)
+        {
+            TreeNode[] found = base.Nodes.Find(key, true);
+            return found.Length == 0 ? null : UltraTreeNode.From(found[0]);
+        }
+
+        internal void Prepare(UltraTreeNode node)
+        {
+            node.ApplyImage(ImageList);
+            foreach (TreeNode child in node.Node.Nodes) Prepare(UltraTreeNode.From(child));
+        }
+
+        protected override void OnBeforeExpand(TreeViewCancelEventArgs e)
+        {
+            base.OnBeforeExpand(e);
+            CancelableNodeEventArgs a = new CancelableNodeEventArgs(UltraTreeNode.From(e.Node));
+            if (BeforeExpand != null) BeforeExpand(this, a);
+            e.Cancel = a.Cancel;
+            foreach (TreeNode child in e.Node.Nodes) Prepare(UltraTreeNode.From(child));
+        }
+
+        protected override void OnAfterExpand(TreeViewEventArgs e)
+        {
+            base.OnAfterExpand(e);
+            if (AfterExpand != null) AfterExpand(this, new NodeEventArgs(UltraTreeNode.From(e.Node)));
+        }
+
+        protected override void OnBeforeSelect(TreeViewCancelEventArgs e)
+        {
+            base.OnBeforeSelect(e);
+            BeforeSelectEventArgs a = new BeforeSelectEventArgs(new SelectedNodesCollection(UltraTreeNode.From(e.Node)));
+            if (BeforeSelect != null) BeforeSelect(this, a);
+            e.Cancel = a.Cancel;
+        }
+
+        protected override void OnAfterSelect(TreeViewEventArgs e)
+        {
+            base.OnAfterSelect(e);
+            if (AfterSelect != null) AfterSelect(this, new SelectEventArgs(new SelectedNodesCollection(UltraTreeNode.From(e.Node))));
+        }
+
+        protected override void OnAfterCheck(TreeViewEventArgs e)
+        {
+            base.OnAfterCheck(e);
+            if (AfterCheck != null) AfterCheck(this, new NodeEventArgs(UltraTreeNode.From(e.Node)));
+        }
+
+        protected override void OnCreateControl()
+        {
+            base.OnCreateControl();
+            foreach (TreeNode n in base.Nodes) Prepare(UltraTreeNode.From(n));
+        }
+
+        public void BeginInit() { }
+        public void EndInit() { if (Appearance != null) Appearance.ApplyTo(this); }
+    }
+}
