@@ -19,7 +19,7 @@ Public Class LicenseSecurityTests
 
 	<Fact>
 	Public Sub EffectiveRights_GrantedAndDeniedBySecurityRows()
-		Dim Security As DataTable = New DBTables().Security
+		Dim Security As DataTable = CType(New DBTables(), DataSet).Tables("Security")
 		Dim ObjSecurity As New SyncObjSecurity(Nothing, Nothing)
 		AddRow(ObjSecurity, Security, "HOST/editors", SecurityPermissionBits.SecurityGranted_ReadData Or SecurityPermissionBits.SecurityGranted_Modify)
 		AddRow(ObjSecurity, Security, "HOST/guests", SecurityPermissionBits.SecurityDenied_Modify)

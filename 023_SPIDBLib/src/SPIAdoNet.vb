@@ -180,11 +180,13 @@ Public Class SPIAdoNet
         End Get
     End Property
 
-    ''' <summary>The longest text a column takes: SQL Server nvarchar (450 in an index), Jet Text.</summary>
+    ''' <summary>
+    ''' The longest text a column of the schema takes (its text columns are nvarchar(255) / Jet
+    ''' Text(255), indexed or not).
+    ''' </summary>
     Public ReadOnly Property MaxTextLengthNum(Optional ByVal AsIndex As Boolean = False) As Integer
         Get
-            If Not IsSqlServer Then Return 255
-            Return If(AsIndex, 450, 4000)
+            Return 255
         End Get
     End Property
 

@@ -81,6 +81,44 @@ Public Class DBTables
                                        New DataColumn() {FileHistory.Columns("RelationId"), FileHistory.Columns("FileId")}, False))
     End Sub
 
+    ''' <summary>
+    ''' CREATE TABLE for one of these tables (InitializeNewDB), in SQL Server or Jet types: the
+    ''' type of each column follows its data type, text its length (ntext / Memo beyond 4000).
+    ''' </summary>
+    Public Shared Function CreateTableDDL(ByVal Table As DataTable, ByVal Jet As Boolean) As String
+        Dim Lines As New List(Of String)
+        For Each Col As DataColumn In Table.Columns
+            Dim ColType As String
+            Select Case Type.GetTypeCode(Col.DataType)
+                Case TypeCode.Int32 : ColType = If(Jet, "LONG", "int")
+                Case TypeCode.Int16 : ColType = If(Jet, "SHORT", "smallint")
+                Case TypeCode.Byte : ColType = If(Jet, "BYTE", "tinyint")
+                Case TypeCode.Boolean : ColType = "bit"
+                Case TypeCode.Double : ColType = If(Jet, "DOUBLE", "float")
+                Case TypeCode.Single : ColType = "real"
+                Case TypeCode.Decimal : ColType = If(Jet, "CURRENCY", "money")
+                Case TypeCode.DateTime : ColType = "datetime"
+                Case Else
+                    If Col.MaxLength > 4000 Then
+                        ColType = If(Jet, "MEMO", "ntext")
+                    Else
+                        ColType = If(Jet, "TEXT(", "nvarchar(") & Col.MaxLength & ")"
+                    End If
+            End Select
+            If Array.IndexOf(Table.PrimaryKey, Col) >= 0 Then
+                ColType &= " NOT NULL"
+            ElseIf Not IsDBNull(Col.DefaultValue) Then
+                ColType &= " NOT NULL DEFAULT 0"
+            End If
+            Lines.Add("[" & Col.ColumnName & "] " & ColType)
+        Next
+        If Table.PrimaryKey.Length > 0 Then
+            Lines.Add("CONSTRAINT [PK_" & Table.TableName & "] PRIMARY KEY (" & _
+                      String.Join(", ", Table.PrimaryKey.Select(Function(c) "[" & c.ColumnName & "]")) & ")")
+        End If
+        Return "CREATE TABLE [" & Table.TableName & "] (" & String.Join(", ", Lines) & ")"
+    End Function
+
     Private Function AddTable(Of T As DataTable)(ByVal Table As T) As T
         Tables.Add(Table)
         Return Table

@@ -8,7 +8,7 @@ Imports SPICommonLib
 ''' through agents are kept by the set under (FileSetIdx, slot); CopyFile moves the data of a source slot to
 ''' every destination slot of the same file set.
 ''' </summary>
-Public Class SPIAgentItem
+Partial Public Class SPIAgentItem
 
 #Region "Types"
     <StructLayout(LayoutKind.Sequential)>
@@ -99,7 +99,7 @@ Public Class SPIAgentItem
     End Enum
 
     <Flags()> Public Enum AccessFlags As Integer
-        WriteOnly = &H40000000
+        [WriteOnly] = &H40000000
         genericwrite = &H40000000
         genericread = &H80000000
     End Enum
@@ -319,7 +319,7 @@ Public Class SPIAgentItem
             Return Invoke(Op, Args)
         Catch ex As Exception
             ErrCode = AgentFileOps.ErrorNumber(ex)
-            m_Set.cSPI.SPI_ErrAttach(ex)
+            m_Set.AttachError(ex)
             Return Nothing
         End Try
     End Function
@@ -504,7 +504,7 @@ Public Class SPIAgentItem
             Return Data.Length > 0
         Catch ex As Exception
             ErrCode = AgentFileOps.ErrorNumber(ex)
-            m_Set.cSPI.SPI_ErrAttach(ex)
+            m_Set.AttachError(ex)
             Return False
         End Try
     End Function
@@ -517,7 +517,7 @@ Public Class SPIAgentItem
             Return True
         Catch ex As Exception
             ErrCode = AgentFileOps.ErrorNumber(ex)
-            m_Set.cSPI.SPI_ErrAttach(ex)
+            m_Set.AttachError(ex)
             Return False
         End Try
     End Function
@@ -605,7 +605,7 @@ Public Class SPIAgentItem
             CloseSuccess = True
             Return True
         Catch ex As Exception
-            m_Set.cSPI.SPI_ErrAttach(ex)
+            m_Set.AttachError(ex)
             Return False
         End Try
     End Function
@@ -637,7 +637,7 @@ Public Class SPIAgentItem
             Return CInt(e.Agent.Invoke("CRC", e.Handle)(0))
         Catch ex As Exception
             ret = AgentFileOps.ErrorNumber(ex)
-            m_Set.cSPI.SPI_ErrAttach(ex)
+            m_Set.AttachError(ex)
             Return 0
         End Try
     End Function

@@ -87,6 +87,15 @@ Public Class SPIAgentSet
         End Get
     End Property
 
+    ''' <summary>Leaves an agent error in cSPI's error state, with its Win32-style number.</summary>
+    Friend Sub AttachError(ByVal ex As Exception)
+        If cSPI IsNot Nothing Then cSPI.SPI_ErrAttach(AgentFileOps.ErrorNumber(ex), , , True, , , , , ex)
+    End Sub
+
+    Friend Sub TraceOn()
+        m_Trace = True
+    End Sub
+
     Friend Sub Trace(ByVal Msg As String)
         If m_Trace AndAlso cSPI IsNot Nothing Then cSPI.cSPILog.InsertMsg(Msg, True, True)
     End Sub
@@ -231,7 +240,7 @@ Public Class SPIAgentSet
             If Len(ServerName) > 0 Then Agent.AgentName = ServerName
             Agent.AgentAccessName = If(Len(AgentAccessName) > 0, AgentAccessName, Agent.AgentAccessName)
         Catch ex As Exception
-            cSPI.SPI_ErrAttach(ex)
+            AttachError(ex)
             Trace("Attach to " & AgentAccessName & ":" & PortNumber & " failed: " & ex.Message)
             Return Nothing
         End Try

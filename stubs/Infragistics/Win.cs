@@ -141,8 +141,12 @@ namespace Infragistics.Win
     /// <summary>A part of a control under the mouse; GetContext hands back the object it shows.</summary>
     public class UIElement
     {
-        private readonly object context;
-        internal UIElement(object context) { this.context = context; }
-        public object GetContext(Type type) { return context != null && type.IsInstanceOfType(context) ? context : null; }
+        private readonly object[] contexts;
+        internal UIElement(params object[] contexts) { this.contexts = contexts; }
+        public object GetContext(Type type)
+        {
+            foreach (object c in contexts) if (c != null && type.IsInstanceOfType(c)) return c;
+            return null;
+        }
     }
 }

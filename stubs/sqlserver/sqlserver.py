@@ -2,7 +2,8 @@
 """Stand-in for Microsoft SQL Server (outside software that can't run here).
 
 A small TDS 7.4 server for the configuration database, as Mono's System.Data.SqlClient speaks to it:
-PRELOGIN (no encryption), LOGIN7 (any SQL login is accepted), SQL batches, RPC (sp_executesql,
+PRELOGIN (no encryption), LOGIN7 (any SQL login is accepted; Mono's client can't use Integrated Security here,
+it asks Kerberos before it connects), SQL batches, RPC (sp_executesql,
 sp_prepexec/sp_execute, stored procedures), transaction-manager requests and attention. Each database
 (Initial Catalog) is one SQLite file <name>.db in the data folder; a database named in a login that does not
 exist yet is created empty. `master` answers the catalogue look-ups. The SQL Server type of every column is
@@ -266,7 +267,6 @@ RESERVED = {'SELECT', 'FROM', 'WHERE', 'AND', 'OR', 'NOT', 'ON', 'JOIN', 'INNER'
 STMT_KW = {'SELECT', 'INSERT', 'UPDATE', 'DELETE', 'CREATE', 'DROP', 'ALTER', 'TRUNCATE', 'EXEC', 'EXECUTE', 'SET',
            'DECLARE', 'IF', 'ELSE', 'BEGIN', 'COMMIT', 'ROLLBACK', 'USE', 'BACKUP', 'RESTORE', 'PRINT', 'RETURN',
            'END', 'GO'}
-LP, RP, COMMA, DOT = ('o', '('), ('o', ')'), ('o', ','), ('o', '.')
 
 
 class Tok(tuple):
@@ -278,6 +278,9 @@ class Tok(tuple):
 
 def T(kind, text):
     return Tok((kind, text))
+
+
+LP, RP, COMMA, DOT = T('o', '('), T('o', ')'), T('o', ','), T('o', '.')
 
 
 def tokenize(sql):
@@ -512,7 +515,7 @@ def column_def(toks, s, table):
             k += 1
         elif u == 'DEFAULT':
             j = k + 1 + (toks[k + 1].text in ('-', '+'))
-            j += toks[j + 1:j + 2] == [LP]
+            j += toks[j].kind == 'w' and toks[j + 1:j + 2] == [LP]
             j = close_paren(toks, j) if toks[j] == LP else j
             expr = toks[k + 1:j + 1]
             while expr and expr[0] == LP and close_paren(expr, 0) == len(expr) - 1:
@@ -681,7 +684,7 @@ class Session:
             self.db.close()
         db = sqlite3.connect(path, timeout=60, isolation_level=None, check_same_thread=False)
         self.dbname = os.path.basename(path)[:-3]
-        for name, n, f in (
+        for fname, n, f in (
                 ('objid', 1, lambda n: zlib.crc32(n.lower().encode()) & 0x7fffffff), ('db_name', 0, lambda: self.dbname),
                 ('db_id', 1, lambda n: self.db_ids().get((n or '').lower())), ('object_id', 1, self.object_id),
                 ('objectproperty', 2, self.objectproperty), ('getdate', 0, lambda: dt_str(datetime.datetime.now())),
@@ -693,7 +696,7 @@ class Session:
                 ('charindex', 2, lambda a, b: None if a is None or b is None else
                  fmt_str(b).lower().find(fmt_str(a).lower()) + 1),
                 ('dateadd', 3, dateadd), ('datediff', 3, datediff), ('cnv_', 2, cnv), ('cnv_', 3, cnv)):
-            db.create_function(name, n, f)
+            db.create_function(fname, n, f)
         db.execute('PRAGMA journal_mode=WAL')
         db.execute('PRAGMA foreign_keys=ON')
         db.executescript(SETUP)
@@ -830,7 +833,6 @@ class Session:
         name = toks[2].text if len(toks) > 2 else ''
         if what in ('DATABASE', 'FILELISTONLY'):
             return self.database(up, name, toks, out)
-        out.append(('done', 0, 0, 0))
         if up == 'TRUNCATE':
             self.run('DELETE FROM "%s"' % name)
             if self.db.execute("SELECT 1 FROM sqlite_master WHERE name = 'sqlite_sequence'").fetchone():
@@ -868,6 +870,7 @@ class Session:
                     self.db.execute('DELETE FROM __coltypes WHERE tbl = ?', (parts[-1],))
         elif up != 'ALTER':
             raise SqlErr(102, "Incorrect syntax near '%s'." % toks[1].text)
+        out.append(('done', 0, 0, 0))
 
     def database(self, up, name, toks, out):
         disk = next((t.text for t in toks if t.kind == 's'), '')
@@ -965,7 +968,7 @@ class Session:
         for i, t in enumerate(toks[:-1]):
             if t.up in ('FROM', 'JOIN', 'UPDATE', 'INTO') and is_name(toks[i + 1]):
                 tables.append(toks[i + 1].text.lower())
-                j = i + 2 + (toks[i + 2:i + 3] == [('w', 'AS')] or toks[i + 2:i + 3] == [('w', 'as')])
+                j = i + 2 + (i + 2 < len(toks) and toks[i + 2].up == 'AS')
                 if j < len(toks) and is_name(toks[j]):
                     aliases[toks[j].text.lower()] = tables[-1]
         items, cols = select_items(toks), []
@@ -1033,7 +1036,7 @@ def update_from(toks):
         setting = setting or depth == 0 and t.up == 'SET'
         if depth == 0 and t.up in ('FROM', 'WHERE'):
             setting = False
-        if setting and depth == 0 and t.text.lower() == target and toks[i + 1] == DOT and (
+        if setting and depth == 0 and t.text.lower() == target and toks[i + 1:i + 2] == [DOT] and (
                 toks[i - 1].up == 'SET' or toks[i - 1] == COMMA):
             i += 2
             continue
@@ -1171,31 +1174,39 @@ class Handler(socketserver.BaseRequestHandler):
                     if self.s.dbname.lower() != self.login_db.lower():
                         self.s.use(self.login_db, True)
                     self.s.nocount, self.s.prepared = False, {}
-                if kind == 0x12:                        # PRELOGIN: version 9.0, encryption not supported, no MARS
-                    self.send(b'\x00\x00\x10\x00\x06\x01\x00\x16\x00\x01\x02\x00\x17\x00\x01\x04\x00\x18\x00\x01\xff'
-                              b'\x09\x00\x13\x88\x00\x00\x02\x00\x00')
-                elif kind == 0x10:
-                    self.send(self.login(data))
-                elif kind == 0x06:                      # attention: the answer was sent already
-                    self.send(b'\xfd' + struct.pack('<HHQ', 0x20, 0, 0))
-                elif kind == 0x03:
-                    self.send(self.rpc(data))
-                else:
-                    out = []
-                    try:
-                        if kind == 0x01:
-                            r = Reader(data)
-                            self.s.batch(data[r.p:].decode('utf-16-le'), out)
-                        else:
-                            self.transaction(Reader(data), out)
-                    except Exception as e:
-                        out += error_items(e)
-                    self.send(stream(out if any(it[0] == 'done' for it in out) else out + [('done', 0, 0, 0)]))
+                try:
+                    self.dispatch(kind, data)
+                except (ConnectionError, OSError):
+                    raise
+                except Exception as e:
+                    self.send(stream(error_items(e)))
         except (ConnectionError, OSError):
             pass
         finally:
             if self.s.db:
                 self.s.db.close()
+
+    def dispatch(self, kind, data):
+        if kind == 0x12:                        # PRELOGIN: version 9.0, encryption not supported, no MARS
+            self.send(b'\x00\x00\x15\x00\x06\x01\x00\x1b\x00\x01\x02\x00\x1c\x00\x01\x04\x00\x1d\x00\x01\xff'
+                      b'\x09\x00\x13\x88\x00\x00\x02\x00\x00')
+        elif kind == 0x10:
+            self.send(self.login(data))
+        elif kind == 0x06:                      # attention: the answer was sent already
+            self.send(b'\xfd' + struct.pack('<HHQ', 0x20, 0, 0))
+        elif kind == 0x03:
+            self.send(self.rpc(data))
+        else:
+            out = []
+            try:
+                if kind == 0x01:
+                    r = Reader(data)
+                    self.s.batch(data[r.p:].decode('utf-16-le'), out)
+                else:
+                    self.transaction(Reader(data), out)
+            except Exception as e:
+                out += error_items(e)
+            self.send(stream(out if any(it[0] == 'done' for it in out) else out + [('done', 0, 0, 0)]))
 
     def login(self, data):
         o, n = struct.unpack('<HH', data[68:72])
