@@ -60,7 +60,7 @@ Public Class ProjectInstaller
         '
         'ProjectInstaller
         '
-        Me.Installers.AddRange(New System.Configuration.Install.Installer() {Me.ServiceInstaller1})
+        Me.Installers.AddRange(New System.Configuration.Install.Installer() {Me.ServiceProcessInstaller1, Me.ServiceInstaller1})
 
     End Sub
     Friend WithEvents ServiceInstaller1 As System.ServiceProcess.ServiceInstaller

@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports SPICommonLib
 Imports System.Threading
-Imports SPIAgentSetLib.SPIAgentSet.AgentSet_LogEventEventHandler
 Imports SPIAgentSetLib
 Imports SPIAgentSetLib.SPIAgentSet
 Imports System.Runtime.InteropServices
@@ -93,6 +92,17 @@ Class SPIAgentService
 
         ' Run blocks until the service has stopped.
         System.ServiceProcess.ServiceBase.Run(ServicesToRun)
+    End Sub
+
+    ''' <summary>
+    ''' mono-service keeps no start or stop timeout and its ServiceBase does not implement this request,
+    ''' so there it is dropped.
+    ''' </summary>
+    Private Shadows Sub RequestAdditionalTime(ByVal milliseconds As Integer)
+        Try
+            MyBase.RequestAdditionalTime(milliseconds)
+        Catch ex As NotImplementedException
+        End Try
     End Sub
 
     ' Required by the Component Designer

@@ -17,6 +17,30 @@ Public Class SPIForms
     SPIStatusBarRemove
     SPIStatusBarInit
     SPIStatusBarReplace
+    ' The other names callers give the same four actions.
+    DefaultPanel = SPIStatusBarAdd
+    StatMainSPIPane = SPIStatusBarAdd
+    SPIStatusBarMessageText = SPIStatusBarAdd
+    SPIStatusBarSetMessage = SPIStatusBarAdd
+    SPIStatusBar_Text = SPIStatusBarAdd
+    SPIStatusBarEnum_Status = SPIStatusBarAdd
+    SPISTATUS_ADDMSG = SPIStatusBarAdd
+    SPI_SB_RIGHT = SPIStatusBarAdd
+    sbShowText = SPIStatusBarAdd
+    pnlInfo = SPIStatusBarAdd
+    Level = SPIStatusBarRemove
+    StatMainSPIPaneRestore = SPIStatusBarRemove
+    SPIStatusBarMessageRestore = SPIStatusBarRemove
+    SPIStatusBarClearMessage = SPIStatusBarRemove
+    SPIStatusBar_Reset = SPIStatusBarRemove
+    SPIStatusBarEnum_Text = SPIStatusBarRemove
+    SPISTATUS_REMOVING = SPIStatusBarRemove
+    SPI_SB_RESTORE = SPIStatusBarRemove
+    SPI_NewSBMsgLevel = SPIStatusBarRemove
+    sbHideText = SPIStatusBarRemove
+    pnlStatus = SPIStatusBarRemove
+    SPI_NoSBMsgLevel = SPIStatusBarInit
+    StatMainSPIPaneUpdate = SPIStatusBarReplace
   End Enum
 
   Private Structure TPointAPI

@@ -29,6 +29,17 @@ Public Class SPIVssSvc
         System.ServiceProcess.ServiceBase.Run(ServicesToRun)
     End Sub
 
+    ''' <summary>
+    ''' mono-service keeps no start or stop timeout and its ServiceBase does not implement this request,
+    ''' so there it is dropped.
+    ''' </summary>
+    Private Shadows Sub RequestAdditionalTime(ByVal milliseconds As Integer)
+        Try
+            MyBase.RequestAdditionalTime(milliseconds)
+        Catch ex As NotImplementedException
+        End Try
+    End Sub
+
     'Required by the Component Designer
     Private components As System.ComponentModel.IContainer
 

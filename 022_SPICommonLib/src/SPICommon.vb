@@ -173,10 +173,10 @@ Public Class SPICommon
     End Enum
 
     ''' <summary>
-    ''' Values for the second argument of SPI_RoutinePush (all only go on the stack).
+    ''' Values for the second argument of SPI_RoutinePush (kept with the entry; every routine is
+    ''' stacked and traced alike).
     ''' </summary>
     Public Enum SPI_RoutinePush_Flags
-        SPI_RoutinePush_StackOnly = SPI_NOFLAGS
         SPI_RoutinePush_BasicRoutine = 1
     End Enum
     Public Enum SPIDebugFlags
@@ -189,7 +189,9 @@ Public Class SPICommon
         debug_interface = 1
     End Enum
     Public Enum TraceLevel
+        Normal = 2
         ttDetail = 4
+        Verbose = ttDetail
     End Enum
     Public Enum SPIErrors
         SPIErr_Success = 0
@@ -244,6 +246,7 @@ Public Class SPICommon
     Private Shared ReadOnly s_Timer As Stopwatch = Stopwatch.StartNew()
 
     Private m_ProductName As String
+    Private m_ProductRegBaseKey As String
     Private m_ProductId As ProductIds
     Private ReadOnly m_ProductVersion As String
     Private ReadOnly m_AssemblyVersion As String
@@ -289,7 +292,7 @@ Public Class SPICommon
         End Set
     End Property
 
-    Public ReadOnly Property ProductVersion As String
+    Friend ReadOnly Property ProductVersion As String
         Get
             Return m_ProductVersion
         End Get
@@ -308,12 +311,17 @@ Public Class SPICommon
     End Property
 
     ''' <summary>
-    ''' The product's key under HKEY_CURRENT_USER / HKEY_LOCAL_MACHINE.
+    ''' The product's key under HKEY_CURRENT_USER / HKEY_LOCAL_MACHINE; "Software\BravaDor\"
+    ''' and the product name until a program sets its own.
     ''' </summary>
-    Public ReadOnly Property ProductRegBaseKey As String
+    Public Property ProductRegBaseKey As String
         Get
-            Return "Software\BravaDor\" & m_ProductName
+            If Len(m_ProductRegBaseKey) = 0 Then Return "Software\BravaDor\" & m_ProductName
+            Return m_ProductRegBaseKey
         End Get
+        Set(ByVal value As String)
+            m_ProductRegBaseKey = value
+        End Set
     End Property
 
     ''' <summary>
@@ -604,7 +612,8 @@ Public Class SPICommon
 
     Public ReadOnly Property IsWorkstation As Boolean
         Get
-            Return Environment.OSVersion.Platform <> PlatformID.Win32NT OrElse Not File.Exists(Path.Combine(Environment.SystemDirectory, "ntdsapi.dll"))
+            If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Return True
+            Return CStr(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Control\ProductOptions", "ProductType", "WinNT")) = "WinNT"
         End Get
     End Property
 

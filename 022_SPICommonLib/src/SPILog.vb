@@ -7,13 +7,6 @@ Imports System.IO
 ''' </summary>
 Public Class SPILog
 
-    ''' <summary>
-    ''' Kinds of log lines.
-    ''' </summary>
-    Public Enum MsgTypes
-        Trace = 0
-    End Enum
-
     Private ReadOnly m_Owner As SPICommon
     Private ReadOnly m_Lock As New Object
     Private m_Active As Boolean
@@ -60,7 +53,7 @@ Public Class SPILog
     ''' <summary>
     ''' The log file's full name.
     ''' </summary>
-    Public ReadOnly Property LogFileName As String
+    Private ReadOnly Property LogFileName As String
         Get
             Dim Folder As String = If(Len(LogFolder) = 0, Path.GetTempPath(), LogFolder)
             Dim Prefix As String = If(Len(LogFileNamePrefix) = 0, m_Owner.ProductName, LogFileNamePrefix)
@@ -99,11 +92,13 @@ Public Class SPILog
     End Sub
 
     ''' <summary>
-    ''' Adds a timestamped line while tracing is active. Flush writes the file through at once.
+    ''' Adds a timestamped line while tracing is active; ShowThread adds the thread id, Flush
+    ''' writes the file through at once.
     ''' </summary>
-    Public Sub InsertMsg(ByVal Msg As String, Optional ByVal LogConsole As Boolean = False, Optional ByVal Flush As Boolean = False)
+    Public Sub InsertMsg(ByVal Msg As String, Optional ByVal LogConsole As Boolean = False, Optional ByVal ShowThread As Boolean = False, _
+                         Optional ByVal Flush As Boolean = False)
         If Not m_Active Then Exit Sub
-        Dim Line As String = Date.Now.ToString("yyyy-MM-dd HH:mm:ss.fff") & " [" & Threading.Thread.CurrentThread.ManagedThreadId & "] " & Msg
+        Dim Line As String = Date.Now.ToString("yyyy-MM-dd HH:mm:ss.fff") & " " & If(ShowThread, "[" & Threading.Thread.CurrentThread.ManagedThreadId & "] ", "") & Msg
         If m_MemoryStats Then Line &= " (memory " & GC.GetTotalMemory(False) & ")"
         SyncLock m_Lock
             If m_WrapLines IsNot Nothing Then

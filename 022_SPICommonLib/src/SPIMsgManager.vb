@@ -371,6 +371,22 @@ Public Module SPIMsgManager
     ''' Message numbers by name: each member's value is the number SPI_Msg looks up.
     ''' </summary>
     Public Enum MsgId
+        ErrAlertNoSel
+        ErrProfileNoSel
+        ErrAlertNoItem
+        ErrAlertNoProfFnd
+        ErrAlertNoTotal
+        ErrDeleteAlertCurr
+        ErrDeleteProfileCurr
+        EditAlertUserCaption
+        EditProfileCaption
+        DeleteAlertUser
+        DeleteSMTPProfile
+        InfoTestMsgFrom
+        InfoTestMsgSent
+        frmMainCaption
+        frmAlert_BarClickError
+        MigratePro
         MSG2810 = 2810
         MSG2811 = 2811
         MSG2812 = 2812
@@ -417,8 +433,8 @@ Public Module SPIMsgManager
     End Enum
 
     ''' <summary>
-    ''' SPI_RoutinePush flag for routines that only go on the stack (see SPICommon.SPI_RoutinePush).
+    ''' SPI_RoutinePush flag of routines pushed without flags.
     ''' </summary>
-    Public Const sembypass As Integer = SPICommon.SPI_RoutinePush_Flags.SPI_RoutinePush_StackOnly
+    Public Const sembypass As Integer = SPICommon.SPI_NOFLAGS
 
 End Module

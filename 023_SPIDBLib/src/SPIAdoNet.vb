@@ -505,17 +505,22 @@ Public Class SPIAdoNet
             Dim KeyWhere As String = " WHERE " & String.Join(" AND ", Table.PrimaryKey.Select(Function(c) "([" & c.ColumnName & "] = @Original_" & c.ColumnName & ")"))
             SqlDA.InsertCommand = New SqlCommand("INSERT INTO [" & Table.TableName & "] (" & Names & ") VALUES (" & _
                                                  String.Join(", ", Cols.Select(Function(c) "@" & c.ColumnName)) & ")", SQLDBConnection)
-            SqlDA.UpdateCommand = New SqlCommand("UPDATE [" & Table.TableName & "] SET " & _
-                                                 String.Join(", ", Cols.Select(Function(c) "[" & c.ColumnName & "] = @" & c.ColumnName)) & KeyWhere, SQLDBConnection)
-            SqlDA.DeleteCommand = New SqlCommand("DELETE FROM [" & Table.TableName & "]" & KeyWhere, SQLDBConnection)
             For Each Col As DataColumn In Cols
                 SqlDA.InsertCommand.Parameters.Add(NewParameter(Col, DataRowVersion.Current))
-                SqlDA.UpdateCommand.Parameters.Add(NewParameter(Col, DataRowVersion.Current))
             Next
-            For Each Col As DataColumn In Table.PrimaryKey
-                SqlDA.UpdateCommand.Parameters.Add(NewParameter(Col, DataRowVersion.Original))
-                SqlDA.DeleteCommand.Parameters.Add(NewParameter(Col, DataRowVersion.Original))
-            Next
+            ' A table without a key (a log) only takes new rows.
+            If Table.PrimaryKey.Length > 0 Then
+                SqlDA.UpdateCommand = New SqlCommand("UPDATE [" & Table.TableName & "] SET " & _
+                                                     String.Join(", ", Cols.Select(Function(c) "[" & c.ColumnName & "] = @" & c.ColumnName)) & KeyWhere, SQLDBConnection)
+                SqlDA.DeleteCommand = New SqlCommand("DELETE FROM [" & Table.TableName & "]" & KeyWhere, SQLDBConnection)
+                For Each Col As DataColumn In Cols
+                    SqlDA.UpdateCommand.Parameters.Add(NewParameter(Col, DataRowVersion.Current))
+                Next
+                For Each Col As DataColumn In Table.PrimaryKey
+                    SqlDA.UpdateCommand.Parameters.Add(NewParameter(Col, DataRowVersion.Original))
+                    SqlDA.DeleteCommand.Parameters.Add(NewParameter(Col, DataRowVersion.Original))
+                Next
+            End If
         End If
         If IsSqlServer Then
             OleDA = Nothing

@@ -126,7 +126,8 @@ Public Class DBTables
 
     ''' <summary>A table of typed rows.</summary>
     Public MustInherit Class DBTable(Of TRow As DataRow)
-        Inherits TypedTableBase(Of TRow)
+        Inherits DataTable
+        Implements IEnumerable(Of TRow)
 
         Protected Sub New(ByVal Name As String)
             TableName = Name
@@ -159,6 +160,14 @@ Public Class DBTables
             End Get
         End Property
 
+        Public Function GetEnumerator() As IEnumerator(Of TRow) Implements IEnumerable(Of TRow).GetEnumerator
+            Return Rows.Cast(Of TRow).GetEnumerator
+        End Function
+
+        Private Function GetRowEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+
         Protected Overrides Function GetRowType() As Type
             Return GetType(TRow)
         End Function
@@ -183,11 +192,47 @@ Public Class DBTables
         End Function
     End Class
 
+    ''' <summary>A row with flag bits, stamped with the time and user of its last change.</summary>
+    Public MustInherit Class StampedRow
+        Inherits DBRow
+
+        Protected Sub New(ByVal rb As DataRowBuilder)
+            MyBase.New(rb)
+        End Sub
+
+        Public Property Flags As Integer
+            Get
+                Return GetValue(Of Integer)("Flags")
+            End Get
+            Set(ByVal value As Integer)
+                Me("Flags") = value
+            End Set
+        End Property
+
+        Public Property LastAlterDate As Date
+            Get
+                Return GetValue(Of Date)("LastAlterDate")
+            End Get
+            Set(ByVal value As Date)
+                Me("LastAlterDate") = value
+            End Set
+        End Property
+
+        Public Property LastAlterUser As String
+            Get
+                Return GetValue(Of String)("LastAlterUser")
+            End Get
+            Set(ByVal value As String)
+                Me("LastAlterUser") = value
+            End Set
+        End Property
+    End Class
+
     Public Class SPI_ControlDataTable
         Inherits DBTable(Of SPI_ControlRow)
 
         Public Sub New()
-        MyBase.New("SPI_Control")
+            MyBase.New("SPI_Control")
             Col("ItemName", GetType(String), 254)
             Col("ItemDescription", GetType(String), 255)
             Col("IntegerValue", GetType(Integer), -1, True)
@@ -306,7 +351,7 @@ Public Class DBTables
         Inherits DBTable(Of ServersRow)
 
         Public Sub New()
-        MyBase.New("Servers")
+            MyBase.New("Servers")
             Col("ServerId", GetType(Integer))
             Col("ServerName", GetType(String), 254)
             Col("AgentAccessName", GetType(String), 254)
@@ -719,7 +764,7 @@ Public Class DBTables
         Inherits DBTable(Of DesktopFoldersRow)
 
         Public Sub New()
-        MyBase.New("DesktopFolders")
+            MyBase.New("DesktopFolders")
             Col("DesktopFolderId", GetType(Integer))
             Col("FolderName", GetType(String), 254)
             Col("FolderDescription", GetType(String), 255)
@@ -750,7 +795,7 @@ Public Class DBTables
     End Class
 
     Public Class DesktopFoldersRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -791,40 +836,13 @@ Public Class DBTables
                 Me("NextSecurityId") = value
             End Set
         End Property
-
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
-            End Set
-        End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class SecurityDataTable
         Inherits DBTable(Of SecurityRow)
 
         Public Sub New()
-        MyBase.New("Security")
+            MyBase.New("Security")
             Col("DesktopFolderId", GetType(Integer))
             Col("ScheduleId", GetType(Integer))
             Col("RelationId", GetType(Integer))
@@ -872,7 +890,7 @@ Public Class DBTables
     End Class
 
     Public Class SecurityRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -940,40 +958,13 @@ Public Class DBTables
                 Me("Permissions") = value
             End Set
         End Property
-
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
-            End Set
-        End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class RelationRootsDataTable
         Inherits DBTable(Of RelationRootsRow)
 
         Public Sub New()
-        MyBase.New("RelationRoots")
+            MyBase.New("RelationRoots")
             Col("RelationId", GetType(Integer))
             Col("RelationName", GetType(String), 254)
             Col("RelationDesc", GetType(String), 1073741823)
@@ -1045,7 +1036,7 @@ Public Class DBTables
     End Class
 
     Public Class RelationRootsRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -1093,15 +1084,6 @@ Public Class DBTables
             End Get
             Set(ByVal value As Integer)
                 Me("PriorityId") = value
-            End Set
-        End Property
-
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
             End Set
         End Property
 
@@ -1356,31 +1338,13 @@ Public Class DBTables
                 Me("BusyAgentId") = value
             End Set
         End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class RelationAgentsDataTable
         Inherits DBTable(Of RelationAgentsRow)
 
         Public Sub New()
-        MyBase.New("RelationAgents")
+            MyBase.New("RelationAgents")
             Col("RelationId", GetType(Integer))
             Col("AgentId", GetType(Integer))
             Col("Flags", GetType(Integer))
@@ -1429,7 +1393,7 @@ Public Class DBTables
     End Class
 
     Public Class RelationAgentsRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -1453,15 +1417,6 @@ Public Class DBTables
             End Set
         End Property
 
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
-            End Set
-        End Property
-
         Public Property AgentReg1 As String
             Get
                 Return GetValue(Of String)("AgentReg1")
@@ -1479,31 +1434,13 @@ Public Class DBTables
                 Me("AgentReg2") = value
             End Set
         End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class RootPathsDataTable
         Inherits DBTable(Of RootPathsRow)
 
         Public Sub New()
-        MyBase.New("RootPaths")
+            MyBase.New("RootPaths")
             Col("RelationId", GetType(Integer))
             Col("RootNumber", GetType(Short))
             Col("RootPath", GetType(String), 255)
@@ -1570,7 +1507,7 @@ Public Class DBTables
     End Class
 
     Public Class RootPathsRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -1666,15 +1603,6 @@ Public Class DBTables
             End Set
         End Property
 
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
-            End Set
-        End Property
-
         Public Property EnableMonitoring As Boolean
             Get
                 Return GetValue(Of Boolean)("EnableMonitoring")
@@ -1728,31 +1656,13 @@ Public Class DBTables
                 Me("ZoneAdj") = value
             End Set
         End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class SchedulesDataTable
         Inherits DBTable(Of SchedulesRow)
 
         Public Sub New()
-        MyBase.New("Schedules")
+            MyBase.New("Schedules")
             Col("ScheduleId", GetType(Integer))
             Col("ScheduleName", GetType(String), 254)
             Col("Description", GetType(String), 1073741823)
@@ -1869,7 +1779,7 @@ Public Class DBTables
     End Class
 
     Public Class SchedulesRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -1935,15 +1845,6 @@ Public Class DBTables
             End Get
             Set(ByVal value As Integer)
                 Me("PriorityId") = value
-            End Set
-        End Property
-
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
             End Set
         End Property
 
@@ -2306,31 +2207,13 @@ Public Class DBTables
                 Me("BusyAgentId") = value
             End Set
         End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class JobDefinitionsDataTable
         Inherits DBTable(Of JobDefinitionsRow)
 
         Public Sub New()
-        MyBase.New("JobDefinitions")
+            MyBase.New("JobDefinitions")
             Col("ScheduleId", GetType(Integer))
             Col("JobStep", GetType(Short))
             Col("RelationId", GetType(Integer))
@@ -2368,7 +2251,7 @@ Public Class DBTables
     End Class
 
     Public Class JobDefinitionsRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -2400,40 +2283,13 @@ Public Class DBTables
                 Me("RelationId") = value
             End Set
         End Property
-
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
-            End Set
-        End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class MonitorIntervalsDataTable
         Inherits DBTable(Of MonitorIntervalsRow)
 
         Public Sub New()
-        MyBase.New("MonitorIntervals")
+            MyBase.New("MonitorIntervals")
             Col("ScheduleId", GetType(Integer))
             Col("IntervalId", GetType(Integer))
             Col("PriorityId", GetType(Integer))
@@ -2475,7 +2331,7 @@ Public Class DBTables
     End Class
 
     Public Class MonitorIntervalsRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -2543,40 +2399,13 @@ Public Class DBTables
                 Me("FilterFileSize") = value
             End Set
         End Property
-
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
-            End Set
-        End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class RelationRulesDataTable
         Inherits DBTable(Of RelationRulesRow)
 
         Public Sub New()
-        MyBase.New("RelationRules")
+            MyBase.New("RelationRules")
             Col("RelationId", GetType(Integer))
             Col("RuleNumber", GetType(Short))
             Col("Method", GetType(Short))
@@ -2630,7 +2459,7 @@ Public Class DBTables
     End Class
 
     Public Class RelationRulesRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -2816,15 +2645,6 @@ Public Class DBTables
             End Set
         End Property
 
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
-            End Set
-        End Property
-
         Public Property Flags2 As Integer
             Get
                 Return GetValue(Of Integer)("Flags2")
@@ -2869,31 +2689,13 @@ Public Class DBTables
                 Me("MigratedUserPassword") = value
             End Set
         End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class RelationRulePathsDataTable
         Inherits DBTable(Of RelationRulePathsRow)
 
         Public Sub New()
-        MyBase.New("RelationRulePaths")
+            MyBase.New("RelationRulePaths")
             Col("RelationId", GetType(Integer))
             Col("RuleNumber", GetType(Short))
             Col("RootNumber", GetType(Short))
@@ -2932,7 +2734,7 @@ Public Class DBTables
     End Class
 
     Public Class RelationRulePathsRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -2973,40 +2775,13 @@ Public Class DBTables
                 Me("Action") = value
             End Set
         End Property
-
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
-            End Set
-        End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class PriorityDefinitionsDataTable
         Inherits DBTable(Of PriorityDefinitionsRow)
 
         Public Sub New()
-        MyBase.New("PriorityDefinitions")
+            MyBase.New("PriorityDefinitions")
             Col("PriorityId", GetType(Integer))
             Col("PriorityName", GetType(String), 254)
             Col("TaskPriority", GetType(Integer))
@@ -3048,7 +2823,7 @@ Public Class DBTables
     End Class
 
     Public Class PriorityDefinitionsRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -3105,15 +2880,6 @@ Public Class DBTables
             End Get
             Set(ByVal value As Integer)
                 Me("NumThreads") = value
-            End Set
-        End Property
-
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
             End Set
         End Property
 
@@ -3197,31 +2963,13 @@ Public Class DBTables
                 Me("MinPolicedSize") = value
             End Set
         End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class ArchiveRulesDataTable
         Inherits DBTable(Of ArchiveRulesRow)
 
         Public Sub New()
-        MyBase.New("ArchiveRules")
+            MyBase.New("ArchiveRules")
             Col("ArchiveRuleId", GetType(Integer))
             Col("IntervalEnd", GetType(Double))
             Col("ArchiveRuleName", GetType(String), 254)
@@ -3250,7 +2998,7 @@ Public Class DBTables
     End Class
 
     Public Class ArchiveRulesRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -3309,40 +3057,13 @@ Public Class DBTables
                 Me("ArchiveRetention") = value
             End Set
         End Property
-
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
-            End Set
-        End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class AlertDataDataTable
         Inherits DBTable(Of AlertDataRow)
 
         Public Sub New()
-        MyBase.New("AlertData")
+            MyBase.New("AlertData")
             Col("AlertName", GetType(String), 254)
             Col("AlertAddress", GetType(String), 254)
             Col("AlertProfile", GetType(String), 254)
@@ -3368,7 +3089,7 @@ Public Class DBTables
     End Class
 
     Public Class AlertDataRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -3400,40 +3121,13 @@ Public Class DBTables
                 Me("AlertProfile") = value
             End Set
         End Property
-
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
-            End Set
-        End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class SmtpProfilesDataTable
         Inherits DBTable(Of SmtpProfilesRow)
 
         Public Sub New()
-        MyBase.New("SmtpProfiles")
+            MyBase.New("SmtpProfiles")
             Col("ProfileId", GetType(String), 254)
             Col("SmtpAddress", GetType(String), 254)
             Col("SmtpPort", GetType(Integer))
@@ -3470,7 +3164,7 @@ Public Class DBTables
     End Class
 
     Public Class SmtpProfilesRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -3573,40 +3267,13 @@ Public Class DBTables
         Public Function IsSmtpRegister2Null() As Boolean
             Return IsNull("SmtpRegister2")
         End Function
-
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
-            End Set
-        End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class FtpProfilesDataTable
         Inherits DBTable(Of FtpProfilesRow)
 
         Public Sub New()
-        MyBase.New("FtpProfiles")
+            MyBase.New("FtpProfiles")
             Col("FtpProfileID", GetType(Integer))
             Col("ProfileName", GetType(String), 254)
             Col("ConnectionType", GetType(Integer))
@@ -3655,7 +3322,7 @@ Public Class DBTables
     End Class
 
     Public Class FtpProfilesRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -3862,40 +3529,13 @@ Public Class DBTables
                 Me("ProxyBypass") = value
             End Set
         End Property
-
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
-            End Set
-        End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class LicensesDataTable
         Inherits DBTable(Of LicensesRow)
 
         Public Sub New()
-        MyBase.New("Licenses")
+            MyBase.New("Licenses")
             Col("Serial", GetType(String), 254)
             Col("License", GetType(String), 1073741823)
             Col("Flags", GetType(Integer))
@@ -3924,7 +3564,7 @@ Public Class DBTables
     End Class
 
     Public Class LicensesRow
-        Inherits DBRow
+        Inherits StampedRow
 
         Friend Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
@@ -3951,40 +3591,13 @@ Public Class DBTables
         Public Sub SetLicenseNull()
             Me("License") = DBNull.Value
         End Sub
-
-        Public Property Flags As Integer
-            Get
-                Return GetValue(Of Integer)("Flags")
-            End Get
-            Set(ByVal value As Integer)
-                Me("Flags") = value
-            End Set
-        End Property
-
-        Public Property LastAlterDate As Date
-            Get
-                Return GetValue(Of Date)("LastAlterDate")
-            End Get
-            Set(ByVal value As Date)
-                Me("LastAlterDate") = value
-            End Set
-        End Property
-
-        Public Property LastAlterUser As String
-            Get
-                Return GetValue(Of String)("LastAlterUser")
-            End Get
-            Set(ByVal value As String)
-                Me("LastAlterUser") = value
-            End Set
-        End Property
     End Class
 
     Public Class AgentLogonsDataTable
         Inherits DBTable(Of AgentLogonsRow)
 
         Public Sub New()
-        MyBase.New("AgentLogons")
+            MyBase.New("AgentLogons")
             Col("AgentPgmID", GetType(Integer))
             Col("Computer", GetType(String), 254)
             Col("AgentGUID", GetType(String), 254)
@@ -4123,7 +3736,7 @@ Public Class DBTables
         Inherits DBTable(Of QueueRow)
 
         Public Sub New()
-        MyBase.New("Queue")
+            MyBase.New("Queue")
             Col("QID", GetType(String), 38)
             Col("QRunTime", GetType(Date))
             Col("EventType", GetType(Short))
@@ -4290,7 +3903,7 @@ Public Class DBTables
         Inherits DBTable(Of JobLogRow)
 
         Public Sub New()
-        MyBase.New("JobLog")
+            MyBase.New("JobLog")
             Col("ExecId", GetType(Integer))
             Col("EventNum", GetType(Integer))
             Col("EventTime", GetType(Date))
@@ -4588,7 +4201,7 @@ Public Class DBTables
         Inherits DBTable(Of JobStatisticsRow)
 
         Public Sub New()
-        MyBase.New("JobStatistics")
+            MyBase.New("JobStatistics")
             Col("ExecId", GetType(Integer))
             Col("EventNum", GetType(Integer))
             Col("RelationId", GetType(Integer))
@@ -5022,7 +4635,7 @@ Public Class DBTables
         Inherits DBTable(Of NodesRow)
 
         Public Sub New()
-        MyBase.New("Nodes")
+            MyBase.New("Nodes")
             Col("RelationId", GetType(Integer))
             Col("NodeId", GetType(Integer))
             Col("ParentNodeId", GetType(Integer))
@@ -5123,7 +4736,7 @@ Public Class DBTables
         Inherits DBTable(Of FileActionsRow)
 
         Public Sub New()
-        MyBase.New("FileActions")
+            MyBase.New("FileActions")
             Col("RelationId", GetType(Integer))
             Col("FileId", GetType(Integer))
             Col("NodeId", GetType(Integer))
@@ -5284,7 +4897,7 @@ Public Class DBTables
         Inherits DBTable(Of FileHistoryRow)
 
         Public Sub New()
-        MyBase.New("FileHistory")
+            MyBase.New("FileHistory")
             Col("RelationId", GetType(Integer))
             Col("FileId", GetType(Integer))
             Col("RootNumber", GetType(Short))
