@@ -437,4 +437,9 @@ Public Module SPIMsgManager
     ''' </summary>
     Public Const sembypass As Integer = SPICommon.SPI_NOFLAGS
 
+    ''' <summary>
+    ''' The date callers pass as the third argument of SyncControlValueGet.
+    ''' </summary>
+    Public Const cCOL As Date = #1/1/1900#
+
 End Module

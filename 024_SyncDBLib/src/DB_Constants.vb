@@ -19,8 +19,13 @@ Public Enum dbSchedFlags
     Sched_Flags_INHERIT_SECURITY = &H100000
 End Enum
 
-''' <summary>RelationRoots.Flags: the relation takes the security of its desktop folder.</summary>
-Public Enum dbRelationFlags
+''' <summary>
+''' RelationRoots.Flags: what a relation keeps of the files it copies; the relation takes the
+''' security of its desktop folder.
+''' </summary>
+Public Enum DBRelationFlags
+    History = &H1000
+    Snapshot = &H4000
     Rel_Flags_INHERIT_SECURITY = &H100000
 End Enum
 
@@ -60,12 +65,67 @@ Public Enum eRule
     AlwaysOpenFiles = &H400
 End Enum
 
-''' <summary>RelationRules.Method values whose root paths all take the same action.</summary>
+''' <summary>RelationRules.Method values whose root paths all take the same action (the values of SyncCommon.RuleMethods).</summary>
 Public Enum eRelationRuleMethod As Short
-    BidirDelete = 4
-    BidirNewer = 5
-    BidirMigrate = 9
-    DoNotProcess = 10
-    ShareReplicate = 13
-    SendToRSS = 14
+    BidirDelete = 1
+    BidirNewer = 2
+    DoNotProcess = 6
+    BidirMigrate = 10
+    ShareReplicate = 14
+    SendToRSS = 15
+End Enum
+
+''' <summary>RelationRules.Method values in the words of the rule pages (the values of SyncCommon.RuleMethods).</summary>
+Public Enum eSync As Short
+    Clone = 1
+    Update = 2
+End Enum
+
+Public Enum SyncType As Short
+    Backup = 1
+    Mirror = 9
+End Enum
+
+Public Enum TSRelationRuleMethod As Short
+    rrSelectFiles = 6
+End Enum
+
+''' <summary>RelationRules.Flags: the file options of a rule (beside those of eRule).</summary>
+Public Enum RelRuleFlags
+    MustExist = &H800
+    FoldersMustExist = &H1000
+    ExpndAttrPropNW = &H2000
+    NoSizeDate = &H4000
+    NoContentComp = &H8000
+    NewArchCopyRights = &H10000
+    ArchDataAndPerm = &H20000
+    ArchDataOnly = &H40000
+    RestoreCopyRights = &H80000
+End Enum
+
+''' <summary>RelationRules.Flags: how a rule runs.</summary>
+Public Enum TSRecordFlags
+    rrT_RunDefault = &H100000
+    rrT_ExcludeSysHidden = &H200000
+End Enum
+
+''' <summary>RelationRules.Flags2.</summary>
+Public Enum RelRuleFlags2
+    DeselectStreamCopy = &H1
+    CopyReparsePoints = &H2
+End Enum
+
+''' <summary>Rights a user needs to change a relation's rules.</summary>
+Public Enum RoleRights
+    ModifySyncs = SecurityPermissionBits.SecurityGranted_Modify
+End Enum
+
+''' <summary>RootPaths.Flags: the root is a volume snapshot.</summary>
+Public Enum DBRootPathFlags
+    IsSnapshot = &H2000
+End Enum
+
+''' <summary>JobStatistics.FileAction (the values of SyncCommon.SyncActions).</summary>
+Public Enum DBFileActionENUM
+    Add = 5
 End Enum

@@ -141,22 +141,24 @@ Partial Public Class SyncCommon
     ''' value. Actions from 5 up to FA_DestinationError are counted in the preview's status bar.
     ''' </summary>
     Public Enum SyncActions As Byte
-        SyncAction_None = 0                         ' no action; as an Orig* value: not overridden
-        cNone = SyncAction_None
-        FA_None = SyncAction_None
-        NotUsed = SyncAction_None
-        SyncAction_ListingAgain = 1                 ' listed, nothing to do
-        cNoFileAction = SyncAction_ListingAgain
-        FA_NoAction = SyncAction_ListingAgain
+        ' Within one value the SyncAction_ name stands where Enum.ToString (a binary search over
+        ' the values in declaration order) lands, so the preview shows that name.
+        cNone = 0                                   ' no action; as an Orig* value: not overridden
+        FA_None = 0
+        SyncAction_None = 0
+        NotUsed = 0
+        cNoFileAction = 1                           ' listed, nothing to do
+        SyncAction_ListingAgain = 1
+        FA_NoAction = 1
+        cSkip = 2
         SyncAction_Skipped = 2
-        cSkip = SyncAction_Skipped
-        cSkipFile = SyncAction_Skipped
-        Skip = SyncAction_Skipped
+        cSkipFile = 2
+        Skip = 2
         SyncAction_UnresolvableMissingFolder = 3
         SyncAction_AddToSource = 4
+        cCopy = 5
         SyncAction_AddToDest = 5
-        cCopy = SyncAction_AddToDest
-        cCopyNew_or_Overwrite = SyncAction_AddToDest
+        cCopyNew_or_Overwrite = 5
         cMove = 6
         SyncAction_DeletedDest = 7
         cDelete = SyncAction_DeletedDest
@@ -183,9 +185,9 @@ Partial Public Class SyncCommon
         FolderChangesDetail = 27                    ' a folder whose children take different actions
         cTotalActions = FolderChangesDetail
         MaxActions = FolderChangesDetail
+        cError = 28
+        FA_DestinationError = 28
         SyncAction_Add_Error = 28
-        cError = SyncAction_Add_Error
-        FA_DestinationError = SyncAction_Add_Error
         SyncAction_Delete_Error = 29
         cUndetermined = 255                         ' not worked out yet
     End Enum

@@ -286,7 +286,7 @@ Partial Public Class SyncAsyncMsgs
                 TrackRecord(Agent, Blk, Rec, ptrRec)
                 RaiseEvent AsyncEventRecord(Me, Agent, Blk, Rec, ptrRec)
             Catch ex As Exception
-                cSPI.SPI_ErrAttach(ex)
+                cSPI.SPI_ErrAttach(0, , , , , , , , ex)
             End Try
             Posn += Rec.RecLength
         Loop
