@@ -22,6 +22,11 @@ Module M_DorriLix
     ''' at 1.
     ''' </summary>
     Friend m_UserFunction As Integer
+    ''' <summary>
+    ''' The one enum of the dialog mode: FDorriLix sets it as FromFunc.frmAlert_*, F_AddUser tests
+    ''' it as eFunction.* and F_AddProfile as the numbers 5 and 6. FromFunc and eFunction are
+    ''' project imports naming this enum.
+    ''' </summary>
     Public Enum UserFunctionCodes
         NoOp = 1
         AddUser
@@ -30,6 +35,36 @@ Module M_DorriLix
         AddProfile
         EditProfile
         DeleteProfile
+        Copy
+        Retry
+        Alert
+        frmAlert_AddButton = AddUser
+        frmAlert_Edit = EditUser
+        frmAlert_Delete = DeleteUser
+        frmAlert_AddProfile = AddProfile
+        frmAlert_EditProfile = EditProfile
+        frmAlert_DeleteProfile = DeleteProfile
+        Add = AddUser
+        Edit = EditUser
+        Delete = DeleteUser
+    End Enum
+
+    ''' <summary>
+    ''' Message numbers of the alert user dialog; where F_AddProfile shows the same message it
+    ''' passes the number given here.
+    ''' </summary>
+    Friend Enum eSPIMsg
+        NM_EMPTY
+        EM_EMPTY
+        PROFILE_ID
+        EMPTY
+        ALERT_UPDATE = 2556
+        BAD_FUNCTION_CODE = 3248
+        UPDATE_ERR = 3326
+        ALERT_COPY = 3327
+        ALERT_DELETE = 3328
+        ALERT_USER = 3331
+        ALERT_RETRY = 3777
     End Enum
 
 #Region "Alert functions"

@@ -11,9 +11,9 @@ Module SPIMsgManager
 
     Private m_cSPI As SPICommonLib.SPICommon
     Private m_TextResourceMgr As Resources.ResourceManager
-    Private m_LockTextResourceMgr As Object
+    Private m_LockTextResourceMgr As Object = New Object
     Private m_SPI_MsgEnabled As Boolean
-    Private m_EnglishCultureInfo As System.Globalization.CultureInfo
+    Private m_EnglishCultureInfo As System.Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
     Private m_DefaultTransactionTimeout As System.TimeSpan
 
 

@@ -75,6 +75,31 @@ Partial Public Class SPIServerItem
         ''' Valid* bit must be added here too, or it survives the reset in KeepRowCurrent.
         ''' </summary>
         ValidAllLicenses = &H88195      ' All the valid license bits
+
+        ' The names the desktop, its agent import and the status tool use for the same bits.
+        fIsWorkStation = Workstation
+        fIsSPIAgent = UsesAgent
+        UseSvrAgent = UsesAgent
+        SERVER_USES_FTP_PROFILE_FOR_AGENT = UsesAgent
+        fTraceControl = TraceControl
+        fTraceSession = TraceSession
+        fTraceSockets = TraceSockets
+        fTraceDriver = TraceDriver
+        fWrapTrace = TraceWrap
+        MiscAgentTraceC = TraceControl
+        MiscAgentTraceS = TraceSession
+        MiscAgentTraceK = TraceSockets
+        MiscAgentTraceD = TraceDriver
+        MiscAgentTraceW = TraceWrap
+        fIsServer = &H1000
+        fIsSPIRestore = &H1000000
+        UseSvrAgentAvailable = &H2000000
+        UserSpecified = &H4000000
+        ConnectToServer = &H8000000
+    End Enum
+
+    Public Enum eFlags
+        eIsAgentType = ServersFlags.UsesAgent
     End Enum
 
     Public Property ServerVoid() As Boolean
@@ -838,6 +863,21 @@ Partial Public Class SPIServerItem
             cSPI.SPI_RoutinePop(Rtn)
         End Try
     End Function
+
+    ''' <summary>Writes what m_SvrInfo holds back into the row: the reverse of the load in KeepRowCurrent.</summary>
+    Private Sub CopySvrInfoToRecord()
+        With m_ServersRow
+            If .SV_Type <> m_SvrInfo.SV_Type Then .SV_Type = m_SvrInfo.SV_Type
+            If .SID <> m_SvrInfo.SID Then .SID = m_SvrInfo.SID & ""
+            If .DomainName <> m_SvrInfo.DomainName Then .DomainName = m_SvrInfo.DomainName & ""
+            If .Provider <> m_SvrInfo.Provider Then .Provider = m_SvrInfo.Provider & ""
+            If .VersionMajor <> m_SvrInfo.VersionMajor Then .VersionMajor = m_SvrInfo.VersionMajor
+            If .VersionMinor <> m_SvrInfo.VersionMinor Then .VersionMinor = m_SvrInfo.VersionMinor
+            If .NetType <> (m_SvrInfo.NetType >> 16) Then .NetType = CShort(m_SvrInfo.NetType >> 16)
+            If .NetSubType <> (m_SvrInfo.NetType And &HFFFF) Then .NetSubType = m_SvrInfo.NetType And &HFFFF
+            If .SV_Flags <> m_SvrInfo.SV_Flags Then .SV_Flags = m_SvrInfo.SV_Flags
+        End With
+    End Sub
 
     Public Property SvrInfo() As SPI_SERVER_INFO
         Get

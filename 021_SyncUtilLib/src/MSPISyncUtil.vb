@@ -45,6 +45,10 @@ Module MSPISyncUtil
         OpenExistingSQL = 5
     End Enum
     Friend Const MaxUpdatesInTrans As Integer = 200
+    ''' <summary>Trace level handed to SPI_RoutinePush by the dialogs.</summary>
+    Friend Enum LogLevels
+        Normal_1 = 1
+    End Enum
     Const ModuleName As String = "MSPISyncUtil"
 #End Region
 

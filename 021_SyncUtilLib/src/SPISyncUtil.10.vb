@@ -454,12 +454,12 @@ Partial Public Class SPISyncUtil
                 Try
                     objAdoXUtility.clsAdoNet = cOldAdoNet
 
-                    objAdoXUtility.CreateIndexStart("FileActions", "RelationID_NodeId", False)
+                    objAdoXUtility.CreateIndexStart("FileActions", "RelationID_NodeId", False, 0, False, False)
                     objAdoXUtility.CreateIndexColumn("RelationId")
                     objAdoXUtility.CreateIndexColumn("NodeId")
                     objAdoXUtility.CreateIndexFinish()
 
-                    objAdoXUtility.CreateIndexStart("FileHistory", "RelationId_NodeId", False)
+                    objAdoXUtility.CreateIndexStart("FileHistory", "RelationId_NodeId", False, 0, False, False)
                     objAdoXUtility.CreateIndexColumn("RelationId")
                     objAdoXUtility.CreateIndexColumn("NodeId")
                     objAdoXUtility.CreateIndexFinish()

@@ -359,7 +359,7 @@ Partial Public Class SPISyncUtil
         Else ' old from SPILocalAgent crypto method/version
             ' This is the only path that uses cAgentSet, so the agent set is created only when an
             ' old-format value is met.
-            UpgradeTranslations = SPILicenseLib.SPICrypto.Symmetric.TranslateTo(cAgentSet.LocalAgent.DecryptString(SourceText, ItemType), ItemType)
+            UpgradeTranslations = SPILicenseLib.SPICrypto.Symmetric.TranslateTo(CObj(cAgentSet.LocalAgent).DecryptString(SourceText, ItemType), ItemType)
         End If
     End Function
 End Class

@@ -89,7 +89,7 @@ Partial Public Class SPISyncUtil
                 ElseIf cSPI.NoUserInterface Then
                     Exit Function
                 End If
-                UtilDialog = UtilDialogs.SPISyncWelcome
+                UtilDialog = UtilDialog_UpgradeDB
                 If WelcomeForm Is Nothing Then
                     WelcomeForm = New FSPISyncWelcome
                 End If

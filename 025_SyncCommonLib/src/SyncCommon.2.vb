@@ -90,6 +90,13 @@ Partial Public Class SyncCommon
         Years = Year
     End Enum
 
+    ''' <summary>Database versions (stored times ten) that the copy of an older database tells apart.</summary>
+    Public Enum Schedule_ConstantsEnum
+        Upgrade32_VersionMajor = 32
+        Upgrade50_VersionMajor = 50
+        Upgrade60_VersionMajor = 60
+    End Enum
+
     ''' <summary>What the scheduler does with a run it missed.</summary>
     Public Enum JobMissedOptions
         EnumSkipMissedJobs = 0
@@ -151,18 +158,19 @@ Partial Public Class SyncCommon
         SyncAction_ListingAgain = 1
         FA_NoAction = 1
         cSkip = 2
-        SyncAction_Skipped = 2
         cSkipFile = 2
         Skip = 2
+        Update = 2                                  ' as a right: the modify bit of EffectiveRights
+        SyncAction_Skipped = 2
         SyncAction_UnresolvableMissingFolder = 3
         SyncAction_AddToSource = 4
-        cCopy = 5
         SyncAction_AddToDest = 5
+        cCopy = 5
         cCopyNew_or_Overwrite = 5
         cMove = 6
+        cDelete = 7
+        Delete = 7                                  ' the last of the plain actions a folder can take over
         SyncAction_DeletedDest = 7
-        cDelete = SyncAction_DeletedDest
-        Delete = SyncAction_DeletedDest             ' the last of the plain actions a folder can take over
         cSyncFileToNewer = 8
         cSyncFileToOlder = 9
         cArchive = 10
@@ -186,8 +194,8 @@ Partial Public Class SyncCommon
         cTotalActions = FolderChangesDetail
         MaxActions = FolderChangesDetail
         cError = 28
-        FA_DestinationError = 28
         SyncAction_Add_Error = 28
+        FA_DestinationError = 28
         SyncAction_Delete_Error = 29
         cUndetermined = 255                         ' not worked out yet
     End Enum

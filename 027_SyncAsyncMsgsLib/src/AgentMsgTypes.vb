@@ -455,6 +455,12 @@ Partial Public Class SyncAsyncMsgs
         SecurityDenied_SAT_StopJob = &H200000
     End Enum
 
+    ''' <summary>A record waiting to be sent: its prefix and its body (RecPrefix.RecLength less the prefix) at ptrRecord.</summary>
+    Public Structure StatusRec
+        Public RecPrefix As AgentMsgRecordPrefix
+        Public ptrRecord As IntPtr
+    End Structure
+
 #Region "Lock lists kept for the scheduler"
     Public Class InternalLockUserId
         Public UserId As String
