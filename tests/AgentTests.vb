@@ -127,6 +127,44 @@ Public Class AgentTests
 	End Sub
 
 	<Fact>
+	Public Sub AgentService_UnderMonoService_ServesFileWork()
+		Dim Exe As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(AgentTests).Assembly.Location), "..", "..", "bin", "SPIAgentService.exe"))
+		Dim Probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+		Probe.Start()
+		Dim Port As Integer = CType(Probe.LocalEndpoint, Net.IPEndPoint).Port
+		Probe.Stop()
+		Dim Lock As String = Path.Combine(Path.GetTempPath, "agenttest" & Port & ".lock")
+		Dim Start As New ProcessStartInfo("mono-service", "-d:""" & Path.GetDirectoryName(Exe) & """ -l:" & Lock & " SPIAgentService.exe") With {.UseShellExecute = False}
+		Start.EnvironmentVariables("SPI_AGENT_PORT") = CStr(Port)
+		Process.Start(Start).WaitForExit()
+		Dim cSPI As SPICommon = NewSPI(SPICommon.AgentPgmIDs.SyncNT)
+		Dim AgentSet As New SPIAgentSet(cSPI, True)
+		Dim Lost As New ManualResetEvent(False)
+		AddHandler AgentSet.AgentConnectionLost, Sub(a) Lost.Set()
+		Try
+			' The service sleeps 1 s and waits 2 s (/W) before its agent set listens.
+			Dim OtherGuid As Guid, Agent As SPIAgentItem = Nothing
+			Dim Until As Date = Date.UtcNow.AddSeconds(30)
+			Do While Agent Is Nothing AndAlso Date.UtcNow < Until
+				Thread.Sleep(500)
+				Agent = AgentSet.AttachAgent(Environment.MachineName, "", Port, 1, Guid.Empty, OtherGuid, True)
+			Loop
+			Assert.NotNull(Agent)
+			Assert.Equal(SPICommon.AgentPgmIDs.SPIAgent, Agent.agPgmID)
+			Dim Info As New SPIAgentItem.SPI_AGENT_INFO
+			Assert.True(Agent.SPIAgent_GetAgentInfo(Info))
+			Assert.Equal(Path.GetDirectoryName(Exe), Info.AgentPath.TrimEnd(Path.DirectorySeparatorChar))
+			Assert.Contains("SPIAgentService.exe", ListFolder(Agent, Path.GetDirectoryName(Exe)).Select(Function(m) m.cFileName))
+			' Stopped as mono-service is stopped: the service closes its sessions.
+			Process.Start("kill", File.ReadAllText(Lock).Trim).WaitForExit()
+			Assert.True(Lost.WaitOne(30000))
+		Finally
+			AgentSet.Dispose()
+			If File.Exists(Lock) Then Process.Start("kill", File.ReadAllText(Lock).Trim).WaitForExit()
+		End Try
+	End Sub
+
+	<Fact>
 	Public Sub AgentErrors_ReachTheCaller()
 		Dim Folder As String = NewFolder()
 		Dim Host As New SPIAgentSet(NewSPI(SPICommon.AgentPgmIDs.Scheduler), True)

@@ -277,7 +277,6 @@ Friend Class AppInitialize
             End If
 
             ' Save the path in case we're Jet
-            cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
             cAdoNet.SaveConnectionInfo(jet, logon, data)
 
             If cAdoNet.IsJet Then

@@ -48,7 +48,9 @@ Module SPIServiceUpdate
 
         If ProcessCommandLine() = False Then Exit Sub
         If Not ServiceStop() Then
-            ' A failed stop ends the run before any file is copied.
+            ' A failed stop ends the run before any file is copied; the services already stopped
+            ' are started again.
+            ServiceStart()
             cSPI.SPI_DebugNotify(SPI_Msg(3783) & SPI_Msg(3784), MsgBoxStyle.Critical, True)
             Exit Sub
         End If
@@ -86,6 +88,7 @@ Module SPIServiceUpdate
                 try
                     ' Clearing the read-only attribute first matters because an overwriting
                     ' File.Copy fails on a read-only target.
+                    Directory.CreateDirectory(Path.GetDirectoryName(DestFile))
                     if File.Exists(DestFile) Then File.SetAttributes(DestFile, File.GetAttributes(DestFile) And Not(FileAttributes.ReadOnly))
                     File.Copy(SourceFile.FullName, DestFile, true)
                     ' Only completed copies are counted. Skipped files and retries are not.
@@ -95,8 +98,7 @@ Module SPIServiceUpdate
                     ' The 30-second deadline is set once before the loop and is shared by every
                     ' file, not reset per file. Before it passes, any copy error waits one second
                     ' and retries the same file. After it passes, the first error is rethrown to
-                    ' the outer handler, so ServiceStart is never reached and the services stay
-                    ' stopped.
+                    ' the outer handler, which starts the services again.
                     If DateTime.UtcNow < CreateTime Then 
                         bEndCopy = True
                         Thread.Sleep(1000)
@@ -116,6 +118,7 @@ Module SPIServiceUpdate
         If Not cSPI.NoUserInterface Then MsgBox(String.Format(SPI_Msg(3785), iCopied))
 
       Catch ex As Exception
+         ServiceStart()
          cSPI.SPI_DebugNotify(ex, SPI_Msg(3810), MsgBoxStyle.Critical)
       End Try
     end sub
@@ -344,7 +347,8 @@ Module SPIServiceUpdate
 
          Catch ex As Exception
             cSPI.SPI_ErrAttach(0, "", True, False, -1, False, 0, 0, ex, "")
-            ' A per-service error is logged, but ServiceStart stays True.
+            ' A per-service error is logged and makes the result False.
+            ServiceStart = False
             ServiceNames(iSvc) = "" ' to prevent retry next time
          End Try
       Next
@@ -394,7 +398,7 @@ Module SPIServiceUpdate
                         SchedCtl.Stop()
                         StopTime = DateTime.UtcNow.AddMinutes(3)
                         Do While SchedCtl.Status <> ServiceProcess.ServiceControllerStatus.Stopped
-                            If DateTime.UtcNow > StopTime Then Throw New Exception(String.Format(SPI_Msg(3806), ServiceNames(iSvc)))
+                            If DateTime.UtcNow > StopTime Then ServiceStop = False : Throw New Exception(String.Format(SPI_Msg(3806), ServiceNames(iSvc)))
                             Application.DoEvents()
                             Threading.Thread.Sleep(500)
                             SchedCtl.Refresh()
@@ -407,8 +411,9 @@ Module SPIServiceUpdate
          Catch ex As Exception
                 cSPI.SPI_ErrAttach(0, "", True, False, -1, False, 0, 0, ex, "")
                 ' Blanking the name also means ServiceStart skips this service, so a service that
-                ' failed to stop is not restarted. A per-service error does not set ServiceStop to
-                ' False; only a service that cannot stop does.
+                ' failed to stop is not restarted. A service that cannot stop, or did not stop in
+                ' time, sets ServiceStop to False; other per-service errors (such as a service that
+                ' is not installed) are logged and the service is skipped.
                 ServiceNames(iSvc) = "" ' to prevent retry next time
             End Try
         Next

@@ -164,10 +164,9 @@ Friend Class FSPIDatabaseOpen2
                             End If
 
                             Dim connBuilder As New System.Data.SqlClient.SqlConnectionStringBuilder()
-                            ' The connection uses the current Windows account and names no
-                            ' database, so CREATE DATABASE runs in that login's default database
-                            ' context.
-                            connBuilder.IntegratedSecurity = True
+                            ' The connection uses the login of the database layer on Master, so
+                            ' CREATE DATABASE runs there.
+                            connBuilder.ConnectionString = (New SPIDBLib.SPIAdoNet(cSPI) With {.SQLServerName = MSPISyncUtil.cAdoNet.SQLServerName, .SQLDBName = "Master"}).DBConnString
                             connBuilder.DataSource = MSPISyncUtil.cAdoNet.SQLServerName
                             Dim sqlConn As System.Data.SqlClient.SqlConnection = New System.Data.SqlClient.SqlConnection(connBuilder.ConnectionString)
                             sqlConn.Open()

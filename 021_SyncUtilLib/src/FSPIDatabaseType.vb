@@ -61,7 +61,7 @@ Friend Class FSPIDatabaseType
 
     ''' <summary>
     ''' Cancel empties all four results so the caller gets empty strings back. Closing the window
-    ''' any other way leaves the values ChooseType was given.
+    ''' any other way returns an empty type too, which the caller takes as cancel.
     ''' </summary>
     Private Sub cmdCancel_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdCancel.Click
         DBFormat = ""
@@ -168,6 +168,7 @@ Friend Class FSPIDatabaseType
             ' Runs once before showing so control states and the path extension match the initial
             ' option.
             EnableControls()
+            DBFormat = ""
             Call Me.ShowDialog()
             DBType = DBFormat
             DBName = DBSQLName

@@ -58,6 +58,19 @@ Partial Public Class SPISyncUtil
         PromptAlways = 1
         PromptNever = 2
         PromptOnError = 3
+        ' The names callers use: services and the desktop's start never prompt, the database menus
+        ' always do, a database named by the caller prompts only when it fails.
+        NoPrompt = PromptNever
+        WithoutPrompt = PromptNever
+        UseRegistryJetPath = PromptAlways
+        UseParameters = PromptOnError
+        PromptIfNeeded = PromptOnError
+        OptionDefault = PromptOnError
+    End Enum
+
+    ''' <summary>The Options of ValidateDB a log viewer passes: open an existing database.</summary>
+    Public Enum DBValFilter
+        cValDBAll = SyncUtilOptions.OpenExistingDB
     End Enum
 
     <Flags()> Public Enum SyncUtilOptions

@@ -405,7 +405,7 @@ Partial Public Class SPISyncUtil : Implements IDisposable : 'DEFECT 6072, 7435
     Finally
       If CopyDatabase = False Then
         If Not cAdoNet Is Nothing AndAlso Not cOldAdoNet Is Nothing Then
-          If Len(cAdoNet.SQLDBName) > 0 Then
+          If NewDBFormat = "Jet" Then
             Kill(NewDataSource)
           End If
         End If

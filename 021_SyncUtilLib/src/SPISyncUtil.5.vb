@@ -233,9 +233,9 @@ Partial Public Class SPISyncUtil
                             NewSQLServer = DBServer
                         End If
                         SPI_CreateDBStatus(String.Format(SPIMsgManager.SPI_Msg(3624), NewSQLServer))
-                        ' Connects to the server without a database, using Windows authentication,
+                        ' Connects to Master with the login of the database layer,
                         ' so databases can be listed and created.
-                        SyncConnection = New SqlConnection("Integrated Security=SSPI;Server=" & NewSQLServer & ";")
+                        SyncConnection = New SqlConnection((New SPIAdoNet(cSPI) With {.SQLServerName = NewSQLServer, .SQLDBName = "Master"}).DBConnString)
 
                         SyncConnection.Open()
                         ' The "DataBases" schema collection lists one row per database, with its
@@ -545,7 +545,7 @@ Partial Public Class SPISyncUtil
                         End If
 
                         SPI_CreateDBStatus(String.Format(SPIMsgManager.SPI_Msg(3625), NewSQLServer))
-                        SyncConnection = New SqlConnection("Integrated Security=SSPI;Server=" & NewSQLServer & ";")
+                        SyncConnection = New SqlConnection((New SPIAdoNet(cSPI) With {.SQLServerName = NewSQLServer, .SQLDBName = "Master"}).DBConnString)
                         SyncConnection.Open()
                         svrDBS = SyncConnection.GetSchema("DataBases")
 

@@ -130,7 +130,7 @@ Partial Public Class SPISyncUtil
                     FileName = .GetOrdinal("FileName")
                     IsSource = .GetOrdinal("IsSource")
                     UsedDeltas = .GetOrdinal("UsedDeltas")
-                    FileAction = .GetOrdinal("RootNum")
+                    FileAction = .GetOrdinal("FileAction")
                 End If
                 While JobStatisticsReader.Read
                     Copy_TestCancel()
@@ -293,6 +293,7 @@ Partial Public Class SPISyncUtil
 
                 ' This compares server and agent IDs on roots that are all servers.
                 Dim AllServers As Boolean = True
+                gotSnapshot = False
 
                 ' The filter string looks like "RelationId=5" and selects the root paths of this
                 ' relation only.

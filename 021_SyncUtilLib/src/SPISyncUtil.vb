@@ -84,7 +84,7 @@ Partial Public Class SPISyncUtil
                 If Major >= 62 Then
                     Exit Function
                 ElseIf Major = 60 OrElse Major = 61 Then
-                    ConvertDatabase6xtoCurrent(Major)
+                    IsValidDatabaseVersion = ConvertDatabase6xtoCurrent(Major)
                     Exit Function
                 ElseIf cSPI.NoUserInterface Then
                     Exit Function
@@ -417,7 +417,7 @@ Partial Public Class SPISyncUtil
                             DBForceInitialized = InitializeNewDB(True)
                             If Not DBForceInitialized Then
                                 ErrNum = 1003
-                                Exit Try
+                                Return ErrNum
                             End If
 
 

@@ -19,6 +19,13 @@ Public Class SyncDBAccess
     Private ReadOnly cSPI As SPICommon
     Private cAdoNet As SPIAdoNet
 
+    ''' <summary>The connection the adapters work on.</summary>
+    Public ReadOnly Property AdoNet As SPIAdoNet
+        Get
+            Return cAdoNet
+        End Get
+    End Property
+
     Public Property Tables As DBTables
 
     Public daSQLSPI_Control, daSQLServers, daSQLDesktopFolders, daSQLSecurity, daSQLRelationRoots, daSQLRelationAgents,

@@ -18,7 +18,6 @@ Partial Public Class SyncCommon
     Private m_SyncDBAccess As SyncDBAccess
     Private ReadOnly m_EventsToDatabase As Boolean
     Private m_DatabaseGUID As String = ""
-    Private m_LockPathBasePath As String = ""
 
     Public Property HelpNamespace As String = ""
     Public Property NTLogLevel As EventSeverity = EventSeverity.Error
@@ -47,11 +46,11 @@ Partial Public Class SyncCommon
         End Get
     End Property
 
-    ''' <summary>The connection of cSyncDBAccess (SyncDBAccess keeps it to itself).</summary>
+    ''' <summary>The connection of cSyncDBAccess.</summary>
     Public ReadOnly Property cAdoNet As SPIAdoNet
         Get
             If m_SyncDBAccess Is Nothing Then Return Nothing
-            Return CType(GetType(SyncDBAccess).GetField("cAdoNet", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(m_SyncDBAccess), SPIAdoNet)
+            Return m_SyncDBAccess.AdoNet
         End Get
     End Property
 
@@ -72,7 +71,7 @@ Partial Public Class SyncCommon
     ' The id each program registers with (cSPI.AgentAppCode) and sends as MsgApp.
     Public ReadOnly Property ProgIdDesktop As AgentPgmIDs
         Get
-            Return If(cSPI.SPI_ProductId = ProductIds.MigratePro, AgentPgmIDs.MigratePro, AgentPgmIDs.EvriNor)
+            Return AgentPgmIDs.PgmID_SyncAsyncMsgs
         End Get
     End Property
 
@@ -193,9 +192,12 @@ Partial Public Class SyncCommon
 
     Private Function OptionsTable() As DataTable
         Dim Options As New DataTable("Options")
-        Options.Columns.Add("ProductId", GetType(Integer))
-        Options.PrimaryKey = New DataColumn() {Options.Columns("ProductId")}
-        If File.Exists(OptionsFile) Then Options.ReadXml(OptionsFile)
+        If File.Exists(OptionsFile) Then
+            Options.ReadXml(OptionsFile)
+        Else
+            Options.Columns.Add("ProductId", GetType(Integer))
+            Options.PrimaryKey = New DataColumn() {Options.Columns("ProductId")}
+        End If
         Return Options
     End Function
 
@@ -255,11 +257,11 @@ Partial Public Class SyncCommon
     ''' A value of the SPI_Control table as the type of DefaultValue; the default when it is not
     ''' stored or there is no database. MinValue is taken for the callers' call shape.
     ''' </summary>
-    Public Function SyncControlValueGet(ByVal ItemName As String, ByVal DefaultValue As Object, Optional ByVal MinValue As Object = Nothing) As Object
+    Public Function SyncControlValueGet(Of T)(ByVal ItemName As String, ByVal DefaultValue As T, Optional ByVal MinValue As Object = Nothing) As T
         If Not HaveDatabase Then Return DefaultValue
         Dim Value As Object = cAdoNet.ControlValueGet(ItemName, DefaultValue)
-        If Value Is Nothing OrElse DefaultValue Is Nothing Then Return Value
-        Return Convert.ChangeType(Value, DefaultValue.GetType, CultureInfo.InvariantCulture)
+        If Value Is Nothing OrElse GetType(T) Is GetType(Object) Then Return CType(Value, T)
+        Return CType(Convert.ChangeType(Value, GetType(T), CultureInfo.InvariantCulture), T)
     End Function
 
     Public Function SyncControlValueSetObj(ByVal ItemName As String, ByVal Value As Object) As Boolean
@@ -309,15 +311,13 @@ Partial Public Class SyncCommon
 
     ''' <summary>
     ''' The folder of the busy objects' lock files: the control value LockFolder, or for a Jet
-    ''' database the folder of its file. Read again on each call (after switching databases).
+    ''' database the folder of its file.
     ''' </summary>
     Public Function LockPathBasePath() As String
-        m_LockPathBasePath = ""
-        If HaveDatabase Then
-            m_LockPathBasePath = cAdoNet.LockPath
-            If Len(m_LockPathBasePath) = 0 AndAlso cAdoNet.IsJet Then m_LockPathBasePath = cSPI.SPI_GetDirFromPath(cAdoNet.JetPath, True)
-        End If
-        Return m_LockPathBasePath
+        If Not HaveDatabase Then Return ""
+        Dim Folder As String = cAdoNet.LockPath
+        If Len(Folder) = 0 AndAlso cAdoNet.IsJet Then Folder = cSPI.SPI_GetDirFromPath(cAdoNet.JetPath, True)
+        Return Folder
     End Function
 
     ''' <summary>

@@ -103,6 +103,14 @@ Friend Module AgentFileOps
         Return 1010
     End Function
 
+    ''' <summary>The folder of the agent's programs (every program of the suite sits beside this library), with a separator at the end.</summary>
+    Private Function AgentFolder() As String
+        Return Path.GetDirectoryName(GetType(AgentFileOps).Assembly.Location) & Path.DirectorySeparatorChar
+    End Function
+
+    ''' <summary>The attributes a file takes over: read-only, hidden, system, archive, normal, temporary.</summary>
+    Private Const FileAttrMask As Integer = &H1A7
+
     Private Function NativePath(ByVal Path As String) As String
         If Path Is Nothing Then Return ""
         If Path.StartsWith("\\?\") Then Path = Path.Substring(4)
@@ -154,7 +162,7 @@ Friend Module AgentFileOps
     Friend Function RunLocal(ByVal AgentSet As SPIAgentSet, ByVal Conn As AgentConnection, ByVal Op As String, ByVal a As Object()) As Object()
         Select Case Op
             Case "Info"
-                Return New Object() {AgentSet.LocalAgent.AgentName, AppDomain.CurrentDomain.BaseDirectory, SPIAgentSet.AgentVersion,
+                Return New Object() {AgentSet.LocalAgent.AgentName, AgentFolder(), SPIAgentSet.AgentVersion,
                                      Environment.OSVersion.Version.Major, Environment.OSVersion.Version.Minor, CInt(Environment.OSVersion.Platform)}
             Case "DirExists"
                 Return New Object() {Directory.Exists(NativePath(CStr(a(0))))}
@@ -211,7 +219,7 @@ Friend Module AgentFileOps
                 Dim p As String = NativePath(CStr(a(0)))
                 If CLng(a(2)) <> 0 Then File.SetCreationTimeUtc(p, DateTime.FromFileTimeUtc(CLng(a(2))))
                 If CLng(a(3)) <> 0 Then File.SetLastWriteTimeUtc(p, DateTime.FromFileTimeUtc(CLng(a(3))))
-                If CInt(a(1)) <> -1 Then File.SetAttributes(p, CType(CInt(a(1)) And &H7FFF, FileAttributes))
+                If CInt(a(1)) <> -1 Then File.SetAttributes(p, CType(CInt(a(1)) And FileAttrMask, FileAttributes))
                 Return New Object() {True}
             Case "Open"
                 ' Path, FileMode, FileAccess, FileShare; answers the handle and the file's find entry.
@@ -276,7 +284,7 @@ Friend Module AgentFileOps
                 Return Sets.ToArray
             Case "Update"
                 ' SPIServiceUpdate stops the agent service, copies the staged Updates folder over the agent's folder and restarts it.
-                Dim Dir As String = AppDomain.CurrentDomain.BaseDirectory
+                Dim Dir As String = AgentFolder()
                 Dim Exe As String = Path.Combine(Dir, "SPIServiceUpdate.exe")
                 If Not File.Exists(Exe) Then Throw New AgentException(2, "The file " & Exe & " was not found.")
                 Dim Args As String = "/N""SPIAgent6"" /U""" & Path.Combine(Dir, "Updates") & """ /D""" & Dir.TrimEnd(Path.DirectorySeparatorChar) & """"

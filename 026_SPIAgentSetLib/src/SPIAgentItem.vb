@@ -463,7 +463,7 @@ Partial Public Class SPIAgentItem
         If r Is Nothing Then Return New IntPtr(-1)
         Dim Found As SPI_FIND_DATA_MEMBER = ToFindMember(CType(r(1), Object()))
         Dim e As New OpenFileEntry With {.Agent = Me, .Handle = CInt(r(0)), .Slot = IdxPath, .FileSetIdx = FileSetIdx, .Flags = Flags,
-                                         .FileSize = CLng(CType(r(1), Object())(5)), .FileAttributes = CInt(FlagsAndAttributes) And &H7FFF}
+                                         .FileSize = CLng(CType(r(1), Object())(5)), .FileAttributes = CInt(FlagsAndAttributes) And &H1A7}
         If (Flags And SPI_File_Request_Flags.DestinationFile) = 0 Then
             FileRequest.CurAttributes = Found.dwFileAttributes
             FileRequest.CurFileSize = e.FileSize

@@ -78,7 +78,38 @@ Partial Public Class SPIAgentItem
         SE_CHANGE_NOTIFY = &H200000
         SE_MANAGE_VOLUME = &H400000
     End Enum
+    ''' <summary>Counters of an agent's file-locking driver, as sent to status programs.</summary>
+    <StructLayout(LayoutKind.Sequential)>
+    Public Structure AgentMsg_DriverStats
+        Public NumOpenFiles As Integer
+        Public NumLockedFiles As Integer
+        Public NumAccessFails As Integer
+        Public Overrides Function ToString() As String
+            Return "NumOpenFiles=" & NumOpenFiles & ", NumLockedFiles=" & NumLockedFiles & ", NumAccessFails=" & NumAccessFails
+        End Function
+    End Structure
+
+    ''' <summary>A file the driver holds locked; the user name and path (UTF-16) follow. StartTime is seconds since 1 Jan 2004.</summary>
+    <StructLayout(LayoutKind.Sequential)>
+    Public Structure AgentMsg_DriverLockedFile
+        Public StartTime As Integer
+        Public NumAccessFails As Integer
+        Public LenUserName As Integer
+        Public LenPath As Integer
+        Public Overrides Function ToString() As String
+            Return "StartTime=" & StartTime & ", NumAccessFails=" & NumAccessFails
+        End Function
+    End Structure
 #End Region
+
+    ''' <summary>
+    ''' Values stored by agents of versions before 4 were encrypted by the agent itself; that format is not
+    ''' known here, so such a value cannot be read back and has to be entered again.
+    ''' </summary>
+    Public Function DecryptString(ByVal Text As String, ByVal ItemType As Integer) As String
+        Throw New AgentException(50, "A value stored in the format of agents before version 4 cannot be read; enter it again.")
+    End Function
+
 
     ''' <summary>The agent's server as SPI_SERVER_INFO; an agent that does not answer gives ErrorCode 53.</summary>
     Public Function SPIAgent_GetServerInfo(ByRef ServerInfo As SPI_SERVER_INFO, Optional ByVal Refresh As Boolean = True) As Boolean

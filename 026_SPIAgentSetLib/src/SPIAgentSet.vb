@@ -231,11 +231,12 @@ Public Class SPIAgentSet
             Dim Hello As AgentConnection.HelloInfo = Conn.RemoteHello
             If AgentGuid <> Guid.Empty AndAlso Hello.AgentGuid <> AgentGuid Then OutGuid = Hello.AgentGuid
             Agent = FindAgentByGUID(Hello.AgentGuid)
-            If Agent IsNot Nothing AndAlso Agent IsNot m_LocalAgent Then
+            If Agent IsNot Nothing Then
+                ' A session to this agent is open already (or the agent is our own).
                 Conn.Close()
-            Else
-                Agent = AddConnection(Conn, False)
+                Return Agent
             End If
+            Agent = AddConnection(Conn, False)
             If ServerId <> 0 Then Agent.ServerId = ServerId
             If Len(ServerName) > 0 Then Agent.AgentName = ServerName
             Agent.AgentAccessName = If(Len(AgentAccessName) > 0, AgentAccessName, Agent.AgentAccessName)

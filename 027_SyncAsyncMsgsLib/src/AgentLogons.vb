@@ -46,7 +46,6 @@ Partial Public Class SyncAsyncMsgs
             Row("Logoff") = DBNull.Value
             DBAccess.DataAdapterUpdate(Table)
         End SyncLock
-        m_DBRegistered = True
     End Sub
 
     ''' <summary>Removes this program's row from AgentLogons.</summary>
@@ -62,7 +61,6 @@ Partial Public Class SyncAsyncMsgs
             Next
             DBAccess.DataAdapterUpdate(Table)
         End SyncLock
-        m_DBRegistered = False
     End Sub
 
     ''' <summary>Reads the programs registered in AgentLogons (rows with an agent GUID), for AgentGuidFromExecId and for sends by GUID.</summary>

@@ -158,6 +158,13 @@ Partial Public Class SyncAsyncMsgs
         End Function
     End Structure
 
+    ''' <summary>Body of a CancelJob sent by SendCancel: RelationId 0 cancels the whole job ExecId. SyncCmd's CancelJob has no body.</summary>
+    <StructLayout(LayoutKind.Sequential)>
+    Public Structure AgentMsg_CancelJob
+        Public RelationId As Integer
+        Public ExecId As Integer
+    End Structure
+
     ''' <summary>Followed by LenUserGroups bytes of UTF-16 group names.</summary>
     <StructLayout(LayoutKind.Sequential)>
     Public Structure AgentMsg_SecurityUser

@@ -5,96 +5,107 @@
 Partial Public Class SyncAsyncMsgs
 
     Public Enum PropertyPageTypes As Integer
-        ptNone = 0
-        PropPage_None = 0
+        ' a relation
         ptRelation = 1
         Relation = 1
         Property_Relation = 1
         PropPgType_Relation = 1
         PropPage_File = 1
-        JobRelation = 1
-        Relation_Job = 1
+        PropPage_Agents = 1
+        FilterPropPage = 1
+        cTwoWayRelation = 1
+        RulesFolder = 1
+        RelationFile = 1
+        ptProject = 1
+        pptPathList = 1
+        PPT_DEST_FOLDERS = 1
+        ' a rule
         ptRule = 2
         Rule = 2
         Property_RelationRule = 2
         PropPgType_Rule = 2
         PropPage_Rule = 2
+        PropPage_Rules = 2
+        SFFilterPropPage = 2
+        Monitor_Rules = 2
+        RescanOptions = 2
+        ' a schedule
         ptSchedule = 3
         Schedule = 3
         Property_Schedule = 3
         PropPgType_Schedule = 3
         PropPage_Schedule = 3
+        OptionPropPage = 3
+        Windows_Schedule = 3
+        ScheduleProperties = 3
+        ' a monitor
         Monitor = 4
         PropPgType_Monitor = 4
         PropPage_Monitor = 4
+        PreviewPropPage = 4
+        None_Schedule = 4
+        ScheduleThatRuns = 4
+        ScheduleSummary = 4
+        ptAgent = 4
+        Property_Agent = 4
+        ' a restore relation
         Restore = 5
         PropPage_Restore = 5
+        PropPage_Transfers = 5
+        RestorePropPage = 5
+        cMirrorRelation = 5
+        SMTPFolder = 5
+        RelationSub = 5
+        PropPgType_Scan = 5
+        ScheduledTask = 5
+        Property_RelationRules = 5
+        pptRootPaths = 5
+        PPT_MON_FOLDERS = 5
+        ' a desktop folder
+        ptNone = 6
+        PropPage_None = 6
         ptFolder = 6
         Folder = 6
         DesktopFolder = 6
-        ptAgent = 7
-        Property_Agent = 7
-        ptProject = 8
-        ptMonitorIntervals = 9
-        ptAgentRelation = 10
-        ptPropsRelation = 11
+        FolderPropPage = 6
+        ClientsFolder = 6
+        PropPage_Preferences = 6
+        ' the Monitors branch of a folder
+        Monitors = 7
+        PropPgType_Monitors = 7
+        JobsFolder = 7
+        Windows_ScheduleFolder = 7
+        SchedInfoPropPage = 7
+        PropPage_Locations = 7
+        ' the Relations branch of a folder
         Relations = 12
         PropPgType_Relations = 12
+        Relation_Job = 12
+        FilePropPage = 12
+        ptAgentRelation = 12
+        PropPage_Advanced = 12
+        ' the Restores branch of a folder
         Restores = 13
         PropPgType_Restores = 13
+        Backup_Job = 13
+        CmdPropPage = 13
+        ptPropsRelation = 13
+        JobRelation = 13
+        PropPage_Advanced_ServerInfo = 13
+        ' the Schedules branch of a folder
         Schedules = 14
         PropPgType_Schedules = 14
         SchedulesFolder = 14
-        Monitors = 15
-        PropPgType_Monitors = 15
-        Property_RelationRules = 16
-        RulesFolder = 16
-        Monitor_Rules = 17
-        PropPgType_Scan = 18
-        ScheduledTask = 19
-        ScheduleThatRuns = 20
-        JobsFolder = 21
-        ClientsFolder = 22
-        SMTPFolder = 23
-        None_Schedule = 24
-        Windows_Schedule = 25
-        Relation_Schedule = 26
-        None_ScheduleFolder = 27
-        Windows_ScheduleFolder = 28
-        Backup_Job = 29
-        cTwoWayRelation = 30
-        cMirrorRelation = 31
-        RelationFile = 32
-        RelationSub = 33
-        RescanOptions = 34
-        ScheduleProperties = 35
-        ScheduleSummary = 36
-        pptPathList = 37
-        pptRootPaths = 38
-        PPT_DEST_FOLDERS = 39
-        PPT_MON_FOLDERS = 40
+        None_ScheduleFolder = 14
+        LogViewerPropPage = 14
+        PropPage_Advanced_AgentUpdt = 14
+        ' record and page kinds that no tree node carries
+        ptMonitorIntervals = 9
+        Relation_Schedule = 16
         General = 41
         [Step] = 42
         OpenSchedule = 43
         Sync = 44
-        CmdPropPage = 45
-        FilePropPage = 46
-        FilterPropPage = 47
-        FolderPropPage = 48
-        LogViewerPropPage = 49
-        OptionPropPage = 50
-        PreviewPropPage = 51
-        RestorePropPage = 52
-        SFFilterPropPage = 53
-        SchedInfoPropPage = 54
-        PropPage_Advanced = 55
-        PropPage_Advanced_AgentUpdt = 56
-        PropPage_Advanced_ServerInfo = 57
-        PropPage_Agents = 58
-        PropPage_Locations = 59
-        PropPage_Preferences = 60
-        PropPage_Rules = 61
-        PropPage_Transfers = 62
     End Enum
 
     <Flags()> Public Enum SyncPropFlags As Integer

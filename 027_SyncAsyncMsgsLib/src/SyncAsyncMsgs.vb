@@ -18,7 +18,6 @@ Partial Public Class SyncAsyncMsgs
     Private m_MainThreadCallback As Action
     Private m_ListLock As New Object
     Private m_Logons As New List(Of DataRow)
-    Private m_DBRegistered As Boolean
 
     ''' <summary>Programs that sent a Connect record; a slot is Nothing when not in use.</summary>
     Public MonitoredAgents() As MonitoredAgent = New MonitoredAgent() {}
@@ -252,7 +251,7 @@ Partial Public Class SyncAsyncMsgs
             TargetGUID = AgentGuidFromExecId(ExecId)
             If TargetGUID = Guid.Empty Then Return False
         End If
-        Dim Rec As New AgentMsg_ReScanFiles With {.RelationId = RelationId, .Flags = ExecId}
+        Dim Rec As New AgentMsg_CancelJob With {.RelationId = RelationId, .ExecId = ExecId}
         Return SendRecords(New AgentMsg_RecType() {AgentMsg_RecType.CancelJob}, New Byte()() {StructBytes(Rec)}, TargetGUID, Nothing, 0, "", 0, 0, "")
     End Function
 
@@ -381,12 +380,6 @@ Partial Public Class SyncAsyncMsgs
 #End Region
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If m_DBRegistered Then
-            Try
-                DeleteSelfFromDB()
-            Catch ex As Exception
-            End Try
-        End If
         If m_OwnAgentSet AndAlso m_AgentSet IsNot Nothing Then m_AgentSet.Dispose()
         m_AgentSet = Nothing
     End Sub

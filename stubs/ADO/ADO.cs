@@ -1,10 +1,17 @@
 // Stand-in for the COM libraries ADODB (ADO), ADOX (ADO Extensions) and JRO (Jet Replication Objects).
-// There is no COM and no Jet here: the types and members callers use are present so the code compiles,
-// and whatever would reach the database (a catalog, a connection, a command, the Jet engine) throws
-// a NotSupportedException that says so. The data-type codes are those of OLE DB (System.Data.OleDb.OleDbType).
+// There is no COM and no Jet here. A connection with the SQL Server provider (Provider=SQLOLEDB) is handed to
+// System.Data.SqlClient, and the catalog reads and changes that database with T-SQL: its tables, their columns,
+// CREATE TABLE for an appended table. Whatever would need Jet (a Jet connection, creating a database file,
+// Jet views and procedures, the Jet engine) throws a NotSupportedException that says so.
+// The data-type codes are those of OLE DB (System.Data.OleDb.OleDbType).
 using System;
 using System.Collections;
+using System.Collections.Generic;
+using System.Data;
+using System.Data.Common;
 using System.Data.OleDb;
+using System.Data.SqlClient;
+using System.Linq;
 
 namespace ADO
 {
@@ -12,7 +19,13 @@ namespace ADO
     {
         internal static Exception Unavailable(string what)
         {
-            return new NotSupportedException(what + " needs ADO/ADOX/JRO (COM) and the Jet or SQLOLEDB provider, which are not available on this system.");
+            return new NotSupportedException(what + " needs ADO/ADOX/JRO (COM) and the Jet provider, which are not available on this system.");
+        }
+
+        /// <summary>"dbo.Name" or "Name" as a bracketed T-SQL name.</summary>
+        internal static string Quote(string name)
+        {
+            return string.Join(".", name.Split('.').Select(p => "[" + p.Replace("]", "]]") + "]"));
         }
     }
 }
@@ -21,10 +34,42 @@ namespace ADODB
 {
     public class Connection
     {
-        public Connection() { throw ADO.Com.Unavailable("ADODB.Connection"); }
+        internal SqlConnection Sql;
         public string ConnectionString { get; set; }
-        public void Open() { throw ADO.Com.Unavailable("ADODB.Connection.Open"); }
-        public object Execute(string CommandText) { throw ADO.Com.Unavailable("ADODB.Connection.Execute"); }
+
+        /// <summary>
+        /// Opens an SQL Server connection (SQLOLEDB) through SqlClient, with the login the database layer uses:
+        /// Windows authentication, or under Mono (which can't do it) an SQL login named after the logon user.
+        /// </summary>
+        public void Open()
+        {
+            var ole = new DbConnectionStringBuilder { ConnectionString = ConnectionString };
+            string provider = ole.ContainsKey("Provider") ? ole["Provider"].ToString() : "";
+            if (!provider.StartsWith("SQLOLEDB", StringComparison.OrdinalIgnoreCase))
+                throw ADO.Com.Unavailable("ADODB.Connection (" + provider + ")");
+            var sql = new SqlConnectionStringBuilder();
+            foreach (string key in new[] { "Server", "Data Source" })
+                if (ole.ContainsKey(key)) sql.DataSource = ole[key].ToString();
+            foreach (string key in new[] { "Database", "Initial Catalog" })
+                if (ole.ContainsKey(key)) sql.InitialCatalog = ole[key].ToString();
+            if (Type.GetType("Mono.Runtime") != null) sql.UserID = Environment.UserName;
+            else sql.IntegratedSecurity = true;
+            Sql = new SqlConnection(sql.ConnectionString);
+            Sql.Open();
+        }
+
+        public object Execute(string CommandText)
+        {
+            if (Sql == null) throw new InvalidOperationException("Operation is not allowed when the object is closed.");
+            using (var cmd = new SqlCommand(CommandText, Sql))
+                return cmd.ExecuteNonQuery();
+        }
+
+        public void Close()
+        {
+            if (Sql != null) Sql.Dispose();
+            Sql = null;
+        }
     }
 
     public class Command
@@ -43,10 +88,11 @@ namespace ADOX
         adBoolean = OleDbType.Boolean, adDecimal = OleDbType.Decimal, adTinyInt = OleDbType.TinyInt,
         adUnsignedTinyInt = OleDbType.UnsignedTinyInt, adUnsignedSmallInt = OleDbType.UnsignedSmallInt,
         adUnsignedInt = OleDbType.UnsignedInt, adBigInt = OleDbType.BigInt, adUnsignedBigInt = OleDbType.UnsignedBigInt,
-        adBinary = OleDbType.Binary, adWChar = OleDbType.WChar, adNumeric = OleDbType.Numeric,
-        adDBDate = OleDbType.DBDate, adDBTime = OleDbType.DBTime, adDBTimeStamp = OleDbType.DBTimeStamp,
-        adVarNumeric = OleDbType.VarNumeric, adVarWChar = OleDbType.VarWChar, adVarBinary = OleDbType.VarBinary,
-        adLongVarBinary = OleDbType.LongVarBinary
+        adGUID = OleDbType.Guid, adBinary = OleDbType.Binary, adChar = OleDbType.Char, adWChar = OleDbType.WChar,
+        adNumeric = OleDbType.Numeric, adDBDate = OleDbType.DBDate, adDBTime = OleDbType.DBTime,
+        adDBTimeStamp = OleDbType.DBTimeStamp, adVarNumeric = OleDbType.VarNumeric, adVarChar = OleDbType.VarChar,
+        adLongVarChar = OleDbType.LongVarChar, adVarWChar = OleDbType.VarWChar, adLongVarWChar = OleDbType.LongVarWChar,
+        adVarBinary = OleDbType.VarBinary, adLongVarBinary = OleDbType.LongVarBinary
     }
 
     public enum RuleEnum { adRINone = 0, adRICascade = 1, adRISetNull = 2 }
@@ -55,56 +101,136 @@ namespace ADOX
 
     public class Catalog
     {
-        public Catalog() { throw ADO.Com.Unavailable("ADOX.Catalog"); }
-        public object ActiveConnection { get; set; }
-        public Tables Tables { get { return null; } }
+        private object m_Connection;
+
+        public Catalog() { Tables = new Tables(this); }
+
+        /// <summary>An open ADODB.Connection (SQL Server), or Nothing.</summary>
+        public object ActiveConnection
+        {
+            get { return m_Connection; }
+            set { m_Connection = value; Tables = new Tables(this); }
+        }
+
+        public Tables Tables { get; private set; }
         public Views Views { get { return null; } }
         public Procedures Procedures { get { return null; } }
         public object Create(string ConnectString) { throw ADO.Com.Unavailable("ADOX.Catalog.Create"); }
+
+        internal SqlConnection Sql
+        {
+            get
+            {
+                var c = m_Connection as ADODB.Connection;
+                if (c == null || c.Sql == null) throw new InvalidOperationException("Operation is not allowed when the object is closed.");
+                return c.Sql;
+            }
+        }
     }
 
-    /// <summary>A collection of a catalog; reachable only through a Catalog, which can't be made here.</summary>
-    public class CatalogCollection : IEnumerable
+    /// <summary>A collection of named items: by name (any case) or by position.</summary>
+    public class CatalogCollection<T> : IEnumerable
     {
-        public int Count { get { throw ADO.Com.Unavailable("ADOX"); } }
-        public void Refresh() { throw ADO.Com.Unavailable("ADOX"); }
-        public void Delete(object Item) { throw ADO.Com.Unavailable("ADOX"); }
-        public IEnumerator GetEnumerator() { throw ADO.Com.Unavailable("ADOX"); }
+        internal List<T> Items = new List<T>();
+        internal Func<T, string> NameOf;
+
+        public int Count { get { Load(); return Items.Count; } }
+        internal virtual void Load() { }
+        public IEnumerator GetEnumerator() { Load(); return Items.GetEnumerator(); }
+        public T this[object Item]
+        {
+            get
+            {
+                Load();
+                if (Item is int) return Items[(int)Item];
+                T found = Items.FirstOrDefault(i => string.Equals(NameOf(i), Item.ToString(), StringComparison.OrdinalIgnoreCase));
+                if (found == null) throw new IndexOutOfRangeException("Item cannot be found in the collection corresponding to the requested name or ordinal: " + Item);
+                return found;
+            }
+        }
     }
 
-    public class Tables : CatalogCollection
+    /// <summary>The tables and views of the catalog's database (INFORMATION_SCHEMA.TABLES), read on first use and on Refresh.</summary>
+    public class Tables : CatalogCollection<Table>
     {
-        public Table this[object Item] { get { throw ADO.Com.Unavailable("ADOX.Tables"); } }
-        public void Append(object Item) { throw ADO.Com.Unavailable("ADOX.Tables.Append"); }
+        private readonly Catalog m_Catalog;
+        private bool m_Loaded;
+
+        internal Tables(Catalog catalog) { NameOf = t => t.Name; m_Catalog = catalog; }
+
+        internal override void Load()
+        {
+            if (m_Loaded) return;
+            var list = new List<Table>();
+            using (var cmd = new SqlCommand("SELECT TABLE_NAME, TABLE_TYPE FROM INFORMATION_SCHEMA.TABLES ORDER BY TABLE_NAME", m_Catalog.Sql))
+            using (var rd = cmd.ExecuteReader())
+                while (rd.Read())
+                {
+                    var t = new Table { Name = rd.GetString(0), Type = rd.GetString(1) == "VIEW" ? "VIEW" : "TABLE", ParentCatalog = m_Catalog };
+                    t.Columns.Loader = t.ReadColumns;
+                    list.Add(t);
+                }
+            Items = list;
+            m_Loaded = true;
+        }
+
+        public void Refresh() { m_Loaded = false; }
+
+        /// <summary>Creates the table from its columns: nullable columns (adColNullable) NULL, the others NOT NULL.</summary>
+        public void Append(object Item)
+        {
+            var table = (Table)Item;
+            var cols = new List<string>();
+            foreach (Column c in table.Columns)
+                cols.Add("[" + c.Name.Replace("]", "]]") + "] " + c.SqlType() + ((c.Attributes & 2) != 0 ? " NULL" : " NOT NULL"));
+            using (var cmd = new SqlCommand("CREATE TABLE " + ADO.Com.Quote(table.Name) + " (" + string.Join(", ", cols) + ")", m_Catalog.Sql))
+                cmd.ExecuteNonQuery();
+            Refresh();
+        }
     }
 
-    public class Columns : CatalogCollection
+    public class Columns : CatalogCollection<Column>
     {
-        public Column this[object Item] { get { throw ADO.Com.Unavailable("ADOX.Columns"); } }
-        public void Append(object Item, DataTypeEnum Type = DataTypeEnum.adVarWChar, int DefinedSize = 0) { throw ADO.Com.Unavailable("ADOX.Columns.Append"); }
+        public Columns() { NameOf = c => c.Name; }
+        internal Func<List<Column>> Loader;
+
+        internal override void Load()
+        {
+            if (Loader != null) { Items = Loader(); Loader = null; }
+        }
+
+        /// <summary>Adds a Column, or a new column by name (index and key columns).</summary>
+        public void Append(object Item, DataTypeEnum Type = DataTypeEnum.adVarWChar, int DefinedSize = 0)
+        {
+            Load();
+            Items.Add(Item as Column ?? new Column { Name = Item.ToString(), Type = Type, DefinedSize = DefinedSize });
+        }
     }
 
-    public class Indexes : CatalogCollection
+    public class Indexes
     {
         public void Append(object Item) { throw ADO.Com.Unavailable("ADOX.Indexes.Append"); }
     }
 
-    public class Keys : CatalogCollection
+    public class Keys
     {
         public void Append(object Item) { throw ADO.Com.Unavailable("ADOX.Keys.Append"); }
     }
 
-    public class Views : CatalogCollection
+    /// <summary>Jet queries; SQL Server views and procedures are made with T-SQL.</summary>
+    public class Views
     {
+        public void Delete(object Item) { throw ADO.Com.Unavailable("ADOX.Views"); }
         public void Append(string Name, object Command) { throw ADO.Com.Unavailable("ADOX.Views.Append"); }
     }
 
-    public class Procedures : CatalogCollection
+    public class Procedures
     {
+        public void Delete(object Item) { throw ADO.Com.Unavailable("ADOX.Procedures"); }
         public void Append(string Name, object Command) { throw ADO.Com.Unavailable("ADOX.Procedures.Append"); }
     }
 
-    public class Properties : CatalogCollection
+    public class Properties
     {
         public Property this[object Item] { get { throw ADO.Com.Unavailable("ADOX.Properties"); } }
     }
@@ -118,10 +244,28 @@ namespace ADOX
     {
         public string Name { get; set; }
         public string Type { get; set; }
-        public Catalog ParentCatalog { get; set; }
         public Columns Columns { get; } = new Columns();
         public Indexes Indexes { get; } = new Indexes();
         public Keys Keys { get; } = new Keys();
+
+        public Catalog ParentCatalog { get; set; }
+
+        /// <summary>The columns of a table of the catalog, as the database describes them.</summary>
+        internal List<Column> ReadColumns()
+        {
+            var list = new List<Column>();
+            using (var cmd = new SqlCommand("SELECT * FROM " + ADO.Com.Quote(Name) + " WHERE 1 = 0", ParentCatalog.Sql))
+            using (var rd = cmd.ExecuteReader())
+                foreach (DataRow r in rd.GetSchemaTable().Rows)
+                    list.Add(new Column
+                    {
+                        Name = (string)r["ColumnName"], Type = Column.FromSql((SqlDbType)(int)r["ProviderType"]),
+                        DefinedSize = (int)r["ColumnSize"], Attributes = (bool)r["AllowDBNull"] ? 2 : 1,
+                        Precision = Convert.ToInt32(r["NumericPrecision"] is DBNull ? 0 : r["NumericPrecision"]),
+                        NumericScale = Convert.ToByte(r["NumericScale"] is DBNull ? 0 : r["NumericScale"])
+                    });
+            return list;
+        }
     }
 
     public class Column
@@ -134,6 +278,61 @@ namespace ADOX
         public int Precision { get; set; }
         public string RelatedColumn { get; set; }
         public Properties Properties { get; } = new Properties();
+
+        internal string SqlType()
+        {
+            switch (Type)
+            {
+                case DataTypeEnum.adSmallInt: return "smallint";
+                case DataTypeEnum.adInteger: case DataTypeEnum.adUnsignedSmallInt: return "int";
+                case DataTypeEnum.adBigInt: case DataTypeEnum.adUnsignedInt: case DataTypeEnum.adUnsignedBigInt: return "bigint";
+                case DataTypeEnum.adTinyInt: case DataTypeEnum.adUnsignedTinyInt: return "tinyint";
+                case DataTypeEnum.adSingle: return "real";
+                case DataTypeEnum.adDouble: return "float";
+                case DataTypeEnum.adCurrency: return "money";
+                case DataTypeEnum.adBoolean: return "bit";
+                case DataTypeEnum.adGUID: return "uniqueidentifier";
+                case DataTypeEnum.adDate: case DataTypeEnum.adDBDate: case DataTypeEnum.adDBTime: case DataTypeEnum.adDBTimeStamp: return "datetime";
+                case DataTypeEnum.adDecimal: case DataTypeEnum.adNumeric: case DataTypeEnum.adVarNumeric:
+                    return "decimal(" + (Precision > 0 ? Precision : 18) + ", " + NumericScale + ")";
+                case DataTypeEnum.adChar: return "char(" + DefinedSize + ")";
+                case DataTypeEnum.adVarChar: return "varchar(" + DefinedSize + ")";
+                case DataTypeEnum.adLongVarChar: return "text";
+                case DataTypeEnum.adWChar: return "nchar(" + DefinedSize + ")";
+                case DataTypeEnum.adLongVarWChar: return "ntext";
+                case DataTypeEnum.adBinary: return "binary(" + DefinedSize + ")";
+                case DataTypeEnum.adVarBinary: return "varbinary(" + DefinedSize + ")";
+                case DataTypeEnum.adLongVarBinary: return "image";
+                default: return "nvarchar(" + (DefinedSize > 0 ? DefinedSize : 255) + ")";
+            }
+        }
+
+        internal static DataTypeEnum FromSql(SqlDbType t)
+        {
+            switch (t)
+            {
+                case SqlDbType.SmallInt: return DataTypeEnum.adSmallInt;
+                case SqlDbType.Int: return DataTypeEnum.adInteger;
+                case SqlDbType.BigInt: return DataTypeEnum.adBigInt;
+                case SqlDbType.TinyInt: return DataTypeEnum.adUnsignedTinyInt;
+                case SqlDbType.Real: return DataTypeEnum.adSingle;
+                case SqlDbType.Float: return DataTypeEnum.adDouble;
+                case SqlDbType.Money: case SqlDbType.SmallMoney: return DataTypeEnum.adCurrency;
+                case SqlDbType.Bit: return DataTypeEnum.adBoolean;
+                case SqlDbType.UniqueIdentifier: return DataTypeEnum.adGUID;
+                case SqlDbType.DateTime: case SqlDbType.SmallDateTime: return DataTypeEnum.adDBTimeStamp;
+                case SqlDbType.Decimal: return DataTypeEnum.adNumeric;
+                case SqlDbType.Char: return DataTypeEnum.adChar;
+                case SqlDbType.VarChar: return DataTypeEnum.adVarChar;
+                case SqlDbType.Text: return DataTypeEnum.adLongVarChar;
+                case SqlDbType.NChar: return DataTypeEnum.adWChar;
+                case SqlDbType.NText: return DataTypeEnum.adLongVarWChar;
+                case SqlDbType.Binary: return DataTypeEnum.adBinary;
+                case SqlDbType.VarBinary: return DataTypeEnum.adVarBinary;
+                case SqlDbType.Image: return DataTypeEnum.adLongVarBinary;
+                default: return DataTypeEnum.adVarWChar;
+            }
+        }
     }
 
     public class Index

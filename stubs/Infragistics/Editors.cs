@@ -35,6 +35,7 @@ namespace Infragistics.Win.UltraWinEditors
         public bool AlwaysInEditMode { get; set; }
         public EmbeddableElementDisplayStyle DisplayStyle { get; set; }
         public Infragistics.Win.Appearance Appearance { get; set; }
+        public void ResetAppearances() { Appearance = null; }
         protected override void OnTextChanged(EventArgs e)
         {
             base.OnTextChanged(e);
@@ -63,6 +64,7 @@ namespace Infragistics.Win.UltraWinEditors
         public bool SyncWithCurrencyManager { get; set; }
         public int DropDownListWidth { get { return DropDownWidth; } set { if (value > 0) DropDownWidth = value; } }
         public ValueListSortStyle SortStyle { get { return sortStyle; } set { sortStyle = value; SyncItems(); } }
+        public void ResetAppearances() { }
 
         public new DropDownStyle DropDownStyle
         {
@@ -132,6 +134,7 @@ namespace Infragistics.Win.UltraWinEditors
 
         public new object Value { get { return base.Value; } set { if (value != null && !(value is DBNull)) base.Value = Convert.ToDateTime(value); } }
         public DateTime DateTime { get { return base.Value; } set { base.Value = value; } }
+        public void ResetAppearances() { }
         public bool SpinWrap { get; set; }
         public char PromptChar { get; set; }
         public MaskMode MaskDisplayMode { get; set; }
@@ -177,6 +180,8 @@ namespace Infragistics.Win.UltraWinEditors
         public MaskMode MaskDisplayMode { get; set; }
         public string FormatString { get; set; }
         public ButtonDisplayStyle SpinButtonDisplayStyle { get; set; }
+        public void ResetAppearances() { }
+        public void SelectAll() { Select(0, Text.Length); }
         public object MinValue { get { return minValue; } set { minValue = value; Minimum = Convert.ToDecimal(value); } }
         public object MaxValue { get { return maxValue; } set { maxValue = value; Maximum = Convert.ToDecimal(value); } }
 
@@ -237,6 +242,7 @@ namespace Infragistics.Win.UltraWinEditors
         public int MaxColumnWidth { get; set; }
         public int MinColumnWidth { get; set; }
         public bool UseMnemonics { get; set; }
+        public Infragistics.Win.Appearance ItemAppearance { get; set; }
         public new UIElementBorderStyle BorderStyle { get; set; }
         public Color BackColorInternal { get { return BackColor; } set { BackColor = value; } }
 

@@ -255,6 +255,8 @@ namespace Infragistics.Win.UltraWinStatusBar
         public string Text { get { return Label.Text; } set { Label.Text = value; } }
         public bool Visible { get { return Label.Available; } set { Label.Available = value; } }
         public int Width { get { return Label.Width; } set { Label.AutoSize = false; Label.Width = value; } }
+        public int MinWidth { get; set; }
+        public DefaultableBoolean WrapText { get; set; }
         public Infragistics.Win.Appearance Appearance { get; set; }
 
         public PanelSizingMode SizingMode
@@ -287,6 +289,7 @@ namespace Infragistics.Win.UltraWinStatusBar
         public UltraStatusPanel Add(string key) { UltraStatusPanel p = new UltraStatusPanel(); p.Key = key; Add(p); return p; }
         public void Add(UltraStatusPanel panel) { list.Add(panel); owner.Items.Add(panel.Label); owner.ShowText(); }
         public void AddRange(UltraStatusPanel[] panels) { foreach (UltraStatusPanel p in panels) Add(p); }
+        public void Clear() { foreach (UltraStatusPanel p in list) owner.Items.Remove(p.Label); list.Clear(); owner.ShowText(); }
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
     }
 

@@ -71,6 +71,8 @@ namespace Infragistics.Win.UltraWinToolbars
         public SharedProps SharedPropsInternal { get { return ownShared; } }
         public SharedProps SharedProps { get { ToolBase r = Root; return r == null ? ownShared : r.ownShared; } }
         public UltraToolbarsManager ToolbarsManager { get { return Manager; } }
+        /// <summary>The popup menu this instance is placed in.</summary>
+        public PopupMenuTool OwningMenu { get; internal set; }
 
         internal ToolBase Root
         {
@@ -162,6 +164,7 @@ namespace Infragistics.Win.UltraWinToolbars
         {
             UltraToolbarsManager m = owner as UltraToolbarsManager;
             if (m != null) { tool.IsRoot = true; tool.Manager = m; tool.SharedPropsInternal.Manager = m; }
+            if (owner is PopupMenuTool) tool.OwningMenu = (PopupMenuTool)owner;
             tools.Add(tool);
         }
         public IEnumerator GetEnumerator() { return tools.GetEnumerator(); }

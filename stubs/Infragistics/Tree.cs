@@ -12,26 +12,39 @@ namespace Infragistics.Win.UltraWinTree
     public enum NodePosition { First, Last, Next, Previous }
     public enum NodeStyle { Default, Standard, CheckBox, CheckBoxTriState, OptionButton }
     public enum SortType { Default, None, Ascending, Descending }
-    public enum SelectType { Default, None, Single, Extended }
+
+    /// <summary>Holds SelectType as a Visual Basic module member: a caller that imports both this
+    /// namespace and UltraWinGrid then gets the grid's SelectType unqualified, while the qualified
+    /// UltraWinTree.SelectType still names this one.</summary>
+    [Microsoft.VisualBasic.CompilerServices.StandardModule]
+    public static class TreeEnums
+    {
+        public enum SelectType { Default, None, Single, Extended }
+    }
     public enum ViewStyle { Default, Standard, Grid, OutlookExpress }
 
+    /// <summary>Settings of a tree, a node or a node collection: style, sorting, node images.</summary>
     public class Override
     {
-        internal UltraTree Tree;
-        private NodeStyle nodeStyle;
-        private SortType sort;
-        public NodeStyle NodeStyle
-        {
-            get { return nodeStyle; }
-            set { nodeStyle = value; if (Tree != null && value == NodeStyle.CheckBox) Tree.CheckBoxes = true; }
-        }
-        public SortType Sort
-        {
-            get { return sort; }
-            set { sort = value; if (Tree != null && value == SortType.Ascending) Tree.Sorted = true; }
-        }
-        public SelectType SelectionType { get; set; }
+        private Infragistics.Win.Appearance nodeAppearance, selectedAppearance;
+        public NodeStyle NodeStyle { get; set; }
+        public SortType Sort { get; set; }
+        public TreeEnums.SelectType SelectionType { get; set; }
+        public DefaultableBoolean HotTracking { get; set; }
+        public Infragistics.Win.Appearance NodeAppearance { get { return nodeAppearance ?? (nodeAppearance = new Infragistics.Win.Appearance()); } set { nodeAppearance = value; } }
+        public Infragistics.Win.Appearance SelectedNodeAppearance { get { return selectedAppearance ?? (selectedAppearance = new Infragistics.Win.Appearance()); } set { selectedAppearance = value; } }
+        internal object Image { get { return nodeAppearance == null ? null : nodeAppearance.Image; } }
+        internal object SelectedImage { get { return selectedAppearance == null ? Image : selectedAppearance.Image ?? Image; } }
     }
+
+    public class UltraTreeColumnSet { }
+
+    public class TreeColumnSettings
+    {
+        public UltraTreeColumnSet RootColumnSet { get; set; }
+    }
+
+    public class NodeEnumerator { }
 
     public class UltraTreeNode : Infragistics.Shared.SubObjectBase
     {
@@ -49,6 +62,9 @@ namespace Infragistics.Win.UltraWinTree
         public TreeNodesCollection Nodes { get { return nodes ?? (nodes = new TreeNodesCollection(Node.Nodes, this)); } }
         public bool HasNodes { get { return Node.Nodes.Count > 0; } }
         public UltraTreeNode Parent { get { return From(Node.Parent); } }
+        public UltraTreeNode RootNode { get { TreeNode n = Node; while (n.Parent != null) n = n.Parent; return From(n); } }
+        public int GetNodeCount(bool includeSubTrees) { return Node.GetNodeCount(includeSubTrees); }
+        public bool IsSelectable { get { return Node.TreeView != null; } }
         public UltraTree Control { get { return Node.TreeView as UltraTree; } }
         public int Index { get { return Node.Index; } }
         public int Level { get { return Node.Level; } }
@@ -57,7 +73,6 @@ namespace Infragistics.Win.UltraWinTree
         public Rectangle Bounds { get { return Node.Bounds; } }
         public bool IsInView { get { return Node.IsVisible; } }
         public UltraTreeNode NextVisibleNode { get { return From(Node.NextVisibleNode); } }
-        public Infragistics.Win.Appearance Appearance { get; set; }
 
         public bool Expanded
         {
@@ -99,11 +114,11 @@ namespace Infragistics.Win.UltraWinTree
             }
         }
 
-        internal void ApplyImage(ImageList list)
+        internal void ApplyImage()
         {
-            if (Appearance == null || Appearance.Image == null) return;
-            if (Appearance.Image is int) { Node.ImageIndex = Node.SelectedImageIndex = (int)Appearance.Image; }
-            else if (Appearance.Image is string) { Node.ImageKey = Node.SelectedImageKey = (string)Appearance.Image; }
+            object image = nodeOverride.Image, selected = nodeOverride.SelectedImage;
+            if (image is int) Node.ImageIndex = (int)image; else if (image is string) Node.ImageKey = (string)image;
+            if (selected is int) Node.SelectedImageIndex = (int)selected; else if (selected is string) Node.SelectedImageKey = (string)selected;
         }
     }
 
@@ -111,7 +126,11 @@ namespace Infragistics.Win.UltraWinTree
     public class TreeNodesCollection : IEnumerable
     {
         private readonly TreeNodeCollection inner;
+        private readonly Override nodesOverride = new Override();
+        internal UltraTree Tree;
         internal TreeNodesCollection(TreeNodeCollection inner, UltraTreeNode parent) { this.inner = inner; ParentNode = parent; }
+
+        public Override Override { get { return nodesOverride; } }
 
         public UltraTreeNode ParentNode { get; private set; }
         public int Count { get { return inner.Count; } }
@@ -120,7 +139,18 @@ namespace Infragistics.Win.UltraWinTree
 
         public UltraTreeNode Add(string key, string text) { return Add(new UltraTreeNode(key, text)); }
         public UltraTreeNode Add(string key) { return Add(new UltraTreeNode(key, key)); }
-        public UltraTreeNode Add(UltraTreeNode node) { inner.Add(node.Node); Touch(node); return node; }
+        /// <summary>Adds the node, in text order when this collection or the tree sorts ascending.</summary>
+        public UltraTreeNode Add(UltraTreeNode node)
+        {
+            UltraTree tree = Tree ?? (ParentNode == null ? null : ParentNode.Control);
+            SortType sort = nodesOverride.Sort != SortType.Default ? nodesOverride.Sort : tree == null ? SortType.Default : tree.Override.Sort;
+            int at = inner.Count;
+            if (sort == SortType.Ascending)
+                while (at > 0 && string.Compare(inner[at - 1].Text, node.Text, StringComparison.CurrentCultureIgnoreCase) > 0) at--;
+            inner.Insert(at, node.Node);
+            Touch(node);
+            return node;
+        }
         public void Insert(int index, UltraTreeNode node) { inner.Insert(index, node.Node); Touch(node); }
         public void RemoveAt(int index) { inner.RemoveAt(index); }
         public void Remove(UltraTreeNode node) { inner.Remove(node.Node); }
@@ -130,15 +160,17 @@ namespace Infragistics.Win.UltraWinTree
 
         private static void Touch(UltraTreeNode node)
         {
-            UltraTree tree = node.Control;
-            if (tree != null) tree.Prepare(node);
+            node.ApplyImage();
+            foreach (TreeNode child in node.Node.Nodes) Touch(UltraTreeNode.From(child));
         }
     }
 
     public class SelectedNodesCollection : IEnumerable
     {
         private readonly List<UltraTreeNode> list = new List<UltraTreeNode>();
-        internal SelectedNodesCollection(UltraTreeNode node) { if (node != null) list.Add(node); }
+        private readonly TreeView tree;
+        internal SelectedNodesCollection(TreeView tree, UltraTreeNode node) { this.tree = tree; if (node != null) list.Add(node); }
+        public void Clear() { list.Clear(); if (tree != null) tree.SelectedNode = null; }
         public int Count { get { return list.Count; } }
         public UltraTreeNode this[int index] { get { return list[index]; } }
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
@@ -177,10 +209,11 @@ namespace Infragistics.Win.UltraWinTree
     public class UltraTree : TreeView, ISupportInitialize
     {
         private TreeNodesCollection nodes;
-        private readonly Override treeOverride = new Override();
+        private Override treeOverride = new Override();
+        private readonly TreeColumnSettings columnSettings = new TreeColumnSettings();
         private int updating;
 
-        public UltraTree() { treeOverride.Tree = this; HideSelection = false; }
+        public UltraTree() { HideSelection = false; }
 
         public new event BeforeNodeChangedEventHandler BeforeExpand;
         public new event AfterNodeChangedEventHandler AfterExpand;
@@ -188,8 +221,20 @@ namespace Infragistics.Win.UltraWinTree
         public new event AfterNodeSelectEventHandler AfterSelect;
         public new event AfterNodeChangedEventHandler AfterCheck;
 
-        public new TreeNodesCollection Nodes { get { return nodes ?? (nodes = new TreeNodesCollection(base.Nodes, null)); } }
-        public Override Override { get { return treeOverride; } }
+        public new TreeNodesCollection Nodes { get { if (nodes == null) { nodes = new TreeNodesCollection(base.Nodes, null); nodes.Tree = this; } return nodes; } }
+        public TreeColumnSettings ColumnSettings { get { return columnSettings; } }
+        public void ResetComponentSettings() { }
+
+        public Override Override
+        {
+            get { return treeOverride; }
+            set
+            {
+                treeOverride = value ?? new Override();
+                CheckBoxes = treeOverride.NodeStyle == NodeStyle.CheckBox;
+                HotTracking = treeOverride.HotTracking == DefaultableBoolean.True;
+            }
+        }
         public ViewStyle ViewStyle { get; set; }
         public string SettingsKey { get; set; }
         public bool IsUpdating { get { return updating > 0; } }
@@ -201,7 +246,7 @@ namespace Infragistics.Win.UltraWinTree
             set { SelectedNode = value == null ? null : value.Node; }
         }
 
-        public SelectedNodesCollection SelectedNodes { get { return new SelectedNodesCollection(ActiveNode); } }
+        public SelectedNodesCollection SelectedNodes { get { return new SelectedNodesCollection(this, ActiveNode); } }
 
         public new UltraTreeNode TopNode
         {
@@ -221,19 +266,12 @@ namespace Infragistics.Win.UltraWinTree
             return found.Length == 0 ? null : UltraTreeNode.From(found[0]);
         }
 
-        internal void Prepare(UltraTreeNode node)
-        {
-            node.ApplyImage(ImageList);
-            foreach (TreeNode child in node.Node.Nodes) Prepare(UltraTreeNode.From(child));
-        }
-
         protected override void OnBeforeExpand(TreeViewCancelEventArgs e)
         {
             base.OnBeforeExpand(e);
             CancelableNodeEventArgs a = new CancelableNodeEventArgs(UltraTreeNode.From(e.Node));
             if (BeforeExpand != null) BeforeExpand(this, a);
             e.Cancel = a.Cancel;
-            foreach (TreeNode child in e.Node.Nodes) Prepare(UltraTreeNode.From(child));
         }
 
         protected override void OnAfterExpand(TreeViewEventArgs e)
@@ -245,7 +283,7 @@ namespace Infragistics.Win.UltraWinTree
         protected override void OnBeforeSelect(TreeViewCancelEventArgs e)
         {
             base.OnBeforeSelect(e);
-            BeforeSelectEventArgs a = new BeforeSelectEventArgs(new SelectedNodesCollection(UltraTreeNode.From(e.Node)));
+            BeforeSelectEventArgs a = new BeforeSelectEventArgs(new SelectedNodesCollection(this, UltraTreeNode.From(e.Node)));
             if (BeforeSelect != null) BeforeSelect(this, a);
             e.Cancel = a.Cancel;
         }
@@ -253,19 +291,13 @@ namespace Infragistics.Win.UltraWinTree
         protected override void OnAfterSelect(TreeViewEventArgs e)
         {
             base.OnAfterSelect(e);
-            if (AfterSelect != null) AfterSelect(this, new SelectEventArgs(new SelectedNodesCollection(UltraTreeNode.From(e.Node))));
+            if (AfterSelect != null) AfterSelect(this, new SelectEventArgs(new SelectedNodesCollection(this, UltraTreeNode.From(e.Node))));
         }
 
         protected override void OnAfterCheck(TreeViewEventArgs e)
         {
             base.OnAfterCheck(e);
             if (AfterCheck != null) AfterCheck(this, new NodeEventArgs(UltraTreeNode.From(e.Node)));
-        }
-
-        protected override void OnCreateControl()
-        {
-            base.OnCreateControl();
-            foreach (TreeNode n in base.Nodes) Prepare(UltraTreeNode.From(n));
         }
 
         public void BeginInit() { }
