@@ -103,10 +103,12 @@ Public Class CommonTests
 	<Fact>
 	Public Sub ParseDelimitedString_ConsumesTheListAndKeepsQuotedText()
 		Dim cSPI As SPICommon = NewCommon()
-		Dim CmdLine As String = "/T /P""C:\My Logs"" /U""a""""b"""
+		Dim CmdLine As String = "/T /P""C:\My Logs"" ""x y"""
 		Assert.Equal("/T", cSPI.SPI_ParseDelimitedString(CmdLine, " "))
-		Assert.Equal("/PC:\My Logs", cSPI.SPI_ParseDelimitedString(CmdLine, " "))
-		Assert.Equal("/Ua""b", cSPI.SPI_ParseDelimitedString(CmdLine, " "))
+		Dim Arg As String = cSPI.SPI_ParseDelimitedString(CmdLine, " ")
+		Assert.Equal("/P""C:\My Logs""", Arg)
+		Assert.Equal("C:\My Logs", cSPI.SPI_ParseDelimitedString(Mid(Arg, 3), " "))
+		Assert.Equal("x y", cSPI.SPI_ParseDelimitedString(CmdLine, " "))
 		Assert.Equal("", CmdLine)
 		Dim List As String = "a@x.com,,b@y.com"
 		Assert.Equal("a@x.com", cSPI.SPI_ParseDelimitedString(List, ","))

@@ -288,6 +288,65 @@ CmdErrorExit:
         cSPI.SPI_RoutinePop(Rtn)
     End Function
 
+    ''' <summary>
+    ''' Shows the splash, reads the command line, checks and opens the database, then creates the
+    ''' desktop's shared objects and checks the licence. False when the desktop must not start.
+    ''' </summary>
+    Public Function AppInit() As Boolean
+        Dim Rtn As Integer
+        Try
+            Rtn = cSPI.SPI_RoutinePush("AppInitialize.AppInit", -2)
+            Dim Asm As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
+            ResourceMgr = New System.Resources.ResourceManager(Asm.GetName.Name & ".SPIResources", Asm)
+            cForms = New ObteLix.SPIForms(cSPI)
+            cSyncDBAccess = New SyncDBLib.SyncDBAccess(cSPI, Nothing)
+            cSyncDBAccess.ReadOEMxml()
+
+            If cSPI.SPI_ProductId = SPICommonLib.SPICommon.ProductIds.Migration_Pro Then
+                m_frmMProSplash = New MigrateProSplash
+                m_frmMProSplash.Show()
+            Else
+                m_frmSplash = New FSPISplash
+                m_frmSplash.Show()
+            End If
+            System.Windows.Forms.Application.DoEvents()
+
+            If Not ProcessCommandLine() Then Exit Try
+
+            cSyncCommon = New SyncCommonLib.SyncCommon(cSPI, True, cSyncDBAccess)
+            cSyncCommon.SyncOptionsGet()
+            AgentSet = New SPIAgentSetLib.SPIAgentSet(cSPI, True)
+            ServerSet = New QuaroTo.SPIServerSet(cSPI, AgentSet, cAdoNet)
+            ServerSet.Initialize()
+            cSyncAsyncMsgs = New SyncAsyncMsgsLib.SyncAsyncMsgs(cSPI, cSyncCommon, AddressOf fDesktop.cSyncAsyncMsgs_MainThreadCallback, AgentSet, m_TraceAgent)
+            cObjSecurity = New SyncObjSecurityLib.SyncObjSecurity(cSPI, cSyncCommon)
+            CurUserSecurityGroups = cObjSecurity.GetUserGroups()
+
+            DisplayStatus(SPIMsgManager.SPI_Msg(93)) '"Checking License..."
+            cSPILicense = New SPILicenseLib.SPILicense(cSPI)
+            cSyncLicense = New SyncLicenseLib.SyncLicense(cSPI, cSyncCommon, AgentSet)
+            AddHandler cSyncLicense.GettingServerInfo, AddressOf SyncLicense_GettingServerInfo
+            Dim ServersUpdated As Boolean
+            If Not cSyncLicense.VerifyLicense(ServersUpdated) Then Exit Try
+            If ServersUpdated Then ServerSet.Initialize()
+
+            cSyncCommon.GetDatabaseGUID(True)
+            cSyncCommon.LockPathBasePath()
+            cSyncAsyncMsgs.FindActiveAgentsInDB()
+            cSyncAsyncMsgs.IdentifySelfInDB()
+            AppInit = True
+        Catch ex As Exception
+            SPIMsgManager.SPI_AssertErrAttach(ex, "", "")
+            SPIMsgManager.cSPI.SPI_DebugNotify("", MsgBoxStyle.Critical, False)
+        Finally
+            If m_frmSplash IsNot Nothing Then m_frmSplash.Close()
+            If m_frmMProSplash IsNot Nothing Then m_frmMProSplash.Close()
+            m_frmSplash = Nothing
+            m_frmMProSplash = Nothing
+            cSPI.SPI_RoutinePop(Rtn)
+        End Try
+    End Function
+
     Private Sub SyncLicense_GettingServerInfo(ByVal ServerName As String)
         'Indicate the Server name being checked
         DisplayStatus(String.Format("Verifying License for {0}...", ServerName))

@@ -516,7 +516,7 @@ GetOut:
             FormStatusBarIdxSav = cForms.SPI_UpdateStatusBar(SPIStatusBarEnum.StatMainSPIPane, SPIMsgManager.SPI_Msg(2084), _
                                                              -1, Cursors.WaitCursor)
 
-            Application.DoEvents()
+            System.Windows.Forms.Application.DoEvents()
 
             If Not WizPropertyMgr Is Nothing Then
                 SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3182), MsgBoxStyle.OkOnly, , MsgBoxResult.Cancel)

@@ -477,7 +477,7 @@ Partial Friend Class FSPIDesktop
                         If Not FoundFirstEnabledSched Then
                             'No Schedulers are enabled, try to launch only one scheduler based on what 
                             'is newly checked.
-                            If Not ActivateScheduler(LoadSchedPrompt.firstprompt) Then
+                            If Not ActivateScheduler(LoadSchedPrompt.firstprompt, SchedulerName) Then
                                 'Try again without an selection changes
                                 If ObjChanges.PropertyType = PropertyPageTypes.ptSchedule Then
                                     'Schedule

@@ -236,7 +236,7 @@ Partial Friend Class FSPIDesktop
                     bEnable = NewFormEnabled(False)
                     LoadScheduleNodes(e.TreeNode)
 
-                Case PropertyPageTypes.Schedule, PropertyPageTypes.ScheduleThatRuns, PropertyPageTypes.Relation, PropertyPageTypes.JobRelation
+                Case PropertyPageTypes.Schedule, PropertyPageTypes.ScheduleThatRuns, PropertyPageTypes.Relations, PropertyPageTypes.JobRelation
                     bEnable = NewFormEnabled(False)
                     LoadRelationNodes(e.TreeNode)
 

@@ -200,7 +200,7 @@ Partial Friend Class FSPIDesktop
                     End If
 
                     Select Case Info.PropPageType
-                        Case PropertyPageTypes.ptSchedule, CType(7, PropertyPageTypes)
+                        Case PropertyPageTypes.Schedules, CType(7, PropertyPageTypes)
                             UpdateScheduleNodes(ThisNode, ObjChanges, NewObjName)
 
                         Case PropertyPageTypes.ptAgentRelation, PropertyPageTypes.ptPropsRelation 'Get all of the agents (to process with the property pages).

@@ -103,9 +103,9 @@ Partial Friend Class FSPIDesktop
 
 	Public TokenId As Integer
 	Public UserCancel As Boolean
-	Public PropClass As SPIAgentSetLib._StdPropClass
+	Public PropClass As _StdPropClass
 
-    Dim PropertyMgr As EvriNor.FSPIProperties.SyncProperties
+    Dim PropertyMgr As SyncProperties
 
 
     REM  ****************************************************

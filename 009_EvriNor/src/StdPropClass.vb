@@ -12,7 +12,7 @@ Friend Class StdPropClass
     ''' </summary>
     Public SkipEvents_MemberVariable As Boolean
 
-    Public Property SkipEvents() As Boolean
+    Public Property SkipEvents() As Boolean Implements _StdPropClass.SkipEvents
 
         Get
             Return SkipEvents_MemberVariable
@@ -89,7 +89,7 @@ Friend Class StdPropClass
     ''' PropType and EffectiveRights are not part of _StdPropClass. They always read the enum's zero
     ''' value.
     ''' </summary>
-    Public Property PropType() As SyncAsyncMsgsLib.SyncAsyncMsgs.PropertyPageTypes
+    Public Property PropType() As SyncAsyncMsgsLib.SyncAsyncMsgs.PropertyPageTypes Implements _StdPropClass.PropType
 
         Get
         End Get
@@ -100,7 +100,7 @@ Friend Class StdPropClass
 
     End Property
 
-    Public Property EffectiveRights() As SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsg_SecurityGrantedFlags
+    Public Property EffectiveRights() As SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsg_SecurityGrantedFlags Implements _StdPropClass.EffectiveRights
 
         Get
         End Get

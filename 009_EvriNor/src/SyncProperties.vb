@@ -80,6 +80,11 @@ Friend Class SyncProperties
         PropAction_CopyProp = 10
     End Enum
 
+    ''' <summary>Result of PerformAction when the action succeeded.</summary>
+    Public Enum PropActionResults
+        PropActionResult_NoErr = 0
+    End Enum
+
     ' Perform Action Method Here
     Public Function PerformAction(ByVal Action As PropertyActions, Optional ByVal PropertyType As PropertyPageTypes = 0, Optional ByVal FolderId As Integer = 0, Optional ByVal ScheduleId As Integer = 0, Optional ByVal RelationId As Integer = 0, Optional ByVal RuleNumber As Integer = 0, Optional ByVal RunWizard As Boolean = False, Optional ByVal Options As Integer = 0, Optional ByVal CopyParams As String = "", Optional ByVal EffectiveRights As AgentMsg_SecurityGrantedFlags = 0) As Integer
         ' Dispatches one page action and returns 0 on success. A nonzero code from the page

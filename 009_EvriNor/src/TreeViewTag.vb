@@ -3,6 +3,11 @@ Imports SyncAsyncMsgsLib
 Friend Class TreeViewTag
     Implements ICloneable, IComparable
 
+    ''' <summary>The rights bits a node's Permissions are tested for.</summary>
+    Friend Enum TreeViewPermissions
+        Run = SyncAsyncMsgs.AgentMsg_SecurityGrantedFlags.Flag_Run
+    End Enum
+
     Friend PropPageType As SyncAsyncMsgs.PropertyPageTypes
     Friend SysPropPageType As SyncAsyncMsgs.PropertyPageTypes
 

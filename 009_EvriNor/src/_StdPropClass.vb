@@ -14,6 +14,9 @@ Friend Interface _StdPropClass
   Property ScheduleId() As Integer
   Property RelationId() As Integer
   Property RuleNum() As Integer
+  Property SkipEvents() As Boolean
+  Property PropType() As SyncAsyncMsgsLib.SyncAsyncMsgs.PropertyPageTypes
+  Property EffectiveRights() As SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsg_SecurityGrantedFlags
 
 
   Sub ColumnClick(ByVal hWnd As IntPtr, ByVal ColumnHeader As System.Windows.Forms.ColumnHeader)

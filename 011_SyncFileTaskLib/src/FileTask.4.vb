@@ -16,7 +16,6 @@ Partial Public Class FileTask
     Implements IDisposable
 
     Private m_CommandInProcess As String
-    Private Property m_AgentSet As SPIAgentSetLib.SPIAgentSet
     Private m_PrimaryAgentSet As SPIAgentSetLib.SPIAgentSet
     Private m_GetNextCallback As GetNextFileTaskRequest
     Private m_FileTaskRequestComplete As FileTaskRequestComplete

@@ -640,7 +640,8 @@ Public Class SPICommon
     ''' </summary>
     Public ReadOnly Property SPI_IsVista As Boolean
         Get
-            Return Environment.OSVersion.Platform = PlatformID.Win32NT AndAlso Environment.OSVersion.Version.Major >= 6
+            ' A Unix system (Mono) counts as a current one.
+            Return (Environment.OSVersion.Platform = PlatformID.Win32NT AndAlso Environment.OSVersion.Version.Major >= 6) OrElse Environment.OSVersion.Platform = PlatformID.Unix
         End Get
     End Property
 #End Region
@@ -722,6 +723,7 @@ Public Class SPICommon
                     i += 1
                 Else
                     InQuotes = Not InQuotes
+                    Item.Append(c)
                 End If
             ElseIf Not InQuotes AndAlso Delimiters.IndexOf(c) >= 0 Then
                 Exit Do
@@ -731,6 +733,8 @@ Public Class SPICommon
             i += 1
         Loop
         List = If(i + 1 < List.Length, List.Substring(i + 1), "")
+        ' Quotes stay inside an item (/U"a b" parses again later); they go only where they enclose it.
+        If Item.Length >= 2 AndAlso Item(0) = """"c AndAlso Item(Item.Length - 1) = """"c Then Return Item.ToString(1, Item.Length - 2)
         Return Item.ToString()
     End Function
 

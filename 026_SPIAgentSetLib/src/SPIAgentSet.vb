@@ -47,7 +47,7 @@ Public Class SPIAgentSet
     Public Event AsyncMessage(ByVal Agent As SPIAgentItem, ByVal ptrBlock As IntPtr, ByVal Length As Integer)
 
     Public Sub New(ByVal clsSPI As SPICommon, Optional ByVal AllowSessions As Boolean = False, Optional ByVal AgentId As Guid = Nothing,
-                   Optional ByVal NoListen As Boolean = False, Optional ByVal RequestFlags As SPIAgentItem.SPIAgentRequestFlags = SPIAgentItem.SPIAgentRequestFlags.None,
+                   Optional ByVal Reserved0 As Boolean = False, Optional ByVal RequestFlags As SPIAgentItem.SPIAgentRequestFlags = SPIAgentItem.SPIAgentRequestFlags.None,
                    Optional ByVal TraceCtl As Boolean = False, Optional ByVal TraceSocks As Boolean = False, Optional ByVal TraceSessions As Boolean = False,
                    Optional ByVal Reserved As Object = Nothing, Optional ByVal MemoryStats As Boolean = False, Optional ByVal Reserved2 As Boolean = False,
                    Optional ByVal Reserved3 As Boolean = False)

@@ -450,10 +450,10 @@ Partial Public Class SyncAsyncMsgs
         CanListActive = &H10
         SecurityGranted_SAT_StopJob = &H20
         CanAbortJob = &H20
-        _Run = &H40
-        Flag_Run = &H40
-        CanStartJob = &H40
-        CanViewJobLog = &H80
+        _Run = &H4
+        Flag_Run = &H4
+        CanStartJob = &H4
+        CanViewJobLog = &H1
         SecurityDenied_ReadData = &H10000
         SecurityDenied_WriteData = &H20000
         SecurityDenied_FileOrFolderExec = &H40000

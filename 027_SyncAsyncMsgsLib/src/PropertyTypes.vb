@@ -108,6 +108,11 @@ Partial Public Class SyncAsyncMsgs
         Sync = 44
     End Enum
 
+    ''' <summary>Flags of a property-change record beside its SyncPropFlags: refill the changed rows.</summary>
+    <Flags()> Public Enum AgentMsg_Flags As Integer
+        AsyncMsgFlag_ForceRefresh = &H100000
+    End Enum
+
     <Flags()> Public Enum SyncPropFlags As Integer
         None = 0
         RELATION_ACTIVE = &H1

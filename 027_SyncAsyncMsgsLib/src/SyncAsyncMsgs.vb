@@ -79,74 +79,60 @@ Partial Public Class SyncAsyncMsgs
                                  Optional ByVal AgentAccessName As String = "", Optional ByVal RecLength As Integer = 0) As Boolean
         Dim Body(Math.Max(RecLength, 0) - 1) As Byte
         If RecLength > 0 AndAlso ptrRec <> IntPtr.Zero Then Marshal.Copy(ptrRec, Body, 0, RecLength)
-        Return SendRecords(New AgentMsg_RecType() {RecType}, New Byte()() {Body}, TargetGUID, Agent, AgentPgmId, ComputerName, ServerId, AgentPort, AgentAccessName)
+        Return SendRecord(RecType, Body, TargetGUID, Agent, AgentPgmId, ComputerName, AgentPort, AgentAccessName)
     End Function
 
     ''' <summary>Sends a block its caller built (SPIAsyncInfo header first) to Agent.</summary>
     Public Function ASyncBlockSend(ByVal Agent As SPIAgentItem, ByVal ptrBlock As IntPtr, ByVal Length As Integer, Optional ByVal Index As Integer = -1) As Boolean
         Dim Target As SPIAgentItem = OurAgent(Agent.AgentConnect.AgentId.TargetGUID, Agent, "", 0, "")
-        If Target Is Nothing Then Return False
+        Return Target IsNot Nothing AndAlso SendBlock(Target, ptrBlock, Length)
+    End Function
+
+    Private Function SendBlock(ByVal Target As SPIAgentItem, ByVal ptrBlock As IntPtr, ByVal Length As Integer) As Boolean
         Dim ex As SPIException = Target.SPIAgent_AsyncMsgSend(ptrBlock, Length, True, False)
-        If ex IsNot Nothing Then cSPI.cSPILog.InsertMsg("ASyncBlockSend to " & Agent.AgentName & ": " & ex.Message, True, True)
+        If ex IsNot Nothing Then cSPI.cSPILog.InsertMsg("Message to " & Target.AgentName & " not sent: " & ex.Message, True, True)
         Return ex Is Nothing
     End Function
 
-    Private Function SendRecords(ByVal RecTypes As AgentMsg_RecType(), ByVal Bodies As Byte()(), ByVal TargetGUID As Guid, ByVal Agent As SPIAgentItem,
-                                 ByVal AgentPgmId As SPICommon.AgentPgmIDs, ByVal ComputerName As String, ByVal ServerId As Integer,
-                                 ByVal AgentPort As Integer, ByVal AgentAccessName As String) As Boolean
+    Private Function SendRecord(ByVal RecType As AgentMsg_RecType, ByVal Body As Byte(), ByVal TargetGUID As Guid, ByVal Agent As SPIAgentItem,
+                                ByVal AgentPgmId As SPICommon.AgentPgmIDs, ByVal ComputerName As String, ByVal AgentPort As Integer,
+                                ByVal AgentAccessName As String) As Boolean
         Dim Targets As New List(Of SPIAgentItem)
         If Agent IsNot Nothing OrElse TargetGUID <> Guid.Empty Then
-            Dim t As SPIAgentItem = OurAgent(If(Agent Is Nothing, TargetGUID, Agent.AgentConnect.AgentId.TargetGUID), Agent, ComputerName, AgentPort, AgentAccessName)
-            If t IsNot Nothing Then Targets.Add(t)
+            Targets.Add(OurAgent(If(Agent Is Nothing, TargetGUID, Agent.AgentConnect.AgentId.TargetGUID), Agent, ComputerName, AgentPort, AgentAccessName))
         ElseIf AgentPgmId <> 0 Then
             Targets = AttachedPrograms(AgentPgmId)
             If Targets.Count = 0 Then
+                ' None attached yet: every program of that id registered in AgentLogons.
                 FindActiveAgentsInDB()
-                Targets = AttachedPrograms(AgentPgmId)
+                SyncLock m_Logons
+                    For Each Row As DataRow In m_Logons
+                        Dim g As New Guid(CStr(Row("AgentGUID")))
+                        If CInt(Row("AgentPgmID")) = CInt(AgentPgmId) AndAlso g <> LocalAgentId Then Targets.Add(OurAgent(g, Nothing, "", 0, ""))
+                    Next
+                End SyncLock
             End If
         End If
-        Dim Block As Byte() = BuildBlock(RecTypes, Bodies)
-        Dim ptr As IntPtr = Marshal.AllocHGlobal(Block.Length)
-        Dim Sent As Boolean
-        Try
-            Marshal.Copy(Block, 0, ptr, Block.Length)
-            For Each t As SPIAgentItem In Targets
-                Dim ex As SPIException = t.SPIAgent_AsyncMsgSend(ptr, Block.Length, True, False)
-                If ex Is Nothing Then Sent = True Else cSPI.cSPILog.InsertMsg("ASyncMsgSend to " & t.AgentName & ": " & ex.Message, True, True)
-            Next
-        Finally
-            Marshal.FreeHGlobal(ptr)
-        End Try
-        Return Sent
-    End Function
-
-    Private Function BuildBlock(ByVal RecTypes As AgentMsg_RecType(), ByVal Bodies As Byte()()) As Byte()
         Dim InfoSize As Integer = Marshal.SizeOf(GetType(SPIAgentItem.SPIAsyncInfo))
         Dim BlkSize As Integer = Marshal.SizeOf(GetType(AgentMsgBlockPrefix))
         Dim RecSize As Integer = Marshal.SizeOf(GetType(AgentMsgRecordPrefix))
-        Dim Total As Integer = InfoSize + BlkSize
-        For Each b As Byte() In Bodies
-            Total += RecSize + b.Length
-        Next
-        Dim Block(Total - 1) As Byte
-        Dim h As GCHandle = GCHandle.Alloc(Block, GCHandleType.Pinned)
+        Dim Total As Integer = InfoSize + BlkSize + RecSize + Body.Length
+        Dim p As IntPtr = Marshal.AllocHGlobal(Total)
+        Dim Sent As Boolean
         Try
-            Dim p As IntPtr = h.AddrOfPinnedObject
             Marshal.StructureToPtr(New SPIAgentItem.SPIAsyncInfo With {.StructVersion = &HEA61S, .StructSize = Total,
                 .Action = SPIAgentItem.SPIAsyncInfo_Action.X02, .OrigAgentID = LocalAgentId}, p, False)
             Marshal.StructureToPtr(New AgentMsgBlockPrefix With {.MsgApp = cSPI.AgentAppCode, .MsgVersion = 1, .MsgLength = Total - InfoSize}, New IntPtr(p.ToInt64 + InfoSize), False)
-            Dim Posn As Integer = InfoSize + BlkSize
-            For i As Integer = 0 To RecTypes.Length - 1
-                Marshal.StructureToPtr(New AgentMsgRecordPrefix With {.RecType = RecTypes(i), .RecLength = RecSize + Bodies(i).Length,
-                    .Flags = If(i = 0, AgentMsgRecordPrefix_Flags.IsFirstRecord, 0)}, New IntPtr(p.ToInt64 + Posn), False)
-                Posn += RecSize
-                Marshal.Copy(Bodies(i), 0, New IntPtr(p.ToInt64 + Posn), Bodies(i).Length)
-                Posn += Bodies(i).Length
+            Marshal.StructureToPtr(New AgentMsgRecordPrefix With {.RecType = RecType, .RecLength = RecSize + Body.Length,
+                .Flags = AgentMsgRecordPrefix_Flags.IsFirstRecord}, New IntPtr(p.ToInt64 + InfoSize + BlkSize), False)
+            Marshal.Copy(Body, 0, New IntPtr(p.ToInt64 + InfoSize + BlkSize + RecSize), Body.Length)
+            For Each t As SPIAgentItem In Targets
+                If t IsNot Nothing AndAlso SendBlock(t, p, Total) Then Sent = True
             Next
         Finally
-            h.Free()
+            Marshal.FreeHGlobal(p)
         End Try
-        Return Block
+        Return Sent
     End Function
 
     ''' <summary>The item of our own set for the agent TargetGUID, attaching to it when needed.</summary>
@@ -206,8 +192,7 @@ Partial Public Class SyncAsyncMsgs
         If a Is Nothing Then Return False
         If ServerId <> 0 Then a.ServerId = ServerId
         AddMonitored(a, UserId, UserGroups)
-        Return SendRecords(New AgentMsg_RecType() {AgentMsg_RecType.Connect}, New Byte()() {Concat(StructBytes(Rec), Utf16(UserId), Utf16(UserGroups))},
-                           TargetGUID, a, 0, "", 0, 0, "")
+        Return SendRecord(AgentMsg_RecType.Connect, Concat(StructBytes(Rec), Utf16(UserId), Utf16(UserGroups)), TargetGUID, a, 0, "", 0, "")
     End Function
 
     ''' <summary>Attaches to the agent service of a server (port 0 is the agent port) and returns its agent id.</summary>
@@ -252,7 +237,7 @@ Partial Public Class SyncAsyncMsgs
             If TargetGUID = Guid.Empty Then Return False
         End If
         Dim Rec As New AgentMsg_CancelJob With {.RelationId = RelationId, .ExecId = ExecId}
-        Return SendRecords(New AgentMsg_RecType() {AgentMsg_RecType.CancelJob}, New Byte()() {StructBytes(Rec)}, TargetGUID, Nothing, 0, "", 0, 0, "")
+        Return SendRecord(AgentMsg_RecType.CancelJob, StructBytes(Rec), TargetGUID, Nothing, 0, "", 0, "")
     End Function
 
     ''' <summary>Tells the job ExecId (or TargetGUID) the user's groups, so that it re-checks the user's rights.</summary>
@@ -263,8 +248,7 @@ Partial Public Class SyncAsyncMsgs
             If TargetGUID = Guid.Empty Then Return False
         End If
         Dim Rec As New AgentMsg_SecurityUser With {.ExecId = ExecId, .LenUserGroups = Utf16(UserGroups).Length}
-        Return SendRecords(New AgentMsg_RecType() {AgentMsg_RecType.recSecurityUser}, New Byte()() {Concat(StructBytes(Rec), Utf16(UserGroups))},
-                           TargetGUID, Nothing, 0, "", 0, 0, "")
+        Return SendRecord(AgentMsg_RecType.recSecurityUser, Concat(StructBytes(Rec), Utf16(UserGroups)), TargetGUID, Nothing, 0, "", 0, "")
     End Function
 #End Region
 

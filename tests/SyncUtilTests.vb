@@ -1,0 +1,181 @@
+Imports System.Data
+Imports System.Windows.Forms
+Imports SPICommonLib
+Imports SPIDBLib
+Imports SyncDBLib
+Imports SyncUtilLib
+Imports Xunit
+
+' Opening, creating, upgrading and copying the configuration database (SyncUtilLib) against the SQL
+' Server stand-in (127.0.0.1, port SPI_SQL_PORT, default 14333). Runs under Xvfb: the dialogs the jobs
+' open are answered as a user would, through their own buttons.
+Public Class SyncUtilTests
+	Private Shared ReadOnly cSPI As New SPICommon("EvriNor", SPICommon.ProductIds.cNone, "1.0", "1.0", False, SPICommon.AgentPgmIDs.cNone)
+	Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SPI_SQL_PORT"), "14333")
+
+	' Answers the dialogs while a job runs: Button (cmdContinue or cmdCancel) on the database dialogs,
+	' the first button of a message box; the path box of the type dialog gets a path it accepts.
+	Private Class Answers
+		Private WithEvents Tmr As New Timer With {.Interval = 200}
+		Private ReadOnly Button As String
+		Public Shown As New List(Of String)
+		Public Sub New(Optional ByVal Button As String = "cmdContinue")
+			Me.Button = Button
+			Tmr.Start()
+		End Sub
+		Private Sub Tick(ByVal s As Object, ByVal e As EventArgs) Handles Tmr.Tick
+			For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse
+				If Not f.Visible OrElse f.GetType.Name = "FSPISyncWelcome" Then Continue For
+				Dim b As Control() = f.Controls.Find(Button, True)
+				If f.GetType.Name = "FSPIDatabaseType" Then f.Controls.Find("txtDBPath", True)(0).Text = "C:\SQLData\" & f.Controls.Find("txtSQLDBName", True)(0).Text & ".mdf"
+				If b.Length = 0 Then b = f.Controls.OfType(Of Button).ToArray
+				If b.Length = 0 Then Continue For
+				Shown.Add(f.GetType.Name)
+				f.BeginInvoke(New MethodInvoker(AddressOf CType(b(0), Button).PerformClick))
+				Exit Sub
+			Next
+		End Sub
+		Public Sub [Stop]()
+			Tmr.Dispose()
+		End Sub
+	End Class
+
+	Private Shared Function Validate(ByVal Name As String, Optional ByVal Button As String = "cmdContinue") As Integer
+		Dim Answer As New Answers(Button)
+		Dim Util As New SPISyncUtil(cSPI)
+		Try
+			Return Util.ValidateDB("", "", Server, Name, 0, SPISyncUtil.PromptOptions.PromptNever)
+		Finally
+			Util.Dispose()
+			Answer.Stop()
+		End Try
+	End Function
+
+	Private Shared Function Open(ByVal Name As String) As SPIAdoNet
+		Dim AdoNet As New SPIAdoNet(cSPI)
+		AdoNet.SaveConnectionInfo("", Server, Name)
+		Assert.Equal(0, AdoNet.OpenDatabase("", False, True))
+		Return AdoNet
+	End Function
+
+	Private Shared Function Tables(ByVal Name As String) As List(Of String)
+		Dim AdoNet As SPIAdoNet = Open(Name)
+		Dim T As New DataTable
+		AdoNet.FillDataTable("SELECT TABLE_NAME FROM INFORMATION_SCHEMA.TABLES", Nothing, CommandType.Text, 600, Nothing, Nothing, False, T)
+		AdoNet.Dispose()
+		Return T.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToList
+	End Function
+
+	Private Shared Sub Execute(ByVal Name As String, ByVal ParamArray Sql() As String)
+		Dim AdoNet As SPIAdoNet = Open(Name)
+		For Each s As String In Sql
+			AdoNet.ExecuteCmd(s)
+		Next
+		AdoNet.Dispose()
+	End Sub
+
+	' Adds a row as the desktop writes it: every column has a value; Values are name, value pairs.
+	Private Shared Sub AddRow(ByVal Access As SyncDBAccess, ByVal Table As String, ByVal ParamArray Values() As Object)
+		Dim T As DataTable = Access.Tables.Tables(Table)
+		Access.DataAdapterInit(T)
+		Dim Row As DataRow = T.NewRow
+		For Each Col As DataColumn In T.Columns
+			Row(Col) = If(Col.DataType Is GetType(String), "", If(Col.DataType Is GetType(Date), CObj(Now), Convert.ChangeType(0, Col.DataType)))
+		Next
+		For i As Integer = 0 To Values.Length - 1 Step 2
+			Row(CStr(Values(i))) = Values(i + 1)
+		Next
+		T.Rows.Add(Row)
+		Access.DataAdapterUpdate(T)
+	End Sub
+
+	''' <summary>A new configuration database, initialised by ValidateDB as the programs do.</summary>
+	Friend Shared Function NewConfigDB(ByVal Prefix As String) As String
+		Dim Name As String = Prefix & Guid.NewGuid.ToString("N")
+		Assert.Equal(0, Validate(Name))
+		Return Name
+	End Function
+
+	<Fact>
+	Public Sub ValidateDB_InitialisesAnEmptyDatabase()
+		Dim Name As String = NewConfigDB("suinit")
+		Dim Have As List(Of String) = Tables(Name)
+		For Each Table As DataTable In New DBTables().Tables
+			If Table.TableName <> "OEMInfo" Then Assert.Contains(Table.TableName, Have)
+		Next
+		Dim AdoNet As SPIAdoNet = Open(Name)
+		Assert.Equal(62, CInt(AdoNet.ControlValueGet("DBVersion", 0)))
+		Assert.NotEqual("", CStr(AdoNet.ControlValueGet("LockFolder", "")))
+		AdoNet.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub ValidateDB_RefusesAForeignDatabase()
+		Dim Name As String = "suforeign" & Guid.NewGuid.ToString("N")
+		Execute(Name, "CREATE TABLE Customers (Id int NOT NULL, Name nvarchar(50))")
+		' Refused, the open dialog is shown for another database; cancelling it ends the open.
+		Assert.Equal(1001, Validate(Name, "cmdCancel"))
+		Assert.Equal({"Customers"}, Tables(Name))
+	End Sub
+
+	<Fact>
+	Public Sub ValidateDB_DoesNotAcceptAFailedInitialisation()
+		Dim Name As String = "suview" & Guid.NewGuid.ToString("N")
+		' No table, so the database is taken as empty; the view's name stops the schema half-way.
+		Execute(Name, "CREATE VIEW Servers AS SELECT 1 AS ServerId")
+		Assert.Equal(1003, Validate(Name))
+	End Sub
+
+	<Fact>
+	Public Sub ValidateDB_UpgradesVersion60()
+		Dim Name As String = NewConfigDB("su60")
+		Execute(Name, "ALTER TABLE Queue DROP COLUMN FileRetries", "ALTER TABLE Queue DROP COLUMN OpenRetries",
+				"ALTER TABLE Servers DROP COLUMN AgentVerMajor", "ALTER TABLE Servers DROP COLUMN AgentVerMinor",
+				"ALTER TABLE Servers DROP COLUMN AgentRelMajor", "ALTER TABLE Servers DROP COLUMN AgentRelMinor",
+				"UPDATE SPI_Control SET IntegerValue = 60 WHERE ItemName = 'DBVersion'")
+		Assert.Equal(0, Validate(Name))
+		Dim AdoNet As SPIAdoNet = Open(Name)
+		Assert.Equal(62, CInt(AdoNet.ControlValueGet("DBVersion", 0)))
+		AdoNet.ExecuteCmd("SELECT FileRetries, OpenRetries FROM Queue")     ' throws while a column is missing
+		AdoNet.ExecuteCmd("SELECT AgentVerMajor, AgentVerMinor, AgentRelMajor, AgentRelMinor FROM Servers")
+		AdoNet.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub ValidateDB_RefusesAVersion60ThatFailsToConvert()
+		Dim Name As String = NewConfigDB("su60bad")
+		' The Queue table the conversion changes is gone.
+		Execute(Name, "DROP TABLE Queue", "UPDATE SPI_Control SET IntegerValue = 60 WHERE ItemName = 'DBVersion'")
+		Assert.Equal(1010, Validate(Name))
+	End Sub
+
+	<Fact>
+	Public Sub CopyDatabase_CopiesIntoANewDatabase()
+		Dim Name As String = NewConfigDB("sucopy")
+		Dim Source As SPIAdoNet = Open(Name)
+		Dim Access As New SyncDBAccess(cSPI, Source)
+		AddRow(Access, "RelationRoots", "RelationId", 7, "RelationName", "Docs")
+		AddRow(Access, "Schedules", "ScheduleId", 3, "ScheduleName", "Nightly")
+		AddRow(Access, "JobDefinitions", "ScheduleId", 3, "JobStep", 1S, "RelationId", 7)
+		Source.Dispose()
+		Dim Answer As New Answers
+		Dim Util As New SPISyncUtil(cSPI)
+		Dim Jet As String = "", Srv As String = Server, DB As String = Name
+		cSPI.NoUserInterface = True     ' "Supply your own empty database?" is answered No.
+		Try
+			Assert.True(Util.CopyDatabase("", Jet, Srv, DB))
+		Finally
+			cSPI.NoUserInterface = False
+			Util.Dispose()
+			Answer.Stop()
+		End Try
+		Assert.Equal(Name & "_copy", DB)
+		Assert.Equal({"FSPIDatabaseType", "FSPIGetLockPath"}, Answer.Shown.Distinct)
+		Dim AdoNet As SPIAdoNet = Open(DB)
+		Dim T As New DataTable
+		AdoNet.FillDataTable("SELECT RelationName, ScheduleName FROM JobDefinitions J INNER JOIN RelationRoots R ON R.RelationId = J.RelationId " &
+							 "INNER JOIN Schedules S ON S.ScheduleId = J.ScheduleId", Nothing, CommandType.Text, 600, Nothing, Nothing, False, T)
+		AdoNet.Dispose()
+		Assert.Equal("Docs/Nightly", String.Join(";", T.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "/" & r(1))))
+	End Sub
+End Class
