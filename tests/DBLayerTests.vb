@@ -21,13 +21,12 @@ Public Class DBLayerTests
 		Return AdoNet
 	End Function
 
-	' A new database with the tables InitializeNewDB creates.
+	' A new database, initialised by SPISyncUtil.ValidateDB; the desktop's tables are emptied of its first rows.
 	Private Shared Function NewDB() As String
-		Dim Name As String = "dblayer" & Guid.NewGuid.ToString("N")
+		Dim Name As String = SyncUtilTests.NewConfigDB("dblayer")
 		Dim AdoNet As SPIAdoNet = OpenDB(Name)
-		Dim Schema As New DBTables
-		For Each Table As DataTable In Schema.Tables
-			If Table IsNot Schema.OEMInfo Then AdoNet.ExecuteCmd(DBTables.CreateTableDDL(Table, False))
+		For Each Table As String In DesktopTables
+			AdoNet.ExecuteCmd("DELETE FROM " & Table)
 		Next
 		AdoNet.Dispose()
 		Return Name

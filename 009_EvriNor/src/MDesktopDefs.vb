@@ -75,6 +75,22 @@ Friend Module MDesktopDefs
     End Enum
 End Module
 
+''' <summary>The change right of an object (the Modify bit of its rights) by the names the pages use.</summary>
+Friend Enum FPSecurity
+    Update = SyncDBLib.SecurityPermissionBits.SecurityGranted_Modify
+End Enum
+
+Friend Enum RoleRights
+    ModifySyncs = SyncDBLib.SecurityPermissionBits.SecurityGranted_Modify
+End Enum
+
+''' <summary>Trace filter of routines that are not logged one by one.</summary>
+Friend Class SPI_EndUsersEnums
+    Friend Enum SPI_LogFilterLevel
+        FilterLevel_Suppress = -2
+    End Enum
+End Class
+
 ''' <summary>Message numbers of the wizard frame's last button.</summary>
 Friend Enum SPIMsgAPI
     giSPI_MSG_WIZ_FINISH = 3600

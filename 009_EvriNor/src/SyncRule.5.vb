@@ -5,7 +5,7 @@ Imports System.ComponentModel.Design
 
 Imports EvriNor.DB
 Imports SyncDBLib.DBTables
-Imports SyncDBLib = SyncDBLib
+
 
 Imports SPILicenseLib
 Imports SPICommonLib

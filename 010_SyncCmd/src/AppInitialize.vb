@@ -566,8 +566,8 @@ Friend Class AppInitialize
 
             ' The value is seconds, so /W30 sleeps 30000 ms. Values above 2147483 overflow the
             ' Integer product and end up in the Catch below. The wait happens after validation and
-            ' before the database is opened.
-            If parmWaitSeconds > 0 Then
+            ' before the database is opened, unless a job start or stop waits for itself in Main.
+            If parmWaitSeconds > 0 AndAlso Not (m_StartJob OrElse m_StartAll OrElse m_StopJob OrElse m_StopAll) Then
                 cSPI.SPI_Sleep(parmWaitSeconds * 1000)
             End If
 

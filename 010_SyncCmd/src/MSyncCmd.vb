@@ -217,6 +217,7 @@ Module MSyncCmd
                             String.Format(SPI_Msg(3984), AgentLogonRow.AgentIPAddr & "on " & AgentLogonRow.Computer) _
                             & SPI_Msg(3364), True, True)
                     End If
+                    If TimeLineAgent Is Nothing Then Continue For
                     Threading.Thread.Sleep(1000)
                     SendConnect(TimeLineAgent) '''' Send a Connect message for the Scheduler Agent
                     StopRunningJob(TimeLineAgent, AgentLogonRow.AgentGUID)
@@ -419,6 +420,7 @@ Module MSyncCmd
                 AgentLogonRows = CType(cSyncDBAccess.Tables.AgentLogons. _
                     Select("AgentPgmID = " & cSyncCommon.ProgIdScheduler & " and AgentGUID <> '" & "" & "'", "", DataViewRowState.CurrentRows), SyncDBLib.DBTables.AgentLogonsRow())
                 AgentLogonRow = Nothing
+                SchedServerFound = False
                 If Len(m_SchedServer) > 0 Then '''' Look for the desired agent
                     For Each AgentLogonRow In AgentLogonRows
                         If StrComp(AgentLogonRow.Computer, m_SchedServer, CompareMethod.Text) = 0 Then
@@ -613,8 +615,8 @@ Module MSyncCmd
 
             cSyncAsyncMsgs.ASyncMsgSend(AgentMsg_RecType.Shell, SysFolder, , _
                                 SchedAgent, , , 0, 0, , Marshal.SizeOf(ShellParms) + ShellParms.LenCmdOperands)
-            ' The wait ends on a CmdProcessedStatus record, a Disconnect record or a dropped
-            ' connection. The last two set Success to True. Sixty seconds with none of these is
+            ' The wait ends on a CmdProcessedStatus record, a Disconnect record (a refusal) or a
+            ' dropped connection, which sets Success to True. Sixty seconds with none of these is
             ' reported as no response.
             If MyEvent.WaitOne(60000, False) Then
                 If CmdResponse.Success Then
@@ -652,6 +654,7 @@ Module MSyncCmd
             ElseIf Len(m_RelationName) > 0 Then
                 ObjName = "Relation """ & m_RelationName & """"
             End If
+            MyEvent.Reset()
             If Not cSyncAsyncMsgs.ASyncMsgSend(AgentMsg_RecType.CancelJob, , JobAgent.AgentConnect.AgentId.TargetGUID, , , , , , , 0) Then '''' Cancel the sync job
                 cSPI.cSPILog.InsertMsg("Error sending cancel job request.", True, True)
             Else
@@ -1301,10 +1304,10 @@ LoopExit:
                         GetType(SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsg_CmdProcessed)), _
                         SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsg_CmdProcessed)
                     ' The message text follows the AgentMsg_CmdProcessed structure in the same
-                    ' record. MsgLength counts UTF-16 characters, not bytes.
+                    ' record. MsgLength counts bytes of UTF-16 text with its terminator.
                     StringPointer = New IntPtr(ptrRec.ToInt64 + Marshal.SizeOf(CmdResponse))
-                    If CmdResponse.MsgLength Then
-                        ResponseMsg = Marshal.PtrToStringUni(StringPointer, CmdResponse.MsgLength)
+                    If CmdResponse.MsgLength > 2 Then
+                        ResponseMsg = Marshal.PtrToStringUni(StringPointer, CmdResponse.MsgLength \ 2 - 1)
                     Else
                         ResponseMsg = ""
                     End If
@@ -1313,7 +1316,7 @@ LoopExit:
                 Case SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsg_RecType.Connect
 
                 Case SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsg_RecType.Disconnect
-                    CmdResponse.Success = True
+                    CmdResponse.Success = False
                     ResponseMsg = ""
                     MyEvent.Set()
                 Case SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsg_RecType.ProgressInfo

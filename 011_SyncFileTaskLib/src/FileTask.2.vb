@@ -78,7 +78,7 @@ Partial Public Class FileTask
 		lResult = False
 		Try
 
-			lErr = cSPI.SPI_RoutinePush("FileTask.CloseFile " & AgentSet.Agents(m_CurActionPath.AgentIdx).DisplayName(True) & m_TaskRequest.ActionPaths(m_CurActionPath.IdxPath, True), -2)
+			lErr = cSPI.SPI_RoutinePush("FileTask.CloseFile " & AgentSet.Agents(m_CurActionPath.AgentIdx).DisplayName(True) & m_TaskRequest(m_CurActionPath.IdxPath, True), -2)
 
 			If 0 = FileSetIdx Then
 				'Default to internal thread-worker global
@@ -177,31 +177,24 @@ Partial Public Class FileTask
 			ReDim lByte(0)
 
 			If m_CurActionPath.IsFTP Then
-				If m_ftpIOStreams.Length = 0 OrElse m_ftpIOStreams(m_CurActionPath.IdxPath) Is Nothing Then
+				If m_ftpIOStreams Is Nothing OrElse m_ftpIOStreams(m_CurActionPath.IdxPath) Is Nothing Then
 					CreatePathEvent(m_CurActionPath, SPICommon.EventSeverity.Error, SPICommon.EventCategory.FtpConnection, String.Format(SPI_Msg(4323), m_CurActionPath.FtpProperties.HostName), Nothing)
 					Exit Try
 				Else
-					If Buffer = IntPtr.Zero Then
-						' ReDim takes an upper bound, so the array holds NumberOfBytesToRead + 1
-						' elements.
-						ReDim lByte(NumberOfBytesToRead)
+					' The stream is read into a managed array and copied to Buffer, which grows when
+					' it is smaller than the request.
+					If Buffer = IntPtr.Zero OrElse NumberOfBytesToRead > BufferSize Then
+						If Buffer <> IntPtr.Zero Then cSPI.SPI_MemoryFree(Buffer)
+						Buffer = cSPI.SPI_MemoryAllocate(NumberOfBytesToRead)
 						BufferSize = NumberOfBytesToRead
-					Else
-						'Get current contents of the buffer.
-						Runtime.InteropServices.Marshal.PtrToStructure(Buffer, lByte)
-						If NumberOfBytesToRead > lByte.Length Then
-							ReDim lByte(NumberOfBytesToRead)
-							BufferSize = NumberOfBytesToRead
-						Else
-							BufferSize = lByte.Length
-						End If
 					End If
+					ReDim lByte(NumberOfBytesToRead - 1)
 
 					NumberOfBytesRead = m_ftpIOStreams(m_CurActionPath.IdxPath).Read(lByte, 0, NumberOfBytesToRead)
 					CurFilePosition += NumberOfBytesRead
 
 					'Store the new bytes in the buffer.
-					Runtime.InteropServices.Marshal.StructureToPtr(lByte, Buffer, True)
+					Runtime.InteropServices.Marshal.Copy(lByte, 0, Buffer, NumberOfBytesRead)
 
 					BlockType = 2
 					DataBytes = NumberOfBytesRead
@@ -282,6 +275,7 @@ Partial Public Class FileTask
 			' The next block starts at BlockOffset + DataBytes; for example, 8192 + 4096 gives
 			' 12288.
 			CurFilePosition += DataBytes    ' Starting location for next write.
+			lResult = (NumberOfBytesRead > 0)
 
 		Catch ex As Exception
 			CreatePathEvent(m_CurActionPath, SPICommon.EventSeverity.Failure, SPICommon.EventCategory.OpenFileAccess, "", ex)
@@ -584,7 +578,7 @@ Partial Public Class FileTask
 	''' 1-Date1 is greater than Date2
 	''' -1-Date1 is less than Date2
 	''' </returns>
-	Private Function CompareFileTimes(ByRef Date1 As Long, ByRef Date2 As Long, _
+	Public Shared Function CompareFileTimes(ByRef Date1 As Long, ByRef Date2 As Long, _
 	 Optional ByRef OneHourIsEqual As Boolean = False) As Integer
 		Dim lDiff As Long
 

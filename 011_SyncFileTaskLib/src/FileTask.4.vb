@@ -40,7 +40,7 @@ Partial Public Class FileTask
     ''' Shared by every FileTask instance, so only one task at a time probes and creates destination
     ''' folders. This keeps two tasks from racing to create the same parent.
     ''' </summary>
-    Private Shared FolderCreateLock As Mutex
+    Private Shared FolderCreateLock As New Mutex(False)
     Private Function CalculateCRCViaFtp(ByRef CRCvalue As Integer) As Boolean
 
         Dim LI As Integer
@@ -268,6 +268,7 @@ Partial Public Class FileTask
                 ' Backslashes are used from here on so the parent-walk and the backslash splitting
                 ' below treat FTP and local paths alike.
                 TopFolder = TopFolder.Replace("/", "\")
+                DestinationRoot = StripFtpRoot(DestinationRoot, m_CurActionPath.FtpProperties.HostName, m_CurActionPath.FtpProperties.FtpPathIsAbsolute).Replace("/", "\")
             End If
 
             If FolderExists(TopFolder) Then

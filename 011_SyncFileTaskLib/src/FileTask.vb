@@ -589,15 +589,13 @@ Partial Public Class FileTask
                 End If
 
                 If FetchOutputBuffer Then
+                    ' One stream slot per action path, sized on the first FTP open of the request.
+                    If m_ftpIOStreams Is Nothing OrElse m_ftpIOStreams.Length <> m_TaskRequest.ActionPaths.Length Then
+                        ReDim m_ftpIOStreams(m_TaskRequest.ActionPaths.Length() - 1)
+                    End If
                     'SFtp: Download/Upload Streams
-                    If Not m_sFtpClients(m_CurActionPath.IdxPath) Is Nothing Then
+                    If m_sFtpClients IsNot Nothing AndAlso m_sFtpClients(m_CurActionPath.IdxPath) IsNot Nothing Then
                         If (dwDesiredAccess And AccessFlags.WriteOnly) <> 0 Then
-                            ' The array must not be Nothing. It is sized to one entry per action
-                            ' path only when empty, and ReDim without Preserve drops any streams
-                            ' it held.
-                            If m_ftpIOStreams.Length = 0 Then
-                                ReDim m_ftpIOStreams(m_TaskRequest.ActionPaths.Length() - 1)
-                            End If
                             m_ftpIOStreams(m_CurActionPath.IdxPath) = m_sFtpClients(m_CurActionPath.IdxPath).GetUploadStream(DestFilePath)
                         Else
                             m_ftpIOStreams(m_CurActionPath.IdxPath) = m_sFtpClients(m_CurActionPath.IdxPath).GetDownloadStream(DestFilePath)
@@ -605,8 +603,6 @@ Partial Public Class FileTask
                     Else
                         'Ftp: Download/ Upload Streams
                         If (dwDesiredAccess And AccessFlags.WriteOnly) <> 0 Then
-                            ' This branch never sizes m_ftpIOStreams, so it must already have an
-                            ' entry for IdxPath.
                             m_ftpIOStreams(m_CurActionPath.IdxPath) = m_ftpClients(m_CurActionPath.IdxPath).GetUploadStream(DestFilePath)
                         Else
                             m_ftpIOStreams(m_CurActionPath.IdxPath) = m_ftpClients(m_CurActionPath.IdxPath).GetDownloadStream(DestFilePath)

@@ -88,6 +88,8 @@ Public Class FileTaskRequest : Implements IDisposable
    Public TriggerPathIdx As Integer
    Public MonFileId As Long
    Public QID As Guid
+   ''' <summary>The FileTask that works on the request (0 while it is queued).</summary>
+   Public TaskId As Integer
    Public InQueueTable As Boolean
 
 
@@ -725,6 +727,15 @@ Public Class FileTaskRequest : Implements IDisposable
       ScanReason_BadUSN = &HE00000
       ScanReason_NewJournalId = &HF00000
       AllowFolderDelete = &H1000000
+      DoEncryption = AgentEncryptData
+      LockedReportedByAgent = &H2000000 ' the agent reported the file locked
+      CircularRename = &H4000000 ' renamed on two paths at once
+      FolderEvent = &H8000000 ' a close to hold for a folder, or an unlock close that was ignored
+      CopyEventNotSupported = &H10000000 ' the agent could not report the copy as one event
+   End Enum
+   ''' <summary>Further names of RequestFlags bits.</summary>
+   <Flags()> Public Enum Flgs
+      FileLockAppliedToTarget = RequestFlags.FileLockHeld
    End Enum
    ''' <summary>
    ''' Clone treats NeedsRetry and NeedsOpenRetry as the results that send a path back to Busy
@@ -740,6 +751,15 @@ Public Class FileTaskRequest : Implements IDisposable
       Failure = 6
       PathOffline = 7
       ReevaluateRule = 8
+      Unknown = NoAction
+      YetToStart = Busy
+      ResultOK = Success
+      [Error] = Failure
+      Postponed = 9 ' left for a later request of the same item
+      DelayedDueToFolderIsBusy = 10
+      FileAddRejected = 11 ' the root refused the new file
+      FileAddFolderCreate = 12 ' added; the change events it causes are our own
+      FileDeleteComplete = 13 ' deleted; the change events it causes are our own
    End Enum
 
 #End Region

@@ -240,11 +240,11 @@ Friend Class SPIJobLogDataRetriever
         Dim cmd As String = ""
         'if the MAX length is zero then when a variable char column is set to size of zero and 
         'inserted into the database, an empty string is set to one space; "" becomes " "
-        tmpDataTable.EventDescColumn.MaxLength = adoClass.get_MaxTextLengthNum(False)
-        tmpDataTable.EventDesc2Column.MaxLength = adoClass.get_MaxTextLengthNum(False)
-        tmpDataTable.EventSourceColumn.MaxLength = adoClass.get_MaxTextLengthNum(False)
-        tmpDataTable.FileNameColumn.MaxLength = adoClass.get_MaxTextLengthNum(False)
-        tmpDataTable.FileName2Column.MaxLength = adoClass.get_MaxTextLengthNum(False)
+        tmpDataTable.EventDescColumn.MaxLength = adoClass.MaxTextLengthNum(False)
+        tmpDataTable.EventDesc2Column.MaxLength = adoClass.MaxTextLengthNum(False)
+        tmpDataTable.EventSourceColumn.MaxLength = adoClass.MaxTextLengthNum(False)
+        tmpDataTable.FileNameColumn.MaxLength = adoClass.MaxTextLengthNum(False)
+        tmpDataTable.FileName2Column.MaxLength = adoClass.MaxTextLengthNum(False)
         ' Every database other than SQL Server 2005 or later takes the OleDb path, which keeps a
         ' connection, command and reader open between calls.
         If SyncLog.MSPISyncJobLog.cAdoNet.IsSqlServer2005 = False Then

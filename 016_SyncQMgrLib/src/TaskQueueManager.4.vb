@@ -137,9 +137,9 @@ Partial Public Class TaskQueueManager
             ' Pushed once. GoTo GetRequestLoop stays inside the outer Try, so the matching pop
             ' runs only on the final exit.
             SPI_CallerIndex = clsSPI.SPI_RoutinePush("TaskQueueManager.GetNextFileTaskRequest", -2)
-GetRequestLoop:
             ' // Here we set a delay of 30 seconds to prevent looping on a long running lock
             GetNextTaskExit = DateTime.UtcNow.AddSeconds(30)
+GetRequestLoop:
 
             ' // Exit the task notice if there are too many task, or a terminate was signaled
             ' // We don't need to exit when unloading parent relations because

@@ -382,13 +382,13 @@ Partial Public Class TaskQueueManager
 
          Dim DeleteItem As Boolean
          ' The scan restarts after each release because the enumerator cannot go on once the queue
-         ' changes. The loop ends only if ReleaseJrnlWorkItem takes the item out of
-         ' m_JrnlWorkQueue.
+         ' changes. An item whose QID is still in use stays parked in m_CompletedJrnlWork and
+         ' leaves m_JrnlWorkQueue as well.
          Do
             DeleteItem = False
             For Each ftrItem In m_JrnlWorkQueue
                If ftrItem.Value.WhenToProcess > WhenFuture Then
-                  ReleaseJrnlWorkItem(ftrItem.Value)
+                  If Not ReleaseJrnlWorkItem(ftrItem.Value) Then m_JrnlWorkQueue.Remove(ftrItem.Key)
                   DeleteItem = True
                   Exit For
                End If

@@ -307,7 +307,7 @@ Partial Public Class SyncScheduler
             intRtnRoutine = cSPI.SPI_RoutinePush("SyncScheduler.Terminate")
 
             'Remove ourselves from the database
-            If cAdoNet IsNot Nothing AndAlso cAdoNet.SQLDBConnection IsNot Nothing Then
+            If cSyncAsyncMsgs IsNot Nothing AndAlso cAdoNet IsNot Nothing AndAlso cAdoNet.SQLDBConnection IsNot Nothing Then
                 cSyncAsyncMsgs.DeleteSelfFromDB()
             End If
 
@@ -780,7 +780,7 @@ Partial Public Class SyncScheduler
         Try
             intRtnRoutine = SPIMsgManager.cSPI.SPI_RoutinePush("SyncScheduler.ProcessJobChange")
 
-            MsgRecord.DBToken = cAdoNet.ControlNumIncrement("Token")
+            Dim DBToken As Integer = cAdoNet.ControlNumIncrement("Token")
 
             ptrSendBuff = SPIMsgManager.cSPI.SPI_MemoryAllocate(10240)
             ptrEndOfBuff = ptrSendBuff.ToInt64 + 10240
@@ -788,6 +788,7 @@ Partial Public Class SyncScheduler
             ptrNext = ptrFirstRec
             While m_PendingObjChanges.Count > 0
                 MsgRecord = m_PendingObjChanges.Dequeue
+                MsgRecord.DBToken = DBToken
                 strNewObjName = m_PendingNameChanges.Dequeue
                 MsgRecord.LenObjName = (Len(strNewObjName) + 1) * 2
                 'Reserve space for the record prefix. Will set it for real when we know the 
@@ -1039,6 +1040,7 @@ Partial Public Class SyncScheduler
                                         Exit For
                                     End If
                                 Next
+                                If ScheduleId = 0 Then dbrSchedule = Nothing
                             Else
                                 SPIMsgManager.cSPI.cSPILog.InsertMsg("Could not open schedules table.", True, True)
                                 blnOkayToRun = False
@@ -1428,7 +1430,7 @@ Partial Public Class SyncScheduler
                 GoTo Get_Out
             End If
             'If no incoming trace file specified on command line, then check in database.
-            SPIMsgManager.cSPI.cSPILog.LogFolder = cAdoNet.ControlValueGet("TraceFolder")
+            If Len(strLogFolder) = 0 Then SPIMsgManager.cSPI.cSPILog.LogFolder = cAdoNet.ControlValueGet("TraceFolder")
             If Not paramTrace AndAlso Not paramTraceWrap Then
                 lngLoop = cAdoNet.ControlValueGet("SchedTrace")
                 If lngLoop = 1 Then
@@ -1716,6 +1718,14 @@ Get_Out:
                         & ", MsgVersion=" & CInt(BlkPrefix.MsgVersion), True, True)
                     End If
 
+
+                Case SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsg_RecType.CancelJob
+                    'SyncCmd /XStopAll: stop the jobs running here, for a sender that connected with our database.
+                    If BlkPrefix.MsgApp = cSyncCommon.ProgIdCmd AndAlso Agent.DBGUIDVerified Then
+                        CancelRunningJobs(Agent)
+                    Else
+                        cSyncAsyncMsgs.SendDisconnect(Agent.AgentConnect.AgentId.TargetGUID)
+                    End If
 
                 Case SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsg_RecType.recRequestLockStatus
                     'No action required.
@@ -2005,6 +2015,7 @@ Get_Out:
                     Exit Sub
                 End If
                 SPIMsgManager.cSPI.SPI_MemoryFree(ptrBuff)
+                ptrBuff = IntPtr.Zero
             Loop While lngRecBegin < StatusRecs.Count
 
         Catch ex As Exception

@@ -104,6 +104,17 @@ Partial Public Class SyncCommon
         EnumRunIfWithin = 2
     End Enum
 
+    ''' <summary>Schedules.ScheduleType: a schedule or a monitor.</summary>
+    Public Enum SyncObjType
+        SyncSched = 0
+        SyncMon = 1
+    End Enum
+
+    ''' <summary>Schedules.Flags: any running scheduler may run the job, not only its SchedServer.</summary>
+    Public Enum ScheduleItemFlags
+        SPI_SchedDesignated = SyncDBLib.DBTables.SchedulesDataTable.FlagBits.AnyAgent
+    End Enum
+
     ''' <summary>Kinds of archived copies (the letter in the archive name).</summary>
     Public Enum ArchInternalTypes
         ArchFile = 1

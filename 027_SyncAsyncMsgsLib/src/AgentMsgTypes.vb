@@ -222,14 +222,15 @@ Partial Public Class SyncAsyncMsgs
         Public DBGuid As Guid
         Public ScheduleId As Integer
         Public SchedType As Integer
-        Public Status As Integer
+        Public Status As Char
         Public SecGranted As AgentMsg_SecurityGrantedFlags
         Public AgentGUID As Guid
         Public AgentPort As Integer
         Public LastExecId As Integer
-        Public LastStarted As Date
-        Public LastCompleted As Date
-        Public NextExecution As Date
+        ''' <summary>Seconds since 1 Jan 2004: LastStarted and LastCompleted in UTC, NextExecution in local time.</summary>
+        Public LastStarted As Integer
+        Public LastCompleted As Integer
+        Public NextExecution As Integer
         Public LastDuration As Double
         Public LastBytesCopied As Long
         Public LastItemsScanned As Integer

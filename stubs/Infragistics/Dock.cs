@@ -42,7 +42,7 @@ namespace Infragistics.Win.UltraWinDock
         public DockAreaPane(DockedLocation location, Guid id) { Location = location; }
         internal DockedLocation Location { get; private set; }
         internal List<DockablePaneBase> PaneList { get { return panes.List; } }
-        internal DockablePanesCollection Panes { get { return panes; } }
+        public DockablePanesCollection Panes { get { return panes; } }
     }
 
     public class DockablePanesCollection

@@ -132,7 +132,12 @@ namespace Infragistics.Win.UltraWinEditors
         private string maskInput;
         public UltraDateTimeEditor() { Format = DateTimePickerFormat.Short; }
 
-        public new object Value { get { return base.Value; } set { if (value != null && !(value is DBNull)) base.Value = Convert.ToDateTime(value); } }
+        /// <summary>Nothing (or DBNull) leaves the editor empty: its check box is cleared and Value reads Nothing.</summary>
+        public new object Value
+        {
+            get { return ShowCheckBox && !Checked ? null : (object)base.Value; }
+            set { bool empty = value == null || value is DBNull; if (empty) ShowCheckBox = true; else base.Value = Convert.ToDateTime(value); Checked = !empty; }
+        }
         public DateTime DateTime { get { return base.Value; } set { base.Value = value; } }
         public void ResetAppearances() { }
         public bool SpinWrap { get; set; }

@@ -134,6 +134,11 @@ namespace Infragistics.Win
         public ValueListItem FindByDataValue(object dataValue)
         {
             foreach (ValueListItem i in items) if (object.Equals(i.DataValue, dataValue)) return i;
+            // A number matches a number of another type with the same value (designer Decimal, caller Integer).
+            if (dataValue is IConvertible && !(dataValue is string))
+                foreach (ValueListItem i in items)
+                    if (i.DataValue is IConvertible && !(i.DataValue is string) && !(i.DataValue is DateTime) && !(dataValue is DateTime)
+                        && Convert.ToDecimal(i.DataValue) == Convert.ToDecimal(dataValue)) return i;
             return null;
         }
     }

@@ -1,0 +1,306 @@
+Imports System.Runtime.InteropServices
+Imports SPICommonLib
+Imports SPICommonLib.SPICommon
+Imports SPIAgentSetLib
+Imports SyncAsyncMsgsLib
+Imports SyncAsyncMsgsLib.SyncAsyncMsgs
+Imports SyncDBLib
+Imports SyncQMgrLib
+
+''' <summary>
+''' SyncFiles, the job runner. Started by the scheduler, SyncStatusD, SyncPreview or the desktop with
+''' /Q /C"computer" /U"user" /S"schedule" | /M"monitor" | /R"relation" /J"jet" | /I"server" /D"database"
+''' [/XT trial run] [/XP preview] [/2"agent" /3"name" /4"address" /5"port" of the window that follows the job]
+''' [/P"log folder"] [/T|/TW]. It registers its ExecId, runs the relations of the job through
+''' TaskQueueManager and FileTask, and writes the job log. The exit code is 0 when every action succeeded,
+''' 1 when some failed, 2 when the job was cancelled, 3 when it could not run.
+''' </summary>
+Module MSyncFiles
+
+    Friend cAdoNet As SPIDBLib.SPIAdoNet
+    Friend cSyncDBAccess As SyncDBAccess
+    Friend cSyncCommon As SyncCommonLib.SyncCommon
+    ''' <summary>The agents of the relations' root paths; the FileTasks work through copies of it.</summary>
+    Friend AgentSet As SPIAgentSet
+    Friend WithEvents cSyncAsyncMsgs As SyncAsyncMsgs
+    Friend QMgr As TaskQueueManager
+
+    Friend ExecId As Integer
+    Friend ScheduleId As Integer
+    ''' <summary>/XT or /XP: the actions are worked out and logged, not carried out.</summary>
+    Friend TrialRun As Boolean
+    Friend Preview As Boolean
+    ''' <summary>Set when a CancelJob for the whole job arrives.</summary>
+    Friend CancelRequested As Boolean
+    ''' <summary>The relation a CancelJob asked to skip (0: none).</summary>
+    Friend SkipRelationId As Integer
+
+    Private m_JobKind As String = ""
+    Private m_JobName As String = ""
+    Private m_UserId As String = ""
+    Private m_Computer As String = ""
+    Private m_EventNum As Integer
+    Private m_StatusAgent As Guid
+    Private m_StatusName As String = "", m_StatusAccess As String = "", m_StatusPort As Integer
+    Private m_LastPing As DateTime
+
+    Public Function Main() As Integer
+        cSPI = New SPICommon("EvriNor", ProductIds.EvriNor, SPI_ProductVersion(), SPI_AssemblyVersion(), False, CType(12, AgentPgmIDs))
+        Dim Result As Integer = 3
+        Try
+            If Not ProcessCommandLine(Command()) Then Return 3
+            cSyncDBAccess = New SyncDBAccess(cSPI, cAdoNet)
+            cSyncCommon = New SyncCommonLib.SyncCommon(cSPI, True, cSyncDBAccess)
+            AgentSet = New SPIAgentSet(cSPI, True, Guid.Empty, False, SPIAgentItem.SPIAgentRequestFlags.None)
+            cSyncAsyncMsgs = New SyncAsyncMsgs(cSPI, cSyncCommon)
+            QMgr = New TaskQueueManager(cSPI, AgentSet, False)
+            ExecId = cAdoNet.ControlNumIncrement("ExecId")
+            cSyncAsyncMsgs.IdentifySelfInDB(ExecId)
+            ConnectToScheduler()
+            If m_StatusAgent <> Guid.Empty AndAlso
+                Not cSyncAsyncMsgs.ConnectToAgentForStatus(m_StatusName, 0, m_StatusAgent, m_StatusPort, m_StatusAccess) Then m_StatusAgent = Guid.Empty
+            Result = RunJob()
+        Catch ex As Exception
+            cSPI.cSPILog.InsertMsg("SyncFiles failed: " & SPIException.SPI_ExceptionMessage(ex), True, True)
+            If ExecId <> 0 Then LogJob(EventSeverity.Fatal, EventCategory.UnexpectedException, SPIException.SPI_ExceptionMessage(ex))
+            Result = 3
+        Finally
+            Terminate()
+        End Try
+        Return Result
+    End Function
+
+    ''' <summary>The switches of the command line; False (with the reason logged) when the job can't run.</summary>
+    Private Function ProcessCommandLine(ByVal CmdLine As String) As Boolean
+        Dim JetPath As String = "", Server As String = "", DBName As String = "", Errors As New Text.StringBuilder
+        Do While Len(CmdLine) <> 0
+            Dim Element As String = Trim(cSPI.SPI_ParseDelimitedString(CmdLine))
+            If Len(Element) = 0 Then Continue Do
+            Dim Keyword As String = UCase(Left(Element, 2))
+            Dim Value As String = If(Len(Element) > 2, Trim(cSPI.SPI_ParseDelimitedString(Mid(Element, 3))), "")
+            Select Case Keyword
+                Case "/Q" : cSPI.NoUserInterface = True
+                Case "/C" : m_Computer = Value
+                Case "/U" : m_UserId = Value
+                Case "/S", "/M", "/R"
+                    If Len(m_JobKind) > 0 Then Errors.Append("Only one of /S, /M and /R may be given. ")
+                    m_JobKind = Keyword.Substring(1)
+                    m_JobName = Value
+                Case "/J" : JetPath = Value
+                Case "/I" : Server = Value
+                Case "/D" : DBName = Value
+                Case "/P" : cSPI.cSPILog.LogFolder = Value
+                Case "/T" : cSPI.cSPILog.LogStart(False, UCase(Value) = "W", If(UCase(Value) = "W", 1000, 0))
+                Case "/X"
+                    If UCase(Value) = "T" Then TrialRun = True
+                    If UCase(Value) = "P" Then TrialRun = True : Preview = True
+                Case "/2"
+                    Guid.TryParse(Value, m_StatusAgent)
+                Case "/3" : m_StatusName = Value
+                Case "/4" : m_StatusAccess = Value
+                Case "/5" : Integer.TryParse(Value, m_StatusPort)
+                Case Else : Errors.Append("Invalid switch " & Element & ". ")
+            End Select
+        Loop
+        If Len(m_JobKind) = 0 OrElse Len(m_JobName) = 0 Then Errors.Append("No job: /S, /M or /R with its name is required. ")
+        If Len(JetPath) = 0 AndAlso Len(DBName) = 0 Then Errors.Append("No database: /J or /I and /D are required. ")
+        If Errors.Length = 0 Then
+            cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
+            cAdoNet.SaveConnectionInfo(JetPath, If(Len(Server) = 0 AndAlso Len(DBName) > 0, cSPI.SPI_GetComputerName, Server), DBName)
+            If cAdoNet.OpenDatabase("", False, True) <> 0 Then Errors.Append("The database could not be opened: " & cSPI.SPIErr_Description)
+        End If
+        If Errors.Length = 0 Then Return True
+        cSPI.cSPILog.InsertMsg("SyncFiles " & Command() & vbCrLf & Errors.ToString, True, True)
+        cSPI.SPIMsgBox(Errors.ToString, MsgBoxStyle.Critical)
+        Return False
+    End Function
+
+    ''' <summary>Lets the scheduler of this computer know the job's agent (it relays lock status and changes).</summary>
+    Private Sub ConnectToScheduler()
+        Try
+            Dim Scheduler As Guid = cSyncAsyncMsgs.ConnectToScheduler(If(Len(m_Computer) > 0, m_Computer, cSPI.SPI_GetComputerName), Guid.Empty, 0, "")
+            If Scheduler <> Guid.Empty Then cSyncAsyncMsgs.ConnectToAgentForStatus("", 0, Scheduler, 0, "")
+        Catch ex As Exception
+            cSPI.cSPILog.InsertMsg("No scheduler reached: " & ex.Message, True, True)
+        End Try
+    End Sub
+
+    ''' <summary>Finds the job's relations, marks the job busy, runs each relation and records the run.</summary>
+    Private Function RunJob() As Integer
+        Dim Started As DateTime = DateTime.UtcNow
+        Dim Schedule As DBTables.SchedulesRow = Nothing
+        Dim Relations As New List(Of DBTables.RelationRootsRow)
+        Dim Tables As DBTables = cSyncDBAccess.Tables
+        cAdoNet.FillDataTable("SELECT * FROM RelationRoots", Nothing, , , , , False, Tables.RelationRoots)
+        If m_JobKind = "R" Then
+            Relations.AddRange(Tables.RelationRoots.Where(Function(r) String.Equals(r.RelationName, m_JobName, StringComparison.OrdinalIgnoreCase)).Take(1))
+        Else
+            cSyncDBAccess.DataAdapterInit(Tables.Schedules)
+            cSyncDBAccess.DataAdapterFill(Tables.Schedules)
+            Schedule = Tables.Schedules.FirstOrDefault(Function(s) String.Equals(s.ScheduleName, m_JobName, StringComparison.OrdinalIgnoreCase) AndAlso
+                                                                   (s.ScheduleType = 0) = (m_JobKind = "S"))
+            If Schedule IsNot Nothing Then
+                ScheduleId = Schedule.ScheduleId
+                cAdoNet.FillDataTable("SELECT * FROM JobDefinitions WHERE ScheduleId = @ScheduleId ORDER BY JobStep, RelationId", Nothing, , ,
+                                      {ScheduleId}, {"@ScheduleId"}, False, Tables.JobDefinitions)
+                For Each JobStep As DBTables.JobDefinitionsRow In Tables.JobDefinitions
+                    Dim Row As DBTables.RelationRootsRow = Tables.RelationRoots.FindByRelationId(JobStep.RelationId)
+                    If Row IsNot Nothing Then Relations.Add(Row)
+                Next
+            End If
+        End If
+        LogJob(EventSeverity.Severity_Lev2, EventCategory.Synchronization,
+               String.Format("{0} {1} started{2} by {3} on {4}.", If(m_JobKind = "R", "Relation", If(m_JobKind = "S", "Schedule", "Monitor")), m_JobName,
+                             If(TrialRun, " as a trial run", ""), If(Len(m_UserId) > 0, m_UserId, cSPI.SPI_GetLogonId), cSPI.SPI_GetComputerName),
+               , If(m_JobKind = "R" AndAlso Relations.Count > 0, Relations(0).RelationId, 0))
+        If Relations.Count = 0 Then
+            LogJob(EventSeverity.Error, EventCategory.UserInput, "The job " & m_JobName & " has no relation to run.")
+            Return 3
+        End If
+        MarkScheduleBusy(Schedule, True)
+        SendStatus(AgentMsg_RecType.SPIAgtMsgJob, New AgentMsg_JobHdr With {.ExecId = ExecId, .JobType = If(Relations.Count > 1, 1, 0),
+                   .NumSteps = Relations.Count, .StartTime = Seconds2004(Started), .CurTime = Seconds2004(DateTime.UtcNow)}, m_JobName)
+
+        Dim Files As Integer, Scanned As Integer, Errors As Integer, Bytes As Long
+        For IdxRel As Integer = 0 To Relations.Count - 1
+            If CancelRequested Then Exit For
+            SendStatus(AgentMsg_RecType.SPIAgtMsgSynchRelation, New AgentMsg_RelationHdr With {.IdxRel = IdxRel}, Relations(IdxRel).RelationName)
+            SendStatus(AgentMsg_RecType.SPIAgtMsgSynchStep, New AgentMsg_StepHdr With {.ExecId = ExecId, .RelationId = Relations(IdxRel).RelationId,
+                       .StepNum = IdxRel + 1}, Relations(IdxRel).RelationName)
+            Dim Sync As New RelationSync(Relations(IdxRel), IdxRel)
+            Sync.Run()
+            Files += Sync.FilesDone : Scanned += Sync.FilesScanned : Errors += Sync.NumErrors : Bytes += Sync.BytesCopied
+        Next
+
+        Dim Duration As Double = (DateTime.UtcNow - Started).TotalSeconds
+        MarkScheduleBusy(Schedule, False, Duration, Files, Scanned, Bytes)
+        SendStatus(AgentMsg_RecType.SPIAgtMsgCounters, New AgentMsg_Counters With {.NumFiles = Files, .NumErrors = Errors})
+        If Preview Then SendStatus(AgentMsg_RecType.recPreviewReady, New AgentMsg_PreviewReady With {.DBToken = cAdoNet.ControlNumIncrement("Token")})
+        LogJob(EventSeverity.Severity_Stat, EventCategory.Synchronization,
+               String.Format("{0} {1}: {2} items {3}, {4} errors, {5} items scanned.", m_JobName, If(CancelRequested, "cancelled", "completed"), Files,
+                             If(TrialRun, "to act on", "acted on"), Errors, Scanned), , , , Bytes, Duration)
+        If Not cSPI.NoUserInterface Then cSPI.SPIMsgBox(String.Format("{0}: {1} items, {2} errors.", m_JobName, Files, Errors), MsgBoxStyle.Information)
+        If CancelRequested Then Return 2
+        Return If(Errors > 0, 1, 0)
+    End Function
+
+    ''' <summary>A schedule or monitor is busy (B) with this ExecId while it runs; afterwards it waits (W) for its next run.</summary>
+    Private Sub MarkScheduleBusy(ByVal Schedule As DBTables.SchedulesRow, ByVal Busy As Boolean, Optional ByVal Duration As Double = 0,
+                                 Optional ByVal Files As Integer = 0, Optional ByVal Scanned As Integer = 0, Optional ByVal Bytes As Long = 0)
+        If Schedule Is Nothing OrElse TrialRun Then Exit Sub
+        With Schedule
+            If Busy Then
+                .Status = "B" : .ExecId = ExecId : .BusyMachine = cSPI.SPI_GetComputerName
+                .BusyProcessId = Process.GetCurrentProcess.Id : .BusyAgentId = cSyncAsyncMsgs.LocalAgentId.ToString("B")
+            Else
+                .Status = "W" : .BusyProcessId = 0 : .BusyMachine = "" : .BusyAgentId = ""
+                .LastCompleted = DateTime.UtcNow : .LastDuration = Duration : .LastNumFiles = Files : .LastNumFilesScanned = Scanned
+                .LastBytesPerSecond = If(Duration > 0, Bytes / Duration, 0)
+                cSyncCommon.Reschedule(Nothing, Nothing, Nothing, Schedule)
+            End If
+        End With
+        cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.Schedules)
+    End Sub
+
+    ''' <summary>Adds a row to the job log of this run (ExecId); EventNum 1 is the start line.</summary>
+    Friend Sub LogJob(ByVal Severity As EventSeverity, ByVal Category As EventCategory, ByVal Desc As String, Optional ByVal FileName As String = "",
+                      Optional ByVal RelationId As Integer = 0, Optional ByVal ErrNum As Integer = 0, Optional ByVal BytesCopied As Long = 0,
+                      Optional ByVal Duration As Double = 0, Optional ByVal AgentName As String = "")
+        m_EventNum += 1
+        cSPI.cSPILog.InsertMsg(String.Format("Job log {0}/{1}: {2} {3}", Severity, Category, Desc, FileName), True, True)
+        cAdoNet.ExecuteCmd("INSERT INTO JobLog (ExecId, EventNum, EventTime, EventSeverity, EventCategory, ErrNum, MsgNum, EventDesc, EventSource, " &
+                           "FileName, AgentName, UserId, ScheduleId, RelationId, Duration, BytesCopied, Flags) VALUES (@ExecId, @EventNum, @EventTime, " &
+                           "@EventSeverity, @EventCategory, @ErrNum, 0, @EventDesc, @EventSource, @FileName, @AgentName, @UserId, @ScheduleId, " &
+                           "@RelationId, @Duration, @BytesCopied, @Flags)", , ,
+                           {ExecId, m_EventNum, DateTime.UtcNow, CShort(Severity), CShort(Category), ErrNum, Desc, cSPI.SPI_ProgramName, FileName,
+                            If(Len(AgentName) > 0, AgentName, cSPI.SPI_GetComputerName), If(Len(m_UserId) > 0, m_UserId, cSPI.SPI_GetLogonId),
+                            ScheduleId, RelationId, Duration, CDec(BytesCopied), If(TrialRun, 1, 0)},
+                           {"@ExecId", "@EventNum", "@EventTime", "@EventSeverity", "@EventCategory", "@ErrNum", "@EventDesc", "@EventSource",
+                            "@FileName", "@AgentName", "@UserId", "@ScheduleId", "@RelationId", "@Duration", "@BytesCopied", "@Flags"})
+    End Sub
+
+#Region "Messages"
+    Private Function Seconds2004(ByVal Time As DateTime) As Integer
+        Return CInt((Time - New DateTime(2004, 1, 1)).TotalSeconds)
+    End Function
+
+    ''' <summary>
+    ''' Sends a status record (its structure followed by its strings, UTF-16 with terminators, whose byte
+    ''' lengths go into the structure's Len* fields in order) to the window that follows the job.
+    ''' </summary>
+    Friend Sub SendStatus(ByVal RecType As AgentMsg_RecType, ByVal Rec As Object, ParamArray Texts() As String)
+        If m_StatusAgent = Guid.Empty Then Exit Sub
+        Try
+            Dim Lens = Rec.GetType.GetFields.Where(Function(f) f.Name.StartsWith("Len")).ToArray
+            For i As Integer = 0 To Math.Min(Lens.Length, Texts.Length) - 1
+                Lens(i).SetValue(Rec, (Len(Texts(i)) + 1) * 2)
+            Next
+            Dim Size As Integer = Marshal.SizeOf(Rec)
+            Dim Body As New List(Of Byte)(New Byte(Size - 1) {})
+            For Each t As String In Texts
+                Body.AddRange(Text.Encoding.Unicode.GetBytes(If(t, "") & ChrW(0)))
+            Next
+            Dim h As GCHandle = GCHandle.Alloc(Body.ToArray, GCHandleType.Pinned)
+            Try
+                Marshal.StructureToPtr(Rec, h.AddrOfPinnedObject, False)
+                cSyncAsyncMsgs.ASyncMsgSend(RecType, h.AddrOfPinnedObject, m_StatusAgent, , , , , , , Body.Count)
+            Finally
+                h.Free()
+            End Try
+            m_LastPing = DateTime.UtcNow
+        Catch ex As Exception
+            cSPI.cSPILog.InsertMsg("Status not sent: " & ex.Message, True, True)
+        End Try
+    End Sub
+
+    ''' <summary>Progress of the running relation, and a ping at least every 10 seconds.</summary>
+    Friend Sub SendProgress(ByVal Active As Integer, ByVal Queued As Integer, ByVal Status1 As String, ByVal Status2 As String,
+                            ByVal PctComplete As Integer, ByVal Started As DateTime, ByVal Bytes As Long)
+        If m_StatusAgent = Guid.Empty Then Exit Sub
+        SendStatus(AgentMsg_RecType.SPIAgtMsgTaskName, New AgentMsg_TaskHdr With {.NumActiveTasks = Active, .NumItemsQueued = Queued}, Status1, Status2)
+        SendStatus(AgentMsg_RecType.SPIAgtMsgProgress, New AgentMsg_Progress With {.PctComplete = PctComplete,
+                   .Duration = CInt((DateTime.UtcNow - Started).TotalSeconds), .BytesCopied = Bytes, .BytesTransmitted = Bytes})
+    End Sub
+
+    ''' <summary>CancelJob: RelationId 0 (or no body, as SyncCmd sends it) cancels the job, another relation id skips that relation.</summary>
+    Private Sub cSyncAsyncMsgs_AsyncEventRecord(ByVal Sender As SyncAsyncMsgs, ByVal Agent As SPIAgentItem, ByVal BlkPrefix As AgentMsgBlockPrefix,
+                                                ByVal RecPrefix As AgentMsgRecordPrefix, ByVal ptrRec As IntPtr) Handles cSyncAsyncMsgs.AsyncEventRecord
+        If RecPrefix.RecType <> AgentMsg_RecType.CancelJob Then Exit Sub
+        Dim Cancel As New AgentMsg_CancelJob
+        If RecPrefix.RecLength >= Marshal.SizeOf(RecPrefix) + Marshal.SizeOf(Cancel) Then Cancel = CType(Marshal.PtrToStructure(ptrRec, GetType(AgentMsg_CancelJob)), AgentMsg_CancelJob)
+        If Cancel.ExecId <> 0 AndAlso Cancel.ExecId <> ExecId Then Exit Sub
+        cSPI.cSPILog.InsertMsg(String.Format("CancelJob from {0}: RelationId={1}", Agent.AgentName, Cancel.RelationId), True, True)
+        If Cancel.RelationId = 0 Then CancelRequested = True Else SkipRelationId = Cancel.RelationId
+        Dim Reply As New AgentMsg_CmdProcessed With {.Success = True}
+        Dim p As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(Reply))
+        Try
+            Marshal.StructureToPtr(Reply, p, False)
+            Sender.ASyncMsgSend(AgentMsg_RecType.CmdProcessedStatus, p, , Agent, , , , , , Marshal.SizeOf(Reply))
+        Finally
+            Marshal.FreeHGlobal(p)
+        End Try
+    End Sub
+#End Region
+
+    ''' <summary>Reports an error of the rule masks (SPIRuleMasks) the way the desktop does.</summary>
+    Friend Sub AssertDebugNotify(Optional ByVal Exception As Exception = Nothing, Optional ByVal OptMsg As String = "", Optional ByVal OptIcon As MsgBoxStyle = MsgBoxStyle.Critical)
+        cSyncCommon.DebugNotify(Exception, OptMsg, OptIcon)
+    End Sub
+
+    Private Sub Terminate()
+        Try
+            If QMgr IsNot Nothing Then QMgr.CancelJob(False)
+            If cSyncAsyncMsgs IsNot Nothing Then
+                If m_StatusAgent <> Guid.Empty Then cSyncAsyncMsgs.SendDisconnect(m_StatusAgent)
+                cSyncAsyncMsgs.DeleteSelfFromDB()
+                cSyncAsyncMsgs.Dispose()
+            End If
+            If AgentSet IsNot Nothing Then AgentSet.Dispose()
+            If cAdoNet IsNot Nothing Then cAdoNet.CloseDB()
+        Catch ex As Exception
+            cSPI.cSPILog.InsertMsg("Ending SyncFiles: " & ex.Message, True, True)
+        End Try
+        cSPI.cSPILog.LogStop()
+    End Sub
+
+End Module
