@@ -5,6 +5,7 @@ Imports SyncDBLib
 Imports Xunit
 
 ' The database layer against the SQL Server stand-in (127.0.0.1, port SPI_SQL_PORT, default 14333).
+<Collection("ConfigDB")>
 Public Class DBLayerTests
 	Private Shared ReadOnly cSPI As New SPICommon("EvriNor", SPICommon.ProductIds.cNone, "1.0", "1.0", False, SPICommon.AgentPgmIDs.cNone)
 	' The tables the desktop saves, in the order of its save (FSPIDesktop.SaveDBTables), then the

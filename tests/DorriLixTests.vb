@@ -199,14 +199,17 @@ Public Class DorriLixTests
 			Run(Nothing, "AddNewAlertRow", "Ann", "ann@example.com", "Office")
 			Dim Main As Form = CType(Activator.CreateInstance(Asm.GetType("DorriLix.FDorriLix"), True), Form)
 			Run(Main, "ShowAlertData")
-			CType(Ctl(Main, "lvwAlertUsers"), ListView).Items(0).Selected = True
+			Dim List As ListView = CType(Ctl(Main, "lvwAlertUsers"), ListView)
+			List.Handle.ToString()
+			List.Items(0).Selected = True
 			Run(Main, "SendTestMsg")
 
-			Dim Mail As String = File.ReadAllText(Directory.GetFiles(Folder).Single)
-			Assert.Contains("X-Rcpt-To: <ann@example.com>", Mail)
-			Assert.Contains("Subject: DorriLix Test message", Mail)
-			Assert.Contains("alerts@example.com", Mail)
-			Assert.Contains(SPIMsgManager.SPI_Msg(SPIMsgManager.MsgId.InfoTestMsgFrom), Mail)
+			' The headers, then the body in base64 (UTF-8).
+			Dim Mail() As String = File.ReadAllText(Directory.GetFiles(Folder).Single).Split({vbCrLf & vbCrLf}, 2, StringSplitOptions.None)
+			Assert.Contains("X-Rcpt-To: <ann@example.com>", Mail(0))
+			Assert.Contains("Subject: DorriLix Test message", Mail(0))
+			Assert.Contains("From: ""Alerts"" <alerts@example.com>", Mail(0))
+			Assert.Equal(SPIMsgManager.SPI_Msg(SPIMsgManager.MsgId.InfoTestMsgFrom), Text.Encoding.UTF8.GetString(Convert.FromBase64String(Mail(1).Trim)))
 		Finally
 			Sink.Kill()
 		End Try

@@ -9,12 +9,14 @@ Imports Xunit
 ' Opening, creating, upgrading and copying the configuration database (SyncUtilLib) against the SQL
 ' Server stand-in (127.0.0.1, port SPI_SQL_PORT, default 14333). Runs under Xvfb: the dialogs the jobs
 ' open are answered as a user would, through their own buttons.
+<Collection("ConfigDB")>
 Public Class SyncUtilTests
 	Private Shared ReadOnly cSPI As New SPICommon("EvriNor", SPICommon.ProductIds.cNone, "1.0", "1.0", False, SPICommon.AgentPgmIDs.cNone)
 	Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SPI_SQL_PORT"), "14333")
 
-	' Answers the dialogs while a job runs: Button (cmdContinue or cmdCancel) on the database dialogs,
-	' the first button of a message box; the path box of the type dialog gets a path it accepts.
+	' Answers the dialogs while a job runs: Button (cmdContinue or cmdCancel) on the database dialogs, or
+	' "Close" as by the title bar; the first button of a message box; the path box of the type dialog gets
+	' a path it accepts.
 	Private Class Answers
 		Private WithEvents Tmr As New Timer With {.Interval = 200}
 		Private ReadOnly Button As String
@@ -31,6 +33,7 @@ Public Class SyncUtilTests
 				If b.Length = 0 Then b = f.Controls.OfType(Of Button).ToArray
 				If b.Length = 0 Then Continue For
 				Shown.Add(f.GetType.Name)
+				If Button = "Close" Then f.BeginInvoke(New MethodInvoker(AddressOf f.Close)) : Exit Sub
 				f.BeginInvoke(New MethodInvoker(AddressOf CType(b(0), Button).PerformClick))
 				Exit Sub
 			Next
@@ -149,6 +152,19 @@ Public Class SyncUtilTests
 		Assert.Equal(1010, Validate(Name))
 	End Sub
 
+	Private Shared Function Copy(ByVal Answer As Answers, ByRef DB As String) As Boolean
+		Dim Util As New SPISyncUtil(cSPI)
+		Dim Jet As String = "", Srv As String = Server
+		cSPI.NoUserInterface = True     ' "Supply your own empty database?" is answered No.
+		Try
+			Return Util.CopyDatabase("", Jet, Srv, DB)
+		Finally
+			cSPI.NoUserInterface = False
+			Util.Dispose()
+			Answer.Stop()
+		End Try
+	End Function
+
 	<Fact>
 	Public Sub CopyDatabase_CopiesIntoANewDatabase()
 		Dim Name As String = NewConfigDB("sucopy")
@@ -158,17 +174,8 @@ Public Class SyncUtilTests
 		AddRow(Access, "Schedules", "ScheduleId", 3, "ScheduleName", "Nightly")
 		AddRow(Access, "JobDefinitions", "ScheduleId", 3, "JobStep", 1S, "RelationId", 7)
 		Source.Dispose()
-		Dim Answer As New Answers
-		Dim Util As New SPISyncUtil(cSPI)
-		Dim Jet As String = "", Srv As String = Server, DB As String = Name
-		cSPI.NoUserInterface = True     ' "Supply your own empty database?" is answered No.
-		Try
-			Assert.True(Util.CopyDatabase("", Jet, Srv, DB))
-		Finally
-			cSPI.NoUserInterface = False
-			Util.Dispose()
-			Answer.Stop()
-		End Try
+		Dim Answer As New Answers, DB As String = Name
+		Assert.True(Copy(Answer, DB), cSPI.SPIErr_Description)
 		Assert.Equal(Name & "_copy", DB)
 		Assert.Equal({"FSPIDatabaseType", "FSPIGetLockPath"}, Answer.Shown.Distinct)
 		Dim AdoNet As SPIAdoNet = Open(DB)
@@ -177,5 +184,16 @@ Public Class SyncUtilTests
 							 "INNER JOIN Schedules S ON S.ScheduleId = J.ScheduleId", Nothing, CommandType.Text, 600, Nothing, Nothing, False, T)
 		AdoNet.Dispose()
 		Assert.Equal("Docs/Nightly", String.Join(";", T.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "/" & r(1))))
+	End Sub
+
+	<Fact>
+	Public Sub CopyDatabase_DialogClosedByItsTitleBarCopiesNothing()
+		Dim Name As String = NewConfigDB("suclose")
+		Assert.False(Copy(New Answers("Close"), Name))
+		Dim AdoNet As SPIAdoNet = Open("master"), T As New DataTable
+		AdoNet.FillDataTable("SELECT name FROM sysdatabases", Nothing, CommandType.Text, 600, Nothing, Nothing, False, T)
+		AdoNet.Dispose()
+		Assert.Contains(Name, T.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+		Assert.DoesNotContain(Name & "_copy", T.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
 	End Sub
 End Class

@@ -250,7 +250,7 @@ Public Class SPIServerSet
     End Sub
 
     Public Function FindServer(ByVal ServerName As String, _
-                           ByVal AgentAccessName As String, ByVal SID As String) As SPIServerItem
+                           Optional ByVal AgentAccessName As String = "", Optional ByVal SID As String = "") As SPIServerItem
         Dim x As Integer
         Dim z As SPIServerItem
         Dim FirstMatchAAn, FirstMatchName As SPIServerItem

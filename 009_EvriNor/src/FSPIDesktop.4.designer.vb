@@ -143,7 +143,7 @@ Partial Class FSPIDesktop
         '
         'OleDbConnection1
         '
-        Me.OleDbConnection1.ConnectionString = resources.GetString("OleDbConnection1.ConnectionString")
+        If Me.OleDbConnection1 IsNot Nothing Then Me.OleDbConnection1.ConnectionString = resources.GetString("OleDbConnection1.ConnectionString")
         '
         'SqlSelectCommand16
         '

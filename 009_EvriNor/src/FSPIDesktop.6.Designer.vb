@@ -8,6 +8,28 @@ Partial Class FSPIDesktop
     ''' strip, refresh timer) and the adapters of Schedules, DesktopFolders and RelationRoots.
     ''' </summary>
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponentPart3()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FSPIDesktop))
+        '
+        'Images16x16 (the small images of the tree, lists and status bar, by ImageIndexes)
+        '
+        Me.Images16x16.ImageStream = CType(resources.GetObject("Images16x16.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.Images16x16.TransparentColor = System.Drawing.Color.Navy
+        '
+        '_FSPIDesktop_Toolbars_Dock_Area_Right, _Top, _Bottom (the left one is set up with the toolbars)
+        '
+        For Each Area As Infragistics.Win.UltraWinToolbars.UltraToolbarsDockArea In New Infragistics.Win.UltraWinToolbars.UltraToolbarsDockArea() { _
+                Me._FSPIDesktop_Toolbars_Dock_Area_Right, Me._FSPIDesktop_Toolbars_Dock_Area_Top, Me._FSPIDesktop_Toolbars_Dock_Area_Bottom}
+            Area.AccessibleRole = System.Windows.Forms.AccessibleRole.Grouping
+            Area.BackColor = Me._FSPIDesktop_Toolbars_Dock_Area_Left.BackColor
+            Area.ForeColor = System.Drawing.SystemColors.ControlText
+            Area.ToolbarsManager = Me.ToolBarMgr
+        Next
+        Me._FSPIDesktop_Toolbars_Dock_Area_Right.DockedPosition = Infragistics.Win.UltraWinToolbars.DockedPosition.Right
+        Me._FSPIDesktop_Toolbars_Dock_Area_Right.Name = "_FSPIDesktop_Toolbars_Dock_Area_Right"
+        Me._FSPIDesktop_Toolbars_Dock_Area_Top.DockedPosition = Infragistics.Win.UltraWinToolbars.DockedPosition.Top
+        Me._FSPIDesktop_Toolbars_Dock_Area_Top.Name = "_FSPIDesktop_Toolbars_Dock_Area_Top"
+        Me._FSPIDesktop_Toolbars_Dock_Area_Bottom.DockedPosition = Infragistics.Win.UltraWinToolbars.DockedPosition.Bottom
+        Me._FSPIDesktop_Toolbars_Dock_Area_Bottom.Name = "_FSPIDesktop_Toolbars_Dock_Area_Bottom"
         '
         'TreeView
         '

@@ -124,7 +124,8 @@ Partial Class FSPIDesktop
         Me.SqlInsertCommand14 = New System.Data.SqlClient.SqlCommand
         Me.SqlSelectCommand14 = New System.Data.SqlClient.SqlCommand
         Me.SqlUpdateCommand14 = New System.Data.SqlClient.SqlCommand
-        Me.OleDbConnection1 = New System.Data.OleDb.OleDbConnection
+        ' Mono has no OleDb (its connection throws when created), so the Jet connection exists only where OleDb does.
+        If Type.GetType("Mono.Runtime") Is Nothing Then Me.OleDbConnection1 = New System.Data.OleDb.OleDbConnection
         Me.SqlSelectCommand16 = New System.Data.SqlClient.SqlCommand
         Me.SqlInsertCommand16 = New System.Data.SqlClient.SqlCommand
         Me.SqlUpdateCommand16 = New System.Data.SqlClient.SqlCommand

@@ -75,6 +75,11 @@ Friend Module MDesktopDefs
     End Enum
 End Module
 
+''' <summary>Server flags by the name the template import tests.</summary>
+Friend Enum eServerFlags
+    IsAgent = QuaroTo.SPIServerItem.ServersFlags.UsesAgent
+End Enum
+
 ''' <summary>The change right of an object (the Modify bit of its rights) by the names the pages use.</summary>
 Friend Enum FPSecurity
     Update = SyncDBLib.SecurityPermissionBits.SecurityGranted_Modify

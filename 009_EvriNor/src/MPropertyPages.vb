@@ -19,7 +19,6 @@ Friend Module MPropertyPages
     ''' Parent's pools (a field of a type no pool holds gets a new control on the host).
     ''' </summary>
     Friend Sub BindPageControls(ByVal Handler As Object, ByVal Parent As SyncProperties, ByVal ParamArray Names() As String)
-        Parent.ResetControls()
         Dim Fields As New List(Of FieldInfo)
         For Each Name As String In Names
             Dim Field As FieldInfo = Handler.GetType.GetField(Name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
@@ -37,6 +36,8 @@ Friend Module MPropertyPages
         Next
         Parent.CreateControls(Counts(0), Counts(1), Counts(2), Counts(3), Counts(4), Counts(5), Counts(6), Counts(7), Counts(8), Counts(9),
                               Counts(10), Counts(11), Counts(12), Counts(13), Counts(14), Counts(15), Counts(16))
+        ' New pooled controls get their parent, the host, here.
+        Parent.ResetControls()
         Dim Pools() As Array = {Parent.lblProperty, Parent.txtProperty, Parent.comboProperty, Parent.frameProperty, Parent.radioProperty,
                                 Parent.chkProperty, Parent.cmdProperty, Parent.picProperty, Parent.listviewProperty, Parent.treeProperty,
                                 Parent.chklistProperty, Parent.timepickProperty, Parent.numUpDnProperty, Parent.listProperty,

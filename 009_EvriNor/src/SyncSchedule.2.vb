@@ -64,7 +64,7 @@ Partial Friend Class SyncSchedule
 			
 			' Resources come from the FLayoutScheduleFrequency layout, so text and placement
 			' follow that form's localized resources.
-			Dim resources As New ComponentModel.ComponentResourceManager(GetType(FLayoutScheduleFrequency))
+			Dim resources As New System.ComponentModel.ComponentResourceManager(GetType(FLayoutScheduleFrequency))
 			' These are indexes into optsFrequency items: 0 is the first item added and 1 the
 			' second.
 			Const none As Short = 0
@@ -241,7 +241,7 @@ Partial Friend Class SyncSchedule
 		Try
 			
 			' Resources come from the FLayoutScheduleRunDate layout.
-			Dim resources As New ComponentModel.ComponentResourceManager(GetType(FLayoutScheduleRunDate))
+			Dim resources As New System.ComponentModel.ComponentResourceManager(GetType(FLayoutScheduleRunDate))
 			'*******************************************************************************
 			'This property group contains the following fields:
 			'dtpRunTime and dtpRunDate.  These fields define the date and time that the
@@ -353,7 +353,7 @@ Partial Friend Class SyncSchedule
         Try
 
             ' Resources come from the FLayoutLogging layout.
-            Dim resources As New ComponentModel.ComponentResourceManager(GetType(FLayoutLogging))
+            Dim resources As New System.ComponentModel.ComponentResourceManager(GetType(FLayoutLogging))
             '*******************************************************************************
             'This property group contains the following fields:
             'comboReportingLevel, comboWinLogLevel, chkFileStatistics and the trace options

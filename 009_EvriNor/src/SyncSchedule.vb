@@ -413,13 +413,13 @@ Partial Friend Class SyncSchedule
             ' The time part of Terminate is honoured only when TermTimeValid is set.
             ' CancelOnTermTime is read only inside this branch, so it has no effect on the page
             ' without a valid end time.
-            If CBool(Me.SchedulesRow.Flags And DBTables.Schedules.FlagBits.TermTimeValid) Then
+            If CBool(Me.SchedulesRow.Flags And DBTables.SchedulesDataTable.FlagBits.TermTimeValid) Then
                 Me.chkTermTime.Checked = True
                 ' Only the time of day from Terminate is used here. It is added to the same fixed
                 ' base date, so the date part of this picker carries no meaning, and AddDays(0)
                 ' changes nothing.
                 Me.dtpTermTime.Value = New Date(599266080000000000).AddDays(0).Add(Me.SchedulesRow.Terminate.TimeOfDay)
-                If CBool(Me.SchedulesRow.Flags And DBTables.Schedules.FlagBits.CancelOnTermTime) Then
+                If CBool(Me.SchedulesRow.Flags And DBTables.SchedulesDataTable.FlagBits.CancelOnTermTime) Then
                     Me.chkCancelFileCopy.Checked = True
                 End If
             End If
@@ -501,7 +501,7 @@ Partial Friend Class SyncSchedule
 
             ' The AnyAgent flag alone decides this box, independently of the server selected
             ' above.
-            If CBool(Me.SchedulesRow.Flags And DBTables.Schedules.FlagBits.AnyAgent) Then
+            If CBool(Me.SchedulesRow.Flags And DBTables.SchedulesDataTable.FlagBits.AnyAgent) Then
                 Me.chkAnyServer.CheckState = CheckState.Checked
             Else
                 Me.chkAnyServer.CheckState = CheckState.Unchecked

@@ -695,6 +695,7 @@ Module MSyncCmd
 
             If Not IsNumeric(ClearKey) Then
                 cSPI.SPIMsgBox(String.Format(SPI_Msg(3981), ClearKey), , , MsgBoxResult.Cancel)
+                Exit Sub
             End If
             OptionFile = cSPI.SharedDataFolder & "\BravaDor\" & cSPI.ProductName & "\Options.xml"
             If File.Exists(OptionFile) Then
@@ -748,8 +749,8 @@ Module MSyncCmd
                 End With
                 XmlDataSet.Dispose()
                 XmlDataSet = Nothing
+                cSPI.SPIMsgBox(SPI_Msg(3868), , , MsgBoxResult.Cancel)
             End If
-            cSPI.SPIMsgBox(SPI_Msg(3868), , , MsgBoxResult.Cancel)
 
         Catch ex As Exception
             cSyncCommon.DebugNotify(ex,,MsgBoxStyle.Critical)
@@ -780,8 +781,8 @@ Module MSyncCmd
 
         Try
             IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.AddDefaultSecurity", -2)
-            ' Key generation and the exact key "SPI" require membership in the named group.
-            If Key = "SPI" OrElse Key.StartsWith("{") Then
+            ' Key generation and the key "SPI", in any case, require membership in the named group.
+            If String.Equals(Key, "SPI", StringComparison.OrdinalIgnoreCase) OrElse Key.StartsWith("{") Then
                 Dim Groups As String = SyncObjSecurity.GetUserGroups.ToLower
                 If Groups.IndexOf("spi-intranet/evrinor tech") < 0 Then
                     cSPI.SPIMsgBox(SPI_Msg(3749), , , MsgBoxResult.Cancel)

@@ -15,7 +15,7 @@ Imports System.Runtime.InteropServices
 Partial Public Class FileTask
     Implements IDisposable
 
-    Private m_CommandInProcess As String
+    Private m_CommandInProcess As String = ""
     Private m_PrimaryAgentSet As SPIAgentSetLib.SPIAgentSet
     Private m_GetNextCallback As GetNextFileTaskRequest
     Private m_FileTaskRequestComplete As FileTaskRequestComplete

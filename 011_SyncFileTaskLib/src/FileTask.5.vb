@@ -85,7 +85,11 @@ Partial Public Class FileTask
         Finally
             ' TerminateThread waits for this exit; Dispose releases the lock again.
             m_LockThreadTerm.WaitOne()
-            Dispose()
+            Try
+                Dispose()
+            Catch ex As Exception
+                SPIMsgManager.cSPI.cSPILog.InsertMsg("FileTask " & m_TaskId & " ended with: " & ex.Message, True, True)
+            End Try
         End Try
     End Sub
 
@@ -111,6 +115,8 @@ Partial Public Class FileTask
         Catch ex As Exception
             CreateTaskException(ex)
         Finally
+            ' The FTP streams of the request were closed with its paths.
+            m_ftpIOStreams = Nothing
             m_TaskRequest.TaskFinishTime = DateTime.UtcNow
             SPIMsgManager.cSPI.SPI_RoutinePop(rtn)
         End Try

@@ -78,6 +78,7 @@ Partial Friend Class FSPIDeleteLog
             If Not IsNumeric(nudOlderDays.Text) Then
                 Cursor.Current = System.Windows.Forms.Cursors.Default
                 cSPI.SPIMsgBox(SPI_Msg(61), MsgBoxStyle.Exclamation, , MsgBoxResult.Cancel)
+                Call cSPI.SPI_RoutinePop(RoutineLevel)
                 Exit Sub
             End If
             If chkExclude.CheckState = System.Windows.Forms.CheckState.Checked Then

@@ -120,6 +120,8 @@ Friend Class FSPILogDetails
                 Else
                     txtRelation.Text = relation.RelationName
                 End If
+            Else
+                txtRelation.Text = ""
             End If
             If joblog.IsAgentNameNull Then
                 txtAgent.Text = ""

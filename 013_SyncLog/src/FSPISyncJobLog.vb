@@ -287,7 +287,7 @@ Friend Class FSPISyncJobLog
                 End If
 
 
-                ' The provider is rebuilt only after it is set to Nothing, on a job change or a
+                ' The provider is rebuilt only after it is set to Nothing, on a job change, View Refresh or a
                 ' detail refresh. Otherwise it is reused, so a header sort set in AfterSortChange
                 ' survives a reload. Sort arrows are cleared so none is left showing from the
                 ' previous provider.
@@ -1378,7 +1378,7 @@ Friend Class FSPISyncJobLog
             Dim errNum As Integer = e.Row.Cells("ErrNum").Value
             ' Only the low 16 bits of ErrNum are kept. For example, &H80070005 And &HFFFF gives 5.
             Dim ApiErrValue As SPICommonLib.WindowsAPIs.APIErrors = CType((errNum) And &HFFFF&, WindowsAPIs.APIErrors)
-            If (ApiErrValue <> 0) Then
+            If (ApiErrValue = 0) Then
                 description = SPI_Msg(112)
             Else
                 description = cSPI.SPI_DecodeAPIError(ApiErrValue)

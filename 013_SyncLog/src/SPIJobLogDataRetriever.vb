@@ -51,13 +51,13 @@ Friend Class SPIJobLogDataRetriever
     Private m_SortOnColumns As String = "EventTime, EventNum"
 
     ''' <summary>
-    ''' Evaluates to "5,6,4,6,3,7,2"; used as the category list when FileEventsFilter is empty.
+    ''' Evaluates to "5,6,4,8,3,7,2"; used as the category list when FileEventsFilter is empty.
     ''' </summary>
     Private AllFileCatagoriesFilter As String = _
                 5 & _
                 "," & 6 & _
                 "," & 4 & _
-                "," & 6 & _
+                "," & 8 & _
                 "," & 3 & _
                 "," & 7 & _
                 "," & 2
@@ -285,7 +285,7 @@ Friend Class SPIJobLogDataRetriever
             ' rowsPerPage 50, reader rows 1 to 50 are loaded and m_CurReaderPos ends at 50.
             Do While m_jetReader.Read()
                 m_CurReaderPos = m_CurReaderPos + 1
-                If (m_CurReaderPos >= lowerPageBoundary) Then
+                If (m_CurReaderPos > lowerPageBoundary) Then
                     remainingRows = remainingRows - 1
                     ' Values are loaded by position into the typed table, accepting changes so the
                     ' rows stay Unchanged.
@@ -354,7 +354,7 @@ Friend Class SPIJobLogDataRetriever
 
                     ' With ExecId 12, level 6 and no FileEventsFilter this adds " AND
                     ' ((EventSeverity <> 10) OR ((EventSeverity = 10) AND (EventCategory NOT IN
-                    ' (5,6,4,6,3,7,2))))". An empty FileEventsFilter excludes the categories in
+                    ' (5,6,4,8,3,7,2))))". An empty FileEventsFilter excludes the categories in
                     ' AllFileCatagoriesFilter; a non-empty one is inserted as is and must be a
                     ' comma-separated list of numbers.
                     whereList.AppendFormat("{0} ((EventSeverity <> {1}) OR ((EventSeverity = {1}) AND (EventCategory {3} IN ({2}))))", _
@@ -435,7 +435,7 @@ Friend Class SPIJobLogDataRetriever
                 BuildQueryWhereForDetails(), _
                 startRow + 1, _
                 startRow + numberOfRows, _
-                SortColumn)
+                sortColumnValue)
         Return jetJoblogCmd.ToString()
     End Function
     ''' <summary>
@@ -461,7 +461,7 @@ Friend Class SPIJobLogDataRetriever
                                   CommaSeparatedListOfColumnNames, _
                                   BuildQueryWhereForDetails(), _
                                   SortColumn, _
-                                  IIf(Expression:=SortAscending, Truepart:="ASC", FalsePart:="DESC"))
+                                  IIf(Expression:=SortAscending OrElse SortColumn.ToLower().EndsWith(" desc"), Truepart:="", FalsePart:="DESC"))
         Return jetJoblogCmd.ToString()
     End Function
 

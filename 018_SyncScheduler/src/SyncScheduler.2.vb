@@ -71,6 +71,12 @@ Partial Public Class SyncScheduler
                 m_NextRun = #12:00:00 AM#
                 cSyncDBAccess.Tables.Schedules.Clear()
                 If Not FillSchedulesTable() Then Exit Try
+                'A schedule the desktop made has not yet run anywhere.
+                For Each dbrSchedule In cSyncDBAccess.Tables.Schedules.Rows
+                    If dbrSchedule.IsNull("LastStarted") Then dbrSchedule("LastStarted") = #1/1/1900#
+                    If dbrSchedule.IsNull("SchedulerUsed") Then dbrSchedule("SchedulerUsed") = ""
+                Next
+                cSyncDBAccess.Tables.Schedules.AcceptChanges()
                 cSyncDBAccess.DataAdapterInit(cSyncDBAccess.Tables.AgentLogons, False)
                 cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.AgentLogons)
                 'A job we started counts as just started until it shows up busy, for five minutes at most.
@@ -104,7 +110,7 @@ Partial Public Class SyncScheduler
                 cSyncAsyncMsgs.UnlockLists()
             End Try
             If m_NextRun <> #12:00:00 AM# AndAlso m_NextRun < NextScan Then NextScan = m_NextRun
-            If m_StartedJobs.Count > 0 AndAlso Now.AddSeconds(5) < NextScan Then NextScan = Now.AddSeconds(5)
+            If m_StartedJobs.Exists(Function(Job) Job.RequestorAgent.agPgmID = cSyncCommon.ProgIdStatusD) AndAlso Now.AddSeconds(5) < NextScan Then NextScan = Now.AddSeconds(5)
 
         Catch ex As Exception
             cSyncCommon.DebugNotify(ex)

@@ -815,13 +815,13 @@ Public Class SPICommon
     End Sub
 
     ''' <summary>
-    ''' Text with the pattern characters of Like ([ ? # *) bracketed, so that a path matches
-    ''' itself in a Like pattern.
+    ''' Text with the Like pattern characters that occur in names ([ #) bracketed; the mask
+    ''' wildcards * and ? keep their meaning.
     ''' </summary>
     Public Function SPI_RemoveLikeCharacters(ByVal Text As String) As String
         Dim Result As New StringBuilder
         For Each c As Char In If(Text, "")
-            If "[?#*".IndexOf(c) >= 0 Then Result.Append("[").Append(c).Append("]") Else Result.Append(c)
+            If "[#".IndexOf(c) >= 0 Then Result.Append("[").Append(c).Append("]") Else Result.Append(c)
         Next
         Return Result.ToString()
     End Function

@@ -57,7 +57,7 @@ Partial Public Class SyncCommon
 
     ''' <summary>RelationRoots.Flags.</summary>
     Public Enum RelationRootFlags
-        BackupJob = &H200000
+        BackupJob = &H100
     End Enum
 
     ''' <summary>RootPaths.Flags set from the columns of an imported path list.</summary>

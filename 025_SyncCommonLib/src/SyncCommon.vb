@@ -159,9 +159,9 @@ Partial Public Class SyncCommon
             If Not m_EventsToDatabase OrElse Not HaveDatabase Then Exit Sub
             If Not ForceEntry AndAlso EventSeverity < CInt(SyncControlValueGet("JobLogLevel", CInt(EventSeverity.Warning))) Then Exit Sub
             cAdoNet.ExecuteCmd("INSERT INTO JobLog (ExecId, EventNum, EventTime, EventSeverity, EventCategory, ErrNum, MsgNum, EventDesc, " & _
-                               "EventSource, FileName, AgentName, UserId, ScheduleId, RelationId, Duration, BytesCopied, Flags) VALUES " & _
+                               "EventSource, FileName, AgentName, UserId, ScheduleId, RelationId, Duration, BytesCopied, Flags, EventDesc2, FileName2) VALUES " & _
                                "(0, 0, @EventTime, @EventSeverity, @EventCategory, @ErrNum, @MsgNum, @EventDesc, @EventSource, @FileName, " & _
-                               "@AgentName, @UserId, 0, 0, @Duration, @BytesCopied, 0)", , , _
+                               "@AgentName, @UserId, 0, 0, @Duration, @BytesCopied, 0, '', '')", , , _
                                New Object() {Date.UtcNow, CShort(EventSeverity), CShort(EventCategory), ErrNum, Math.Max(MsgNum, 0), EventDesc, _
                                              cSPI.SPI_ProgramName, FileName, AgentName, cSPI.SPI_GetLogonId, Duration, CDec(BytesCopied)}, _
                                New String() {"@EventTime", "@EventSeverity", "@EventCategory", "@ErrNum", "@MsgNum", "@EventDesc", _

@@ -191,8 +191,17 @@ Partial Public Class SyncAsyncMsgs
         Public RelationId As Integer
         Public RuleNumber As Integer
         Public ScheduleId As Integer
-        Public NextExecution As Date
+        Private NextExecutionOADate As Double
         Public LenObjName As Integer
+        ''' <summary>Carried as an OLE date: Mono's marshaller takes no Date field.</summary>
+        Public Property NextExecution As Date
+            Get
+                Return Date.FromOADate(NextExecutionOADate)
+            End Get
+            Set(ByVal value As Date)
+                NextExecutionOADate = value.ToOADate
+            End Set
+        End Property
         Public Overrides Function ToString() As String
             Return "DBToken=" & DBToken & ", DBGuid=" & DBGuid.ToString("B") & ", PropertyType=" & PropertyType.ToString & ", Flags=" & Flags.ToString &
                 ", FolderId=" & FolderId & ", RelationId=" & RelationId & ", RuleNumber=" & RuleNumber & ", ScheduleId=" & ScheduleId & ", LenObjName=" & LenObjName

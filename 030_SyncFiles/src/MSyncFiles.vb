@@ -42,10 +42,9 @@ Module MSyncFiles
     Private m_EventNum As Integer
     Private m_StatusAgent As Guid
     Private m_StatusName As String = "", m_StatusAccess As String = "", m_StatusPort As Integer
-    Private m_LastPing As DateTime
 
     Public Function Main() As Integer
-        cSPI = New SPICommon("EvriNor", ProductIds.EvriNor, SPI_ProductVersion(), SPI_AssemblyVersion(), False, CType(12, AgentPgmIDs))
+        cSPI = New SPICommon("EvriNor", ProductIds.EvriNor, SPI_ProductVersion(), SPI_AssemblyVersion(), True, CType(12, AgentPgmIDs))
         Dim Result As Integer = 3
         Try
             If Not ProcessCommandLine(Command()) Then Return 3
@@ -99,7 +98,7 @@ Module MSyncFiles
                 Case "/3" : m_StatusName = Value
                 Case "/4" : m_StatusAccess = Value
                 Case "/5" : Integer.TryParse(Value, m_StatusPort)
-                Case Else : Errors.Append("Invalid switch " & Element & ". ")
+                Case Else : cSPI.cSPILog.InsertMsg("Switch ignored: " & Element, True, True)
             End Select
         Loop
         If Len(m_JobKind) = 0 OrElse Len(m_JobName) = 0 Then Errors.Append("No job: /S, /M or /R with its name is required. ")
@@ -111,7 +110,7 @@ Module MSyncFiles
         End If
         If Errors.Length = 0 Then Return True
         cSPI.cSPILog.InsertMsg("SyncFiles " & Command() & vbCrLf & Errors.ToString, True, True)
-        cSPI.SPIMsgBox(Errors.ToString, MsgBoxStyle.Critical)
+        Notify(Errors.ToString, MsgBoxStyle.Critical)
         Return False
     End Function
 
@@ -179,10 +178,19 @@ Module MSyncFiles
         LogJob(EventSeverity.Severity_Stat, EventCategory.Synchronization,
                String.Format("{0} {1}: {2} items {3}, {4} errors, {5} items scanned.", m_JobName, If(CancelRequested, "cancelled", "completed"), Files,
                              If(TrialRun, "to act on", "acted on"), Errors, Scanned), , , , Bytes, Duration)
-        If Not cSPI.NoUserInterface Then cSPI.SPIMsgBox(String.Format("{0}: {1} items, {2} errors.", m_JobName, Files, Errors), MsgBoxStyle.Information)
+        Notify(String.Format("{0}: {1} items, {2} errors.", m_JobName, Files, Errors), MsgBoxStyle.Information)
         If CancelRequested Then Return 2
         Return If(Errors > 0, 1, 0)
     End Function
+
+    ''' <summary>Tells the user (not with /Q, which the scheduler passes: no one would answer).</summary>
+    Private Sub Notify(ByVal Text As String, ByVal Style As MsgBoxStyle)
+        Try
+            cSPI.SPIMsgBox(Text, Style)
+        Catch ex As Exception
+            cSPI.cSPILog.InsertMsg("No message shown: " & ex.Message, True, True)
+        End Try
+    End Sub
 
     ''' <summary>A schedule or monitor is busy (B) with this ExecId while it runs; afterwards it waits (W) for its next run.</summary>
     Private Sub MarkScheduleBusy(ByVal Schedule As DBTables.SchedulesRow, ByVal Busy As Boolean, Optional ByVal Duration As Double = 0,
@@ -208,9 +216,9 @@ Module MSyncFiles
                       Optional ByVal Duration As Double = 0, Optional ByVal AgentName As String = "")
         m_EventNum += 1
         cSPI.cSPILog.InsertMsg(String.Format("Job log {0}/{1}: {2} {3}", Severity, Category, Desc, FileName), True, True)
-        cAdoNet.ExecuteCmd("INSERT INTO JobLog (ExecId, EventNum, EventTime, EventSeverity, EventCategory, ErrNum, MsgNum, EventDesc, EventSource, " &
-                           "FileName, AgentName, UserId, ScheduleId, RelationId, Duration, BytesCopied, Flags) VALUES (@ExecId, @EventNum, @EventTime, " &
-                           "@EventSeverity, @EventCategory, @ErrNum, 0, @EventDesc, @EventSource, @FileName, @AgentName, @UserId, @ScheduleId, " &
+        cAdoNet.ExecuteCmd("INSERT INTO JobLog (ExecId, EventNum, EventTime, EventSeverity, EventCategory, ErrNum, MsgNum, EventDesc, EventDesc2, EventSource, " &
+                           "FileName, FileName2, AgentName, UserId, ScheduleId, RelationId, Duration, BytesCopied, Flags) VALUES (@ExecId, @EventNum, @EventTime, " &
+                           "@EventSeverity, @EventCategory, @ErrNum, 0, @EventDesc, '', @EventSource, @FileName, '', @AgentName, @UserId, @ScheduleId, " &
                            "@RelationId, @Duration, @BytesCopied, @Flags)", , ,
                            {ExecId, m_EventNum, DateTime.UtcNow, CShort(Severity), CShort(Category), ErrNum, Desc, cSPI.SPI_ProgramName, FileName,
                             If(Len(AgentName) > 0, AgentName, cSPI.SPI_GetComputerName), If(Len(m_UserId) > 0, m_UserId, cSPI.SPI_GetLogonId),
@@ -247,13 +255,12 @@ Module MSyncFiles
             Finally
                 h.Free()
             End Try
-            m_LastPing = DateTime.UtcNow
         Catch ex As Exception
             cSPI.cSPILog.InsertMsg("Status not sent: " & ex.Message, True, True)
         End Try
     End Sub
 
-    ''' <summary>Progress of the running relation, and a ping at least every 10 seconds.</summary>
+    ''' <summary>Progress of the running relation (every 2 seconds while it copies, which also tells the window the job is alive).</summary>
     Friend Sub SendProgress(ByVal Active As Integer, ByVal Queued As Integer, ByVal Status1 As String, ByVal Status2 As String,
                             ByVal PctComplete As Integer, ByVal Started As DateTime, ByVal Bytes As Long)
         If m_StatusAgent = Guid.Empty Then Exit Sub

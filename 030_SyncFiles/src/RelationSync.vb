@@ -59,7 +59,6 @@ Friend Class RelationSync
     Private ReadOnly m_Roots As New List(Of Root)
     Private ReadOnly m_Rules As New List(Of Rule)
     Private ReadOnly m_Items As New SortedDictionary(Of String, Item)(StringComparer.OrdinalIgnoreCase)
-    Private ReadOnly m_Queued As New List(Of String)
     Private m_Started As DateTime
 
     Public FilesDone As Integer, FilesScanned As Integer, NumErrors As Integer, BytesCopied As Long
@@ -171,9 +170,7 @@ Friend Class RelationSync
         Try
             If r.Path.StartsWith("ftp:", StringComparison.OrdinalIgnoreCase) Then
                 r.Ftp = New SPIFtpProperties
-                Dim Host As String = r.Path.Substring(r.Path.IndexOf("//") + 2).Split("/"c, "\"c)(0)
-                r.Ftp.HostName = Host.Split(":"c)(0)
-                If Host.Contains(":") Then r.Ftp.PortNumber = CInt(Host.Split(":"c)(1))
+                r.Ftp.HostName = r.Path.Substring(r.Path.IndexOf("//") + 2).Split("/"c, "\"c)(0)
                 If Col(Row, "FtpProfileID", 0) <> 0 Then
                     cAdoNet.FillDataTable("SELECT * FROM FtpProfiles WHERE FtpProfileID = @Id", Nothing, , , {Row.FtpProfileID}, {"@Id"}, False, cSyncDBAccess.Tables.FtpProfiles)
                     Dim Profile As DBTables.FtpProfilesRow = cSyncDBAccess.Tables.FtpProfiles.FindByFtpProfileID(Row.FtpProfileID)
@@ -256,14 +253,57 @@ Friend Class RelationSync
 #End Region
 
 #Region "Listing"
+    ''' <summary>
+    ''' An FTP root is known from what the last run left on it; an item no longer listed in its folder on
+    ''' the server is taken as gone.
+    ''' </summary>
+    Private Sub CheckFtpRoot(ByVal Idx As Integer)
+        Dim Props As SPIFtpProperties = m_Roots(Idx).Ftp
+        Dim Client As Object
+        If Props.IsSftp Then
+            Client = New Rebex.Net.Sftp
+            Client.Connect(Props.HostName, Props.PortNumber)
+        Else
+            Client = New Rebex.Net.Ftp
+            Client.Connect(Props.HostName, Props.PortNumber, Nothing, Props.FtpSecurityType)
+        End If
+        Try
+            Client.Login(SPILicenseLib.SPICrypto.Symmetric.TranslateFrom(Props.UserName, 1), SPILicenseLib.SPICrypto.Symmetric.TranslateFrom(Props.UserPassword, 2))
+            Dim Base As String = m_Roots(Idx).Path.Substring(m_Roots(Idx).Path.IndexOf("//") + 2)
+            Base = Base.Substring(Base.IndexOfAny({"/"c, "\"c}) + 1).Replace("\", "/")
+            For Each Folder As IGrouping(Of String, Item) In m_Items.Values.Where(Function(x) x.State(Idx) IsNot Nothing).GroupBy(Function(x) x.Subfolder).ToList
+                Dim Names As String() = {}
+                Try
+                    Names = Client.GetNameList((Base & Folder.Key.Replace("\", "/")).TrimEnd("/"c))
+                Catch ex As Exception
+                End Try
+                For Each it As Item In Folder
+                    If Not Names.Contains(it.Name, StringComparer.OrdinalIgnoreCase) Then it.State(Idx) = Nothing
+                Next
+            Next
+        Finally
+            Client.Disconnect()
+            Client.Dispose()
+        End Try
+    End Sub
+
     ''' <summary>Lists a folder of an agent root and, where a rule takes its subfolders, those too.</summary>
     Private Sub ScanRoot(ByVal Idx As Integer, ByVal Subfolder As String)
         Dim r As Root = m_Roots(Idx)
-        If r.Ftp IsNot Nothing Then Exit Sub
+        If r.Ftp IsNot Nothing Then
+            Try
+                CheckFtpRoot(Idx)
+            Catch ex As Exception
+                r.Online = False
+                NumErrors += 1
+                LogJob(EventSeverity.Error, EventCategory.FtpConnection, SPIException.SPI_ExceptionMessage(ex), r.Path, RelationId)
+            End Try
+            Exit Sub
+        End If
         Dim Agent As SPIAgentItem = AgentSet(r.AgentIdx)
         Dim Folders As New List(Of String)
         Dim ReleasePtr As IntPtr, Size As Integer
-        If Idx = 0 OrElse Subfolder.Length > 0 Then SendProgress(0, 0, "\" & Subfolder, m_Relation.RelationName, 0, m_Started, 0)
+        SendProgress(0, 0, "\" & Subfolder, m_Relation.RelationName, 0, m_Started, 0)
         Dim Entry As IntPtr = Agent.SPIAgent_FindFirstFile(r.Path & Subfolder & "*", ReleasePtr, 0, Size)
         Do While Entry <> IntPtr.Zero
             Dim Head As SPI_FIND_DATA = CType(Runtime.InteropServices.Marshal.PtrToStructure(ReleasePtr, GetType(SPI_FIND_DATA)), SPI_FIND_DATA)
@@ -502,7 +542,7 @@ Friend Class RelationSync
             .SourcePathIdx = If(Delete, -1, it.Source)
             .IdxRel = m_IdxRel
             .NodeItemId = m_IdxRel & "|" & it.Subfolder.ToUpper
-            .RuleNumber = it.Rule.Row.RuleNumber
+            .RuleNum = it.Rule.Row.RuleNumber
             .WhenToProcess = DateTime.UtcNow
         End With
         Return Req

@@ -64,6 +64,7 @@ namespace Infragistics.Win.UltraWinEditors
         public bool SyncWithCurrencyManager { get; set; }
         public int DropDownListWidth { get { return DropDownWidth; } set { if (value > 0) DropDownWidth = value; } }
         public ValueListSortStyle SortStyle { get { return sortStyle; } set { sortStyle = value; SyncItems(); } }
+        public void Clear() { items.Clear(); Text = ""; }
         public void ResetAppearances() { }
 
         public new DropDownStyle DropDownStyle

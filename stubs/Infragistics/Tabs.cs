@@ -127,7 +127,7 @@ namespace Infragistics.Win.UltraWinTabControl
         public Infragistics.Win.Appearance Appearance { get; set; }
         public Infragistics.Win.Appearance ClientAreaAppearance { get; set; }
         public Infragistics.Win.Appearance HotTrackAppearance { get; set; }
-        public DefaultableBoolean ShowTabListButton { get; set; }
+        internal DefaultableBoolean ShowTabListButton { get; set; }
         public DefaultableBoolean UseHotTracking { get; set; }
         public UltraTabControlStyle Style { get; set; }
         public TabLayoutStyle TabLayoutStyle

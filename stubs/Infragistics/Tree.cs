@@ -99,6 +99,7 @@ namespace Infragistics.Win.UltraWinTree
         }
 
         public void BringIntoView() { Node.EnsureVisible(); }
+        public void BringIntoView(bool includeChildren) { Node.EnsureVisible(); }
         public void Remove() { Node.Remove(); }
         public void ExpandAll() { Node.ExpandAll(); }
         public void CollapseAll() { Node.Collapse(false); }

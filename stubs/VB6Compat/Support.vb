@@ -33,6 +33,13 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
             Items(Index) = New ItemWithData(Text, ItemData)
         End Sub
 
+        ''' <summary>The ItemData stored on the item at Index (0 when none was stored).</summary>
+        Public Function GetItemData(ByVal Control As Control, ByVal Index As Integer) As Integer
+            Dim Items As IList = If(TypeOf Control Is ListBox, CType(DirectCast(Control, ListBox).Items, IList), DirectCast(Control, ComboBox).Items)
+            Dim Item As ItemWithData = TryCast(Items(Index), ItemWithData)
+            Return If(Item Is Nothing, 0, Item.Data)
+        End Function
+
         Private Function DpiX() As Single
             Using g As Graphics = Graphics.FromHwnd(IntPtr.Zero)
                 Return g.DpiX
