@@ -5,6 +5,10 @@ Imports System.Threading
 Imports System.Windows.Forms
 Imports Xunit
 
+' The forms' .resources name their reader as System.Resources.Extensions 4.0.0.0; each program's .exe.config
+' redirects that to the copy beside it, the test host has no such redirect: it is given here for every test.
+<Assembly: TestFramework("SuiteTests.ResourcesExtensionsBinding", "SuiteTests")>
+
 ''' <summary>
 ''' The forms lay themselves out from their embedded .resx (resources.ApplyResources in InitializeComponent):
 ''' every Form and UserControl of every WinForms program or library built into bin/ is created, and none may
@@ -64,5 +68,26 @@ Public Class FormResourcesTests
         Assert.True(Created > 0, "no form found in " & BinDir)
         Assert.True(Missing.Count = 0, String.Join(Environment.NewLine, Missing))
     End Sub
+
+End Class
+
+''' <summary>xunit's framework with one addition: System.Resources.Extensions resolves to the copy built beside the tests.</summary>
+Public Class ResourcesExtensionsBinding
+    Inherits Sdk.XunitTestFramework
+
+    Public Sub New(ByVal MessageSink As Abstractions.IMessageSink)
+        MyBase.New(MessageSink)
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf Resolve
+    End Sub
+
+    Private Shared Function Resolve(ByVal sender As Object, ByVal e As ResolveEventArgs) As Assembly
+        If New AssemblyName(e.Name).Name <> "System.Resources.Extensions" Then Return Nothing
+        Dim Here As String = Path.GetDirectoryName(GetType(ResourcesExtensionsBinding).Assembly.Location)
+        For Each Dir As String In {Here, Path.Combine(Here, "..", "..", "bin")}
+            Dim FileName As String = Path.Combine(Dir, "System.Resources.Extensions.dll")
+            If File.Exists(FileName) Then Return Assembly.LoadFrom(FileName)
+        Next
+        Return Nothing
+    End Function
 
 End Class

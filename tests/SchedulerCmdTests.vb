@@ -296,7 +296,6 @@ Public Class SchedulerCmdTests
 		End Using
 	End Sub
 
-	' SyncCmd joins the solution once SyncLicenseLib (012) compiles.
 	Private Function SyncCmd(ByVal Operands As String) As Integer
 		Dim Run As Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} /I{2} /D{3} /T /P""{4}""", Path.Combine(SchedulerFixture.Bin, "SyncCmd.exe"),
 		                                                                               Operands, fx.Server, fx.DBName, fx.Folder)) With {.UseShellExecute = False})
@@ -304,13 +303,13 @@ Public Class SchedulerCmdTests
 		Return Run.ExitCode
 	End Function
 
-	<Fact(Skip:="SyncCmd joins the solution once SyncLicenseLib compiles")>
+	<Fact>
 	Public Sub SyncCmd_XStart_HasTheSchedulerStartTheJob()
 		Assert.Equal(0, SyncCmd("/XStart /S""CmdStart"""))
 		Assert.NotNull(StartedRow(9, 1))
 	End Sub
 
-	<Fact(Skip:="SyncCmd joins the solution once SyncLicenseLib compiles")>
+	<Fact>
 	Public Sub SyncCmd_XStopAll_HasTheSchedulerCancelTheJobs()
 		Using Job As New SchedPeer(fx, JobPgm)
 			Job.Msgs.IdentifySelfInDB(778)

@@ -96,6 +96,22 @@ Partial Public Class SPIServerItem
         UseSvrAgentAvailable = &H2000000
         UserSpecified = &H4000000
         ConnectToServer = &H8000000
+
+        ' The names the licence scan (SyncLicenseLib) uses: the Valid*/Uses* bits above, and two of its own.
+        SvrFlg_EvriNorValid = ValidStdLic
+        SvrFlg_WorkstationLicValid = Workstation
+        SvrFlg_BlkLvlSyncValid = ValidBlockLevel
+        SvrFlg_MProLicKeyValid = ValidMProLic
+        SvrFlg_SPIAgentValid = ValidAgentLic
+        SvrFlg_ArchiveSourceLicValid = ValidArchiveLic
+        SvrFlg_LockingLicValid = ValidLocking
+        SvrFlg_BlkLvlSyncUsed = UsesBlockLevel
+        SvrFlg_LockingUsed = UsesLocking
+        SvrFlg_SPIAgentUsed = UsesAgent
+        SvrFlg_VSSDBsetted = ArchiveSource
+        SvrFlg_ExpiredTempLic = RequiresActivation
+        SvrFlg_Monitoring = &H10000000          ' A monitoring job's source is on this server
+        SvrFlg_UsedInScheduledJob = &H20000000
     End Enum
 
     Public Enum eFlags

@@ -301,6 +301,8 @@ CmdErrorExit:
             cForms = New ObteLix.SPIForms(cSPI)
             cSyncDBAccess = New SyncDBLib.SyncDBAccess(cSPI, Nothing)
             cSyncDBAccess.ReadOEMxml()
+            ' The OEM row is read from a file, not the database: it is no pending change to save.
+            cSyncDBAccess.Tables.OEMInfo.AcceptChanges()
 
             If cSPI.SPI_ProductId = SPICommonLib.SPICommon.ProductIds.Migration_Pro Then
                 m_frmMProSplash = New MigrateProSplash

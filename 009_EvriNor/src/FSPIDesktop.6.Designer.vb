@@ -23,6 +23,8 @@ Partial Class FSPIDesktop
             Area.BackColor = Me._FSPIDesktop_Toolbars_Dock_Area_Left.BackColor
             Area.ForeColor = System.Drawing.SystemColors.ControlText
             Area.ToolbarsManager = Me.ToolBarMgr
+            ' An area without toolbars takes no room; the top one grows to its toolbars.
+            Area.Size = New System.Drawing.Size(0, 0)
         Next
         Me._FSPIDesktop_Toolbars_Dock_Area_Right.DockedPosition = Infragistics.Win.UltraWinToolbars.DockedPosition.Right
         Me._FSPIDesktop_Toolbars_Dock_Area_Right.Name = "_FSPIDesktop_Toolbars_Dock_Area_Right"

@@ -99,6 +99,7 @@ Friend Module MPropertyPages
         Dim IsNew As Boolean = (Row Is Nothing)
         If IsNew Then
             Row = cSyncDBAccess.Tables.RootPaths.NewRootPathsRow
+            InitRow(Row)
             Dim Last As Integer = 0
             For Each Other As RootPathsRow In cSyncDBAccess.Tables.RootPaths.Select("RelationId=" & RelationId)
                 If Other.RootNumber > Last Then Last = Other.RootNumber
@@ -156,6 +157,21 @@ Friend Module MPropertyPages
         Change.PropertyType = PropType
         If Len(cSyncCommon.GetDatabaseGUID(False)) > 0 Then Change.DBGuid = New Guid(cSyncCommon.GetDatabaseGUID(False))
         fDesktop.PropertyUpdated(Change, Name, SysPropType, FolderId, ScheduleId)
+    End Sub
+
+    ''' <summary>Gives every column of a new row its empty value: "" for text, 0 or False, 1/1/1900 for dates.</summary>
+    Friend Sub InitRow(ByVal Row As DataRow)
+        For Each Col As DataColumn In Row.Table.Columns
+            If Col.DataType Is GetType(String) Then
+                Row(Col) = ""
+            ElseIf Col.DataType Is GetType(Date) Then
+                Row(Col) = #1/1/1900#
+            ElseIf Col.DataType Is GetType(Boolean) Then
+                Row(Col) = False
+            Else
+                Row(Col) = Convert.ChangeType(0, Col.DataType)
+            End If
+        Next
     End Sub
 
     ''' <summary>A new row of Table holding Source's values (the caller sets the new key).</summary>

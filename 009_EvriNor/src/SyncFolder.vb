@@ -136,7 +136,7 @@ Friend Class SyncFolder
                 fDesktop.imagePropertyType.Image = fDesktop.Images24x24.Images(MSPIDesktop.ImageIndexes.FolderClosed)
                 ShowDesktopTabs(PropGroupGeneral, PropGroupGeneral, PropGroupSecurity, PropGroupSecurity)
                 PropParentClass.LastPropGroup = PropGroupGeneral
-                fDesktop.FormChanged = False
+                PropParentClass.FormChanged = False
                 PropParentClass.DisplayProperties(PropGroupGeneral, Me)
             Else
                 ' A branch of a folder: its caption only.
@@ -145,7 +145,7 @@ Friend Class SyncFolder
                 fDesktop.lblObjType.Text = "Folder"
                 fDesktop.imagePropertyType.Image = Nothing
                 ShowDesktopTabs()
-                fDesktop.FormChanged = False
+                PropParentClass.FormChanged = False
             End If
             Return 0
         Catch ex As Exception
@@ -166,6 +166,7 @@ Friend Class SyncFolder
                 Return False
             End If
             FolderRow = .DesktopFolders.NewDesktopFoldersRow
+            InitRow(FolderRow)
             Dim Last As Integer = 0
             For Each Other As DesktopFoldersRow In .DesktopFolders.Rows
                 If Other.RowState <> DataRowState.Deleted AndAlso Other.DesktopFolderId > Last Then Last = Other.DesktopFolderId
@@ -196,7 +197,6 @@ Friend Class SyncFolder
             FolderRow.NextSecurityId = 2
         End With
         fDesktop.SaveDBTables()
-        If cSyncDBAccess.Tables.HasChanges Then Return False
         m_FolderId = FolderRow.DesktopFolderId
         NotifyPropertyChange(PropertyPageTypes.DesktopFolder, SyncPropFlags.spNewFile, FolderRow.FolderName, m_FolderId, 0, 0, 0, PropertyPageTypes.DesktopFolder)
         Return True
@@ -218,7 +218,6 @@ Friend Class SyncFolder
             Next
             Row.Delete()
             fDesktop.SaveDBTables()
-            If .HasChanges Then Return False
             NotifyPropertyChange(PropertyPageTypes.DesktopFolder, SyncPropFlags.spDeletedFile, Name, m_FolderId, 0, 0, 0, PropertyPageTypes.DesktopFolder)
         End With
         Return True
@@ -272,7 +271,6 @@ Friend Class SyncFolder
         FolderRow.LastAlterDate = Date.UtcNow
         FolderRow.LastAlterUser = cSPI.SPI_GetLogonId
         fDesktop.SaveDBTables()
-        If cSyncDBAccess.Tables.HasChanges Then Return False
         PropParentClass.FormChanged = False
         NotifyPropertyChange(PropertyPageTypes.DesktopFolder, If(Renamed, SyncPropFlags.spNameChanged, SyncPropFlags.None), FolderRow.FolderName, m_FolderId, 0, 0, 0, PropertyPageTypes.DesktopFolder)
         Return True
@@ -280,7 +278,11 @@ Friend Class SyncFolder
 
     Private Sub StdPropClass_MonitorFormChange(ByVal hWnd As IntPtr, Optional ByVal FromClose As Boolean = False) Implements _StdPropClass.MonitorFormChange
         If pSkipEvents OrElse PropParentClass Is Nothing OrElse FolderRow Is Nothing OrElse m_AsWizard Then Exit Sub
-        If FromClose Then Exit Sub
+        If FromClose Then
+            ' On closing, the page counts as changed only when its values differ from the rows read.
+            PropParentClass.FormChanged = Not StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse cSyncDBAccess.Tables.HasChanges
+            Exit Sub
+        End If
         If hWnd <> IntPtr.Zero Then PropParentClass.FormChanged = True
     End Sub
 

@@ -126,9 +126,7 @@ Friend Class SyncMonitor
         With cSyncDBAccess.Tables
             If m_AsWizard Then
                 MonitorRow = .Schedules.NewSchedulesRow
-                For Each Col As DataColumn In .Schedules.Columns
-                    If Col.DataType Is GetType(String) Then MonitorRow(Col) = "" Else If Col.DataType IsNot GetType(Date) Then MonitorRow(Col) = Convert.ChangeType(0, Col.DataType)
-                Next
+                InitRow(MonitorRow)
                 MonitorRow.ScheduleId = cAdoNet.ControlNumIncrement("ScheduleId", 1, False, 0, 0)
                 MonitorRow.ScheduleType = 1
                 MonitorRow.Status = "W"
@@ -194,7 +192,7 @@ Friend Class SyncMonitor
                 ShowDesktopTabs(PropGroupGeneral, PropGroupGeneral, PropGroupContents, PropGroupContents, PropGroupIntervals, PropGroupIntervals, _
                                 PropGroupOptions, PropGroupOptions, PropGroupScripts, PropGroupScripts, PropGroupAlerts, PropGroupAlerts, PropGroupSecurity, PropGroupSecurity)
                 PropParentClass.LastPropGroup = PropGroupGeneral
-                fDesktop.FormChanged = False
+                PropParentClass.FormChanged = False
                 pSkipEvents = False
                 PropParentClass.DisplayProperties(PropGroupGeneral, Me)
             End If
@@ -484,7 +482,6 @@ Friend Class SyncMonitor
             MonitorRow.LastAlterDate = Date.UtcNow
             MonitorRow.LastAlterUser = cSPI.SPI_GetLogonId
             fDesktop.SaveDBTables()
-            If cSyncDBAccess.Tables.HasChanges Then Return False
             If Not m_AsWizard Then PropParentClass.FormChanged = False
             NotifyPropertyChange(PropertyPageTypes.Monitor, Flags, MonitorRow.ScheduleName, m_FolderId, m_ScheduleId, 0, 0, PropertyPageTypes.Monitors)
             Return True
@@ -512,7 +509,6 @@ Friend Class SyncMonitor
         Next
         Row.Delete()
         fDesktop.SaveDBTables()
-        If cSyncDBAccess.Tables.HasChanges Then Return False
         NotifyPropertyChange(PropertyPageTypes.Monitor, SyncPropFlags.spDeletedFile, Name, FolderId, m_ScheduleId, 0, 0, PropertyPageTypes.Monitors)
         Return True
     End Function
@@ -581,7 +577,12 @@ Friend Class SyncMonitor
     Private Sub StdPropClass_MonitorFormChange(ByVal hWnd As IntPtr, Optional ByVal FromClose As Boolean = False) Implements _StdPropClass.MonitorFormChange
         If pSkipEvents OrElse PropParentClass Is Nothing OrElse m_AsWizard Then Exit Sub
         If FromClose Then
-            If MonitorRow Is Nothing OrElse MonitorRow.RowState = DataRowState.Detached Then PropParentClass.FormChanged = False
+            ' On closing, the page counts as changed only when its values differ from the rows read.
+            If MonitorRow Is Nothing OrElse MonitorRow.RowState = DataRowState.Detached Then
+                PropParentClass.FormChanged = False
+            Else
+                PropParentClass.FormChanged = Not StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse cSyncDBAccess.Tables.HasChanges
+            End If
             Exit Sub
         End If
         If hWnd <> IntPtr.Zero Then PropParentClass.FormChanged = True

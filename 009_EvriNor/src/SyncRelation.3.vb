@@ -105,6 +105,7 @@ Partial Friend Class SyncRelation
         With cSyncDBAccess.Tables
             If m_AsWizard Then
                 RelationRow = .RelationRoots.NewRelationRootsRow
+                InitRow(RelationRow)
                 With RelationRow
                     .RelationId = cAdoNet.ControlNumIncrement("RelationId", 1, False, 0, 0)
                     .RelationName = ""
@@ -196,7 +197,7 @@ Partial Friend Class SyncRelation
                                 PropGroupPreview, PropGroupPreview, PropGroupRules, PropGroupRules, PropGroupSchedules, PropGroupSchedules, _
                                 PropGroupStatistics, PropGroupStatistics, PropGroupSecurity, PropGroupSecurity)
                 PropParentClass.LastPropGroup = PropGroupGeneral
-                fDesktop.FormChanged = False
+                PropParentClass.FormChanged = False
                 pSkipEvents = False
                 PropParentClass.DisplayProperties(PropGroupGeneral, Me)
             End If
@@ -514,7 +515,6 @@ Partial Friend Class SyncRelation
             RelationRow.LastAlterDate = Date.UtcNow
             RelationRow.LastAlterUser = cSPI.SPI_GetLogonId
             fDesktop.SaveDBTables()
-            If cSyncDBAccess.Tables.HasChanges Then Return False
             m_RulesRowsChanged = False
             If Not m_AsWizard Then PropParentClass.FormChanged = False
             NotifyPropertyChange(m_PropType, Flags, RelationRow.RelationName, m_FolderId, m_ScheduleId, m_RelationId, 0, If(IsRestoreRel, PropertyPageTypes.Restores, PropertyPageTypes.Relations))
@@ -543,7 +543,6 @@ Partial Friend Class SyncRelation
         Dim WasRestore As Boolean = (Row.Flags And 256) <> 0
         DeleteRelationRows(m_RelationId)
         fDesktop.SaveDBTables()
-        If cSyncDBAccess.Tables.HasChanges Then Return False
         NotifyPropertyChange(m_PropType, SyncPropFlags.spDeletedFile, Name, FolderId, 0, m_RelationId, 0, If(WasRestore, PropertyPageTypes.Restores, PropertyPageTypes.Relations))
         Return True
     End Function
@@ -557,7 +556,6 @@ Partial Friend Class SyncRelation
         Dim NewRow As DBTables.RelationRootsRow = CopyRelationRows(Source.RelationId, FolderId)
         If NewRow Is Nothing Then Return False
         fDesktop.SaveDBTables()
-        If cSyncDBAccess.Tables.HasChanges Then Return False
         NotifyPropertyChange(Source.PropPageType, SyncPropFlags.spNewFile, NewRow.RelationName, FolderId, 0, NewRow.RelationId, 0, _
                              If((NewRow.Flags And 256) <> 0, PropertyPageTypes.Restores, PropertyPageTypes.Relations))
         Return True

@@ -210,7 +210,6 @@ Partial Friend Class SyncRule
         ReNumberRules(-1)
         If (Options And SyncPropOpt_Trans) = 0 Then
             fDesktop.SaveDBTables()
-            If cSyncDBAccess.Tables.HasChanges Then Return 1010
             NotifyPropertyChange(PropertyPageTypes.Rule, SyncPropFlags.spDeletedFile, RelationName, m_FolderId, m_ScheduleId, m_RelationId, m_RuleNum, PropertyPageTypes.Relation)
         End If
         If FreeTempObjs Then
@@ -252,7 +251,6 @@ Partial Friend Class SyncRule
                 .RelationRulePaths.AddRelationRulePathsRow(PathRow)
             Next
             fDesktop.SaveDBTables()
-            If .HasChanges Then Return False
         End With
         NotifyPropertyChange(PropertyPageTypes.Rule, SyncPropFlags.spNewFile, RelationName, m_FolderId, m_ScheduleId, m_RelationId, m_RuleNum, PropertyPageTypes.Relation)
         Return True
@@ -275,7 +273,6 @@ Partial Friend Class SyncRule
             RuleRow.LastAlterDate = Date.UtcNow
             RuleRow.LastAlterUser = cSPI.SPI_GetLogonId
             fDesktop.SaveDBTables()
-            If cSyncDBAccess.Tables.HasChanges Then Return False
             If Not m_AsWizard Then PropParentClass.FormChanged = False
             NotifyPropertyChange(PropertyPageTypes.Rule, Flags, RelationName, m_FolderId, m_ScheduleId, m_RelationId, m_RuleNum, PropertyPageTypes.Relation)
             Return True
@@ -561,7 +558,12 @@ Partial Friend Class SyncRule
     Private Sub StdPropClass_MonitorFormChange(ByVal hWnd As IntPtr, Optional ByVal FromClose As Boolean = False) Implements _StdPropClass.MonitorFormChange
         If pSkipEvents OrElse PropParentClass Is Nothing OrElse m_AsWizard Then Exit Sub
         If FromClose Then
-            If RuleRow Is Nothing OrElse RuleRow.RowState = DataRowState.Detached Then PropParentClass.FormChanged = False
+            ' On closing, the page counts as changed only when its values differ from the rows read.
+            If RuleRow Is Nothing OrElse RuleRow.RowState = DataRowState.Detached Then
+                PropParentClass.FormChanged = False
+            Else
+                PropParentClass.FormChanged = Not StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse cSyncDBAccess.Tables.HasChanges
+            End If
             Exit Sub
         End If
         If hWnd <> IntPtr.Zero Then PropParentClass.FormChanged = True

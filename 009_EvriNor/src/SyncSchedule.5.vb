@@ -186,6 +186,7 @@ Partial Friend Class SyncSchedule
         With cSyncDBAccess.Tables
             If m_AsWizard Then
                 SchedulesRow = .Schedules.NewSchedulesRow
+                InitRow(SchedulesRow)
                 With SchedulesRow
                     .ScheduleId = cAdoNet.ControlNumIncrement("ScheduleId", 1, False, 0, 0)
                     .ScheduleName = ""
@@ -302,7 +303,6 @@ Partial Friend Class SyncSchedule
             SchedulesRow.LastAlterDate = Date.UtcNow
             SchedulesRow.LastAlterUser = cSPI.SPI_GetLogonId
             fDesktop.SaveDBTables()
-            If cSyncDBAccess.Tables.HasChanges Then Return False
             OrigSchedRec = ReadSchedRec(SchedulesRow)
             If Not m_AsWizard Then PropParentClass.FormChanged = False
             NotifyPropertyChange(PropertyPageTypes.Schedule, Flags, SchedulesRow.ScheduleName, m_FolderId, m_ScheduleId, 0, 0, PropertyPageTypes.Schedules)
@@ -337,7 +337,6 @@ Partial Friend Class SyncSchedule
         End With
         Row.Delete()
         fDesktop.SaveDBTables()
-        If cSyncDBAccess.Tables.HasChanges Then Return False
         NotifyPropertyChange(PropertyPageTypes.Schedule, SyncPropFlags.spDeletedFile, Name, FolderId, m_ScheduleId, 0, 0, PropertyPageTypes.Schedules)
         Return True
     End Function
@@ -367,7 +366,6 @@ Partial Friend Class SyncSchedule
                 Next
             Next
             fDesktop.SaveDBTables()
-            If .HasChanges Then Return False
             NotifyPropertyChange(Source.PropPageType, SyncPropFlags.spNewFile, NewRow.ScheduleName, NewRow.DesktopFolderId, NewRow.ScheduleId, 0, 0, _
                                  If(NewRow.ScheduleType = 1, PropertyPageTypes.Monitors, PropertyPageTypes.Schedules))
         End With
@@ -423,7 +421,7 @@ Partial Friend Class SyncSchedule
                                             PropGroupAlerts, PropGroupAlerts, PropGroupLogging, PropGroupLogging, PropGroupSecurity, PropGroupSecurity})
                 ShowDesktopTabs(Tabs.ToArray)
                 PropParentClass.LastPropGroup = PropGroupGeneral
-                fDesktop.FormChanged = False
+                PropParentClass.FormChanged = False
                 pSkipEvents = False
                 PropParentClass.DisplayProperties(PropGroupGeneral, Me)
             End If
@@ -794,7 +792,12 @@ Partial Friend Class SyncSchedule
     Private Sub StdPropClass_MonitorFormChange(ByVal hWnd As IntPtr, Optional ByVal FromClose As Boolean = False) Implements _StdPropClass.MonitorFormChange
         If pSkipEvents OrElse PropParentClass Is Nothing OrElse m_AsWizard Then Exit Sub
         If FromClose Then
-            If SchedulesRow Is Nothing OrElse SchedulesRow.RowState = DataRowState.Detached Then PropParentClass.FormChanged = False
+            ' On closing, the page counts as changed only when its values differ from the rows read.
+            If SchedulesRow Is Nothing OrElse SchedulesRow.RowState = DataRowState.Detached Then
+                PropParentClass.FormChanged = False
+            Else
+                PropParentClass.FormChanged = Not _StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse cSyncDBAccess.Tables.HasChanges
+            End If
             Exit Sub
         End If
         If hWnd <> IntPtr.Zero Then PropParentClass.FormChanged = True

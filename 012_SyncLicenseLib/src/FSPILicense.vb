@@ -405,6 +405,9 @@ Friend Class FSPILicense
             ' Both numbers shown come from NumActivated: its return value and act.
             myMachineId = m_cSyncLicense.NumActivated(m_cSyncLicense.cSPILicense.PrimaryProductId, act)
             Me.lblActivations.Text = String.Format(SPI_Msg(4165) & vbCrLf & SPI_Msg(4166), myMachineId, act)
+            ' Without a loaded licence there is nothing to activate, and saving would overwrite the
+            ' stored licence rows with empty ones.
+            Me.cmdActivations.Enabled = m_cSyncLicense.cSPILicense.LicenseSummaries.Count > 0
 
 
         Catch ex As Exception

@@ -28,6 +28,12 @@ Public Class SyncLicense
     Implements IDisposable
 #Region "Data Members"
     Private Const ModuleName As String = "SyncLicense"
+    ' Server type of a machine reached only by its UNC path (no agent reports its type); no agent reports this value.
+    Private Const SVT_DEVICE As SV_Constant = CType(&H8000000, SV_Constant)
+    ' Severity and category of the licence events VerifyLicense logs.
+    Private Const ES_INFORMATION As EventSeverity = EventSeverity.Information
+    Private Const ES_UNLICENSED As EventSeverity = EventSeverity.Error
+    Private Const EC_LICENSE As EventCategory = CType(32, EventCategory)
     Private m_cSPILicense As SPILicense
 
     ''' <summary>
@@ -101,7 +107,8 @@ Public Class SyncLicense
             ' A new connection and table set are built on every call except one made while the
             ' form is open with tables already loaded.
             If Not DisplayActiveMode OrElse cSyncDBAccess.Tables Is Nothing Then
-                cSyncDBAccess.Dispose()
+                ' Nothing after an earlier call failed to open its database.
+                If cSyncDBAccess IsNot Nothing Then cSyncDBAccess.Dispose()
                 cSyncDBAccess = Nothing
                 If cAdoNet IsNot Nothing Then
                     cAdoNet.Dispose()
@@ -289,6 +296,18 @@ Public Class SyncLicense
             cSyncCommon.DebugNotify(ex, , vbCritical)
             ' Exceptions are not rethrown. The caller sees failures only as text added to LicMsgs.
             LicMsgs &= vbCrLf & ex.Message
+            ' With no licence loaded the form still opens, showing why, so that a licence file can
+            ' be imported from it.
+            If DisplayLicenses AndAlso Not DisplayActiveMode AndAlso Not cSPI.NoUserInterface AndAlso cSyncDBAccess IsNot Nothing AndAlso cSPILicense.LicenseSummaries.Count = 0 Then
+                cFSPILicense = New FSPILicense
+                Try
+                    DisplayActiveMode = True
+                    cFSPILicense.DisplayLicenses6(Me, LicMsgs, ParentForm)
+                Finally
+                    cFSPILicense.Dispose()
+                    DisplayActiveMode = False
+                End Try
+            End If
         Finally
             ' The connection is closed only if this call opened it. A connection already open when
             ' the call started is left open.
@@ -826,7 +845,7 @@ Public Class SyncLicense
                         cSPI.cSPILog.InsertMsg(String.Format("Checking root path={0}, ServerName={1}, AgentName={2}", .RootPath, SPIPath.ServerName, ServerAgent.AgentName))
                         ' AddServer is expected to return the existing item when the name is
                         ' already known, so the ServerId stays the same when nothing differs.
-                        NewServerItem = ServerSet.AddServer(SPIPath.ServerName, "", "", Nothing, ServerAgent, SPIPath.IsFTP, SVT_DEVICE)
+                        NewServerItem = ServerSet.AddServer(SPIPath.ServerName, "", "", Nothing, ServerAgent, SPIPath.IsFTP)
 
                         If NewServerItem.ServerId <> .ServerId Then
                             'Update the RootPaths table to the correct server id
@@ -1256,7 +1275,7 @@ Public Class SyncLicense
             ' The Shared adapters and connection are released only on an explicit Dispose, never
             ' from a finalizer.
             If Not FromFinalize Then
-                cSyncDBAccess.DataAdapterFreeAll()
+                If cSyncDBAccess IsNot Nothing Then cSyncDBAccess.DataAdapterFreeAll()
                 If cAdoNet IsNot Nothing Then
                     cAdoNet.Dispose()
                     cAdoNet = Nothing

@@ -813,6 +813,8 @@ Friend Class FSPISyncJobLog
         If cmbJobList.SelectedItem IsNot Nothing Then
             selectedExecId = cmbJobList.SelectedItem.DataValue
         End If
+        ' A new provider counts the run's events again.
+        JobLogDataProvider = Nothing
 
         RefreshJobList(selectedExecId)
     End Sub

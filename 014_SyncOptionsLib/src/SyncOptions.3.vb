@@ -259,8 +259,8 @@ Partial Public Class SyncOptions
             DataExcept.Row.RejectChanges()
             MsgBox(SPIMsgManager.SPI_Msg(2845) & SPIMsgManager.SPI_Msg(2846))
             ' Reloads the tables so the form shows what is now stored in the database.
+            cAdoNet.RollbackTransaction()
             LoadDBTables()
-            cAdoNet.CommitTransaction(False)
 
         Catch Exception As Exception
             Dim sb As New System.Text.StringBuilder
@@ -284,8 +284,8 @@ Partial Public Class SyncOptions
                 Next dt
             End If
 
-            'Commit transaction, close DB
-            cAdoNet.CommitTransaction(False)
+            'Roll back the transaction, so no table is saved in part
+            cAdoNet.RollbackTransaction()
 
             AssertDebugNotify(Exception, sb.ToString)
         End Try

@@ -202,8 +202,8 @@ Partial Public Class SyncOptions
     Private txtProxyBypass As UltraTextEditor
     Private cmdFTPRemove As Infragistics.Win.Misc.UltraButton
     Private ckbUseClearCommandChannel As UltraCheckEditor
-    Private ckbSSL30 As UltraCheckEditor
-    Private ckbTLS10 As UltraCheckEditor
+    Private ckbSSL30 As System.Windows.Forms.CheckBox
+    Private ckbTLS10 As System.Windows.Forms.CheckBox
     Private ckbUsePassive As UltraCheckEditor
     Private comboFTPProfile As UltraComboEditor
     Private comboFTPConnectionType As UltraComboEditor
@@ -292,7 +292,7 @@ Partial Public Class SyncOptions
                     ' path. With log folder C:\Logs and wrapped tracing it becomes "  /P"C:\Logs"
                     ' /TW".
                     TaskArg = " "
-                    TaskPath = AppPath & "DorriLix.Exe"
+                    TaskPath = AppPath & "DorriLix.exe"
 
                     If Len(cSPI.cSPILog.LogFolder) > 0 Then
                         TaskArg = TaskArg & " /P""" & cSPI.cSPILog.LogFolder & """"

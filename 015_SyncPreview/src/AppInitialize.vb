@@ -595,9 +595,10 @@ Friend Class AppInitialize
             End If
 
             ' Replaces the SPIAdoNet instance created in AppInit with one built from the parsed
-            ' options.
+            ' options, for the data adapters too.
             MSPIPreview.cAdoNet = New SPIDBLib.SPIAdoNet(SPIMsgManager.cSPI)
             MSPIPreview.cAdoNet.SaveConnectionInfo(paramDatabasePath, paramInstance, paramDatabaseName)
+            MSPIPreview.cSyncDBAccess.SetAdoNet(MSPIPreview.cAdoNet)
             Try
                 MSPIPreview.cAdoNet.OpenDatabase("", False, True)
             Catch ExAll2 As Exception

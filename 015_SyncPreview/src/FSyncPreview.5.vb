@@ -16,12 +16,6 @@ Partial Friend Class FSyncPreview
     Inherits System.Windows.Forms.Form
 
 
-    ''' <summary>
-    ''' Length is a byte count, not a character count. Source is passed as a wide string whatever
-    ''' the Ansi keyword says.
-    ''' </summary>
-    Private Declare Ansi Sub CopyMemoryString Lib "kernel32" Alias "RtlMoveMemory" (ByVal DestinationAddr As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal Source As String, ByVal Length As Int32)
-
     Private Sub RegistryValuesSet()
 
         Dim RegistrySpiBaseKey As RegistryKey = Nothing

@@ -44,7 +44,7 @@ Partial Friend Class FSyncPreview
 
         Try
 
-            RoutineIndex = SPI_RoutinePush(Routine, -2)
+            RoutineIndex = cSPI.SPI_RoutinePush(Routine, -2)
 
             ' Any band other than FileActions is treated as the file history band.
             If e.Row.Band.Key = "FileActions" Then
@@ -54,25 +54,25 @@ Partial Friend Class FSyncPreview
                 ' override overlay through OverrideIcon.
                 If (CInt(e.Row.Cells(Me.FileGrid_Actions_Column_Flags).Value) And SyncActionFlags.SyncFlag_ReadOnly) <> 0 Then
                     If (CInt(e.Row.Cells(Me.FileGrid_Actions_Column_Flags).Value) And SyncActionFlags.SyncFlag_DiffSubfolder) = 0 Then
-                        BMP = New Bitmap(Me.Icons16x16.Images(IconIndexes.SyncUnresolvedFolder))
+                        BMP = New Bitmap(Me.Icons16x16.Images(IconIndexes.Action_Unknown))
                     Else
-                        BMP = OverrideIcon(New Bitmap(Me.Icons16x16.Images(IconIndexes.SyncUnresolvedFolder)))
+                        BMP = OverrideIcon(New Bitmap(Me.Icons16x16.Images(IconIndexes.Action_Unknown)))
                     End If
                 Else
                     If (CInt(e.Row.Cells(Me.FileGrid_Actions_Column_Flags).Value) And SyncActionFlags.SyncFlag_DiffSubfolder) = 0 Then
-                        BMP = New Bitmap(Me.Icons16x16.Images(IconIndexes.UnknownFolder))
+                        BMP = New Bitmap(Me.Icons16x16.Images(IconIndexes.Action_None))
                     Else
-                        BMP = OverrideIcon(New Bitmap(Me.Icons16x16.Images(IconIndexes.UnknownFolder)))
+                        BMP = OverrideIcon(New Bitmap(Me.Icons16x16.Images(IconIndexes.Action_None)))
                     End If
                 End If
                 ' The folder or file glyph is combined after the status icon, so the status always
                 ' comes first in the image.
                 If (CInt(e.Row.Cells(Me.FileGrid_Actions_Column_Flags).Value) And SyncActionFlags.SyncFlag_IsFolder) Then
                     e.Row.Cells(Me.FileGrid_Actions_Column_IsFolder).Value = True
-                    e.Row.Cells(Me.FileGrid_Actions_Column_FileName).Appearance.Image = CombineBitmaps({BMP, New Bitmap(Me.Icons16x16.Images(IconIndexes.Folder))})
+                    e.Row.Cells(Me.FileGrid_Actions_Column_FileName).Appearance.Image = CombineBitmaps({BMP, New Bitmap(Me.Icons16x16.Images(IconIndexes.FolderClosed))})
                 Else
                     e.Row.Cells(Me.FileGrid_Actions_Column_IsFolder).Value = False
-                    e.Row.Cells(Me.FileGrid_Actions_Column_FileName).Appearance.Image = CombineBitmaps({BMP, New Bitmap(Me.Icons16x16.Images(IconIndexes.File))})
+                    e.Row.Cells(Me.FileGrid_Actions_Column_FileName).Appearance.Image = CombineBitmaps({BMP, New Bitmap(Me.Icons16x16.Images(IconIndexes.DefaultFile))})
                 End If
                 ' The subfolder column is only filled while the second tab is selected.
                 If Me.TabControl.SelectedTab.Index = 1 Then
@@ -131,11 +131,12 @@ Partial Friend Class FSyncPreview
                     If FH.RootPathsRowParent.AgentId = 0 Then
                         e.Row.Cells("RootPathCalc").Value = FH.RootPathsRowParent.RootPath
                     Else
-                        Dim ServerDisplayNode As String = "[" & MSPIPreview.ServerSet(FH.RootPathsRowParent.AgentId).ServerName & "] "
+                        Dim ServerDisplayNode As String = "[" & MSPIPreview.ServerSet(FH.RootPathsRowParent.ServerId).ServerName & "] "
                         e.Row.Cells("RootPathCalc").Value = ServerDisplayNode & FH.RootPathsRowParent.RootPath
                     End If
                 End If
 
+                ThisIsFolder = (CInt(e.Row.Cells("Attributes").Value) And FileAttributes.Directory) <> 0
                 If Me.DisplayColors Then
 
                     ' With no date, the row is coloured as deleted from destination or as missing.
@@ -191,12 +192,12 @@ Partial Friend Class FSyncPreview
                     FileIconIndex = GetIconIndex(FileAction, True, (CByte(e.Row.Cells("OrigFileAction").Value) <> SyncActions.SyncAction_None))
                     ' This strips the SyncAction_ prefix, so SyncAction_AddToDest is shown as
                     ' AddToDest. Every SyncActions name must start with that prefix.
-                    e.Row.Cells("ActionCalc").Value = DirAction.ToString.Remove(0, "SyncAction_".Length)
+                    e.Row.Cells("ActionCalc").Value = DirAction.ToString.Replace("SyncAction_", "")
                     e.Row.Cells("RootPathCalc").Appearance.Image = CombineBitmaps({New Bitmap(Me.Icons16x16.Images(FolderIconIndex)), New Bitmap(Me.Icons16x16.Images(FileIconIndex))})
                 Else
                     FileIconIndex = GetIconIndex(FileAction, False, (CByte(e.Row.Cells("OrigFileAction").Value) <> SyncActions.SyncAction_None))
                     e.Row.Cells("IsFolder").Value = False
-                    e.Row.Cells("ActionCalc").Value = FileAction.ToString.Remove(0, "SyncAction_".Length)
+                    e.Row.Cells("ActionCalc").Value = FileAction.ToString.Replace("SyncAction_", "")
                     e.Row.Cells("RootPathCalc").Appearance.Image = FileIconIndex
                 End If
 
@@ -210,7 +211,7 @@ Partial Friend Class FSyncPreview
 
         End Try
 
-        SPI_RoutinePop(RoutineIndex)
+        cSPI.SPI_RoutinePop(RoutineIndex)
 
     End Sub
 
@@ -228,7 +229,7 @@ Partial Friend Class FSyncPreview
 
         Try
 
-            RoutineIndex = SPI_RoutinePush(Routine, -2)
+            RoutineIndex = cSPI.SPI_RoutinePush(Routine, -2)
 
             Dim ChildNode As UltraTreeNode
             For Each X As UltraTreeNode In Node.Nodes
@@ -254,7 +255,7 @@ Partial Friend Class FSyncPreview
 
         End Try
 
-        SPI_RoutinePop(RoutineIndex)
+        cSPI.SPI_RoutinePop(RoutineIndex)
 
         Return ReturnNode
 
@@ -271,7 +272,7 @@ Partial Friend Class FSyncPreview
         'are actually looked at.
         Dim Routine As String = "FSyncPreview.CheckAndFillFileHistory"
         ' The push happens before the Try so that the Finally always has a matching index to pop.
-        Dim RoutineIndex As Integer = SPI_RoutinePush(Routine, -2)
+        Dim RoutineIndex As Integer = cSPI.SPI_RoutinePush(Routine, -2)
         Dim FilteredFileHistory As DataView
         Dim RecIndex As Integer
         Dim IDList As New StringBuilder(10)
@@ -357,7 +358,7 @@ Partial Friend Class FSyncPreview
 
         Finally
 
-            SPI_RoutinePop(RoutineIndex)
+            cSPI.SPI_RoutinePop(RoutineIndex)
 
         End Try
 
@@ -391,31 +392,24 @@ Partial Friend Class FSyncPreview
 
     Private Function GetIconIndex(ActionCode As SyncActions, IsFolder As Boolean, IsOverridden As Boolean) As Integer
 
-        ' AddToSource and None are drawn with the ListingAgain icon.
-        If ActionCode = SyncActions.SyncAction_AddToSource OrElse _
-           ActionCode = SyncActions.SyncAction_None Then
-            ActionCode = SyncActions.SyncAction_ListingAgain
-        End If
-
-        Dim IconIndex As Integer
-        If IsFolder Then
-            ' TrimStart strips any leading characters from the set S, y, n, c, not the literal
-            ' prefix. SyncAction_AddToDest becomes Action_AddToDest, because trimming stops at the
-            ' A. IconIndexes names must follow that Action_ form.
-            Dim IconName As String = ActionCode.ToString.TrimStart("Sync".ToCharArray)
-            If ActionCode = SyncActions.SyncAction_ListingAgain OrElse _
-               ActionCode = SyncActions.SyncAction_Skipped Then
-                IconIndex = CInt([Enum].Parse(GetType(IconIndexes), IconName))
-            Else
-                ' Apart from ListingAgain and Skipped, folder icons use the name with Folder
-                ' appended, for example Action_AddToDestFolder. Enum.Parse throws if IconIndexes
-                ' has no member with the built name.
-                IconIndex = CInt([Enum].Parse(GetType(IconIndexes), IconName & "Folder"))
-            End If
-        Else
-            Dim IconName As String = ActionCode.ToString.TrimStart("Sync".ToCharArray)
-            IconIndex = CInt([Enum].Parse(GetType(IconIndexes), IconName))
-        End If
+        ' The icon of each action, and its folder icon where there is one.
+        Dim IconIndex As IconIndexes
+        Select Case ActionCode
+            Case SyncActions.cCopy, SyncActions.cArchive, SyncActions.SyncAction_AddToSource : IconIndex = If(IsFolder, IconIndexes.Action_SourceFolder, IconIndexes.Action_Source)
+            Case SyncActions.cSyncFileToNewer, SyncActions.cLinkToFileInDestDir, SyncActions.cLinkToFileInArchiveDir : IconIndex = If(IsFolder, IconIndexes.Action_AddFolder, IconIndexes.Action_Add)
+            Case SyncActions.cSyncFileToOlder, SyncActions.cArchiveOverwritten : IconIndex = If(IsFolder, IconIndexes.Action_ReplaceFolder, IconIndexes.Action_Replace)
+            Case SyncActions.cDelete, SyncActions.cDeleteToArchive, SyncActions.cArchiveIgnoredDelete, SyncActions.cFolderFromNewestTreeDeleted : IconIndex = If(IsFolder, IconIndexes.Action_RemoveFolder, IconIndexes.Action_Remove)
+            Case SyncActions.cMove, SyncActions.cMoveToArchive : IconIndex = If(IsFolder, IconIndexes.Action_MoveFolder, IconIndexes.Action_Move)
+            Case SyncActions.cOverrideCompare : IconIndex = If(IsFolder, IconIndexes.Action_CompareFolder, IconIndexes.Action_Compare)
+            Case SyncActions.cArchiveCopy, SyncActions.cCopyIgnored : IconIndex = IconIndexes.Action_ArchAdd
+            Case SyncActions.cSkipDelete, SyncActions.cSkipCopy, SyncActions.cSkipArchive : IconIndex = IconIndexes.Action_ArchAttr
+            Case SyncActions.cExcludeFile : IconIndex = IconIndexes.Action_Flag
+            Case SyncActions.FolderChangesFiles, SyncActions.FolderChangesDetail : IconIndex = IconIndexes.Action_Multiple
+            Case SyncActions.SyncAction_SuspiciousNewSource : IconIndex = IconIndexes.Action_MisMatch
+            Case SyncActions.cError, SyncActions.SyncAction_Delete_Error : IconIndex = IconIndexes.Action_Error
+            Case SyncActions.SyncAction_UnresolvableMissingFolder, SyncActions.cUndetermined : IconIndex = IconIndexes.Action_Unknown
+            Case Else : IconIndex = If(IsFolder, IconIndexes.Action_NoneFolder, IconIndexes.Action_None)
+        End Select
 
         ' The overridden variant of each icon sits ActionOverrideIconIndex entries after its
         ' normal icon in the image list.

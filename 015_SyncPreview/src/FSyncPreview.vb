@@ -94,6 +94,7 @@ Partial Class FSyncPreview
     Private CurRelationId As Integer
     Private SkipEvents As Boolean
 
+    Private LastTabControlIndex As Integer
     Private SinglePaneInitialized As Boolean
     Private MaxQuerySize As Integer = 5000
     Private LastActionListFilter As String = ""

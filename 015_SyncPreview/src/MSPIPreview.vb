@@ -134,4 +134,111 @@ Friend Module MSPIPreview
            cSyncCommon.LogEvent(SPIException, AgentName, FileName, ForceEntry, 0, 0.0, SyncDBLib.SyncDBAccess.LogType.cLog)
        End Sub
 
+       ''' <summary>
+       ''' The agent records arrive on the agent set's thread and point into its buffer, so they are
+       ''' handed to the form's thread and processed before the buffer is released.
+       ''' </summary>
+       Private Sub cSyncAsyncMsgs_AsyncEventRecord(Sender As SyncAsyncMsgsLib.SyncAsyncMsgs, Agent As SPIAgentSetLib.SPIAgentItem, BlkPrefix As SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsgBlockPrefix,
+                                                   RecPrefix As SyncAsyncMsgsLib.SyncAsyncMsgs.AgentMsgRecordPrefix, ptrRec As IntPtr) Handles cSyncAsyncMsgs.AsyncEventRecord
+           Dim Form As FSyncPreview = frmSyncPreview
+           If Form Is Nothing OrElse Not Form.IsHandleCreated Then Exit Sub
+           Form.Invoke(New FSyncPreview.ProcessAsyncMsgDelegate(AddressOf Form.ProcessAsyncMsg), Agent, BlkPrefix, RecPrefix, ptrRec)
+       End Sub
+
+       Friend Const STACK_ONLY As Integer = -2
+       Friend Const ERR_UNABLE_TO_OPEN_REGISTRY_KEY As Integer = 1010
+
+       ''' <summary>Every row of every table of the data set, one line a row, for the log.</summary>
+       Friend Function DisplayDatasetRows(ByVal Data As DataSet, ByVal WithErrors As Boolean) As String
+           Dim Text As New System.Text.StringBuilder
+           For Each Table As DataTable In Data.Tables
+               For Each Row As DataRow In Table.Rows
+                   Text.Append(Table.TableName).Append(": ").Append(String.Join(", ", Row.ItemArray.Select(Function(v) Convert.ToString(v))))
+                   If WithErrors AndAlso Row.HasErrors Then Text.Append(" <- ").Append(Row.RowError)
+                   Text.AppendLine()
+               Next
+           Next
+           Return Text.ToString
+       End Function
+
+#Region "Parent and child rows of the preview's tables"
+       <System.Runtime.CompilerServices.Extension()>
+       Friend Function FileActionsRowParent(ByVal Row As SyncDBLib.DBTables.FileHistoryRow) As SyncDBLib.DBTables.FileActionsRow
+           Return CType(Row.Table.DataSet, SyncDBLib.DBTables).FileActions.FindByRelationIdFileId(Row.RelationId, Row.FileId)
+       End Function
+
+       <System.Runtime.CompilerServices.Extension()>
+       Friend Function RootPathsRowParent(ByVal Row As SyncDBLib.DBTables.FileHistoryRow) As SyncDBLib.DBTables.RootPathsRow
+           Return CType(Row.Table.DataSet, SyncDBLib.DBTables).RootPaths.FindByRelationIdRootNumber(Row.RelationId, Row.RootNumber)
+       End Function
+
+       <System.Runtime.CompilerServices.Extension()>
+       Friend Function NodesRowParent(ByVal Row As SyncDBLib.DBTables.FileActionsRow) As SyncDBLib.DBTables.NodesRow
+           Return CType(Row.Table.DataSet, SyncDBLib.DBTables).Nodes.FindByRelationIdNodeId(Row.RelationId, Row.NodeId)
+       End Function
+
+       <System.Runtime.CompilerServices.Extension()>
+       Friend Function RelationRootsRow(ByVal Row As SyncDBLib.DBTables.NodesRow) As SyncDBLib.DBTables.RelationRootsRow
+           Return CType(Row.Table.DataSet, SyncDBLib.DBTables).RelationRoots.FindByRelationId(Row.RelationId)
+       End Function
+
+       <System.Runtime.CompilerServices.Extension()>
+       Friend Function RelationRootsRow(ByVal Row As SyncDBLib.DBTables.RootPathsRow) As SyncDBLib.DBTables.RelationRootsRow
+           Return CType(Row.Table.DataSet, SyncDBLib.DBTables).RelationRoots.FindByRelationId(Row.RelationId)
+       End Function
+
+       <System.Runtime.CompilerServices.Extension()>
+       Friend Function GetRootPathsRows(ByVal Row As SyncDBLib.DBTables.RelationRootsRow) As SyncDBLib.DBTables.RootPathsRow()
+           Return CType(Row.Table.DataSet, SyncDBLib.DBTables).RootPaths.Where(Function(r) r.RelationId = Row.RelationId).ToArray
+       End Function
+#End Region
+
    End Module
+
+''' <summary>What a node of the folder tree stands for.</summary>
+Friend Class CTreeViewTag
+    Public RelationId As Integer
+    Public NodeId As Integer
+End Class
+
+''' <summary>
+''' FileActions.Flags as the job runner writes them (SyncFileTaskLib's FileActionsFlags); the preview's
+''' files also name this enum FileActionFlags and SyncActionFlags.
+''' </summary>
+<Flags()> Public Enum FileActionsFlag
+    cIsAdsZeroBit = 4                       ' a folder
+    SyncFlag_IsFolder = 4
+    cModified = 16                          ' an action on at least one root path
+    Subtree = 16
+    FLAGS_ROWVISIBLE = 32
+    cOverridden = &H1000
+    Overridden = &H1000
+    SyncFlag_DiffSubfolder = &H1000
+    SyncFlag_ReadOnly = &H2000              ' no rule takes the item
+End Enum
+
+''' <summary>The flags of RelationRoots, RootPaths and FileActions rows that the preview tests.</summary>
+Friend Module SyncDB
+    Public Const FLAGS_NORUN As Integer = &H40       ' RelationRoots: the relation is not run; only actions and errors are shown
+    Public Const FLAGS_MIRROR As Integer = &H400     ' RootPaths: a mirror archive path
+    Public Const FLAGS_ROWVISIBLE As Integer = FileActionsFlag.FLAGS_ROWVISIBLE
+End Module
+
+Public Enum RelationRootsFlag
+    cArchive_RootBit = 512
+End Enum
+
+Public Enum RootPathFlag
+    cIsArchive = 512
+End Enum
+
+Public Enum SyncMethods
+    cSyncKeepFilesInSync = SyncCommonLib.SyncCommon.RuleMethods.Synchronize_Clone
+End Enum
+
+''' <summary>The images of the version list.</summary>
+Public Enum ListViewIcons
+    SPILISTVIEW_FILE = 0
+    SPILISTVIEW_ERROR = 1
+    SPILISTVIEW_REMOVE = 2
+End Enum

@@ -64,10 +64,10 @@ Partial Public Class SyncAsyncMsgs
         recShell = 28
         srqShell = 28
         AgentMsg_Shell = 28
+        PREVIEW_REPORT_INIT = 28                    ' the preview's request to a scheduler to start SyncFiles
         AgentMsg_Trace = 29
         srqTrace = 29
         amRecTrace = 29
-        PREVIEW_REPORT_INIT = 30
         SyncQMgr_Status_FileCopy = 31
         SPIAgtMsgLockInfo = 31
         SyncQMgr_Event_Queued = 32
@@ -345,13 +345,15 @@ Partial Public Class SyncAsyncMsgs
         End Function
     End Structure
 
+    ''' <summary>Files and folders by action: 0 added, 1 replaced, 2 removed, 3 altered, 4 scanned.</summary>
     <StructLayout(LayoutKind.Sequential)>
     Public Structure AgentMsg_Counters
-        Public NumFiles As Integer
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=5)> Public NumFiles() As Integer
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=5)> Public NumDirs() As Integer
         Public NumErrors As Integer
         Public NumExceptions As Integer
         Public Overrides Function ToString() As String
-            Return "NumFiles=" & NumFiles & ", NumErrors=" & NumErrors & ", NumExceptions=" & NumExceptions
+            Return "NumFiles=" & If(NumFiles Is Nothing, "", String.Join(",", NumFiles)) & ", NumErrors=" & NumErrors & ", NumExceptions=" & NumExceptions
         End Function
     End Structure
 
@@ -385,11 +387,13 @@ Partial Public Class SyncAsyncMsgs
     <StructLayout(LayoutKind.Sequential)>
     Public Structure AgentMsg_VersionsListRec
         Public VersionNumber As Integer
-        Public EntryType As Integer
+        ''' <summary>The archive event: P, A, B, D or R.</summary>
+        Public EntryType As Char
         Public Attributes As Integer
         Public FileSize As Long
-        Public CreateDate As Date
-        Public ModDate As Date
+        ''' <summary>FILETIMEs.</summary>
+        Public CreateDate As Long
+        Public ModDate As Long
         Public Overrides Function ToString() As String
             Return "VersionNumber=" & VersionNumber & ", EntryType=" & EntryType & ", FileSize=" & FileSize & ", ModDate=" & ModDate
         End Function

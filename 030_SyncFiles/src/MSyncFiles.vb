@@ -34,6 +34,8 @@ Module MSyncFiles
     Friend CancelRequested As Boolean
     ''' <summary>The relation a CancelJob asked to skip (0: none).</summary>
     Friend SkipRelationId As Integer
+    ''' <summary>The preview window asked to run the job with the actions it shows (recRunFromPreview).</summary>
+    Friend RunFromPreview As Boolean
 
     Private m_JobKind As String = ""
     Private m_JobName As String = ""
@@ -161,26 +163,55 @@ Module MSyncFiles
                    .NumSteps = Relations.Count, .StartTime = Seconds2004(Started), .CurTime = Seconds2004(DateTime.UtcNow)}, m_JobName)
 
         Dim Files As Integer, Scanned As Integer, Errors As Integer, Bytes As Long
-        For IdxRel As Integer = 0 To Relations.Count - 1
-            If CancelRequested Then Exit For
-            SendStatus(AgentMsg_RecType.SPIAgtMsgSynchRelation, New AgentMsg_RelationHdr With {.IdxRel = IdxRel}, Relations(IdxRel).RelationName)
-            SendStatus(AgentMsg_RecType.SPIAgtMsgSynchStep, New AgentMsg_StepHdr With {.ExecId = ExecId, .RelationId = Relations(IdxRel).RelationId,
-                       .StepNum = IdxRel + 1}, Relations(IdxRel).RelationName)
-            Dim Sync As New RelationSync(Relations(IdxRel), IdxRel)
-            Sync.Run()
-            Files += Sync.FilesDone : Scanned += Sync.FilesScanned : Errors += Sync.NumErrors : Bytes += Sync.BytesCopied
-        Next
+        Dim Counts As AgentMsg_Counters
+        Do
+            Files = 0 : Scanned = 0 : Errors = 0 : Bytes = 0
+            Counts = New AgentMsg_Counters With {.NumFiles = New Integer(4) {}, .NumDirs = New Integer(4) {}}
+            For IdxRel As Integer = 0 To Relations.Count - 1
+                If CancelRequested Then Exit For
+                SendStatus(AgentMsg_RecType.SPIAgtMsgSynchRelation, New AgentMsg_RelationHdr With {.IdxRel = IdxRel}, Relations(IdxRel).RelationName)
+                SendStatus(AgentMsg_RecType.SPIAgtMsgSynchStep, New AgentMsg_StepHdr With {.ExecId = ExecId, .RelationId = Relations(IdxRel).RelationId,
+                           .StepNum = IdxRel + 1}, Relations(IdxRel).RelationName)
+                Dim Sync As New RelationSync(Relations(IdxRel), IdxRel)
+                Sync.Run()
+                Files += Sync.FilesDone : Scanned += Sync.FilesScanned : Errors += Sync.NumErrors : Bytes += Sync.BytesCopied
+                For i As Integer = 0 To 4
+                    Counts.NumFiles(i) += Sync.Counts(False)(i) : Counts.NumDirs(i) += Sync.Counts(True)(i)
+                Next
+            Next
+            Counts.NumErrors = Errors
+            If Not Preview Then Exit Do
+            ' The preview window shows the actions (and saves the user's overrides to the file history); the
+            ' job then runs them when the window asks, or ends.
+            SendStatus(AgentMsg_RecType.SPIAgtMsgProgress, New AgentMsg_Progress With {.PctComplete = 100, .BytesCopied = Bytes})
+            SendStatus(AgentMsg_RecType.SPIAgtMsgCounters, Counts)
+            SendStatus(AgentMsg_RecType.recPreviewReady, New AgentMsg_PreviewReady With {.DBToken = cAdoNet.ControlNumIncrement("Token")})
+            If Not WaitForPreview() Then Exit Do
+            Preview = False : TrialRun = False
+            LogJob(EventSeverity.Severity_Lev2, EventCategory.Synchronization, m_JobName & " run from the preview.")
+            MarkScheduleBusy(Schedule, True)
+        Loop
 
         Dim Duration As Double = (DateTime.UtcNow - Started).TotalSeconds
         MarkScheduleBusy(Schedule, False, Duration, Files, Scanned, Bytes)
-        SendStatus(AgentMsg_RecType.SPIAgtMsgCounters, New AgentMsg_Counters With {.NumFiles = Files, .NumErrors = Errors})
-        If Preview Then SendStatus(AgentMsg_RecType.recPreviewReady, New AgentMsg_PreviewReady With {.DBToken = cAdoNet.ControlNumIncrement("Token")})
+        If Not Preview Then SendStatus(AgentMsg_RecType.SPIAgtMsgCounters, Counts)
         LogJob(EventSeverity.Severity_Stat, EventCategory.Synchronization,
                String.Format("{0} {1}: {2} items {3}, {4} errors, {5} items scanned.", m_JobName, If(CancelRequested, "cancelled", "completed"), Files,
                              If(TrialRun, "to act on", "acted on"), Errors, Scanned), , , , Bytes, Duration)
         Notify(String.Format("{0}: {1} items, {2} errors.", m_JobName, Files, Errors), MsgBoxStyle.Information)
         If CancelRequested Then Return 2
         Return If(Errors > 0, 1, 0)
+    End Function
+
+    ''' <summary>
+    ''' Waits for the preview window's answer: True when it asks to run the job, False when it cancels it,
+    ''' disconnects or goes away.
+    ''' </summary>
+    Private Function WaitForPreview() As Boolean
+        Do Until RunFromPreview OrElse CancelRequested OrElse m_StatusAgent = Guid.Empty OrElse Not cSyncAsyncMsgs.IsAgentAttached(m_StatusAgent)
+            Threading.Thread.Sleep(200)
+        Loop
+        Return RunFromPreview
     End Function
 
     ''' <summary>Tells the user (not with /Q, which the scheduler passes: no one would answer).</summary>
@@ -234,9 +265,10 @@ Module MSyncFiles
 
     ''' <summary>
     ''' Sends a status record (its structure followed by its strings, UTF-16 with terminators, whose byte
-    ''' lengths go into the structure's Len* fields in order) to the window that follows the job.
+    ''' lengths go into the structure's Len* fields in order) to the window that follows the job. Rec is a
+    ''' ValueType: VB hands an Object holding a structure on as a copy, which would lose the lengths set.
     ''' </summary>
-    Friend Sub SendStatus(ByVal RecType As AgentMsg_RecType, ByVal Rec As Object, ParamArray Texts() As String)
+    Friend Sub SendStatus(ByVal RecType As AgentMsg_RecType, ByVal Rec As ValueType, ParamArray Texts() As String)
         If m_StatusAgent = Guid.Empty Then Exit Sub
         Try
             Dim Lens = Rec.GetType.GetFields.Where(Function(f) f.Name.StartsWith("Len")).ToArray
@@ -269,9 +301,19 @@ Module MSyncFiles
                    .Duration = CInt((DateTime.UtcNow - Started).TotalSeconds), .BytesCopied = Bytes, .BytesTransmitted = Bytes})
     End Sub
 
-    ''' <summary>CancelJob: RelationId 0 (or no body, as SyncCmd sends it) cancels the job, another relation id skips that relation.</summary>
+    ''' <summary>
+    ''' CancelJob: RelationId 0 (or no body, as SyncCmd and the preview send it) cancels the job, another relation
+    ''' id skips that relation. The preview window asks to run the job (recRunFromPreview); a window that
+    ''' connects (the status window started from the preview) gets the status, one that disconnects no more.
+    ''' </summary>
     Private Sub cSyncAsyncMsgs_AsyncEventRecord(ByVal Sender As SyncAsyncMsgs, ByVal Agent As SPIAgentItem, ByVal BlkPrefix As AgentMsgBlockPrefix,
                                                 ByVal RecPrefix As AgentMsgRecordPrefix, ByVal ptrRec As IntPtr) Handles cSyncAsyncMsgs.AsyncEventRecord
+        Select Case RecPrefix.RecType
+            Case AgentMsg_RecType.recRunFromPreview : RunFromPreview = True
+            Case AgentMsg_RecType.Connect : m_StatusAgent = Agent.AgentConnect.AgentId.TargetGUID
+            Case AgentMsg_RecType.Disconnect
+                If Agent.AgentConnect.AgentId.TargetGUID = m_StatusAgent Then m_StatusAgent = Guid.Empty
+        End Select
         If RecPrefix.RecType <> AgentMsg_RecType.CancelJob Then Exit Sub
         Dim Cancel As New AgentMsg_CancelJob
         If RecPrefix.RecLength >= Marshal.SizeOf(RecPrefix) + Marshal.SizeOf(Cancel) Then Cancel = CType(Marshal.PtrToStructure(ptrRec, GetType(AgentMsg_CancelJob)), AgentMsg_CancelJob)

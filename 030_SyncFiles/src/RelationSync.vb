@@ -41,6 +41,11 @@ Friend Class RelationSync
         Public Action() As SyncActions
         Public Rule As Rule
         Public Source As Integer = -1
+        ''' <summary>The action each root takes in the preview the job runs from (with the user's overrides).</summary>
+        Public Saved() As SyncActions
+        Public InPreview As Boolean
+        ''' <summary>The source goes once its copies are made.</summary>
+        Public Moved As Boolean
     End Class
 
     Friend Class Rule
@@ -84,7 +89,7 @@ Friend Class RelationSync
                 If m_Roots(r).Online Then ScanRoot(r, "")
             Next
             For Each it As Item In m_Items.Values
-                Decide(it)
+                If it.InPreview Then TakePreview(it) Else Decide(it)
             Next
             If TrialRun Then LogPlanned() Else CarryOut()
             SaveHistory()
@@ -230,7 +235,12 @@ Friend Class RelationSync
             Dim Key As String = NodePath(Action.NodeId) & Action.FileName & If((Col(Action, "Flags", 0) And FileTaskRequest.FileActionsFlags.Folder) <> 0, "\", "")
             For Each Hist As DBTables.FileHistoryRow In cSyncDBAccess.Tables.FileHistory.Where(Function(h) h.FileId = Action.FileId)
                 Dim Idx As Integer = m_Roots.FindIndex(Function(x) x.Row.RootNumber = Hist.RootNumber)
-                If Idx < 0 OrElse Col(Hist, "AlterDate", 0D) = 0 Then Continue For
+                If Idx < 0 Then Continue For
+                If RunFromPreview Then
+                    GetItem(Key).Saved(Idx) = CType(If(Key.EndsWith("\"), Hist.DirAction, Hist.FileAction), SyncActions)
+                    GetItem(Key).InPreview = True
+                End If
+                If Col(Hist, "AlterDate", 0D) = 0 Then Continue For
                 Dim it As Item = GetItem(Key)
                 it.Prior(Idx) = New FileState With {.Size = CLng(Col(Hist, "FileSize", 0D)), .Time = CLng(Hist.AlterDate * 1000), .Attributes = Col(Hist, "Attributes", 0)}
                 If m_Roots(Idx).Ftp IsNot Nothing Then it.State(Idx) = it.Prior(Idx)
@@ -246,7 +256,7 @@ Friend Class RelationSync
         Dim Trimmed As String = Key.TrimEnd("\"c)
         Dim Cut As Integer = Trimmed.LastIndexOf("\"c)
         it = New Item With {.IsFolder = IsFolder, .Subfolder = Trimmed.Substring(0, Cut + 1), .Name = Trimmed.Substring(Cut + 1)}
-        ReDim it.State(m_Roots.Count - 1), it.Prior(m_Roots.Count - 1), it.Action(m_Roots.Count - 1)
+        ReDim it.State(m_Roots.Count - 1), it.Prior(m_Roots.Count - 1), it.Action(m_Roots.Count - 1), it.Saved(m_Roots.Count - 1)
         m_Items.Add(Key, it)
         Return it
     End Function
@@ -400,6 +410,28 @@ Friend Class RelationSync
     End Sub
 
     ''' <summary>
+    ''' The actions of the preview the job runs from, as the preview records them: the root marked to copy (or
+    ''' move) from is the source, cSyncFileToNewer and cSyncFileToOlder take a copy, a compared file one when
+    ''' it differs from the source, cDelete is deleted; the other roots are left as they are.
+    ''' </summary>
+    Private Sub TakePreview(ByVal it As Item)
+        it.Rule = FindRule(it)
+        For p As Integer = 0 To it.Action.Length - 1
+            it.Action(p) = SyncActions.cNoFileAction
+            Select Case it.Saved(p)
+                Case SyncActions.cCopy, SyncActions.cArchive : it.Source = p
+                Case SyncActions.cMove : it.Source = p : it.Moved = True
+                Case SyncActions.cSyncFileToNewer : it.Action(p) = SyncActions.cCopy
+                Case SyncActions.cSyncFileToOlder, SyncActions.cDelete : it.Action(p) = it.Saved(p)
+            End Select
+        Next
+        For p As Integer = 0 To it.Action.Length - 1
+            If it.Saved(p) = SyncActions.cOverrideCompare AndAlso it.Source >= 0 AndAlso Differs(it.State(it.Source), it.State(p)) Then it.Action(p) = SyncActions.cSyncFileToOlder
+        Next
+        it.Moved = it.Moved AndAlso it.Action.Any(AddressOf IsCopy)
+    End Sub
+
+    ''' <summary>
     ''' From the source to each other root: new items are copied, differing files replaced (Mirror
     ''' Clone Extended only by a newer or larger source); the Mirror methods delete what the source lacks.
     ''' </summary>
@@ -498,12 +530,31 @@ Friend Class RelationSync
         Return m_Roots(Idx).Path & it.Subfolder & it.Name
     End Function
 
-    ''' <summary>Logs every action a trial run found, without carrying it out.</summary>
+    ''' <summary>Counts an action done (or, in a trial run, to be done) by its kind.</summary>
+    Private Sub Tally(ByVal it As Item, ByVal p As Integer)
+        FilesDone += 1
+        Select Case True
+            Case it.Action(p) = SyncActions.cDelete AndAlso it.IsFolder : m_FoldersRemoved += 1
+            Case it.Action(p) = SyncActions.cDelete : m_Removed += 1
+            Case it.IsFolder : m_FoldersAdded += 1
+            Case it.Action(p) = SyncActions.cSyncFileToOlder : m_Replaced += 1
+            Case Else : m_Added += 1
+        End Select
+    End Sub
+
+    ''' <summary>The counts of the relation by kind (added, replaced, removed, altered, scanned), of files or of folders.</summary>
+    Friend Function Counts(ByVal Folders As Boolean) As Integer()
+        If Folders Then Return {m_FoldersAdded, 0, m_FoldersRemoved, 0, m_FoldersScanned}
+        Return {m_Added, m_Replaced, m_Removed, 0, FilesScanned}
+    End Function
+
+    ''' <summary>Logs every action a trial run found, without carrying it out; BytesCopied adds up what would be copied.</summary>
     Private Sub LogPlanned()
         For Each it As Item In m_Items.Values
             For p As Integer = 0 To m_Roots.Count - 1
                 If IsCopy(it.Action(p)) OrElse it.Action(p) = SyncActions.cDelete Then
-                    FilesDone += 1
+                    Tally(it, p)
+                    If IsCopy(it.Action(p)) AndAlso it.Source >= 0 AndAlso it.State(it.Source) IsNot Nothing Then BytesCopied += it.State(it.Source).Size
                     LogJob(EventSeverity.Information, Category(it, it.Action(p)), ActionText(it.Action(p)) & If(it.Source >= 0 AndAlso IsCopy(it.Action(p)), " from " & FullName(it, it.Source), ""),
                            FullName(it, p), RelationId)
                 End If
@@ -542,7 +593,7 @@ Friend Class RelationSync
             .SourcePathIdx = If(Delete, -1, it.Source)
             .IdxRel = m_IdxRel
             .NodeItemId = m_IdxRel & "|" & it.Subfolder.ToUpper
-            .RuleNum = it.Rule.Row.RuleNumber
+            .RuleNum = If(it.Rule Is Nothing, 0S, it.Rule.Row.RuleNumber)
             .WhenToProcess = DateTime.UtcNow
         End With
         Return Req
@@ -574,6 +625,15 @@ Friend Class RelationSync
                 If Items.ContainsKey(Req) Then
                     Done += 1
                     Completed(Req, Items(Req))
+                    Dim it As Item = Items(Req)
+                    If it.Moved AndAlso Req.FileAction = ActionRequests.CopyFile AndAlso
+                        Req.ActionPaths.All(Function(ap) ap.IsSourcePath OrElse ap.ActionResult <> FileTaskRequest.ActionResults.Failure) Then
+                        it.Moved = False
+                        it.Action(it.Source) = SyncActions.cDelete
+                        Dim Delete As FileTaskRequest = NewRequest(it, True)
+                        Items.Add(Delete, it)
+                        QMgr.QueueFileTaskRequest(Delete)
+                    End If
                 End If
                 Req.Dispose()
             Loop
@@ -591,15 +651,8 @@ Friend Class RelationSync
             Dim p As Integer = ap.IdxPath
             If ap.IsSourcePath OrElse it.Action(p) = SyncActions.cNoFileAction OrElse IsCopy(it.Action(p)) = (Req.FileAction = ActionRequests.DeleteFile) Then Continue For
             If ap.ActionResult = FileTaskRequest.ActionResults.Success Then
-                FilesDone += 1
+                Tally(it, p)
                 BytesCopied += ap.BytesCopied
-                Select Case True
-                    Case it.Action(p) = SyncActions.cDelete AndAlso it.IsFolder : m_FoldersRemoved += 1
-                    Case it.Action(p) = SyncActions.cDelete : m_Removed += 1
-                    Case it.IsFolder : m_FoldersAdded += 1
-                    Case it.Action(p) = SyncActions.cSyncFileToOlder : m_Replaced += 1
-                    Case Else : m_Added += 1
-                End Select
                 If it.Action(p) = SyncActions.cDelete Then
                     it.State(p) = Nothing
                 ElseIf it.IsFolder Then
@@ -622,6 +675,13 @@ Friend Class RelationSync
 #End Region
 
 #Region "Recording"
+    ''' <summary>An action as the preview reads it: the source of a copy records cCopy, a root that gets a new copy cSyncFileToNewer.</summary>
+    Private Shared Function Recorded(ByVal it As Item, ByVal p As Integer) As SyncActions
+        If p = it.Source AndAlso it.Action.Any(AddressOf IsCopy) Then Return SyncActions.cCopy
+        If it.Action(p) = SyncActions.cCopy Then Return SyncActions.cSyncFileToNewer
+        Return it.Action(p)
+    End Function
+
     Private Shared Sub AddRow(ByVal Table As DataTable, ByVal ParamArray NameValues() As Object)
         Dim Row As DataRow = Table.NewRow
         For i As Integer = 0 To UBound(NameValues) Step 2
@@ -665,10 +725,10 @@ Friend Class RelationSync
                    "Flags", If(it.IsFolder, FileTaskRequest.FileActionsFlags.Folder, 0) Or If(HasActions, FileTaskRequest.FileActionsFlags.Actions, 0))
             For p As Integer = 0 To m_Roots.Count - 1
                 Dim s As FileState = it.State(p)
-                Dim Action As Byte = CByte(it.Action(p))
+                Dim Action As Byte = CByte(Recorded(it, p))
                 AddRow(Tables.FileHistory, "RelationId", RelationId, "FileId", FileId, "RootNumber", m_Roots(p).Row.RootNumber, "NodeId", NodeId,
                        "FileName", it.Name, "FileAction", If(it.IsFolder, CByte(0), Action), "OrigFileAction", CByte(0), "DirAction", If(it.IsFolder, Action, CByte(0)),
-                       "OrigDirAction", CByte(0), "Attributes", If(s Is Nothing, 0, s.Attributes), "OrigAttr", 0, "FileSize", If(s Is Nothing, 0D, CDec(s.Size)),
+                       "OrigDirAction", CByte(0), "Attributes", If(s Is Nothing, If(it.IsFolder, &H10, 0), s.Attributes), "OrigAttr", 0, "FileSize", If(s Is Nothing, 0D, CDec(s.Size)),
                        "AlterDate", If(s Is Nothing, 0D, CDec(s.Time) / 1000), "OrigDate", 0D, "CreateDate", 0D, "Flags", 0)
             Next
         Next

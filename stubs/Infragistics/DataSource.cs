@@ -18,7 +18,6 @@ namespace Infragistics.Win.UltraWinDataSource
         public DefaultableBoolean ReadOnly { get; set; }
         public DefaultableBoolean AllowDBNull { get; set; }
         public UltraDataBand Band { get; internal set; }
-        public int Index { get { return Band == null ? -1 : Band.Columns.IndexOf(this); } }
     }
 
     public class UltraDataColumnsCollection : IEnumerable
@@ -26,11 +25,8 @@ namespace Infragistics.Win.UltraWinDataSource
         private readonly List<UltraDataColumn> list = new List<UltraDataColumn>();
         private readonly UltraDataBand band;
         internal UltraDataColumnsCollection(UltraDataBand band) { this.band = band; }
-        public int Count { get { return list.Count; } }
         public UltraDataColumn this[int index] { get { return list[index]; } }
         public UltraDataColumn this[string key] { get { return list.Find(c => string.Equals(c.Key, key, StringComparison.OrdinalIgnoreCase)); } }
-        public int IndexOf(UltraDataColumn c) { return list.IndexOf(c); }
-        public UltraDataColumn Add(string key) { UltraDataColumn c = new UltraDataColumn(key); AddRange(new object[] { c }); return c; }
         public void AddRange(object[] columns) { foreach (UltraDataColumn c in columns) { c.Band = band; list.Add(c); } }
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
     }
@@ -40,7 +36,6 @@ namespace Infragistics.Win.UltraWinDataSource
         private readonly List<UltraDataBand> list = new List<UltraDataBand>();
         private readonly UltraDataBand parent;
         internal UltraDataBandsCollection(UltraDataBand parent) { this.parent = parent; }
-        public int Count { get { return list.Count; } }
         public UltraDataBand this[int index] { get { return list[index]; } }
         public void AddRange(object[] bands) { foreach (UltraDataBand b in bands) { b.ParentBand = parent; list.Add(b); } }
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
@@ -68,7 +63,7 @@ namespace Infragistics.Win.UltraWinDataSource
         internal UltraDataRow(UltraDataRowsCollection owner) { Owner = owner; }
 
         public int Index { get { return Owner.IndexOf(this); } }
-        public UltraDataBand Band { get { return Owner.Band; } }
+        internal UltraDataBand Band { get { return Owner.Band; } }
 
         public object this[string key]
         {
@@ -82,7 +77,7 @@ namespace Infragistics.Win.UltraWinDataSource
             set { values[Band.Columns[index].Key] = value; }
         }
 
-        public object GetCellValue(UltraDataColumn column)
+        internal object GetCellValue(UltraDataColumn column)
         {
             if (column == null) return null;
             object v;
@@ -102,9 +97,9 @@ namespace Infragistics.Win.UltraWinDataSource
         internal UltraDataBand Band;
         internal UltraDataRowsCollection(UltraDataSource source, UltraDataBand band) { Source = source; Band = band; }
 
-        public int Count { get { return list.Count; } }
+        internal int Count { get { return list.Count; } }
         public UltraDataRow this[int index] { get { return list[index]; } }
-        public int IndexOf(UltraDataRow row) { return list.IndexOf(row); }
+        internal int IndexOf(UltraDataRow row) { return list.IndexOf(row); }
 
         /// <summary>Adds a row; its cells start at the columns' default values.</summary>
         public UltraDataRow Add(bool raiseItemAdded)

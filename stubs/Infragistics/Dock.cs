@@ -61,7 +61,6 @@ namespace Infragistics.Win.UltraWinDock
     {
         private readonly List<DockableControlPane> list;
         internal ControlPanesCollection(List<DockableControlPane> list) { this.list = list; }
-        public int Count { get { return list.Count; } }
         public DockableControlPane this[int index] { get { return list[index]; } }
     }
 

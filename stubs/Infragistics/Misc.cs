@@ -15,7 +15,6 @@ namespace Infragistics.Win.Misc
         public new Infragistics.Win.Appearance Appearance { get { return appearance; } set { appearance = value ?? new Infragistics.Win.Appearance(); appearance.ApplyTo(this); } }
         public DefaultableBoolean UseHotTracking { get; set; }
         public Color BackColorInternal { get { return BackColor; } set { BackColor = value; } }
-        public new ImageList ImageList { get { return base.ImageList; } set { base.ImageList = value; } }
         protected override void OnCreateControl()
         {
             Image img = appearance.ResolveImage(base.ImageList);

@@ -70,7 +70,7 @@ namespace Infragistics.Win.UltraWinTabControl
         public int Count { get { return list.Count; } }
         public UltraTab this[int index] { get { return list[index]; } }
         public UltraTab this[string key] { get { return list.Find(t => t.Key == key); } }
-        public int IndexOf(UltraTab tab) { return list.IndexOf(tab); }
+        internal int IndexOf(UltraTab tab) { return list.IndexOf(tab); }
 
         public UltraTab Add(string key, string text)
         {
@@ -93,18 +93,9 @@ namespace Infragistics.Win.UltraWinTabControl
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
     }
 
-    public class SelectedTabChangingEventArgs : CancelEventArgs
-    {
-        public SelectedTabChangingEventArgs(UltraTab tab) { Tab = tab; }
-        public UltraTab Tab { get; private set; }
-    }
+    public class SelectedTabChangingEventArgs : CancelEventArgs { }
 
-    public class SelectedTabChangedEventArgs : EventArgs
-    {
-        public SelectedTabChangedEventArgs(UltraTab previous, UltraTab tab) { PreviousSelectedTab = previous; Tab = tab; }
-        public UltraTab PreviousSelectedTab { get; private set; }
-        public UltraTab Tab { get; private set; }
-    }
+    public class SelectedTabChangedEventArgs : EventArgs { }
 
     public delegate void SelectedTabChangingEventHandler(object sender, SelectedTabChangingEventArgs e);
     public delegate void SelectedTabChangedEventHandler(object sender, SelectedTabChangedEventArgs e);
@@ -117,6 +108,8 @@ namespace Infragistics.Win.UltraWinTabControl
         private UltraTabSharedControlsPage shared;
         private UltraTab lastSelected;
         private int syncing;
+        /// <summary>Between BeginInit and EndInit (the designer's InitializeComponent) no event is raised.</summary>
+        private int initializing;
 
         public event SelectedTabChangingEventHandler SelectedTabChanging;
         public event SelectedTabChangedEventHandler SelectedTabChanged;
@@ -127,7 +120,7 @@ namespace Infragistics.Win.UltraWinTabControl
         public Infragistics.Win.Appearance Appearance { get; set; }
         public Infragistics.Win.Appearance ClientAreaAppearance { get; set; }
         public Infragistics.Win.Appearance HotTrackAppearance { get; set; }
-        internal DefaultableBoolean ShowTabListButton { get; set; }
+        public DefaultableBoolean ShowTabListButton { get; set; }
         public DefaultableBoolean UseHotTracking { get; set; }
         public UltraTabControlStyle Style { get; set; }
         public TabLayoutStyle TabLayoutStyle
@@ -156,7 +149,6 @@ namespace Infragistics.Win.UltraWinTabControl
 
         public UltraTab ActiveTab { get { return SelectedTab; } set { SelectedTab = value; } }
 
-        public void BeginUpdate() { SuspendLayout(); }
         public void EndUpdate() { ResumeLayout(); }
 
         internal void SyncPages()
@@ -193,17 +185,16 @@ namespace Infragistics.Win.UltraWinTabControl
 
         private void RaiseChanged()
         {
-            UltraTab previous = lastSelected;
             lastSelected = SelectedTab;
             ShowShared();
-            if (SelectedTabChanged != null) SelectedTabChanged(this, new SelectedTabChangedEventArgs(previous, lastSelected));
+            if (SelectedTabChanged != null && initializing == 0) SelectedTabChanged(this, new SelectedTabChangedEventArgs());
         }
 
         protected override void OnSelecting(TabControlCancelEventArgs e)
         {
             base.OnSelecting(e);
             if (syncing > 0 || e.TabPage == null || SelectedTabChanging == null) return;
-            SelectedTabChangingEventArgs a = new SelectedTabChangingEventArgs(e.TabPage.Tag as UltraTab);
+            SelectedTabChangingEventArgs a = new SelectedTabChangingEventArgs();
             SelectedTabChanging(this, a);
             e.Cancel = a.Cancel;
         }
@@ -230,8 +221,8 @@ namespace Infragistics.Win.UltraWinTabControl
             }
         }
 
-        public void BeginInit() { }
-        public void EndInit() { SyncPages(); }
+        public void BeginInit() { initializing++; }
+        public void EndInit() { SyncPages(); initializing--; }
     }
 
     public class UltraTabControl : UltraTabControlBase { }
@@ -286,7 +277,6 @@ namespace Infragistics.Win.UltraWinStatusBar
         public int Count { get { return list.Count; } }
         public UltraStatusPanel this[int index] { get { return list[index]; } }
         public UltraStatusPanel this[string key] { get { return list.Find(p => p.Key == key); } }
-        public UltraStatusPanel Add(string key) { UltraStatusPanel p = new UltraStatusPanel(); p.Key = key; Add(p); return p; }
         public void Add(UltraStatusPanel panel) { list.Add(panel); owner.Items.Add(panel.Label); owner.ShowText(); }
         public void AddRange(UltraStatusPanel[] panels) { foreach (UltraStatusPanel p in panels) Add(p); }
         public void Clear() { foreach (UltraStatusPanel p in list) owner.Items.Remove(p.Label); list.Clear(); owner.ShowText(); }

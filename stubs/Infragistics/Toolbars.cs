@@ -40,7 +40,6 @@ namespace Infragistics.Win.UltraWinToolbars
         public bool Enabled { get { return enabled; } set { enabled = value; Changed(); } }
         public bool Visible { get { return visible; } set { visible = value; Changed(); } }
         public string Category { get; set; }
-        public string ToolTipText { get; set; }
         public Shortcut Shortcut { get; set; }
         public ToolDisplayStyle DisplayStyle { get; set; }
         public AppearancesHolder AppearancesSmall { get { return small; } }
@@ -453,7 +452,7 @@ namespace Infragistics.Win.UltraWinToolbars
             if (!h.HasAppearance) h = sp.AppearancesSmall.HasAppearance ? sp.AppearancesSmall : sp.AppearancesLarge;
             Image img = h.HasAppearance ? h.Appearance.ResolveImage(onToolbar && UseLargeImagesOnToolbar ? ImageListLarge : ImageListSmall) : null;
             item.Image = img;
-            if (onToolbar && img != null) { item.DisplayStyle = ToolStripItemDisplayStyle.Image; item.ToolTipText = sp.ToolTipText ?? sp.Caption; }
+            if (onToolbar && img != null) { item.DisplayStyle = ToolStripItemDisplayStyle.Image; item.ToolTipText = sp.Caption; }
             ToolStripMenuItem mi = item as ToolStripMenuItem;
             if (mi != null && sp.Shortcut != Shortcut.None) mi.ShortcutKeys = (Keys)sp.Shortcut;
             StateButtonTool st = tool as StateButtonTool;

@@ -27,12 +27,20 @@ namespace Infragistics.Win.UltraWinTree
     public class Override
     {
         private Infragistics.Win.Appearance nodeAppearance, selectedAppearance;
+        internal event EventHandler ImageChanged;
         public NodeStyle NodeStyle { get; set; }
         public SortType Sort { get; set; }
         public TreeEnums.SelectType SelectionType { get; set; }
         public DefaultableBoolean HotTracking { get; set; }
-        public Infragistics.Win.Appearance NodeAppearance { get { return nodeAppearance ?? (nodeAppearance = new Infragistics.Win.Appearance()); } set { nodeAppearance = value; } }
-        public Infragistics.Win.Appearance SelectedNodeAppearance { get { return selectedAppearance ?? (selectedAppearance = new Infragistics.Win.Appearance()); } set { selectedAppearance = value; } }
+        public Infragistics.Win.Appearance NodeAppearance { get { return nodeAppearance ?? (NodeAppearance = new Infragistics.Win.Appearance()); } set { nodeAppearance = Watch(value); } }
+        public Infragistics.Win.Appearance SelectedNodeAppearance { get { return selectedAppearance ?? (SelectedNodeAppearance = new Infragistics.Win.Appearance()); } set { selectedAppearance = Watch(value); } }
+
+        private Infragistics.Win.Appearance Watch(Infragistics.Win.Appearance a)
+        {
+            if (a != null) a.ImageChanged += delegate { if (ImageChanged != null) ImageChanged(this, EventArgs.Empty); };
+            if (ImageChanged != null) ImageChanged(this, EventArgs.Empty);
+            return a;
+        }
         internal object Image { get { return nodeAppearance == null ? null : nodeAppearance.Image; } }
         internal object SelectedImage { get { return selectedAppearance == null ? Image : selectedAppearance.Image ?? Image; } }
     }
@@ -53,7 +61,13 @@ namespace Infragistics.Win.UltraWinTree
         private readonly Override nodeOverride = new Override();
 
         public UltraTreeNode() : this(null, "") { }
-        public UltraTreeNode(string key, string text) { Node = new TreeNode(text); Node.Name = key ?? ""; Node.Tag = this; }
+        public UltraTreeNode(string key, string text)
+        {
+            Node = new TreeNode(text);
+            Node.Name = key ?? "";
+            Node.Tag = this;
+            nodeOverride.ImageChanged += delegate { ApplyImage(); };
+        }
 
         internal static UltraTreeNode From(TreeNode n) { return n == null ? null : (UltraTreeNode)n.Tag; }
 

@@ -58,8 +58,10 @@ namespace Infragistics.Win
         public GradientStyle BackGradientStyle { get; set; }
         public GradientAlignment BackGradientAlignment { get; set; }
         public TextTrimming TextTrimming { get; set; }
+        private object image;
+        internal event EventHandler ImageChanged;
         /// <summary>An Image, an index or a key into the owner's image list.</summary>
-        public object Image { get; set; }
+        public object Image { get { return image; } set { image = value; if (ImageChanged != null) ImageChanged(this, EventArgs.Empty); } }
         public Image ImageBackground { get; set; }
         public FontData FontData { get { return fontData; } }
 
