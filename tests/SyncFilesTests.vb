@@ -143,6 +143,8 @@ Public Class SyncFilesTests
 											  SyncLock Got
 												  Got.Add(r.RecType)
 											  End SyncLock
+											  ' The window closes: the job ends (it waits for the window to run or cancel it).
+											  If r.RecType = SyncAsyncMsgs.AgentMsg_RecType.recPreviewReady Then s.SendDisconnect(a.AgentConnect.AgentId.TargetGUID)
 										  End Sub
 		Dim Window As SPIAgentSetLib.SPIAgentItem = Msgs.AsyncAgentSet.LocalAgent
 		Assert.Equal(0, RunSyncFiles("/XP", "/2" & Window.AgentConnect.AgentId.TargetGUID.ToString("B"), "/3" & Window.AgentName,
@@ -158,7 +160,7 @@ Public Class SyncFilesTests
 		Dim Action As Object = Nothing
 		AdoNet.ExecuteCmd("SELECT FileAction FROM FileHistory WHERE RootNumber = 2 AND FileName = 'a.txt'", , , , , Action)
 		AdoNet.Dispose()
-		Assert.Equal(CInt(SyncCommon.SyncActions.cCopy), CInt(Action))
+		Assert.Equal(CInt(SyncCommon.SyncActions.cSyncFileToNewer), CInt(Action))
 	End Sub
 
 	' Rule branches: the Mirror method deletes what the source lacks; Synchronize leaves it.

@@ -2,7 +2,6 @@ Imports System.Data
 Imports System.IO
 Imports System.Security.Cryptography
 Imports System.Windows.Forms
-Imports System.Xml
 Imports SPICommonLib
 Imports SPIDBLib
 Imports SyncDBLib
@@ -45,8 +44,11 @@ Public Class SyncLicenseTests
 		Return CType(f.Controls.Find(Name, True)(0), T)
 	End Function
 
+	' The process's one SPICommon (the first one assigned stays), with or without a user interface.
 	Private Shared Function NewSPI(ByVal UserInterface As Boolean) As SPICommon
-		Return New SPICommon("EvriNor", SPICommon.ProductIds.EvriNor, "1.0", "1.0", UserInterface, SPICommon.AgentPgmIDs.EvriNor)
+		If Not SPIMsgManager.IsSPICommonInitialized Then SPIMsgManager.cSPI = New SPICommon("EvriNor", SPICommon.ProductIds.EvriNor, "1.0", "1.0", False, SPICommon.AgentPgmIDs.EvriNor)
+		SPIMsgManager.cSPI.NoUserInterface = Not UserInterface
+		Return SPIMsgManager.cSPI
 	End Function
 
 	' A database with the configuration tables and the given Licenses rows (serial, text pairs).
@@ -75,7 +77,7 @@ Public Class SyncLicenseTests
 		Dim AdoNet As SPIAdoNet = Open(cSPI, Name)
 		AdoNet.FillDataTable("SELECT Serial, License FROM Licenses ORDER BY Serial", Nothing, CommandType.Text, 600, Nothing, Nothing, False, T)
 		AdoNet.Dispose()
-		Return T.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "=" & r(1)).ToArray
+		Return T.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray
 	End Function
 
 	' The licence object of the program, built as the desktop builds it.
@@ -86,11 +88,9 @@ Public Class SyncLicenseTests
 
 	' A licence claiming five seats, with a signature nobody made.
 	Private Shared Function ForgedLicence() As String
-		Dim Doc As New XmlDocument
-		Doc.LoadXml("<SPILicense><License OrgId=""7"" OrgName=""Forged"" PrimaryProductId=""3""><Product Id=""3"" Servers=""5"" Workstations=""5"" Expiration=""2090-01-01""/></License><PublicKey/><Signature/></SPILicense>")
-		Doc.DocumentElement("PublicKey").InnerText = New RSACryptoServiceProvider(1024).ToXmlString(False)
-		Doc.DocumentElement("Signature").InnerText = Convert.ToBase64String(New Byte(127) {})
-		Return "<?xml version=""1.0"" encoding=""utf-8""?>" & Doc.DocumentElement.OuterXml
+		Return "<?xml version=""1.0"" encoding=""utf-8""?><SPILicense><License OrgId=""7"" OrgName=""Forged"" PrimaryProductId=""3""><Product Id=""3"" Servers=""5"" " &
+		       "Workstations=""5"" Expiration=""2090-01-01""/></License><PublicKey>" & New RSACryptoServiceProvider(1024).ToXmlString(False).Replace("<", "&lt;").Replace(">", "&gt;") &
+		       "</PublicKey><Signature>" & Convert.ToBase64String(New Byte(127) {}) & "</Signature></SPILicense>"
 	End Function
 
 	<Fact>
@@ -112,6 +112,7 @@ Public Class SyncLicenseTests
 			Licence.GetLicenses(Nothing, True, "", Server, DB, 0, False, "", LicMsgs)
 		Finally
 			Run.Stop()
+			cSPI.NoUserInterface = True
 		End Try
 		Assert.Equal(0, Products)
 		Assert.False(Activations)
@@ -156,7 +157,8 @@ Public Class SyncLicenseTests
 				File.Delete(FileName)
 			End Try
 			Assert.True(StayedOpen, c.Key)
-			If c.Key.StartsWith("sig") Then Assert.Contains(c.Key, cSPI.SPIErr_Description)
+			' Only the licence itself (not the file checks before it) attaches its refusal.
+			Assert.Equal(c.Key.StartsWith("sig"), cSPI.SPIErr_Description.Contains(c.Key))
 		Next
 		Assert.Empty(Licence.cSPILicense.LicenseSummaries)
 		Assert.Empty(Rows(cSPI, DB))

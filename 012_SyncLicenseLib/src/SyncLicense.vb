@@ -28,7 +28,7 @@ Public Class SyncLicense
     Implements IDisposable
 #Region "Data Members"
     Private Const ModuleName As String = "SyncLicense"
-    ' Server type of a machine reached only by its UNC path (no agent reports its type); no agent reports this value.
+    ' Server type of a device (a machine reached only by its UNC path); no agent reports it, so no server here is one.
     Private Const SVT_DEVICE As SV_Constant = CType(&H8000000, SV_Constant)
     ' Severity and category of the licence events VerifyLicense logs.
     Private Const ES_INFORMATION As EventSeverity = EventSeverity.Information

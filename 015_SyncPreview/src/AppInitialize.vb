@@ -810,7 +810,7 @@ Friend Class AppInitialize
             End If
             m_OutputCmd.Append("""")
             m_OutputCmd.Append(" /U""")
-            If Len(paramComputerName) > 0 Then
+            If Len(paramUserId) > 0 Then
                 m_OutputCmd.Append(paramUserId)
             Else
                 m_OutputCmd.Append(SPIMsgManager.cSPI.SPI_GetLogonId)

@@ -104,6 +104,7 @@ Friend Class C_AppInitialize
 				If Not ValidateError Then
 					' write changes to the OEM file so they are available for next session
 					cAdoNet.SaveConnectionInfo(JetDBName, SQLDBServer, SQLDBName)
+					cSyncDBAccess.SetAdoNet(cAdoNet)
 				End If
 
 				AppInit = True

@@ -77,7 +77,7 @@ Public Class DBTables
         For Each Name As String In {"SplashFile", "SupportEMail", "SalesEMail", "ContactPhone", "Website"}
             OEMInfo.Columns.Add(Name, GetType(String))
         Next
-        Relations.Add(New DataRelation("FileActions_FileHistory", New DataColumn() {FileActions.Columns("RelationId"), FileActions.Columns("FileId")}, _
+        Relations.Add(New DataRelation("FileActionsFileHistory", New DataColumn() {FileActions.Columns("RelationId"), FileActions.Columns("FileId")}, _
                                        New DataColumn() {FileHistory.Columns("RelationId"), FileHistory.Columns("FileId")}, False))
     End Sub
 
@@ -4889,7 +4889,7 @@ Public Class DBTables
         End Property
 
         Public Function GetFileHistoryRows() As FileHistoryRow()
-            Return CType(GetChildRows("FileActions_FileHistory"), FileHistoryRow())
+            Return CType(GetChildRows("FileActionsFileHistory"), FileHistoryRow())
         End Function
     End Class
 

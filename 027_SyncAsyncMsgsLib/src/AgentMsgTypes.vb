@@ -257,6 +257,23 @@ Partial Public Class SyncAsyncMsgs
         End Function
     End Structure
 
+    ''' <summary>AgentMsg_Schedule.SchedType: Schedules.ScheduleType of a schedule (a monitor is 1).</summary>
+    Public Enum ScheduleTypes As Integer
+        SchedSubscriber = SyncCommonLib.SyncCommon.SyncObjType.SyncSched
+    End Enum
+
+    ''' <summary>
+    ''' The kind of job in AgentMsg_JobHdr.JobType and in the status windows: a schedule (/S), a monitor (/M) or
+    ''' a relation (/R). A schedule's job syncs its relations step by step; a monitor's copies blocks as they change.
+    ''' </summary>
+    Public Enum SyncObjectTypes As Integer
+        SyncObjectSchedule = SyncCommonLib.SyncCommon.SyncObjType.SyncSched
+        Sync = SyncObjectSchedule
+        SyncObjectMonitor = SyncCommonLib.SyncCommon.SyncObjType.SyncMon
+        BlockCopy = SyncObjectMonitor
+        SyncObjectRelation = 2
+    End Enum
+
     <StructLayout(LayoutKind.Sequential)>
     Public Structure AgentMsg_Trace
         Public Action As AgentMsg_TraceActions
@@ -352,6 +369,17 @@ Partial Public Class SyncAsyncMsgs
         <MarshalAs(UnmanagedType.ByValArray, SizeConst:=5)> Public NumDirs() As Integer
         Public NumErrors As Integer
         Public NumExceptions As Integer
+        Public NumJrnlProcessed As Integer
+        Public NumJrnlSkipped As Integer
+        Public NumQueuedForRetry As Integer
+        Public NumFolderScans As Integer
+        Public NumSubfolderScans As Integer
+        Public NumFullScans As Integer
+        ''' <summary>All counts zero, with room for the five actions.</summary>
+        Public Sub Initialize()
+            NumFiles = New Integer(4) {} : NumDirs = New Integer(4) {} : NumErrors = 0 : NumExceptions = 0
+            NumJrnlProcessed = 0 : NumJrnlSkipped = 0 : NumQueuedForRetry = 0 : NumFolderScans = 0 : NumSubfolderScans = 0 : NumFullScans = 0
+        End Sub
         Public Overrides Function ToString() As String
             Return "NumFiles=" & If(NumFiles Is Nothing, "", String.Join(",", NumFiles)) & ", NumErrors=" & NumErrors & ", NumExceptions=" & NumExceptions
         End Function

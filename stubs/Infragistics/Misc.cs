@@ -12,7 +12,7 @@ namespace Infragistics.Win.Misc
     public class UltraButton : Button, ISupportInitialize
     {
         private Infragistics.Win.Appearance appearance = new Infragistics.Win.Appearance();
-        public new Infragistics.Win.Appearance Appearance { get { return appearance; } set { appearance = value ?? new Infragistics.Win.Appearance(); appearance.ApplyTo(this); } }
+        public Infragistics.Win.Appearance Appearance { get { return appearance; } set { appearance = value ?? new Infragistics.Win.Appearance(); appearance.ApplyTo(this); } }
         public DefaultableBoolean UseHotTracking { get; set; }
         public Color BackColorInternal { get { return BackColor; } set { BackColor = value; } }
         protected override void OnCreateControl()
@@ -34,7 +34,7 @@ namespace Infragistics.Win.Misc
     {
         private Infragistics.Win.Appearance appearance = new Infragistics.Win.Appearance();
         private Infragistics.Win.Appearance content = new Infragistics.Win.Appearance();
-        public new Infragistics.Win.Appearance Appearance { get { return appearance; } set { appearance = value; appearance.ApplyTo(this); } }
+        public Infragistics.Win.Appearance Appearance { get { return appearance; } set { appearance = value; appearance.ApplyTo(this); } }
         public Infragistics.Win.Appearance ContentAreaAppearance { get { return content; } set { content = value; content.ApplyTo(this); } }
         public Infragistics.Win.Appearance HeaderAppearance { get; set; }
         public GroupBoxViewStyle ViewStyle { get; set; }

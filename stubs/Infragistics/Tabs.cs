@@ -248,7 +248,13 @@ namespace Infragistics.Win.UltraWinStatusBar
         public int Width { get { return Label.Width; } set { Label.AutoSize = false; Label.Width = value; } }
         public int MinWidth { get; set; }
         public DefaultableBoolean WrapText { get; set; }
-        public Infragistics.Win.Appearance Appearance { get; set; }
+        private Infragistics.Win.Appearance appearance;
+        /// <summary>Made on first use, as the control's own; its image is the label's.</summary>
+        public Infragistics.Win.Appearance Appearance
+        {
+            get { if (appearance == null) { appearance = new Infragistics.Win.Appearance(); appearance.ImageChanged += (s, e) => Label.Image = appearance.Image as Image; } return appearance; }
+            set { appearance = value; }
+        }
 
         public PanelSizingMode SizingMode
         {

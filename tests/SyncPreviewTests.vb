@@ -1,0 +1,298 @@
+Imports System.Data
+Imports System.IO
+Imports System.Reflection
+Imports System.Runtime.InteropServices
+Imports System.Windows.Forms
+Imports SPICommonLib
+Imports SPIDBLib
+Imports SyncAsyncMsgsLib
+Imports SyncCommonLib
+Imports SyncDBLib
+Imports Xunit
+
+''' <summary>
+''' SyncPreview's jobs on a relation "rel" from Src (root 1) to Dst (root 2), against a preview computed by
+''' SyncFiles and the SQL Server stand-in (127.0.0.1, port SPI_SQL_PORT, default 14333). The program's module
+''' and form are Friend, so they are reached by name; the globals are set as AppInit sets them.
+''' </summary>
+Public Class SyncPreviewTests
+	Private Shared ReadOnly Asm As Assembly = Assembly.Load("SyncPreview")
+	Private Shared ReadOnly ModuleType As Type = Asm.GetType("SyncPreview.MSPIPreview")
+	Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
+	Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SPI_SQL_PORT"), "14333")
+	Private Shared ReadOnly Bin As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(SyncPreviewTests).Assembly.Location), "..", "..", "bin"))
+
+	Private ReadOnly DBName As String = "preview" & Guid.NewGuid.ToString("N")
+	Private ReadOnly Src As String = Path.Combine(Path.GetTempPath, "pv" & Guid.NewGuid.ToString("N"), "src")
+	Private ReadOnly Dst As String = Path.Combine(Path.GetDirectoryName(Src), "dst")
+	Private Job As Process
+	Private Form As Form
+
+	' The relation with a.txt to add, c.txt to replace and sub\b.txt to add; Dst also holds old.txt.
+	Public Sub New()
+		Directory.CreateDirectory(Path.Combine(Src, "sub"))
+		Directory.CreateDirectory(Dst)
+		File.WriteAllText(Path.Combine(Src, "a.txt"), "alpha")
+		File.WriteAllText(Path.Combine(Src, "c.txt"), "gamma 2")
+		File.WriteAllText(Path.Combine(Src, "sub", "b.txt"), "beta")
+		File.WriteAllText(Path.Combine(Dst, "c.txt"), "gamma")
+		File.SetLastWriteTimeUtc(Path.Combine(Dst, "c.txt"), New Date(2020, 1, 2))
+		File.WriteAllText(Path.Combine(Dst, "old.txt"), "old")
+		Dim AdoNet As SPIAdoNet = OpenDB()
+		For Each Table As DataTable In New DBTables().Tables
+			If Table.TableName <> "OEMInfo" Then AdoNet.ExecuteCmd(DBTables.CreateTableDDL(Table, False))
+		Next
+		For Each Row As Object() In {New Object() {"RelationRoots", "RelationId", 1, "RelationName", "rel", "DesktopFolderId", 0, "Flags", 0},
+									 {"RootPaths", "RelationId", 1, "RootNumber", 1S, "RootPath", Src, "ServerId", 0, "AgentId", 0, "Flags", 0},
+									 {"RootPaths", "RelationId", 1, "RootNumber", 2S, "RootPath", Dst, "ServerId", 0, "AgentId", 0, "Flags", 0},
+									 {"RelationRules", "RelationId", 1, "RuleNumber", 1S, "Method", 1S, "SubDir", "", "FileMask", "*.*", "DoSubs", True},
+									 {"RelationRulePaths", "RelationId", 1, "RuleNumber", 1S, "RootNumber", 1S, "Action", 4, "Flags", 0},
+									 {"RelationRulePaths", "RelationId", 1, "RuleNumber", 1S, "RootNumber", 2S, "Action", 5, "Flags", 1},
+									 {"Schedules", "ScheduleId", 7, "ScheduleName", "nightly", "ScheduleType", CByte(0), "DesktopFolderId", 0, "Flags", 0, "SchedServer", Environment.MachineName},
+									 {"JobDefinitions", "ScheduleId", 7, "JobStep", 1S, "RelationId", 1}}
+			Dim Names As String() = Row.Skip(1).Where(Function(x, i) i Mod 2 = 0).Cast(Of String).ToArray
+			AdoNet.ExecuteCmd("INSERT INTO " & CStr(Row(0)) & " (" & String.Join(", ", Names) & ") VALUES (@" & String.Join(", @", Names) & ")", , ,
+							  Row.Skip(1).Where(Function(x, i) i Mod 2 = 1).ToArray, Names.Select(Function(n) "@" & n).ToArray)
+		Next
+		AdoNet.Dispose()
+	End Sub
+
+	Private Shared Function Common() As SPICommon
+		If Not SPIMsgManager.IsSPICommonInitialized Then
+			SPIMsgManager.cSPI = New SPICommon("EvriNor", SPICommon.ProductIds.cProdSSPreview, "1.0", "1.0", False, SPICommon.AgentPgmIDs.cSPIAgentDummy)
+		End If
+		SPIMsgManager.cSPI.NoUserInterface = True
+		SPIMsgManager.cSPI.SPI_TerminateProgram = False
+		Return SPIMsgManager.cSPI
+	End Function
+
+	Private Function OpenDB() As SPIAdoNet
+		Dim AdoNet As New SPIAdoNet(Common())
+		AdoNet.SaveConnectionInfo("", Server, DBName)
+		Assert.Equal(0, AdoNet.OpenDatabase("", False, True))
+		Return AdoNet
+	End Function
+
+	Private Function Query(ByVal Sql As String) As DataRowCollection
+		Dim AdoNet As SPIAdoNet = OpenDB()
+		Dim t As DataTable = Nothing
+		AdoNet.FillDataTable(Sql, t)
+		AdoNet.Dispose()
+		Return t.Rows
+	End Function
+
+	Private Function Member(ByVal Name As String) As Object
+		Dim f As FieldInfo = Form.GetType.GetField(Name, AnyMember)
+		If f IsNot Nothing Then Return f.GetValue(Form)
+		Return Form.GetType.GetProperty(Name, AnyMember).GetValue(Form, Nothing)
+	End Function
+
+	Private Function Run(ByVal Name As String, ByVal ParamArray Args() As Object) As Object
+		Return Form.GetType.GetMethod(Name, AnyMember).Invoke(Form, Args)
+	End Function
+
+	' MSPIPreview.OverrideMethods: 1 copy, 2 skip, 3 delete, 4 move, 6 undo.
+	Private Sub Override(ByVal Method As Integer, ByVal AskForPaths As Boolean)
+		Run("OverrideFiles", [Enum].ToObject(ModuleType.GetNestedType("OverrideMethods", AnyMember), Method), AskForPaths)
+	End Sub
+
+	Private Shared Sub SetGlobal(ByVal Name As String, ByVal Value As Object)
+		Dim p As PropertyInfo = ModuleType.GetProperty(Name, AnyMember)
+		If p IsNot Nothing Then p.SetValue(Nothing, Value, Nothing) Else ModuleType.GetField(Name, AnyMember).SetValue(Nothing, Value)
+	End Sub
+
+	Private Shared Sub PumpUntil(ByVal Done As Func(Of Boolean), ByVal What As String)
+		Dim Until As Date = Date.UtcNow.AddSeconds(90)
+		Do Until Done()
+			Assert.True(Date.UtcNow < Until, What)
+			Application.DoEvents()
+			Threading.Thread.Sleep(20)
+		Loop
+	End Sub
+
+	' The preview form with the globals of AppInit, and SyncFiles started with its options (/Q as well: a test
+	' can't answer its closing message); returns when the preview is shown.
+	Private Sub OpenPreview()
+		Dim AdoNet As SPIAdoNet = OpenDB()
+		Dim Access As New SyncDBAccess(Common(), AdoNet)
+		Access.Tables.EnforceConstraints = False
+		Access.DataAdapterFill(Access.Tables.RelationRoots)
+		Access.DataAdapterFill(Access.Tables.RootPaths)
+		Dim SyncCommon As New SyncCommon(Common(), True, Access)
+		Dim AgentSet As New SPIAgentSetLib.SPIAgentSet(Common())
+		SetGlobal("cAdoNet", AdoNet)
+		SetGlobal("cSyncDBAccess", Access)
+		SetGlobal("cSyncCommon", SyncCommon)
+		SetGlobal("AgentSet", AgentSet)
+		SetGlobal("cSyncAsyncMsgs", New SyncAsyncMsgs(Common(), SyncCommon, Nothing, AgentSet, False))
+		SetGlobal("RelationName", "rel")
+		SetGlobal("ScheduleName", "")
+		Form = CType(Activator.CreateInstance(Asm.GetType("SyncPreview.FSyncPreview"), True), Form)
+		Assert.NotEqual(IntPtr.Zero, Form.Handle)
+		SetGlobal("frmSyncPreview", Form)
+		Job = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" /Q /XP /D""{1}"" /I""{2}"" /R""rel"" /C""{3}"" /U""tester"" /2""{4}"" /3""{3}"" /4""127.0.0.1"" /5""{5}""",
+								 Path.Combine(Bin, "SyncFiles.exe"), DBName, Server, Environment.MachineName, AgentSet.LocalAgent.AgentConnect.AgentId.TargetGUID.ToString("B"),
+								 AgentSet.LocalAgent.AgentConnect.AgentPort)) With {.UseShellExecute = False})
+		PumpUntil(Function() CType(Member("FolderTree"), Infragistics.Win.UltraWinTree.UltraTree).Nodes.Count > 0, "The preview was not shown.")
+	End Sub
+
+	Private Function EndJob() As Integer
+		PumpUntil(Function() Job.HasExited, "SyncFiles did not end.")
+		Dim AgentSet As IDisposable = CType(ModuleType.GetProperty("AgentSet", AnyMember).GetValue(Nothing, Nothing), IDisposable)
+		If AgentSet IsNot Nothing Then AgentSet.Dispose()
+		Return Job.ExitCode
+	End Function
+
+	' The root node's files (what has an action: old.txt has none) and the row of one of them, selected.
+	Private Function ShowRoot(Optional ByVal SelectName As String = "") As List(Of String)
+		Dim Tree As Infragistics.Win.UltraWinTree.UltraTree = CType(Member("FolderTree"), Infragistics.Win.UltraWinTree.UltraTree)
+		Run("ProcessNodeClick", Tree.Nodes(0))
+		Dim Grid As Infragistics.Win.UltraWinGrid.UltraGrid = CType(Member("FileGrid"), Infragistics.Win.UltraWinGrid.UltraGrid)
+		Dim Names As New List(Of String)
+		For i As Integer = 0 To Grid.Rows.Count - 1
+			Names.Add(CStr(Grid.Rows(i).Cells("FileName").Value))
+			If Names(i) = SelectName Then Grid.Rows(i).Selected = True
+		Next
+		Return Names
+	End Function
+
+	Private Function Actions(ByVal FileName As String) As String
+		Return String.Join(" ", Query("SELECT FileAction, OrigFileAction FROM FileHistory WHERE FileName = '" & FileName & "' ORDER BY RootNumber").Cast(Of DataRow).Select(Function(r) r(0).ToString & "/" & r(1).ToString))
+	End Function
+
+	Private Shared Function Listing(ByVal Folder As String) As String()
+		Return Directory.GetFileSystemEntries(Folder, "*", SearchOption.AllDirectories).Select(Function(f) f.Substring(Folder.Length + 1)).OrderBy(Function(f) f).ToArray
+	End Function
+
+	' The start: the command line names the relation (or schedule), the database and the user; SyncFiles
+	' computes the preview with them (its job log names the user) and records the actions as the preview reads
+	' them: the source copies (cCopy), the target gets a new copy (cSyncFileToNewer); nothing is copied.
+	<Theory>
+	<InlineData("/R""rel""", "Relation rel")>
+	<InlineData("/S""nightly""", "Schedule nightly")>
+	Public Sub Start_ComputesThePreviewOfTheRelationOrSchedule(ByVal JobSwitch As String, ByVal Started As String)
+		Dim Preview As Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} /I""{2}"" /D""{3}"" /U""tester""",
+																						  Path.Combine(Bin, "SyncPreview.exe"), JobSwitch, Server, DBName)) With {.UseShellExecute = False})
+		Try
+			PumpUntil(Function() Query("SELECT * FROM FileHistory").Count = 10, "No preview was computed.")
+			Assert.Equal(Started & " started as a trial run by tester on " & Environment.MachineName & ".", Query("SELECT EventDesc FROM JobLog WHERE EventNum = 1")(0)(0))
+			Assert.Equal("5/0 8/0", Actions("a.txt"))
+			Assert.Equal("5/0 9/0", Actions("c.txt"))
+			Assert.Equal({"c.txt", "old.txt"}, Listing(Dst))
+		Finally
+			' The preview and its SyncFiles (whose command line names this test's database).
+			For Each Id As String In Directory.GetDirectories("/proc").Select(Function(d) Path.GetFileName(d)).Where(Function(d) IsNumeric(d))
+				Try
+					If Id = Preview.Id.ToString OrElse File.ReadAllText("/proc/" & Id & "/cmdline").Contains(DBName) Then Process.GetProcessById(CInt(Id)).Kill()
+				Catch ex As Exception
+				End Try
+			Next
+		End Try
+	End Sub
+
+	' Shown when ready: the relation's folder tree, its root paths, the totals SyncFiles counted and the files
+	' with an action; a file's history gives one row per root path.
+	<Fact>
+	Public Sub Show_TheTreeRootsTotalsAndFilesOfThePreview()
+		OpenPreview()
+		Dim Tree As Infragistics.Win.UltraWinTree.UltraTree = CType(Member("FolderTree"), Infragistics.Win.UltraWinTree.UltraTree)
+		Assert.Equal("rel", Tree.Nodes(0).Text)
+		Assert.Equal({"sub"}, Tree.Nodes(0).Nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode).Select(Function(n) n.Text))
+		Assert.Equal(2, CType(Member("lvwRootList"), ListView).Items.Count)
+		Assert.Equal(3, CInt(Member("NumFilesToCopy")))
+		Assert.Equal(5L + 7 + 4, CLng(Member("NumBytesToCopy")))
+		Assert.Equal({"a.txt", "c.txt", "sub"}, ShowRoot().OrderBy(Function(n) n))
+		Dim Access As SyncDBAccess = CType(ModuleType.GetField("cSyncDBAccess", AnyMember).GetValue(Nothing), SyncDBAccess)
+		Run("FillFileHistory", "1", Nothing, Nothing, Nothing, True, 2)
+		Assert.Equal(2, Access.Tables.FileActions.FindByRelationIdFileId(1, 2).GetFileHistoryRows.Length)
+		Run("FSyncPreview_FormClosed", Form, Nothing)
+		EndJob()
+	End Sub
+
+	' An override is saved to the file history (the original action kept for undo) and undone again.
+	<Fact>
+	Public Sub Override_SkipIsSavedAndUndone()
+		OpenPreview()
+		ShowRoot("a.txt")
+		Override(2, False)
+		Assert.Equal("2/5 2/8", Actions("a.txt"))
+		Assert.NotEqual(0, CInt(Query("SELECT Flags FROM FileActions WHERE FileName = 'a.txt'")(0)(0)) And &H1000)
+		Override(6, False)
+		Assert.Equal("5/0 8/0", Actions("a.txt"))
+		Run("FSyncPreview_FormClosed", Form, Nothing)
+		EndJob()
+	End Sub
+
+	' Run from the preview: SyncFiles carries out the actions with the user's overrides: a.txt moved to the
+	' target (the paths asked for, as the dialog offers them), c.txt skipped.
+	<Fact>
+	Public Sub RunFromPreview_CarriesOutTheOverrides()
+		OpenPreview()
+		ShowRoot("a.txt")
+		Dim Answer As New System.Windows.Forms.Timer With {.Interval = 200}
+		AddHandler Answer.Tick, Sub()
+									For Each Dialog As Form In Application.OpenForms
+										If Dialog.GetType.Name = "FSyncOverride" Then CType(Dialog.GetType.GetProperty("cmdOK", AnyMember).GetValue(Dialog, Nothing), Button).PerformClick()
+									Next
+								End Sub
+		Answer.Start()
+		Override(4, True)
+		Answer.Stop()
+		Assert.Equal("6/5 8/0", Actions("a.txt"))
+		ShowRoot("c.txt")
+		Override(2, False)
+		Run("RunSynchronization")
+		Assert.Equal(0, EndJob())
+		Assert.Equal({"a.txt", "c.txt", "old.txt", "sub", Path.Combine("sub", "b.txt")}, Listing(Dst))
+		Assert.Equal({"c.txt", "sub", Path.Combine("sub", "b.txt")}, Listing(Src))
+		Assert.Equal("gamma", File.ReadAllText(Path.Combine(Dst, "c.txt")))
+		Assert.Contains("rel run from the preview.", Query("SELECT EventDesc FROM JobLog").Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+	End Sub
+
+	' Cancel: the job ends without copying anything.
+	<Fact>
+	Public Sub Cancel_EndsTheJob()
+		OpenPreview()
+		Run("FSyncPreview_FormClosed", Form, Nothing)
+		Assert.Equal(2, EndJob())
+		Assert.Equal({"c.txt", "old.txt"}, Listing(Dst))
+	End Sub
+
+	' The versions SyncFiles lists for a file (recVersionsList): version 0 is the current file and is not listed.
+	<Fact>
+	Public Sub VersionList_ShowsTheArchivedVersions()
+		Common()
+		Dim Versions As Form = CType(Activator.CreateInstance(Asm.GetType("SyncPreview.FSelectVersion"), BindingFlags.Instance Or BindingFlags.Public, Nothing, New Object() {"sub\b.txt"}, Nothing), Form)
+		Dim Recs = {New SyncAsyncMsgs.AgentMsg_VersionsListRec With {.VersionNumber = 0, .EntryType = "P"c},
+					New SyncAsyncMsgs.AgentMsg_VersionsListRec With {.VersionNumber = 3, .EntryType = "P"c, .FileSize = 4, .ModDate = New Date(2021, 3, 4).ToFileTime, .CreateDate = New Date(2021, 3, 4).ToFileTime}}
+		Dim RecSize As Integer = Marshal.SizeOf(GetType(SyncAsyncMsgs.AgentMsg_VersionsListRec))
+		Dim p As IntPtr = Marshal.AllocHGlobal(4 + 2 * RecSize)
+		Try
+			Marshal.StructureToPtr(New SyncAsyncMsgs.AgentMsg_VersionsListHdr With {.RecCnt = 2}, p, False)
+			For i As Integer = 0 To 1
+				Marshal.StructureToPtr(Recs(i), New IntPtr(p.ToInt64 + 4 + i * RecSize), False)
+			Next
+			Assert.True(CBool(Versions.GetType.GetMethod("SetVersions").Invoke(Versions, {p})))
+		Finally
+			Marshal.FreeHGlobal(p)
+		End Try
+		Dim List As ListView = CType(Versions.GetType.GetProperty("listVersions", AnyMember).GetValue(Versions, Nothing), ListView)
+		Assert.Equal({"3"}, List.Items.Cast(Of ListViewItem).Select(Function(it) it.Text))
+		Assert.Equal(New Date(2021, 3, 4).ToString("g"), List.Items(0).SubItems(2).Text)
+	End Sub
+
+	' Every action, of a file or a folder, overridden or not, has an icon of the list (grid, count panels, legend).
+	<Fact>
+	Public Sub Icons_EveryActionHasOne()
+		Common()
+		Form = CType(Activator.CreateInstance(Asm.GetType("SyncPreview.FSyncPreview"), True), Form)
+		Run("BuildOverrideIcons")
+		Dim Count As Integer = CType(Member("Icons16x16"), ImageList).Images.Count
+		For Each Action As SyncCommon.SyncActions In [Enum].GetValues(GetType(SyncCommon.SyncActions))
+			For Each Folder As Boolean In {False, True}
+				Assert.InRange(CInt(Run("GetIconIndex", Action, Folder, True)), 0, Count - 1)
+			Next
+		Next
+	End Sub
+
+End Class
