@@ -43,13 +43,13 @@ Public Class SyncPreviewTests
 			If Table.TableName <> "OEMInfo" Then AdoNet.ExecuteCmd(DBTables.CreateTableDDL(Table, False))
 		Next
 		For Each Row As Object() In {New Object() {"RelationRoots", "RelationId", 1, "RelationName", "rel", "DesktopFolderId", 0, "Flags", 0},
-									 {"RootPaths", "RelationId", 1, "RootNumber", 1S, "RootPath", Src, "ServerId", 0, "AgentId", 0, "Flags", 0},
-									 {"RootPaths", "RelationId", 1, "RootNumber", 2S, "RootPath", Dst, "ServerId", 0, "AgentId", 0, "Flags", 0},
-									 {"RelationRules", "RelationId", 1, "RuleNumber", 1S, "Method", 1S, "SubDir", "", "FileMask", "*.*", "DoSubs", True},
-									 {"RelationRulePaths", "RelationId", 1, "RuleNumber", 1S, "RootNumber", 1S, "Action", 4, "Flags", 0},
-									 {"RelationRulePaths", "RelationId", 1, "RuleNumber", 1S, "RootNumber", 2S, "Action", 5, "Flags", 1},
-									 {"Schedules", "ScheduleId", 7, "ScheduleName", "nightly", "ScheduleType", CByte(0), "DesktopFolderId", 0, "Flags", 0, "SchedServer", Environment.MachineName},
-									 {"JobDefinitions", "ScheduleId", 7, "JobStep", 1S, "RelationId", 1}}
+									 New Object() {"RootPaths", "RelationId", 1, "RootNumber", 1S, "RootPath", Src, "ServerId", 0, "AgentId", 0, "Flags", 0},
+									 New Object() {"RootPaths", "RelationId", 1, "RootNumber", 2S, "RootPath", Dst, "ServerId", 0, "AgentId", 0, "Flags", 0},
+									 New Object() {"RelationRules", "RelationId", 1, "RuleNumber", 1S, "Method", 1S, "SubDir", "", "FileMask", "*.*", "DoSubs", True},
+									 New Object() {"RelationRulePaths", "RelationId", 1, "RuleNumber", 1S, "RootNumber", 1S, "Action", 4, "Flags", 0},
+									 New Object() {"RelationRulePaths", "RelationId", 1, "RuleNumber", 1S, "RootNumber", 2S, "Action", 5, "Flags", 1},
+									 New Object() {"Schedules", "ScheduleId", 7, "ScheduleName", "nightly", "ScheduleType", CByte(0), "DesktopFolderId", 0, "Flags", 0, "SchedServer", Environment.MachineName},
+									 New Object() {"JobDefinitions", "ScheduleId", 7, "JobStep", 1S, "RelationId", 1}}
 			Dim Names As String() = Row.Skip(1).Where(Function(x, i) i Mod 2 = 0).Cast(Of String).ToArray
 			AdoNet.ExecuteCmd("INSERT INTO " & CStr(Row(0)) & " (" & String.Join(", ", Names) & ") VALUES (@" & String.Join(", @", Names) & ")", , ,
 							  Row.Skip(1).Where(Function(x, i) i Mod 2 = 1).ToArray, Names.Select(Function(n) "@" & n).ToArray)
@@ -140,6 +140,8 @@ Public Class SyncPreviewTests
 		PumpUntil(Function() Job.HasExited, "SyncFiles did not end.")
 		Dim AgentSet As IDisposable = CType(ModuleType.GetProperty("AgentSet", AnyMember).GetValue(Nothing, Nothing), IDisposable)
 		If AgentSet IsNot Nothing Then AgentSet.Dispose()
+		' The form's closing ends the program (SPI_TerminateProgram); the tests that follow share cSPI.
+		SPIMsgManager.cSPI.SPI_TerminateProgram = False
 		Return Job.ExitCode
 	End Function
 
@@ -149,6 +151,7 @@ Public Class SyncPreviewTests
 		Run("ProcessNodeClick", Tree.Nodes(0))
 		Dim Grid As Infragistics.Win.UltraWinGrid.UltraGrid = CType(Member("FileGrid"), Infragistics.Win.UltraWinGrid.UltraGrid)
 		Dim Names As New List(Of String)
+		Grid.Selected.Rows.Clear()
 		For i As Integer = 0 To Grid.Rows.Count - 1
 			Names.Add(CStr(Grid.Rows(i).Cells("FileName").Value))
 			If Names(i) = SelectName Then Grid.Rows(i).Selected = True
@@ -231,7 +234,7 @@ Public Class SyncPreviewTests
 		ShowRoot("a.txt")
 		Dim Answer As New System.Windows.Forms.Timer With {.Interval = 200}
 		AddHandler Answer.Tick, Sub()
-									For Each Dialog As Form In Application.OpenForms
+									For Each Dialog As Form In Application.OpenForms.Cast(Of Form).ToList
 										If Dialog.GetType.Name = "FSyncOverride" Then CType(Dialog.GetType.GetProperty("cmdOK", AnyMember).GetValue(Dialog, Nothing), Button).PerformClick()
 									Next
 								End Sub

@@ -503,6 +503,7 @@ Friend Class FSPIBrowseFolder
 
             ' Close ends ShowDialog in GetFolder or GetSubFolders, which then read m_ReturnData.
             m_ReturnData = True
+            Enabled = True ' Mono ignores Close on a disabled form
             Close()
 
         Catch e As Exception

@@ -41,9 +41,9 @@ Partial Friend Class FSPIDesktop
             Else
                 Parent.Nodes.Insert(NodeNext.Index, Node)
             End If
-            ' The empty child shows the node as expandable until its children are loaded.
-            If HasChildren Then Node.Nodes.Add(String.Empty)
         End If
+        ' The empty child shows the node as expandable until its children are loaded.
+        If HasChildren AndAlso Not Node.HasNodes Then Node.Nodes.Add(String.Empty)
         Node.Text = Text
         Node.Override.NodeAppearance.Image = Image
         Node.Override.SelectedNodeAppearance.Image = Image
@@ -68,7 +68,7 @@ Partial Friend Class FSPIDesktop
         Tag.ScheduleId = ParentTag.ScheduleId
         Tag.RelationId = Row.RelationId
         Tag.Name = Row.RelationName
-        Tag.Permissions = cObjSecurity.EffectiveRights(Row.DesktopFolderId, 0, Row.RelationId, cSyncDBAccess.Tables.Security, False, CurUserSecurityGroups)
+        Tag.Permissions = cObjSecurity.EffectiveRights(Row.DesktopFolderId, 0, Row.RelationId, cSyncDBAccess.Tables.Security, (Row.Flags And SyncDBLib.dbRelationFlags.Rel_Flags_INHERIT_SECURITY) <> 0, CurUserSecurityGroups)
         Tag.VerifyBusySubnodes = F5Request
         Dim Image As ImageIndexes = If(Tag.PropPageType = PropertyPageTypes.Relation, ImageIndexes.Relation, ImageIndexes.Restore)
         If Not Row.IsNull("BusyScheduleId") AndAlso Row.BusyScheduleId <> 0 Then Image = ImageIndexes.Run
@@ -86,7 +86,7 @@ Partial Friend Class FSPIDesktop
         Tag.DesktopFolderId = Row.DesktopFolderId
         Tag.ScheduleId = Row.ScheduleId
         Tag.Name = Row.ScheduleName
-        Tag.Permissions = cObjSecurity.EffectiveRights(Row.DesktopFolderId, Row.ScheduleId, 0, cSyncDBAccess.Tables.Security, False, CurUserSecurityGroups)
+        Tag.Permissions = cObjSecurity.EffectiveRights(Row.DesktopFolderId, Row.ScheduleId, 0, cSyncDBAccess.Tables.Security, (Row.Flags And SyncDBLib.dbSchedFlags.Sched_Flags_INHERIT_SECURITY) <> 0, CurUserSecurityGroups)
         Tag.VerifyBusySubnodes = F5Request
 
         Dim Status As String = If(Row.IsNull("Status"), "", Row.Status)

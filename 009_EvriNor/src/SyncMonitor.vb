@@ -522,7 +522,7 @@ Friend Class SyncMonitor
         Dim Pages() As String = WizardPages()
         Dim Index As Integer = Array.IndexOf(Pages, PropParentClass.LastPropGroup)
         If Index >= Pages.Length - 1 Then
-            If StdPropClass_SaveChanges() Then frmWizard.Close()
+            If StdPropClass_SaveChanges() Then pSkipEvents = True : frmWizard.Close() ' the saved rows were reloaded: no check on closing
             Exit Sub
         End If
         frmWizard.cmdBack.Enabled = True

@@ -112,7 +112,7 @@ Partial Friend Class SyncRelation
                     .RelationDesc = ""
                     .DesktopFolderId = m_FolderId
                     .PriorityId = 0
-                    .Flags = If(m_PropType = PropertyPageTypes.Restore, 256, 0)
+                    .Flags = If(m_PropType = PropertyPageTypes.Restore, 256, 0) Or SyncDBLib.dbRelationFlags.Rel_Flags_INHERIT_SECURITY
                     .Compression = 0
                     .Encryption = 0
                     .MaxDeletesCancel = 0
@@ -576,7 +576,7 @@ Partial Friend Class SyncRelation
         Dim Pages() As String = WizardPages()
         Dim Index As Integer = Array.IndexOf(Pages, PropParentClass.LastPropGroup)
         If Index >= Pages.Length - 1 Then
-            If StdPropClass_SaveChanges() Then frmWizard.Close()
+            If StdPropClass_SaveChanges() Then pSkipEvents = True : frmWizard.Close() ' the saved rows were reloaded: no check on closing
             Exit Sub
         End If
         frmWizard.cmdBack.Enabled = True

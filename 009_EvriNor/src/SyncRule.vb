@@ -254,8 +254,10 @@ Partial Friend Class SyncRule
                     frmWizard = New FSyncWizard
                 End If
                 frmWizard.Initialize(Me, PropParentClass)
+                ToolTip = frmWizard.ToolTip
             Else
                 fDesktop.Initialize(Me)
+                ToolTip = fDesktop.ToolTip
             End If
 
             clsBrowse = New SyncBrowse

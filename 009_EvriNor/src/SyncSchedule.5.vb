@@ -228,6 +228,8 @@ Partial Friend Class SyncSchedule
                     .LastAlterUser = cSPI.SPI_GetLogonId
                 End With
                 m_ScheduleId = SchedulesRow.ScheduleId
+                ' In the table from the start (the checks look it up there); the wizard's close rejects it unless saved.
+                .Schedules.AddSchedulesRow(SchedulesRow)
             Else
                 SchedulesRow = .Schedules.FindByScheduleId(m_ScheduleId)
                 If SchedulesRow Is Nothing Then Throw New Exception(SPI_Msg(3096) & m_ScheduleId)
@@ -295,6 +297,8 @@ Partial Friend Class SyncSchedule
             Dim Flags As SyncPropFlags = SyncPropFlags.None
             If SchedulesRow.RowState = DataRowState.Detached Then
                 cSyncDBAccess.Tables.Schedules.AddSchedulesRow(SchedulesRow)
+                Flags = SyncPropFlags.spNewFile
+            ElseIf SchedulesRow.RowState = DataRowState.Added Then
                 Flags = SyncPropFlags.spNewFile
             ElseIf SchedulesRow.RowState = DataRowState.Modified Then
                 If CStr(SchedulesRow("ScheduleName", DataRowVersion.Original)) <> SchedulesRow.ScheduleName Then Flags = Flags Or SyncPropFlags.spNameChanged
@@ -727,7 +731,7 @@ Partial Friend Class SyncSchedule
         Dim Pages() As String = WizardPages()
         Dim Index As Integer = Array.IndexOf(Pages, PropParentClass.LastPropGroup)
         If Index >= Pages.Length - 1 Then
-            If StdPropClass_SaveChanges() Then frmWizard.Close()
+            If StdPropClass_SaveChanges() Then pSkipEvents = True : frmWizard.Close() ' the saved rows were reloaded: no check on closing
             Exit Sub
         End If
         PropParentClass.DisplayProperties(Pages(Index + 1), Me)

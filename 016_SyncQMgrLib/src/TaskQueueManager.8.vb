@@ -34,12 +34,6 @@ Partial Public Class TaskQueueManager
         Public SessionRequests As SortedDictionary(Of Guid, FileTask)
     End Class
 
-    ''' <summary>One status record for status windows: its prefix and its body (freed by the receiver of the list).</summary>
-    Public Class StatusRec
-        Public RecPrefix As AgentMsgRecordPrefix
-        Public ptrRecord As IntPtr
-    End Class
-
     ''' <summary>
     ''' Key of a journal item in the journal queues: its due time, then its item number, so the queues
     ''' sort by due time and keep the order items were queued in.

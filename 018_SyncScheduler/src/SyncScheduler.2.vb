@@ -234,7 +234,7 @@ Partial Public Class SyncScheduler
     End Sub
 
     Private Shared Function Seconds2004(ByVal Row As DataRow, ByVal Column As String) As Integer
-        If Row.IsNull(Column) Then Return 0
+        If Row.IsNull(Column) OrElse CDate(Row(Column)) < #1/1/2004# Then Return 0
         Return CInt(CDate(Row(Column)).Subtract(#1/1/2004#).TotalSeconds)
     End Function
 

@@ -91,9 +91,8 @@ Public Class ServerListWindow
                     'Add server to server set
                     With ServerSet.AddServer(lServerName, lAgentSyncName, "", Nothing, Nothing, False, 0, False)
                         .PortNumber = lPortNumber
-                        ' Flags is assigned rather than combined, so the new entry carries exactly
-                        ' UserSpecified and LoadListBox shows it.
-                        .Flags = QuaroTo.SPIServerItem.ServersFlags.UserSpecified
+                        ' UserSpecified lists the server here; ConnectToServer has it followed and saved.
+                        .Flags = QuaroTo.SPIServerItem.ServersFlags.UserSpecified Or QuaroTo.SPIServerItem.ServersFlags.ConnectToServer
                     End With
 
                     ' The save runs before the reload so the list reflects the stored set.

@@ -7,8 +7,8 @@ Partial Friend Class AppInitialize
     ''' /P: log folder; /T, /TW: trace (wrapped). Every switch but /L and /2 to /5 is handed on to SyncFiles
     ''' in g_StartCmdOperands.
     ''' </summary>
-    Private Function ProcessCommandLine() As Boolean
-        Dim CmdOperands As String = Command()
+    Private Function ProcessCommandLine(Optional ByVal CmdOperands As String = Nothing) As Boolean
+        If CmdOperands Is Nothing Then CmdOperands = Command()
         Dim AgentGuid As Guid, AgentName As String = "", AgentAccess As String = "", AgentPort As Integer
         Dim ViaScheduler As Boolean
 

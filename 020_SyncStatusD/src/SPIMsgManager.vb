@@ -112,7 +112,7 @@ Friend Module SPIMsgManager
     'It determines the current CultureInfo.UICulture and if it's different than 
     '   English, it COULD retrieve a "translated" messages and it logs the English
     '   message for troubleshooting purposes.
-    Private m_EnglishCultureInfo As CultureInfo
+    Private m_EnglishCultureInfo As CultureInfo = New CultureInfo("en-US")
     ''' <summary>
     ''' Never throws; a missing key or any failure yields "Undefined Msg: " and the key.
     ''' </summary>

@@ -1,5 +1,5 @@
 Imports System.Windows.Media.Imaging
-Imports SPIMsgManager = SPICommonLib.SPICommon.SPII.RegisterSPII
+Imports SPIMsgManager = SPICommonLib.SPIMsgManager
 
 ''' <summary>
 ''' Dialog that sends a start or stop trace request to the job identified by

@@ -120,9 +120,7 @@ Partial Public Class SyncAsyncMsgs
         Dim p As IntPtr = Marshal.AllocHGlobal(Total)
         Dim Sent As Boolean
         Try
-            Marshal.StructureToPtr(New SPIAgentItem.SPIAsyncInfo With {.StructVersion = &HEA61S, .StructSize = Total,
-                .Action = SPIAgentItem.SPIAsyncInfo_Action.X02, .OrigAgentID = LocalAgentId}, p, False)
-            Marshal.StructureToPtr(New AgentMsgBlockPrefix With {.MsgApp = cSPI.AgentAppCode, .MsgVersion = 1, .MsgLength = Total - InfoSize}, New IntPtr(p.ToInt64 + InfoSize), False)
+            WriteBlockHeader(p, Total)
             Marshal.StructureToPtr(New AgentMsgRecordPrefix With {.RecType = RecType, .RecLength = RecSize + Body.Length,
                 .Flags = AgentMsgRecordPrefix_Flags.IsFirstRecord}, New IntPtr(p.ToInt64 + InfoSize + BlkSize), False)
             Marshal.Copy(Body, 0, New IntPtr(p.ToInt64 + InfoSize + BlkSize + RecSize), Body.Length)
@@ -133,6 +131,38 @@ Partial Public Class SyncAsyncMsgs
             Marshal.FreeHGlobal(p)
         End Try
         Return Sent
+    End Function
+
+    Private Sub WriteBlockHeader(ByVal p As IntPtr, ByVal Total As Integer)
+        Dim InfoSize As Integer = Marshal.SizeOf(GetType(SPIAgentItem.SPIAsyncInfo))
+        Marshal.StructureToPtr(New SPIAgentItem.SPIAsyncInfo With {.StructVersion = &HEA61S, .StructSize = Total,
+            .Action = SPIAgentItem.SPIAsyncInfo_Action.X02, .OrigAgentID = LocalAgentId}, p, False)
+        Marshal.StructureToPtr(New AgentMsgBlockPrefix With {.MsgApp = cSPI.AgentAppCode, .MsgVersion = 1, .MsgLength = Total - InfoSize}, New IntPtr(p.ToInt64 + InfoSize), False)
+    End Sub
+
+    ''' <summary>
+    ''' Sends records their maker built (each prefix with its own flags, the body at ptrRecord) in one block to
+    ''' TargetGUID, in order; the first record's flags then apply to the whole set (e.g. a new list of file copies).
+    ''' </summary>
+    Public Function ASyncRecordsSend(ByVal TargetGUID As Guid, ByVal Records As IEnumerable(Of StatusRec)) As Boolean
+        Dim Target As SPIAgentItem = OurAgent(TargetGUID, Nothing, "", 0, "")
+        If Target Is Nothing OrElse Not Records.Any Then Return False
+        Dim Posn As Integer = Marshal.SizeOf(GetType(SPIAgentItem.SPIAsyncInfo)) + Marshal.SizeOf(GetType(AgentMsgBlockPrefix))
+        Dim RecSize As Integer = Marshal.SizeOf(GetType(AgentMsgRecordPrefix))
+        Dim Total As Integer = Posn + Records.Sum(Function(r) r.RecPrefix.RecLength)
+        Dim p As IntPtr = Marshal.AllocHGlobal(Total)
+        Try
+            WriteBlockHeader(p, Total)
+            For Each r As StatusRec In Records
+                Marshal.StructureToPtr(r.RecPrefix, New IntPtr(p.ToInt64 + Posn), False)
+                Dim Body(r.RecPrefix.RecLength - RecSize - 1) As Byte
+                If Body.Length > 0 Then Marshal.Copy(r.ptrRecord, Body, 0, Body.Length) : Marshal.Copy(Body, 0, New IntPtr(p.ToInt64 + Posn + RecSize), Body.Length)
+                Posn += r.RecPrefix.RecLength
+            Next
+            Return SendBlock(Target, p, Total)
+        Finally
+            Marshal.FreeHGlobal(p)
+        End Try
     End Function
 
     ''' <summary>The item of our own set for the agent TargetGUID, attaching to it when needed.</summary>

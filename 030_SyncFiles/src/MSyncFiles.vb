@@ -159,7 +159,8 @@ Module MSyncFiles
             Return 3
         End If
         MarkScheduleBusy(Schedule, True)
-        SendStatus(AgentMsg_RecType.SPIAgtMsgJob, New AgentMsg_JobHdr With {.ExecId = ExecId, .JobType = If(Relations.Count > 1, 1, 0),
+        SendStatus(AgentMsg_RecType.SPIAgtMsgJob, New AgentMsg_JobHdr With {.ExecId = ExecId,
+                   .JobType = If(m_JobKind = "S", SyncObjectTypes.SyncObjectSchedule, If(m_JobKind = "M", SyncObjectTypes.SyncObjectMonitor, SyncObjectTypes.SyncObjectRelation)),
                    .NumSteps = Relations.Count, .StartTime = Seconds2004(Started), .CurTime = Seconds2004(DateTime.UtcNow)}, m_JobName)
 
         Dim Files As Integer, Scanned As Integer, Errors As Integer, Bytes As Long
@@ -194,6 +195,7 @@ Module MSyncFiles
 
         Dim Duration As Double = (DateTime.UtcNow - Started).TotalSeconds
         MarkScheduleBusy(Schedule, False, Duration, Files, Scanned, Bytes)
+        If Not Preview Then SendStatus(AgentMsg_RecType.SPIAgtMsgProgress, New AgentMsg_Progress With {.PctComplete = 100, .Duration = CInt(Duration), .BytesCopied = Bytes, .BytesTransmitted = Bytes})
         If Not Preview Then SendStatus(AgentMsg_RecType.SPIAgtMsgCounters, Counts)
         LogJob(EventSeverity.Severity_Stat, EventCategory.Synchronization,
                String.Format("{0} {1}: {2} items {3}, {4} errors, {5} items scanned.", m_JobName, If(CancelRequested, "cancelled", "completed"), Files,
@@ -299,6 +301,20 @@ Module MSyncFiles
         SendStatus(AgentMsg_RecType.SPIAgtMsgTaskName, New AgentMsg_TaskHdr With {.NumActiveTasks = Active, .NumItemsQueued = Queued}, Status1, Status2)
         SendStatus(AgentMsg_RecType.SPIAgtMsgProgress, New AgentMsg_Progress With {.PctComplete = PctComplete,
                    .Duration = CInt((DateTime.UtcNow - Started).TotalSeconds), .BytesCopied = Bytes, .BytesTransmitted = Bytes})
+        ' The files being copied now (a new list each time), for the rows of the status window.
+        Dim FileStatus As Dictionary(Of String, SyncAsyncMsgs.StatusRec) = Nothing
+        Try
+            QMgr.GetActiveFileCopyStatus(FileStatus)
+            If FileStatus IsNot Nothing Then cSyncAsyncMsgs.ASyncRecordsSend(m_StatusAgent, FileStatus.Values)
+        Catch ex As Exception
+            cSPI.cSPILog.InsertMsg("File status not sent: " & ex.Message, True, True)
+        Finally
+            If FileStatus IsNot Nothing Then
+                For Each r As SyncAsyncMsgs.StatusRec In FileStatus.Values
+                    If r.ptrRecord <> IntPtr.Zero Then cSPI.SPI_MemoryFree(r.ptrRecord)
+                Next
+            End If
+        End Try
     End Sub
 
     ''' <summary>

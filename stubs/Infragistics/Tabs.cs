@@ -187,7 +187,7 @@ namespace Infragistics.Win.UltraWinTabControl
         {
             lastSelected = SelectedTab;
             ShowShared();
-            if (SelectedTabChanged != null && initializing == 0) SelectedTabChanged(this, new SelectedTabChangedEventArgs());
+            if (SelectedTabChanged != null && initializing == 0) { SelectedTabChanged(this, new SelectedTabChangedEventArgs()); ShowShared(); }
         }
 
         protected override void OnSelecting(TabControlCancelEventArgs e)

@@ -69,7 +69,6 @@ namespace Infragistics.Win.UltraWinToolbars
         public InstanceProps InstanceProps { get { return instanceProps; } }
         public SharedProps SharedPropsInternal { get { return ownShared; } }
         public SharedProps SharedProps { get { ToolBase r = Root; return r == null ? ownShared : r.ownShared; } }
-        public UltraToolbarsManager ToolbarsManager { get { return Manager; } }
         /// <summary>The popup menu this instance is placed in.</summary>
         public PopupMenuTool OwningMenu { get; internal set; }
 
@@ -113,7 +112,7 @@ namespace Infragistics.Win.UltraWinToolbars
 
     public class ListToolItem
     {
-        public ListToolItem(string key) { Key = key; }
+        internal ListToolItem(string key) { Key = key; }
         public string Key { get; private set; }
         public string Text { get; set; }
         public object Value { get; set; }
@@ -147,7 +146,7 @@ namespace Infragistics.Win.UltraWinToolbars
         private readonly object owner;
         internal ToolsCollection(object owner) { this.owner = owner; }
 
-        public int Count { get { return tools.Count; } }
+        internal int Count { get { return tools.Count; } }
         public ToolBase this[int index] { get { return tools[index]; } }
         public ToolBase this[string key]
         {
@@ -157,9 +156,9 @@ namespace Infragistics.Win.UltraWinToolbars
                 throw new ArgumentException("Key not found: " + key, "key");
             }
         }
-        public bool Exists(string key) { foreach (ToolBase t in tools) if (string.Equals(t.Key, key, StringComparison.OrdinalIgnoreCase)) return true; return false; }
+        internal bool Exists(string key) { foreach (ToolBase t in tools) if (string.Equals(t.Key, key, StringComparison.OrdinalIgnoreCase)) return true; return false; }
         public void AddRange(ToolBase[] range) { foreach (ToolBase t in range) Add(t); }
-        public void Add(ToolBase tool)
+        internal void Add(ToolBase tool)
         {
             UltraToolbarsManager m = owner as UltraToolbarsManager;
             if (m != null) { tool.IsRoot = true; tool.Manager = m; tool.SharedPropsInternal.Manager = m; }
@@ -188,13 +187,11 @@ namespace Infragistics.Win.UltraWinToolbars
         private readonly ToolsCollection tools;
         private readonly UltraToolbarSettings settings = new UltraToolbarSettings();
         public UltraToolbar() : this("") { }
-        public UltraToolbar(string key) { Key = key; tools = new ToolsCollection(this); Visible = true; }
+        public UltraToolbar(string key) { Key = key; tools = new ToolsCollection(this); }
         public string Key { get; private set; }
         public string Text { get; set; }
-        public bool Visible { get; set; }
         public int DockedColumn { get; set; }
         public int DockedRow { get; set; }
-        public DockedPosition DockedPosition { get; set; }
         public bool IsMainMenuBar { get; set; }
         public bool ShowInToolbarList { get; set; }
         public ToolsCollection NonInheritedTools { get { return tools; } }
@@ -226,8 +223,7 @@ namespace Infragistics.Win.UltraWinToolbars
 
     public class ToolClickEventArgs : ToolEventArgs
     {
-        public ToolClickEventArgs(ToolBase tool, ListToolItem item) : base(tool) { ListToolItem = item; }
-        public ListToolItem ListToolItem { get; private set; }
+        public ToolClickEventArgs(ToolBase tool) : base(tool) { }
     }
 
     public delegate void ToolClickEventHandler(object sender, ToolClickEventArgs e);
@@ -300,13 +296,11 @@ namespace Infragistics.Win.UltraWinToolbars
             if (built || DockWithinContainer == null) ApplyContextMenu(control, key);
         }
 
-        public void ShowPopup(string key, Control owner, Point screenLocation) { ShowPopup(key, screenLocation); }
-        public void ShowPopup(string key, Point screenLocation)
+        public void ShowPopup(string key, Control owner, Point screenLocation)
         {
             ContextMenuStrip menu = BuildPopup(key);
             if (menu != null) menu.Show(screenLocation);
         }
-        public void ShowPopup(string key) { ShowPopup(key, Cursor.Position); }
 
         public void BeginInit() { }
 
@@ -340,7 +334,6 @@ namespace Infragistics.Win.UltraWinToolbars
                 UltraToolbar bar = ordered[i];
                 ToolStrip strip = bar.IsMainMenuBar ? new MenuStrip() : new ToolStrip();
                 strip.Text = bar.Text;
-                strip.Visible = bar.Visible;
                 strip.Dock = DockStyle.Top;
                 if (!bar.IsMainMenuBar) strip.GripStyle = ToolStripGripStyle.Hidden;
                 strip.ImageList = UseLargeImagesOnToolbar ? ImageListLarge : ImageListSmall;
@@ -398,7 +391,7 @@ namespace Infragistics.Win.UltraWinToolbars
                 {
                     ListToolItem entry = li;
                     ToolStripMenuItem mi = new ToolStripMenuItem(li.Text ?? li.Key);
-                    mi.Click += delegate { list.SelectedItem = entry; OnToolClick(list, entry); };
+                    mi.Click += delegate { list.SelectedItem = entry; OnToolClick(list); };
                     target.Add(mi);
                     Register(tool.Key, mi);
                 }
@@ -424,7 +417,7 @@ namespace Infragistics.Win.UltraWinToolbars
                 {
                     StateButtonTool st = tool as StateButtonTool;
                     if (st != null) st.Checked = !st.Checked;
-                    OnToolClick(tool, null);
+                    OnToolClick(tool);
                 };
             }
             item.MouseEnter += delegate { if (BeforeToolActivate != null) BeforeToolActivate(this, new CancelableToolEventArgs(tool)); };
@@ -476,9 +469,9 @@ namespace Infragistics.Win.UltraWinToolbars
             }
         }
 
-        private void OnToolClick(ToolBase tool, ListToolItem item)
+        private void OnToolClick(ToolBase tool)
         {
-            if (ToolClick != null) ToolClick(this, new ToolClickEventArgs(tool, item));
+            if (ToolClick != null) ToolClick(this, new ToolClickEventArgs(tool));
         }
     }
 }

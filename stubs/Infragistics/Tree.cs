@@ -79,9 +79,8 @@ namespace Infragistics.Win.UltraWinTree
         public UltraTreeNode RootNode { get { TreeNode n = Node; while (n.Parent != null) n = n.Parent; return From(n); } }
         public int GetNodeCount(bool includeSubTrees) { return Node.GetNodeCount(includeSubTrees); }
         public bool IsSelectable { get { return Node.TreeView != null; } }
-        public UltraTree Control { get { return Node.TreeView as UltraTree; } }
+        internal UltraTree Control { get { return Node.TreeView as UltraTree; } }
         public int Index { get { return Node.Index; } }
-        public int Level { get { return Node.Level; } }
         public string FullPath { get { return Node.FullPath; } }
         public Override Override { get { return nodeOverride; } }
         public Rectangle Bounds { get { return Node.Bounds; } }
@@ -106,16 +105,9 @@ namespace Infragistics.Win.UltraWinTree
             set { Node.Checked = value == CheckState.Checked; }
         }
 
-        public bool Visible
-        {
-            get { return Node.TreeView != null; }
-            set { }
-        }
-
         public void BringIntoView() { Node.EnsureVisible(); }
         public void BringIntoView(bool includeChildren) { Node.EnsureVisible(); }
         public void Remove() { Node.Remove(); }
-        public void ExpandAll() { Node.ExpandAll(); }
         public void CollapseAll() { Node.Collapse(false); }
 
         public UltraTreeNode GetSibling(NodePosition position)
