@@ -40,9 +40,13 @@ Public Class FormResourcesTests
                 Types = ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
             End Try
             For Each FormType As Type In Types
-                If FormType.IsAbstract OrElse FormType.ContainsGenericParameters OrElse
-                   Not (GetType(Form).IsAssignableFrom(FormType) OrElse GetType(UserControl).IsAssignableFrom(FormType)) OrElse
-                   FormType.GetConstructor(BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic, Nothing, Type.EmptyTypes, Nothing) Is Nothing Then Continue For
+                Try
+                    If FormType.IsAbstract OrElse FormType.ContainsGenericParameters OrElse
+                       Not (GetType(Form).IsAssignableFrom(FormType) OrElse GetType(UserControl).IsAssignableFrom(FormType)) OrElse
+                       FormType.GetConstructor(BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic, Nothing, Type.EmptyTypes, Nothing) Is Nothing Then Continue For
+                Catch ex As Exception
+                    Continue For        ' a type built on a library that is not to be had here (WPF, Telerik)
+                End Try
                 Dim Failure As Exception = Nothing
                 ' On a thread of its own: a form whose code stops on a message box must not stop the run.
                 Dim Worker As New Thread(Sub()

@@ -15,6 +15,7 @@ Imports Xunit
 ''' SyncFiles and the SQL Server stand-in (127.0.0.1, port SPI_SQL_PORT, default 14333). The program's module
 ''' and form are Friend, so they are reached by name; the globals are set as AppInit sets them.
 ''' </summary>
+<Collection("ConfigDB")>
 Public Class SyncPreviewTests
 	Private Shared ReadOnly Asm As Assembly = Assembly.Load("SyncPreview")
 	Private Shared ReadOnly ModuleType As Type = Asm.GetType("SyncPreview.MSPIPreview")

@@ -1494,7 +1494,7 @@ FOUND_PATH:
 
             ListItem = comboAgents.Items.Add(0, SPI_Msg(1038))
 
-            ' Sorting is off while entries are added and turned on afterwards.
+            ' Unsorted, so the configure entry stays at index 0 and the local agent at index 1.
             comboAgents.SortStyle = Infragistics.Win.ValueListSortStyle.None
             For ndx = 1 To MSPIDesktop.ServerSet.Count()
                 srvItem = MSPIDesktop.ServerSet.Item(ndx)
@@ -1508,7 +1508,6 @@ FOUND_PATH:
                     End With
                 End If
             Next ndx
-            comboAgents.SortStyle = Infragistics.Win.ValueListSortStyle.Ascending
             ' When SelectedItem is 0, index 1 is selected. Otherwise entries from index 2 on are
             ' searched and the last match wins; with no match, index 1 is selected.
             If SelectedItem = 0 Then

@@ -332,8 +332,8 @@ Partial Friend Class FSPIDesktop
                     iAllowSecurityCopy = Math.Abs(CInt((CInt(.Item("Flags")) And 16) <> 0))
                     iEnableMonitor = Math.Abs(CInt(.Item("EnableMonitoring")))
                     ' The stored user ids pass through TranslateFrom before they are written.
-                    sPathUserId = SPICrypto.Symmetric.TranslateFrom(cSPI.SPI_StringFromObj(.Item("FtpRegister1")), SPICrypto.Symmetric.IterationEnum.x10)
-                    sAgentUserId = SPICrypto.Symmetric.TranslateFrom(cSPI.SPI_StringFromObj(.Item("ServerAgentReg1")), SPICrypto.Symmetric.IterationEnum.x10)
+                    sPathUserId = SPICrypto.Symmetric.TranslateFrom(cSPI.SPI_StringFromObj(.Item("FtpRegister1")), 1)
+                    sAgentUserId = SPICrypto.Symmetric.TranslateFrom(cSPI.SPI_StringFromObj(.Item("ServerAgentReg1")), 1)
                     sFtpProfileName = ""
                     ' A profile id of 0 or less means no profile. An id with no matching profile
                     ' also gives an empty name.

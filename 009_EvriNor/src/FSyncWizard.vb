@@ -39,14 +39,16 @@ Friend Class FSyncWizard
       m_Finish = Value
 
       If m_Finish = True Then
-        ' OpenSchedule and Sync page types label the last step Run, every other type Finish.
-        ' Setting False only stores the flag and keeps the current label.
+        ' OpenSchedule and Sync page types label the last step Run, every other type Finish;
+        ' False gives Next back its own caption.
         If PropClass.PropType <> SyncAsyncMsgs.PropertyPageTypes.OpenSchedule And _
         PropClass.PropType <> SyncAsyncMsgs.PropertyPageTypes.Sync Then
           cmdNext.Text = SPI_Msg(SPIMsgAPI.giSPI_MSG_WIZ_FINISH)
         Else
           cmdNext.Text = SPI_Msg(SPIMsgAPI.giSPI_MSG_WIZ_RUN)
         End If
+      Else
+        cmdNext.Text = New System.ComponentModel.ComponentResourceManager(GetType(FSyncWizard)).GetString("cmdNext.Text")
       End If
     End Set
   End Property

@@ -159,6 +159,21 @@ Friend Module MPropertyPages
         fDesktop.PropertyUpdated(Change, Name, SysPropType, FolderId, ScheduleId)
     End Sub
 
+    ''' <summary>True when a row was added or deleted, or a column holds another value than was read (a value set again unchanged counts not).</summary>
+    Friend Function TablesChanged() As Boolean
+        For Each Table As DataTable In cSyncDBAccess.Tables.Tables
+            For Each Row As DataRow In Table.Rows
+                If Row.RowState = DataRowState.Added OrElse Row.RowState = DataRowState.Deleted Then Return True
+                If Row.RowState = DataRowState.Modified Then
+                    For Each Column As DataColumn In Table.Columns
+                        If Not Equals(Row(Column, DataRowVersion.Original), Row(Column, DataRowVersion.Current)) Then Return True
+                    Next
+                End If
+            Next
+        Next
+        Return False
+    End Function
+
     ''' <summary>Gives every column of a new row its empty value: "" for text, 0 or False, 1/1/1900 for dates.</summary>
     Friend Sub InitRow(ByVal Row As DataRow)
         For Each Col As DataColumn In Row.Table.Columns

@@ -280,7 +280,7 @@ Friend Class SyncFolder
         If pSkipEvents OrElse PropParentClass Is Nothing OrElse FolderRow Is Nothing OrElse m_AsWizard Then Exit Sub
         If FromClose Then
             ' On closing, the page counts as changed only when its values differ from the rows read.
-            PropParentClass.FormChanged = Not StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse cSyncDBAccess.Tables.HasChanges
+            PropParentClass.FormChanged = Not StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse TablesChanged()
             Exit Sub
         End If
         If hWnd <> IntPtr.Zero Then PropParentClass.FormChanged = True

@@ -581,7 +581,7 @@ Friend Class SyncMonitor
             If MonitorRow Is Nothing OrElse MonitorRow.RowState = DataRowState.Detached Then
                 PropParentClass.FormChanged = False
             Else
-                PropParentClass.FormChanged = Not StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse cSyncDBAccess.Tables.HasChanges
+                PropParentClass.FormChanged = Not StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse TablesChanged()
             End If
             Exit Sub
         End If

@@ -562,7 +562,7 @@ Partial Friend Class SyncRule
             If RuleRow Is Nothing OrElse RuleRow.RowState = DataRowState.Detached Then
                 PropParentClass.FormChanged = False
             Else
-                PropParentClass.FormChanged = Not StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse cSyncDBAccess.Tables.HasChanges
+                PropParentClass.FormChanged = Not StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse TablesChanged()
             End If
             Exit Sub
         End If

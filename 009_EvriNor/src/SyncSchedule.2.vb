@@ -23,11 +23,6 @@ Partial Friend Class SyncSchedule
     ''' </summary>
     Private PropParentClass As SyncProperties
     Private m_AsWizard As Boolean
-    ''' <summary>
-    ''' When set, the run-date page recalculates the next execution even if the stored one is still
-    ''' in the future.
-    ''' </summary>
-    Private NeedReschedule As Boolean
     Private SchedulesRow As SyncDBLib.DBTables.SchedulesRow
     Private NewSchedRec As TSchedList
 #Region "UI Controls"
@@ -583,12 +578,13 @@ Partial Friend Class SyncSchedule
                 ToolTip.SetToolTip(comboWinLogLevel, .Text)
             End With
 
-            ' This must stay after the combos are filled. Because every trace control was added to
-            ' frameTrace, disabling the frame also disables all of them.
+            ' This must stay after the combos are filled. Disabling frameTrace disables the trace
+            ' controls in it; the statistics box lies outside the frame.
             If ((EffectiveRights And 2) = 0) Then
                 comboReportingLevel.Enabled = False
                 comboWinLogLevel.Enabled = False
                 frameTrace.Enabled = False
+                chkFileStatistics.Enabled = False
             End If
         Catch ex As Exception
             MSPIDesktop.AssertDebugNotify(ex, "", MsgBoxStyle.Critical)

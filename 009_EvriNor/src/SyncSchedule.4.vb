@@ -125,10 +125,8 @@ Partial Friend Class SyncSchedule
             End If
           End If
 
-          If (.Repeat <> CByte(SchedulesRow(PropGroupRepeat, DataRowVersion.Original))) Then
-            ' RunTime is in seconds since midnight, e.g. 14:30 gives 52,200.
-            If .Repeat = 0 Then .RunTime = .NextExecution.TimeOfDay.TotalSeconds
-          End If
+          ' RunTime is in seconds since midnight, e.g. 14:30 gives 52,200.
+          If .Repeat = 0 Then .RunTime = .NextExecution.TimeOfDay.TotalSeconds
         End If
 
       End With
@@ -298,11 +296,13 @@ Partial Friend Class SyncSchedule
               adoTrns = True
             End If
 
-            ' The old job definitions are deleted and written before the new rows are added.
+            ' The old job definitions are deleted (written at once only inside a transaction) before
+            ' the new rows are added, numbered from 1.
             For Each jobDefRow In JobDefsRows
               jobDefRow.Delete()
             Next
-            cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.JobDefinitions)
+            If adoTrns Then cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.JobDefinitions)
+            existingJobstep = 0
 
             For relRowIdx = 0 To lstRelations.Items.Count - 1
               If lstRelations.GetItemChecked(relRowIdx) Then

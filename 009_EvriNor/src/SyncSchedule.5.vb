@@ -36,6 +36,8 @@ Partial Friend Class SyncSchedule
     Private m_PropType As PropertyPageTypes
     Private m_EffectiveRights As AgentMsg_SecurityGrantedFlags
     Private JobDefsRows() As SyncDBLib.DBTables.JobDefinitionsRow
+    Private m_NeedReschedule As Boolean
+    Private Shared ReadOnly CalendarColumnNames() As String = {"Weekdays", "Weeks", "Days", "Months"}
     Private OrigSchedRec As TSchedList
 #End Region
 
@@ -228,6 +230,8 @@ Partial Friend Class SyncSchedule
                     .LastAlterUser = cSPI.SPI_GetLogonId
                 End With
                 m_ScheduleId = SchedulesRow.ScheduleId
+                ' The desktop passes no rights to a wizard: the new schedule has those it inherits from its folder.
+                m_EffectiveRights = cObjSecurity.EffectiveRights(m_FolderId, m_ScheduleId, 0, .Security, True, CurUserSecurityGroups)
                 ' In the table from the start (the checks look it up there); the wizard's close rejects it unless saved.
                 .Schedules.AddSchedulesRow(SchedulesRow)
             Else
@@ -268,18 +272,33 @@ Partial Friend Class SyncSchedule
         Return Text.ToString
     End Function
 
+    ''' <summary>The day columns as the calendar edited on the pages gives them (Weekdays, Weeks, Days, Months).</summary>
+    Private Function CalendarColumns() As String()
+        Return New String() {WriteDigits(NewSchedRec.SchedByWeekday, NewSchedRec.Weekdays), WriteDigits(NewSchedRec.SchedByWeek, NewSchedRec.Weeks), _
+                             WriteDigits(NewSchedRec.SchedByDay, NewSchedRec.Days), WriteDigits(NewSchedRec.SchedByMonth, NewSchedRec.Months)}
+    End Function
+
+    ''' <summary>True when the repeat times were changed or the calendar edited differs from the row's day columns.</summary>
+    Private Property NeedReschedule() As Boolean
+        Get
+            If m_NeedReschedule Then Return True
+            Dim Columns() As String = CalendarColumns()
+            For i As Integer = 0 To 3
+                If SchedulesRow(CalendarColumnNames(i)).ToString <> Columns(i) Then Return True
+            Next
+            Return False
+        End Get
+        Set(ByVal Value As Boolean)
+            m_NeedReschedule = Value
+        End Set
+    End Property
+
     ''' <summary>Puts the calendar edited on the pages into the row and sets the next run from it.</summary>
     Private Sub CalcNextRunDate(ByVal ShowMessage As Boolean)
-        With SchedulesRow
-            Dim Weekdays As String = WriteDigits(NewSchedRec.SchedByWeekday, NewSchedRec.Weekdays)
-            Dim Weeks As String = WriteDigits(NewSchedRec.SchedByWeek, NewSchedRec.Weeks)
-            Dim Days As String = WriteDigits(NewSchedRec.SchedByDay, NewSchedRec.Days)
-            Dim Months As String = WriteDigits(NewSchedRec.SchedByMonth, NewSchedRec.Months)
-            If .Weekdays <> Weekdays Then .Weekdays = Weekdays
-            If .Weeks <> Weeks Then .Weeks = Weeks
-            If .Days <> Days Then .Days = Days
-            If .Months <> Months Then .Months = Months
-        End With
+        Dim Columns() As String = CalendarColumns()
+        For i As Integer = 0 To 3
+            If SchedulesRow(CalendarColumnNames(i)).ToString <> Columns(i) Then SchedulesRow(CalendarColumnNames(i)) = Columns(i)
+        Next
         Dim Severity As SPICommonLib.SPICommon.EventSeverity, Category As SPICommonLib.SPICommon.EventCategory, Desc As String = ""
         If Not cSyncCommon.Reschedule(Severity, Category, Desc, SchedulesRow) AndAlso ShowMessage AndAlso SchedulesRow.SchedInterval <> 0 Then
             cSPI.SPIMsgBox(SPI_Msg(1545), MsgBoxStyle.OkOnly)
@@ -293,7 +312,7 @@ Partial Friend Class SyncSchedule
         Try
             RoutineIdx = cSPI.SPI_RoutinePush("SyncSchedule.SaveChanges", -2)
             If Not _StdPropClass_ValidProperties(IntPtr.Zero, False) Then Return False
-            If SchedulesRow.SchedInterval <> 0 Then CalcNextRunDate(False)
+            If NeedReschedule Then CalcNextRunDate(False)
             Dim Flags As SyncPropFlags = SyncPropFlags.None
             If SchedulesRow.RowState = DataRowState.Detached Then
                 cSyncDBAccess.Tables.Schedules.AddSchedulesRow(SchedulesRow)
@@ -569,12 +588,12 @@ Partial Friend Class SyncSchedule
             If Not Quiet Then cSPI.SPIMsgBox(SPI_Msg(1545), MsgBoxStyle.OkOnly)
             Return False
         End If
-        NeedReschedule = True
         Return True
     End Function
 
     Private Function ValidatePropGroupRepeat(ByVal hWnd As IntPtr, ByRef Quiet As Boolean) As Boolean
         With SchedulesRow
+            Dim Before As String = .Repeat & "|" & .RunTime & "|" & .RepeatInterval & "|" & .RepeatUntil
             Dim Repeat As Byte = CByte(If(chkRepeat.Checked, 1, 0))
             If .Repeat <> Repeat Then .Repeat = Repeat
             If .RunTime <> CDate(dtpDailyRunTime.Value).TimeOfDay.TotalSeconds Then .RunTime = CDate(dtpDailyRunTime.Value).TimeOfDay.TotalSeconds
@@ -586,8 +605,8 @@ Partial Friend Class SyncSchedule
                 If Not Quiet Then cSPI.SPIMsgBox("The repeat interval must be longer than zero. ", MsgBoxStyle.OkOnly)
                 Return False
             End If
+            If Before <> .Repeat & "|" & .RunTime & "|" & .RepeatInterval & "|" & .RepeatUntil Then NeedReschedule = True
         End With
-        NeedReschedule = True
         Return True
     End Function
 
@@ -644,7 +663,6 @@ Partial Friend Class SyncSchedule
             Next
             NewSchedRec.Weeks(Week) = Any
         Next
-        NeedReschedule = True
     End Sub
 
     ''' <summary>True when relations of the schedule share a root path and the user does not accept that.</summary>
@@ -705,16 +723,20 @@ Partial Friend Class SyncSchedule
 #End Region
 
 #Region "Wizard"
-    ''' <summary>The wizard's pages: name, run type, the calendar pages a repeating schedule uses, run date, contents, options.</summary>
+    ''' <summary>
+    ''' The wizard's pages: name, run type, contents, options, the calendar pages a repeating schedule
+    ''' uses and the run date, which finishes (a run-once schedule that runs now finishes on the options).
+    ''' </summary>
     Private Function WizardPages() As String()
-        Dim Pages As New List(Of String)(New String() {PropGroupName, PropGroupType})
+        Dim Pages As New List(Of String)(New String() {PropGroupName, PropGroupType, PropGroupContents, PropGroupOptions})
+        If SchedulesRow.SchedInterval = 0 AndAlso SchedulesRow.Status = "R" Then Return Pages.ToArray
         If SchedulesRow.SchedInterval <> 0 Then
             Pages.Add(PropGroupFrequency)
             If NewSchedRec.SchedByWeekday OrElse NewSchedRec.SchedByWeek Then Pages.Add(PropGroupWeekdays)
             If NewSchedRec.SchedByDay Then Pages.Add(PropGroupDays)
             If NewSchedRec.SchedByMonth Then Pages.Add(PropGroupMonths)
         End If
-        Pages.AddRange(New String() {PropGroupRunDate, PropGroupContents, PropGroupOptions})
+        Pages.Add(PropGroupRunDate)
         Return Pages.ToArray
     End Function
 
@@ -760,6 +782,13 @@ Partial Friend Class SyncSchedule
                     Else
                         EnableRelationArrows(lstRelations)
                     End If
+                Case PropGroupFrequency
+                    ' The four bases are offered while "on selected days" (item 1) is chosen.
+                    If hWnd = optsFrequency.Handle AndAlso (CInt(m_EffectiveRights) And 2) <> 0 Then
+                        For Each Basis As UltraCheckEditor In New UltraCheckEditor() {chkRunByWeekday, chkRunByWeek, chkRunByDay, chkRunByMonth}
+                            Basis.Enabled = (optsFrequency.CheckedIndex = 1)
+                        Next
+                    End If
                 Case PropGroupDays
                     If hWnd = cmdDaysSelectAll.Handle OrElse hWnd = cmdDaysInvert.Handle Then
                         For i As Integer = 0 To chklistSchedDaysOfMth.Items.Count - 1
@@ -800,7 +829,7 @@ Partial Friend Class SyncSchedule
             If SchedulesRow Is Nothing OrElse SchedulesRow.RowState = DataRowState.Detached Then
                 PropParentClass.FormChanged = False
             Else
-                PropParentClass.FormChanged = Not _StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse cSyncDBAccess.Tables.HasChanges
+                PropParentClass.FormChanged = Not _StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse TablesChanged()
             End If
             Exit Sub
         End If

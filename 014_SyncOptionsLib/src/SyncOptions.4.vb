@@ -372,7 +372,7 @@ Partial Public Class SyncOptions
     Private Sub LoadOptions()
         NewRunMissedJobsMax = 24 * 60
         NewJobLogLevel = SPICommon.EventSeverity.Warning
-        NewWinLogLevel = SPICommon.EventSeverity.Severity_Stat
+        NewWinLogLevel = SPICommon.EventSeverity.Error
         NewPurgeLogInterval = 30
         NewAlertName = ""
         NewTraceFolder = ""

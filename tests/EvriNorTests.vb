@@ -1,0 +1,253 @@
+Imports System.Data
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Infragistics.Win.UltraWinTree
+Imports SPICommonLib
+Imports SPIDBLib
+Imports SyncDBLib
+Imports Xunit
+
+''' <summary>
+''' The desktop's main-window jobs (009 EvriNor) against the SQL Server stand-in (127.0.0.1, port
+''' SPI_SQL_PORT, default 14333), under Xvfb. AppInit takes its switches from the process's own command
+''' line, so the database is opened as ProcessCommandLine opens it (ValidateDB, then SPIAdoNet) and the
+''' globals are made as AppInit makes them, licence check included. The module and forms are Friend and
+''' are reached by name; the main form is made but not shown (its Load runs AppInit).
+''' </summary>
+<Collection("ConfigDB")>
+Public Class EvriNorTests
+	Private Shared ReadOnly Asm As Assembly = Assembly.Load("EvriNor")
+	Private Shared ReadOnly Globals As Type = Asm.GetType("EvriNor.MSPIDesktop")
+	Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
+	Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SPI_SQL_PORT"), "14333")
+	Private Const RelFlags As Integer = &H100000 ' rights inherited from the folder
+
+	' While a job runs: a message box gets its first button (Yes, OK), a file dialog the file File.
+	Private Class Answers
+		Implements IDisposable
+		Private WithEvents Tmr As New Timer With {.Interval = 200}
+		Public File As String = ""
+		Public Boxes As Integer
+		Public Sub New()
+			Tmr.Start()
+		End Sub
+		Private Sub Tick(ByVal s As Object, ByVal e As EventArgs) Handles Tmr.Tick
+			For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse
+				If Not f.Visible Then Continue For
+				Dim All As List(Of Control) = Flatten(f)
+				If f.GetType.Name = "DialogForm" Then
+					All.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso Not c.GetType.Name.Contains("Dir")).Text = File
+					f.BeginInvoke(New MethodInvoker(AddressOf All.OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "Save" OrElse b.Text.Replace("&", "") = "Open").PerformClick))
+				ElseIf f.GetType.Name.Contains("MessageBox") Then
+					Boxes += 1
+					f.BeginInvoke(New MethodInvoker(AddressOf All.OfType(Of Button).First.PerformClick))
+				End If
+				Exit Sub
+			Next
+		End Sub
+		Private Shared Function Flatten(ByVal c As Control) As List(Of Control)
+			Dim L As New List(Of Control)
+			For Each Child As Control In c.Controls
+				L.Add(Child)
+				L.AddRange(Flatten(Child))
+			Next
+			Return L
+		End Function
+		Public Sub Dispose() Implements IDisposable.Dispose
+			Tmr.Dispose()
+		End Sub
+	End Class
+
+	Private Shared Sub SetGlobal(ByVal Name As String, ByVal Value As Object)
+		Dim Prop As PropertyInfo = Globals.GetProperty(Name, AnyMember)
+		If Prop IsNot Nothing Then Prop.SetValue(Nothing, Value) Else Globals.GetField(Name, AnyMember).SetValue(Nothing, Value)
+	End Sub
+
+	Private Shared Function Invoke(ByVal Target As Object, ByVal Name As String, ByVal ParamArray Args() As Object) As Object
+		Return Target.GetType.GetMethod(Name, AnyMember).Invoke(Target, Args)
+	End Function
+
+	Private Shared Function Tree(ByVal Desk As Form) As UltraTree
+		Return CType(Desk.GetType.GetProperty("TreeView", AnyMember).GetValue(Desk), UltraTree)
+	End Function
+
+	' The first node whose caption starts with Text, expanding branches on the way as a user does.
+	Private Shared Function FindNode(ByVal Nodes As TreeNodesCollection, ByVal Text As String) As UltraTreeNode
+		For Each Node As UltraTreeNode In Nodes
+			If Node.Text.StartsWith(Text) Then Return Node
+			If Node.Nodes.Count > 0 Then
+				Node.Expanded = True
+				Dim Found As UltraTreeNode = FindNode(Node.Nodes, Text)
+				If Found IsNot Nothing Then Return Found
+			End If
+		Next
+		Return Nothing
+	End Function
+
+	' A row as the desktop writes it: every column has a value; Values are name, value pairs.
+	Private Shared Sub AddRow(ByVal Access As SyncDBAccess, ByVal Table As String, ByVal ParamArray Values() As Object)
+		Dim T As DataTable = Access.Tables.Tables(Table)
+		Access.DataAdapterInit(T)
+		Dim Row As DataRow = T.NewRow
+		For Each Col As DataColumn In T.Columns
+			Row(Col) = If(Col.DataType Is GetType(String), "", If(Col.DataType Is GetType(Date), CObj(#1/1/1900#), Convert.ChangeType(0, Col.DataType)))
+		Next
+		For i As Integer = 0 To Values.Length - 1 Step 2
+			Row(CStr(Values(i))) = Values(i + 1)
+		Next
+		T.Rows.Add(Row)
+		Access.DataAdapterUpdate(T)
+	End Sub
+
+	Private Shared Function Open(ByVal DB As String) As SPIAdoNet
+		Dim AdoNet As New SPIAdoNet(SPIMsgManager.cSPI)
+		AdoNet.SaveConnectionInfo("", Server, DB)
+		Assert.Equal(0, AdoNet.OpenDatabase("", False, False))
+		Return AdoNet
+	End Function
+
+	Private Shared Function Query(ByVal DB As String, ByVal Sql As String) As DataRow()
+		Dim AdoNet As SPIAdoNet = Open(DB)
+		Dim T As New DataTable
+		AdoNet.FillDataTable(Sql, Nothing, CommandType.Text, 600, Nothing, Nothing, False, T)
+		AdoNet.Dispose()
+		Return T.Rows.Cast(Of DataRow).ToArray
+	End Function
+
+	' A new database holding relation Docs (two roots, one rule), schedule Nightly running it and monitor Watch.
+	Private Shared Function NewDB(ByVal Root As String) As String
+		Dim DB As String = SyncUtilTests.NewConfigDB("ev")
+		Dim Access As New SyncDBAccess(SPIMsgManager.cSPI, Open(DB))
+		AddRow(Access, "RelationRoots", "RelationId", 1, "RelationName", "Docs", "Flags", RelFlags, "RetryFileCount", 3)
+		AddRow(Access, "RootPaths", "RelationId", 1, "RootNumber", 1S, "RootPath", Path.Combine(Root, "a"), "ServerId", 1)
+		AddRow(Access, "RootPaths", "RelationId", 1, "RootNumber", 2S, "RootPath", Path.Combine(Root, "b"), "ServerId", 1)
+		AddRow(Access, "RelationRules", "RelationId", 1, "RuleNumber", 1S, "Method", 1, "SubDir", "\", "FileMask", "*.*")
+		AddRow(Access, "RelationRulePaths", "RelationId", 1, "RuleNumber", 1S, "RootNumber", 1S, "Action", 4)
+		AddRow(Access, "RelationRulePaths", "RelationId", 1, "RuleNumber", 1S, "RootNumber", 2S, "Action", 5)
+		AddRow(Access, "Schedules", "ScheduleId", 10, "ScheduleName", "Nightly", "Status", "W", "Flags", RelFlags, "SchedInterval", 1, "NextExecution", Date.Today.AddDays(1))
+		AddRow(Access, "JobDefinitions", "ScheduleId", 10, "JobStep", 1S, "RelationId", 1)
+		AddRow(Access, "Schedules", "ScheduleId", 11, "ScheduleName", "Watch", "ScheduleType", 1, "Status", "W", "Flags", RelFlags)
+		Access.AdoNet.Dispose()
+		Return DB
+	End Function
+
+	' The desktop on DB with its globals made as AppInit makes them and its tree loaded.
+	Private Shared Function Desktop(ByVal DB As String) As Form
+		Dim cSPI As SPICommon = SPIMsgManager.cSPI
+		cSPI.NoUserInterface = False
+		SetGlobal("ResourceMgr", New Resources.ResourceManager("EvriNor.SPIResources", Asm))
+		SetGlobal("cForms", New ObteLix.SPIForms(cSPI))
+		Dim Access As New SyncDBAccess(cSPI, Nothing)
+		Access.ReadOEMxml()
+		Access.Tables.OEMInfo.AcceptChanges()
+		Dim AdoNet As SPIAdoNet = Open(DB)
+		Access.SetAdoNet(AdoNet)
+		SetGlobal("cSyncDBAccess", Access)
+		SetGlobal("cAdoNet", AdoNet)
+		Dim Common As New SyncCommonLib.SyncCommon(cSPI, True, Access)
+		Common.SyncOptionsGet()
+		SetGlobal("cSyncCommon", Common)
+		Dim Agents As New SPIAgentSetLib.SPIAgentSet(cSPI, True)
+		SetGlobal("AgentSet", Agents)
+		Dim Servers As New QuaroTo.SPIServerSet(cSPI, Agents, AdoNet)
+		Servers.Initialize()
+		SetGlobal("ServerSet", Servers)
+		Dim Desk As Form = CType(Activator.CreateInstance(Asm.GetType("EvriNor.FSPIDesktop"), True), Form)
+		SetGlobal("fDesktop", Desk)
+		SetGlobal("cSyncAsyncMsgs", New SyncAsyncMsgsLib.SyncAsyncMsgs(cSPI, Common, CType([Delegate].CreateDelegate(GetType(Action), Desk, "cSyncAsyncMsgs_MainThreadCallback"), Action), Agents))
+		Dim Security As New SyncObjSecurityLib.SyncObjSecurity(cSPI, Common)
+		SetGlobal("cObjSecurity", Security)
+		SetGlobal("CurUserSecurityGroups", Security.GetUserGroups())
+		SetGlobal("cSPILicense", New SPILicenseLib.SPILicense(cSPI))
+		Dim Licence As New SyncLicenseLib.SyncLicense(cSPI, Common, Agents)
+		SetGlobal("cSyncLicense", Licence)
+		' No licence here: the program says so and goes on, as it does for a user.
+		Using New Answers
+			Assert.True(Licence.VerifyLicense(False))
+		End Using
+		Common.GetDatabaseGUID(True)
+		Desk.GetType.GetField("PropertyMgr", AnyMember).SetValue(Desk, Activator.CreateInstance(Asm.GetType("EvriNor.SyncProperties"), AnyMember, Nothing, New Object() {False}, Nothing))
+		Invoke(Desk, "InitializeTree")
+		Return Desk
+	End Function
+
+	' Selects Node in the tree, which has the focus, as a click does.
+	Private Shared Sub Pick(ByVal Desk As Form, ByVal Node As UltraTreeNode)
+		Tree(Desk).ActiveNode = Node
+		Desk.ActiveControl = Tree(Desk)
+	End Sub
+
+	<Fact>
+	Public Sub Tree_ShowsTheObjectsOfTheDatabase()
+		Dim DB As String = NewDB("/tmp/evtree")
+		Dim Desk As Form = Desktop(DB)
+		Dim Nodes As TreeNodesCollection = Tree(Desk).Nodes
+		Dim Docs As UltraTreeNode = FindNode(Nodes, "Docs")
+		Assert.NotNull(Docs)
+		Docs.Expanded = True
+		Assert.Equal(1, Docs.Nodes.Count)
+		Dim Nightly As UltraTreeNode = FindNode(Nodes, "Nightly")
+		Assert.NotNull(Nightly)
+		Nightly.Expanded = True
+		Assert.Equal("Docs", Nightly.Nodes(0).Text)
+		Assert.NotNull(FindNode(Nodes, "Watch"))
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub CopyPaste_CopiesARelationWithItsRootsAndRules()
+		Dim DB As String = NewDB("/tmp/evcopy")
+		Dim Desk As Form = Desktop(DB)
+		Pick(Desk, FindNode(Tree(Desk).Nodes, "Docs"))
+		Invoke(Desk, "mnuEditCopy")
+		Pick(Desk, Tree(Desk).Nodes(0))
+		Using New Answers
+			Invoke(Desk, "mnuEditPaste")
+		End Using
+		Dim Relations() As DataRow = Query(DB, "SELECT RelationId, RelationName FROM RelationRoots ORDER BY RelationId")
+		Assert.Equal(2, Relations.Length)
+		Dim Copy As Integer = CInt(Relations(1)("RelationId"))
+		Assert.Equal(2, Query(DB, "SELECT * FROM RootPaths WHERE RelationId = " & Copy).Length)
+		Assert.Single(Query(DB, "SELECT * FROM RelationRules WHERE RelationId = " & Copy))
+		Assert.NotNull(FindNode(Tree(Desk).Nodes, CStr(Relations(1)("RelationName"))))
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub Delete_RemovesARelationAndItsJobStep()
+		Dim DB As String = NewDB("/tmp/evdel")
+		Dim Desk As Form = Desktop(DB)
+		Pick(Desk, FindNode(Tree(Desk).Nodes, "Docs"))
+		Using Answer As New Answers
+			Invoke(Desk, "mnuEditDelete")
+			Assert.True(Answer.Boxes > 0)
+		End Using
+		Assert.Empty(Query(DB, "SELECT * FROM RelationRoots"))
+		Assert.Empty(Query(DB, "SELECT * FROM RootPaths"))
+		Assert.Empty(Query(DB, "SELECT * FROM JobDefinitions"))
+		Assert.Null(FindNode(Tree(Desk).Nodes, "Docs"))
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub ExportImport_CarriesTheRootPathList()
+		Dim DB As String = NewDB("/tmp/evlist")
+		Dim Desk As Form = Desktop(DB)
+		Dim ListFile As String = Path.Combine(Path.GetTempPath, "evlist" & Guid.NewGuid.ToString("N") & ".txt")
+		Pick(Desk, FindNode(Tree(Desk).Nodes, "Docs"))
+		Using Answer As New Answers With {.File = ListFile}
+			Invoke(Desk, "mnuEditExport")
+		End Using
+		Dim Lines() As String = File.ReadAllLines(ListFile)
+		Assert.Equal(3, Lines.Length)
+		Assert.Equal("/tmp/evlist/b", Lines(2).Split(ControlChars.Tab)(1))
+		' The list, with one path changed, replaces the relation's roots.
+		File.WriteAllLines(ListFile, {Lines(0), Lines(1), Lines(2).Replace("/tmp/evlist/b", "/tmp/evlist/c")})
+		Using Answer As New Answers With {.File = ListFile}
+			Invoke(Desk, "mnuEditImport")
+		End Using
+		Assert.Equal({"/tmp/evlist/a", "/tmp/evlist/c"}, Query(DB, "SELECT RootPath FROM RootPaths WHERE RelationId = 1 ORDER BY RootNumber").Select(Function(r) CStr(r(0))))
+		Desk.Dispose()
+	End Sub
+End Class
