@@ -72,15 +72,13 @@ Public Class EvriNorTests
 		Return CType(Desk.GetType.GetProperty("TreeView", AnyMember).GetValue(Desk), UltraTree)
 	End Function
 
-	' The first node whose caption starts with Text, expanding branches on the way as a user does.
-	Private Shared Function FindNode(ByVal Nodes As TreeNodesCollection, ByVal Text As String) As UltraTreeNode
+	' The first node of the object named Name, expanding branches on the way as a user does.
+	Private Shared Function FindNode(ByVal Nodes As TreeNodesCollection, ByVal Name As String) As UltraTreeNode
 		For Each Node As UltraTreeNode In Nodes
-			If Node.Text.StartsWith(Text) Then Return Node
-			If Node.Nodes.Count > 0 Then
-				Node.Expanded = True
-				Dim Found As UltraTreeNode = FindNode(Node.Nodes, Text)
-				If Found IsNot Nothing Then Return Found
-			End If
+			If Node.Tag IsNot Nothing AndAlso CStr(CallByName(Node.Tag, "Name", CallType.Get)) = Name Then Return Node
+			Node.Expanded = True
+			Dim Found As UltraTreeNode = FindNode(Node.Nodes, Name)
+			If Found IsNot Nothing Then Return Found
 		Next
 		Return Nothing
 	End Function
@@ -115,21 +113,24 @@ Public Class EvriNorTests
 		Return T.Rows.Cast(Of DataRow).ToArray
 	End Function
 
-	' A new database holding relation Docs (two roots, one rule), schedule Nightly running it and monitor Watch.
-	Private Shared Function NewDB(ByVal Root As String) As String
-		Dim DB As String = SyncUtilTests.NewConfigDB("ev")
+	' A new database holding relation Docs (two roots, one rule), schedule Nightly running it and monitor
+	' Watch; their ids are taken from the counters as the desktop takes them. Returns the relation's id.
+	Private Shared Function NewDB(ByVal Root As String, ByRef DB As String) As Integer
+		DB = SyncUtilTests.NewConfigDB("ev")
 		Dim Access As New SyncDBAccess(SPIMsgManager.cSPI, Open(DB))
-		AddRow(Access, "RelationRoots", "RelationId", 1, "RelationName", "Docs", "Flags", RelFlags, "RetryFileCount", 3)
-		AddRow(Access, "RootPaths", "RelationId", 1, "RootNumber", 1S, "RootPath", Path.Combine(Root, "a"), "ServerId", 1)
-		AddRow(Access, "RootPaths", "RelationId", 1, "RootNumber", 2S, "RootPath", Path.Combine(Root, "b"), "ServerId", 1)
-		AddRow(Access, "RelationRules", "RelationId", 1, "RuleNumber", 1S, "Method", 1, "SubDir", "\", "FileMask", "*.*")
-		AddRow(Access, "RelationRulePaths", "RelationId", 1, "RuleNumber", 1S, "RootNumber", 1S, "Action", 4)
-		AddRow(Access, "RelationRulePaths", "RelationId", 1, "RuleNumber", 1S, "RootNumber", 2S, "Action", 5)
-		AddRow(Access, "Schedules", "ScheduleId", 10, "ScheduleName", "Nightly", "Status", "W", "Flags", RelFlags, "SchedInterval", 1, "NextExecution", Date.Today.AddDays(1))
-		AddRow(Access, "JobDefinitions", "ScheduleId", 10, "JobStep", 1S, "RelationId", 1)
-		AddRow(Access, "Schedules", "ScheduleId", 11, "ScheduleName", "Watch", "ScheduleType", 1, "Status", "W", "Flags", RelFlags)
+		Dim Rel As Integer = Access.AdoNet.ControlNumIncrement("RelationId")
+		Dim Sched As Integer = Access.AdoNet.ControlNumIncrement("ScheduleId")
+		AddRow(Access, "RelationRoots", "RelationId", Rel, "RelationName", "Docs", "Flags", RelFlags, "RetryFileCount", 3)
+		AddRow(Access, "RootPaths", "RelationId", Rel, "RootNumber", 1S, "RootPath", Root & "/a", "ServerId", 1)
+		AddRow(Access, "RootPaths", "RelationId", Rel, "RootNumber", 2S, "RootPath", Root & "/b", "ServerId", 1)
+		AddRow(Access, "RelationRules", "RelationId", Rel, "RuleNumber", 1S, "Method", 1, "SubDir", "\", "FileMask", "*.*")
+		AddRow(Access, "RelationRulePaths", "RelationId", Rel, "RuleNumber", 1S, "RootNumber", 1S, "Action", 4)
+		AddRow(Access, "RelationRulePaths", "RelationId", Rel, "RuleNumber", 1S, "RootNumber", 2S, "Action", 5)
+		AddRow(Access, "Schedules", "ScheduleId", Sched, "ScheduleName", "Nightly", "Status", "W", "Flags", RelFlags, "SchedInterval", 1, "NextExecution", Date.Today.AddDays(1))
+		AddRow(Access, "JobDefinitions", "ScheduleId", Sched, "JobStep", 1S, "RelationId", Rel)
+		AddRow(Access, "Schedules", "ScheduleId", Access.AdoNet.ControlNumIncrement("ScheduleId"), "ScheduleName", "Watch", "ScheduleType", 1, "Status", "W", "Flags", RelFlags)
 		Access.AdoNet.Dispose()
-		Return DB
+		Return Rel
 	End Function
 
 	' The desktop on DB with its globals made as AppInit makes them and its tree loaded.
@@ -159,16 +160,18 @@ Public Class EvriNorTests
 		Dim Security As New SyncObjSecurityLib.SyncObjSecurity(cSPI, Common)
 		SetGlobal("cObjSecurity", Security)
 		SetGlobal("CurUserSecurityGroups", Security.GetUserGroups())
-		SetGlobal("cSPILicense", New SPILicenseLib.SPILicense(cSPI))
 		Dim Licence As New SyncLicenseLib.SyncLicense(cSPI, Common, Agents)
 		SetGlobal("cSyncLicense", Licence)
+		SetGlobal("cSPILicense", Licence.cSPILicense)
 		' No licence here: the program says so and goes on, as it does for a user.
 		Using New Answers
 			Assert.True(Licence.VerifyLicense(False))
 		End Using
 		Common.GetDatabaseGUID(True)
 		Desk.GetType.GetField("PropertyMgr", AnyMember).SetValue(Desk, Activator.CreateInstance(Asm.GetType("EvriNor.SyncProperties"), AnyMember, Nothing, New Object() {False}, Nothing))
-		Invoke(Desk, "InitializeTree")
+		Using New Answers
+			Invoke(Desk, "InitializeTree")
+		End Using
 		Return Desk
 	End Function
 
@@ -180,7 +183,8 @@ Public Class EvriNorTests
 
 	<Fact>
 	Public Sub Tree_ShowsTheObjectsOfTheDatabase()
-		Dim DB As String = NewDB("/tmp/evtree")
+		Dim DB As String = ""
+		NewDB("/tmp/evtree", DB)
 		Dim Desk As Form = Desktop(DB)
 		Dim Nodes As TreeNodesCollection = Tree(Desk).Nodes
 		Dim Docs As UltraTreeNode = FindNode(Nodes, "Docs")
@@ -197,7 +201,8 @@ Public Class EvriNorTests
 
 	<Fact>
 	Public Sub CopyPaste_CopiesARelationWithItsRootsAndRules()
-		Dim DB As String = NewDB("/tmp/evcopy")
+		Dim DB As String = ""
+		NewDB("/tmp/evcopy", DB)
 		Dim Desk As Form = Desktop(DB)
 		Pick(Desk, FindNode(Tree(Desk).Nodes, "Docs"))
 		Invoke(Desk, "mnuEditCopy")
@@ -216,7 +221,8 @@ Public Class EvriNorTests
 
 	<Fact>
 	Public Sub Delete_RemovesARelationAndItsJobStep()
-		Dim DB As String = NewDB("/tmp/evdel")
+		Dim DB As String = ""
+		NewDB("/tmp/evdel", DB)
 		Dim Desk As Form = Desktop(DB)
 		Pick(Desk, FindNode(Tree(Desk).Nodes, "Docs"))
 		Using Answer As New Answers
@@ -232,7 +238,8 @@ Public Class EvriNorTests
 
 	<Fact>
 	Public Sub ExportImport_CarriesTheRootPathList()
-		Dim DB As String = NewDB("/tmp/evlist")
+		Dim DB As String = ""
+		Dim Rel As Integer = NewDB("/tmp/evlist", DB)
 		Dim Desk As Form = Desktop(DB)
 		Dim ListFile As String = Path.Combine(Path.GetTempPath, "evlist" & Guid.NewGuid.ToString("N") & ".txt")
 		Pick(Desk, FindNode(Tree(Desk).Nodes, "Docs"))
@@ -247,7 +254,34 @@ Public Class EvriNorTests
 		Using Answer As New Answers With {.File = ListFile}
 			Invoke(Desk, "mnuEditImport")
 		End Using
-		Assert.Equal({"/tmp/evlist/a", "/tmp/evlist/c"}, Query(DB, "SELECT RootPath FROM RootPaths WHERE RelationId = 1 ORDER BY RootNumber").Select(Function(r) CStr(r(0))))
+		Assert.Equal({"/tmp/evlist/a", "/tmp/evlist/c"}, Query(DB, "SELECT RootPath FROM RootPaths WHERE RelationId = " & Rel & " ORDER BY RootNumber").Select(Function(r) CStr(r(0))))
+		Desk.Dispose()
+	End Sub
+	<Fact>
+	Public Sub Paste_RefusesWhatAnotherProgramCopied()
+		Dim DB As String = ""
+		NewDB("/tmp/evforeign", DB)
+		Dim Desk As Form = Desktop(DB)
+		Clipboard.SetText("OtherProduct,DesktopTree,0.0.0.0,Copy,"""","""","""",01,12,""Docs"",0,0,0,0,1,""""")
+		Pick(Desk, Tree(Desk).Nodes(0))
+		Invoke(Desk, "mnuEditPaste")
+		Assert.Single(Query(DB, "SELECT * FROM RelationRoots"))
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub Export_WaitsForUnappliedChanges()
+		Dim DB As String = ""
+		NewDB("/tmp/evunapplied", DB)
+		Dim Desk As Form = Desktop(DB)
+		Dim ListFile As String = Path.Combine(Path.GetTempPath, "evlist" & Guid.NewGuid.ToString("N") & ".txt")
+		Pick(Desk, FindNode(Tree(Desk).Nodes, "Docs"))
+		CType(Desk.GetType.GetProperty("cmdApply", AnyMember).GetValue(Desk), Control).Enabled = True
+		Using Answer As New Answers With {.File = ListFile}
+			Invoke(Desk, "mnuEditExport")
+			Assert.Equal(1, Answer.Boxes)
+		End Using
+		Assert.False(File.Exists(ListFile))
 		Desk.Dispose()
 	End Sub
 End Class

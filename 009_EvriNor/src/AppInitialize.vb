@@ -325,8 +325,8 @@ CmdErrorExit:
             CurUserSecurityGroups = cObjSecurity.GetUserGroups()
 
             DisplayStatus(SPIMsgManager.SPI_Msg(93)) '"Checking License..."
-            cSPILicense = New SPILicenseLib.SPILicense(cSPI)
             cSyncLicense = New SyncLicenseLib.SyncLicense(cSPI, cSyncCommon, AgentSet)
+            cSPILicense = cSyncLicense.cSPILicense
             AddHandler cSyncLicense.GettingServerInfo, AddressOf SyncLicense_GettingServerInfo
             Dim ServersUpdated As Boolean
             If Not cSyncLicense.VerifyLicense(ServersUpdated) Then Exit Try

@@ -77,11 +77,9 @@ Friend Class FMonitorInterval
     End Sub
 
     Private Sub comboFilterFileSize_SelectionChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles comboFilterFileSize.SelectionChanged
-        ' Index 0 leaves the size editor's Enabled state as it is. -1 disables it and any other
-        ' item enables it.
-        If comboFilterFileSize.SelectedIndex <> 0 Then
-            nudFilterFileSize.Enabled = comboFilterFileSize.SelectedIndex > 0
-        End If
+        ' The size is edited while a skip direction (DataValue 1 or -1) is chosen; the list is
+        ' sorted by text, so the items are told apart by their values, not their places.
+        nudFilterFileSize.Enabled = comboFilterFileSize.SelectedItem IsNot Nothing AndAlso CInt(comboFilterFileSize.SelectedItem.DataValue) <> 0
     End Sub
 
     ''' <summary>
@@ -91,7 +89,7 @@ Friend Class FMonitorInterval
     Private Sub comboFilterFileSize_Validating(ByVal eventSender As System.Object, ByVal eventArgs As System.ComponentModel.CancelEventArgs) Handles comboFilterFileSize.Validating
         Try
             If Me.comboFilterFileSize.SelectedIndex <> -1 Then
-                If Me.comboFilterFileSize.SelectedIndex = 0 Then
+                If CInt(Me.comboFilterFileSize.SelectedItem.DataValue) = 0 Then
                     Me.WorkInterval.FilterFileSize = 0
                     Me.nudFilterFileSize.Value = 0
                 Else
@@ -103,7 +101,7 @@ Friend Class FMonitorInterval
             Else
                 Me.WorkInterval.FilterFileSize = 0
                 Me.nudFilterFileSize.Value = 0
-                Me.comboFilterFileSize.SelectedIndex = 0
+                Me.comboFilterFileSize.Value = 0
             End If
         Catch ex As Exception
             MSPIDesktop.AssertDebugNotify(ex,, MsgBoxStyle.Critical)
@@ -194,7 +192,7 @@ Friend Class FMonitorInterval
             ' -1536 bytes shows as 1.
             Me.nudFilterFileSize.Value = Math.Abs(Interval.FilterFileSize) \ 1024
 
-            Me.nudFilterFileSize.Enabled = Me.comboFilterFileSize.SelectedIndex > 0
+            Me.nudFilterFileSize.Enabled = Interval.FilterFileSize <> 0
 
 	        For i = 1 To 7
                 ' Integer values map onto CheckState: 0 is Unchecked, 1 is Checked, 2 is
@@ -232,10 +230,10 @@ Friend Class FMonitorInterval
             If CInt(Me.nudFilterFileSize.Value) = 0 Then
                 Me.WorkInterval.FilterFileSize = 0
                 'Incident #16235, reset file size combo box to no filtering when value = 0 is entered
-                Me.comboFilterFileSize.SelectedIndex = 0
+                Me.comboFilterFileSize.Value = 0
             Else
                 'Incident #21679, reset file size combo to <, if it isn't currently set 
-                If Me.comboFilterFileSize.SelectedIndex <= 0 Then Me.comboFilterFileSize.SelectedIndex = 1
+                If Me.comboFilterFileSize.SelectedItem Is Nothing OrElse CInt(Me.comboFilterFileSize.SelectedItem.DataValue) = 0 Then Me.comboFilterFileSize.Value = 1
 
                 lFactor = CInt(Me.comboFilterFileSize.SelectedItem.DataValue)
                 ' The 1024L makes the multiplication Long. For example, 5 KB with factor -1 gives

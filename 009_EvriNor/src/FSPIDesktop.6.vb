@@ -401,7 +401,7 @@ ExitSub:
             ' Builds one quoted command line. For example, an SQL database with logging and trace
             ' wrap gives ` /I"SRV" /D"SyncDB"  /P"C:\Logs" /TW`, while a Jet database passes /J
             ' with the database path instead of /I and /D.
-            AppLine = AppPath & "DorriLix.Exe"
+            AppLine = AppPath & "DorriLix.exe"
             If cAdoNet.IsJet Then
                 ShellOperands &= "/J" & Chr(34) & cAdoNet.JetPath & Chr(34) & " "
             Else

@@ -819,8 +819,9 @@ Friend Class FSecurity
         Try
             Dim Result As MsgBoxResult
 
-            ' Checked on entry means inheritance is currently on and the user is turning it off.
-            If Me.chkInheritSecurity.CheckState = Windows.Forms.CheckState.Checked Then
+            ' Inheritance on before the click means the user is turning it off (the box may already
+            ' show its new state when Click is raised).
+            If Me.RightsInherited Then
                 'Turning off inheritance
                 Result = cSPI.SPIMsgBox(SPI_Msg(3110), vbYesNoCancel, "", vbCancel)
                 ' Yes keeps the inherited entries by copying them to this level. No drops them.
@@ -934,6 +935,7 @@ Friend Class FSecurity
                     Me.ScheduleRow.Flags = Me.ScheduleRow.Flags And Not SyncDBLib.dbSchedFlags.Sched_Flags_INHERIT_SECURITY
                 End If
             End If
+            Me.chkInheritSecurity.CheckState = If(Me.RightsInherited, Windows.Forms.CheckState.Checked, Windows.Forms.CheckState.Unchecked)
             Me.Pclass.MonitorFormChange(IntPtr.Zero, False)
             ' The flag is cleared on both the normal and the error path, so a later selection
             ' change is not left forcing the box Unchecked.

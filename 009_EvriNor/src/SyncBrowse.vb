@@ -64,8 +64,9 @@ Friend Class SyncBrowse
                 Tree.Nodes.Clear()
                 Dim Agent As SPIAgentItem = If(NumBrowseAgents > 0 OrElse (BrowseAgents IsNot Nothing AndAlso BrowseAgents.Length > 0), BrowseAgents(0), AgentSet.LocalAgent)
                 Dim Computer As UltraTreeNode = AddNode(Tree.Nodes, Agent.DisplayName, "", Agent, "")
-                m_MyComputerIdx = Computer.Index
                 Dim Places As UltraTreeNode = AddNode(Tree.Nodes, SPI_Msg(3051), "", Agent, "")
+                ' Taken once both are in: a sorted tree may put either first.
+                m_MyComputerIdx = Computer.Index
                 m_MyNetPlacesIdx = Places.Index
                 Return True
             End If
@@ -78,7 +79,7 @@ Friend Class SyncBrowse
                     Node.Nodes(m_EntireNetIdx).Nodes.Clear()
                 Else
                     For Each Drive As String In System.IO.Directory.GetLogicalDrives()
-                        AddNode(Node.Nodes, Drive, Drive, Tag.Agent, "")
+                        AddNode(Node.Nodes, Drive, Replace(Drive, "/", "\"), Tag.Agent, "") ' paths in the product's form: "\" is a Unix root
                     Next
                 End If
                 Return True
@@ -116,7 +117,6 @@ Friend Class SyncBrowse
         Tag.RootPath = RootPath
         Node.Tag = Tag
         Node.Nodes.Add("")
-        If Nodes.ParentNode IsNot Nothing AndAlso Nodes.ParentNode.CheckedState = CheckState.Checked Then Node.CheckedState = CheckState.Checked
         Return Node
     End Function
 

@@ -251,7 +251,9 @@ Friend Class SyncFolder
     End Sub
 
     Private Function StdPropClass_ValidProperties(ByVal hWnd As IntPtr, Optional ByVal Quiet As Boolean = False) As Boolean Implements _StdPropClass.ValidProperties
-        If FolderRow Is Nothing OrElse FolderRow.RowState = DataRowState.Detached Then Return True
+        ' The security panel refills DesktopFolders when it numbers a new entry: take the row anew.
+        If FolderRow IsNot Nothing AndAlso FolderRow.RowState = DataRowState.Detached Then FolderRow = cSyncDBAccess.Tables.DesktopFolders.FindByDesktopFolderId(m_FolderId)
+        If FolderRow Is Nothing Then Return True
         Dim Name As String = Trim(fDesktop.txtObjectName.Text)
         If Len(Name) = 0 Then
             If Not Quiet Then cSPI.SPIMsgBox("The folder needs a name. ", MsgBoxStyle.OkOnly)
@@ -278,8 +280,9 @@ Friend Class SyncFolder
 
     Private Sub StdPropClass_MonitorFormChange(ByVal hWnd As IntPtr, Optional ByVal FromClose As Boolean = False) Implements _StdPropClass.MonitorFormChange
         If pSkipEvents OrElse PropParentClass Is Nothing OrElse FolderRow Is Nothing OrElse m_AsWizard Then Exit Sub
-        If FromClose Then
-            ' On closing, the page counts as changed only when its values differ from the rows read.
+        If FromClose OrElse hWnd = IntPtr.Zero Then
+            ' On closing, or when told of a change without a control (the security panel), the page
+            ' counts as changed only when its values differ from the rows read.
             PropParentClass.FormChanged = Not StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse TablesChanged()
             Exit Sub
         End If

@@ -259,11 +259,14 @@ Friend Class SyncMonitor
                         chkAnyServer.Checked = (.Flags And SchedulesDataTable.FlagBits.AnyAgent) <> 0
                         chkCancelFileCopy.Checked = (.Flags And SchedulesDataTable.FlagBits.CancelOnTermTime) <> 0
                         nudMonRetryCount.Value = .RetryCount
+                        dtpMonRetryWait.MaskInput = "{LOC}hh:mm"
                         dtpMonRetryWait.Value = Date.Today.AddSeconds(.RetryWait)
                         If m_AsWizard Then frmWizard.Finish = True
                     Case PropGroupContents
                         ApplyLayout(GetType(FLayoutMonitorContents), Me, PropParentClass, "lblRelations", "lstRelations")
                         lstRelations.DisplayMember = "RelationName"
+                        lstRelations.BackColor = System.Drawing.SystemColors.Window
+                        lstRelations.CheckOnClick = True
                         lstRelations.Items.Clear()
                         For Each Job As JobDefinitionsRow In cSyncDBAccess.Tables.JobDefinitions.Select("ScheduleId=" & m_ScheduleId, "JobStep")
                             Dim Relation As RelationRootsRow = cSyncDBAccess.Tables.RelationRoots.FindByRelationId(Job.RelationId)
@@ -279,11 +282,19 @@ Friend Class SyncMonitor
                     Case PropGroupScripts
                         ApplyLayout(GetType(FLayoutMonitorScripts), Me, PropParentClass, "frameStartScript", "frameEndScript", "lblScriptHoursMin", "dtpScriptWait", _
                                     "cmdScriptOnStart", "cmdScriptOnFinish", "txtScriptOnStart", "txtScriptOnFinish")
+                        ' The layout places these inside their frames.
+                        For Each Ctl As Control In New Control() {txtScriptOnStart, cmdScriptOnStart, dtpScriptWait, lblScriptHoursMin}
+                            frameStartScript.Controls.Add(Ctl)
+                        Next
+                        frameEndScript.Controls.Add(txtScriptOnFinish)
+                        frameEndScript.Controls.Add(cmdScriptOnFinish)
                         txtScriptOnStart.Text = .ScriptOnStart
                         txtScriptOnFinish.Text = .ScriptOnFinish
+                        dtpScriptWait.MaskInput = "{LOC}hh:mm"
                         dtpScriptWait.Value = Date.Today.AddSeconds(.ScriptWait)
                     Case PropGroupAlerts
-                        ApplyLayout(GetType(FLayoutMonitorAlerts), Me, PropParentClass, "lblAlertName", "lblAlertThreshold", "lblAlertDirections", "comboAlertName", "comboAlertThreshold")
+                        ApplyLayout(GetType(FLayoutMonitorAlerts), Me, PropParentClass, "lblAlertName", "lblAlertThreshold", "lblAlertDirections", "comboAlertName", "comboAlertThreshold", _
+                                    "cmdAlertConfigure")
                         comboAlertName.Items.Clear()
                         comboAlertName.SelectedItem = comboAlertName.Items.Add("", "")
                         For Each Alert As DataRow In cSyncDBAccess.Tables.AlertData.Rows
@@ -293,7 +304,7 @@ Friend Class SyncMonitor
                         comboAlertThreshold.Items.Clear()
                         comboAlertThreshold.SelectedItem = comboAlertThreshold.Items.Add(0, SPI_Msg(7))
                         For Each Level As SPICommonLib.SPICommon.EventSeverity In New SPICommonLib.SPICommon.EventSeverity() {SPICommonLib.SPICommon.EventSeverity.miWarning, SPICommonLib.SPICommon.EventSeverity.miError}
-                            Dim Item As Infragistics.Win.ValueListItem = comboAlertThreshold.Items.Add(CInt(Level), Level.ToString)
+                            Dim Item As Infragistics.Win.ValueListItem = comboAlertThreshold.Items.Add(CInt(Level), SPI_Msg(If(Level = SPICommonLib.SPICommon.EventSeverity.miWarning, 854, 856)))
                             If CInt(Level) = .AlertThreshold Then comboAlertThreshold.SelectedItem = Item
                         Next
                     Case PropGroupSecurity
@@ -551,6 +562,8 @@ Friend Class SyncMonitor
                         CType(lvwIntervals.SelectedItems(0).Tag, MonitorIntervalsRow).Delete()
                         FillIntervalList()
                     End If
+                Case PropGroupAlerts
+                    If hWnd = cmdAlertConfigure.Handle Then fDesktop.ConfigureAlerts()
                 Case PropGroupScripts
                     If hWnd = cmdScriptOnStart.Handle OrElse hWnd = cmdScriptOnFinish.Handle Then
                         Using Dialog As New OpenFileDialog
@@ -576,8 +589,9 @@ Friend Class SyncMonitor
 
     Private Sub StdPropClass_MonitorFormChange(ByVal hWnd As IntPtr, Optional ByVal FromClose As Boolean = False) Implements _StdPropClass.MonitorFormChange
         If pSkipEvents OrElse PropParentClass Is Nothing OrElse m_AsWizard Then Exit Sub
-        If FromClose Then
-            ' On closing, the page counts as changed only when its values differ from the rows read.
+        If FromClose OrElse hWnd = IntPtr.Zero Then
+            ' On closing, or when told of a change without a control (the security panel), the page
+            ' counts as changed only when its values differ from the rows read.
             If MonitorRow Is Nothing OrElse MonitorRow.RowState = DataRowState.Detached Then
                 PropParentClass.FormChanged = False
             Else

@@ -414,7 +414,7 @@ Partial Friend Class SyncRelation
                                             'Allow user to ignore this problem on the desktop
                                         Case Else
                                             'Give error message on service
-                                            RootList &= SPI_Msg(1257)
+                                            RootList &= ", " & SPI_Msg(1257)
                                     End Select
                                     ' Only the first overlapping pair is handled. The remaining
                                     ' pairs are not checked.
@@ -430,7 +430,7 @@ Partial Friend Class SyncRelation
                                             'Allow user to ignore this problem on the desktop
                                         Case Else
                                             'Give error message on service
-                                            RootList &= SPI_Msg(1257)
+                                            RootList &= ", " & SPI_Msg(1257)
                                     End Select
                                     GoTo CheckRules
                                 End If
@@ -454,9 +454,8 @@ CheckRules:
                     End With
                 Next
 
-                ' Exit Try goes through Finally and returns Result, which is still empty at this
-                ' point.
-                If Not CheckArchives Then Exit Try
+                ' The overlaps found among this relation's own roots are kept.
+                If Not CheckArchives Then Result = Mid(RootList, 3) : Exit Try
 
             End If
 

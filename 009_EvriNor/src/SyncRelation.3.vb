@@ -275,6 +275,8 @@ Partial Friend Class SyncRelation
                     chkMaxDelCancel.Checked = RelationRow.MaxDeletesCancel > 0
                     nudMaxDelCancel.Value = Math.Max(RelationRow.MaxDeletesCancel, 0)
                     nudRetryFileCount.Value = RelationRow.RetryFileCount
+                    dtpRetryFileWait.MaskInput = "{LOC}hh:mm:ss"
+                    dtpRetryFileWait.DropDownButtonDisplayStyle = Infragistics.Win.ButtonDisplayStyle.Never
                     dtpRetryFileWait.Value = Date.Today.AddSeconds(RelationRow.RetryFileWait)
                     MSPIDesktop.HelpTopicId = If(IsRestoreRel, "109", "3")
                     If m_AsWizard Then
@@ -310,9 +312,9 @@ Partial Friend Class SyncRelation
         End Try
     End Sub
 
-    ''' <summary>Controls stay disabled for a user without the right to change settings.</summary>
+    ''' <summary>Controls stay disabled for a user without the right to change settings (a wizard's new relation is the user's own).</summary>
     Private Sub EnableForRights(ByVal ParamArray Controls() As Control)
-        If (CInt(m_EffectiveRights) And 2) <> 0 Then Exit Sub
+        If m_AsWizard OrElse (CInt(m_EffectiveRights) And 2) <> 0 Then Exit Sub
         For Each Ctl As Control In Controls
             Ctl.Enabled = False
         Next

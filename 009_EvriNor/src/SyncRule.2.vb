@@ -359,6 +359,9 @@ Partial Friend Class SyncRule
             layoutRoots.AccessibleDescription = Nothing
             layoutRoots.AccessibleName = Nothing
             oldResources.ApplyResources(layoutRoots, "layoutRoots")
+            ' The layout's table (a setting Mono's resources cannot carry): source row above destination row.
+            layoutRoots.ColumnCount = 1 : layoutRoots.RowCount = 2 : layoutRoots.RowStyles.Clear()
+            layoutRoots.RowStyles.Add(New RowStyle(SizeType.Percent, 50)) : layoutRoots.RowStyles.Add(New RowStyle(SizeType.Percent, 50))
             layoutRoots.BackColor = System.Drawing.Color.Transparent
             layoutRoots.BackgroundImage = Nothing
             ' Source goes in row 0 and destination in row 1. ExpandDestList collapses row 0 by

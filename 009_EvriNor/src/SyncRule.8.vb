@@ -262,7 +262,7 @@ Partial Friend Class SyncRule
         Try
             RoutineIdx = cSPI.SPI_RoutinePush("SyncRule.SaveChanges", -2)
             If Not StdPropClass_ValidProperties(IntPtr.Zero, False) Then Return False
-            Dim Flags As SyncPropFlags = SyncPropFlags.spFlagsChanged
+            Dim Flags As SyncPropFlags = SyncPropFlags.None ' the rule's node is renamed in place
             If RuleRow.RowState = DataRowState.Detached Then
                 cSyncDBAccess.Tables.RelationRules.AddRelationRulesRow(RuleRow)
                 For Each PathRow As RelationRulePathsRow In RulePathsRows
@@ -274,7 +274,7 @@ Partial Friend Class SyncRule
             RuleRow.LastAlterUser = cSPI.SPI_GetLogonId
             fDesktop.SaveDBTables()
             If Not m_AsWizard Then PropParentClass.FormChanged = False
-            NotifyPropertyChange(PropertyPageTypes.Rule, Flags, RelationName, m_FolderId, m_ScheduleId, m_RelationId, m_RuleNum, PropertyPageTypes.Relation)
+            NotifyPropertyChange(PropertyPageTypes.Rule, Flags, fDesktop.CreateRuleName(RuleRow, ArchivePathExists), m_FolderId, m_ScheduleId, m_RelationId, m_RuleNum, PropertyPageTypes.Relation)
             Return True
         Catch ex As Exception
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
@@ -566,7 +566,7 @@ Partial Friend Class SyncRule
             End If
             Exit Sub
         End If
-        If hWnd <> IntPtr.Zero Then PropParentClass.FormChanged = True
+        If hWnd <> IntPtr.Zero Then PropParentClass.FormChanged = Not StdPropClass_ValidProperties(hWnd, True) OrElse TablesChanged()
     End Sub
 
     Private Sub StdPropClass_ControlDoubleClick(ByVal hWnd As IntPtr) Implements _StdPropClass.ControlDoubleClick

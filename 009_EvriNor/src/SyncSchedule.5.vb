@@ -515,8 +515,16 @@ Partial Friend Class SyncSchedule
                 Case PropGroupLogging : DisplayPropGroupLogging()
                 Case PropGroupRepeat
                     ApplyLayout(GetType(FLayoutScheduleRepeat), Me, PropParentClass, "lineSchedRetry2", "lineSchedRetry1", "lblSchedRetryWait", "lblSchedRetryCount", _
-                                "lblRepeatFrom", "lblRepeatUntil", "lblRepeatInterval", "lblStartTimeEachDay", "chkRepeat", "dtpDailyRunTime", "dtpRepeatInterval", _
+                                "lblRepeatUntil", "lblRepeatInterval", "lblStartTimeEachDay", "chkRepeat", "dtpDailyRunTime", "dtpRepeatInterval", _
                                 "dtpSchedRetryWait", "nudSchedRetryCount", "dtpRepeatUntil")
+                    lineSchedRetry1.BackColor = System.Drawing.SystemColors.ControlDark
+                    lineSchedRetry2.BackColor = System.Drawing.SystemColors.ControlLight
+                    ' Times of day and lengths, as the layout form sets its pickers.
+                    For Each Picker As UltraDateTimeEditor In New UltraDateTimeEditor() {dtpDailyRunTime, dtpRepeatUntil, dtpRepeatInterval, dtpSchedRetryWait}
+                        Picker.DropDownButtonDisplayStyle = Infragistics.Win.ButtonDisplayStyle.Never
+                        Picker.SpinButtonDisplayStyle = Infragistics.Win.ButtonDisplayStyle.Always
+                        Picker.MaskInput = If(Picker Is dtpDailyRunTime OrElse Picker Is dtpRepeatUntil, "{time}", "{LOC}hh:mm")
+                    Next
                     With SchedulesRow
                         chkRepeat.Checked = .Repeat <> 0
                         dtpDailyRunTime.Value = Date.Today.AddSeconds(.RunTime)
@@ -530,8 +538,16 @@ Partial Friend Class SyncSchedule
                     ApplyLayout(GetType(FLayoutScheduleScripts), Me, PropParentClass, "frameStartScript", "frameEndScript", "lblScriptHoursMin", "lblScriptThreshold", _
                                 "txtScriptOnStart", "cmdScriptOnStart", "dtpScriptWait", "txtScriptOnFinish", "cmdScriptOnFinish", "comboScriptThreshold")
                     With SchedulesRow
+                        ' The layout places these inside their frames.
+                        For Each Ctl As Control In New Control() {txtScriptOnStart, cmdScriptOnStart, dtpScriptWait, lblScriptHoursMin}
+                            frameStartScript.Controls.Add(Ctl)
+                        Next
+                        For Each Ctl As Control In New Control() {txtScriptOnFinish, cmdScriptOnFinish, comboScriptThreshold, lblScriptThreshold}
+                            frameEndScript.Controls.Add(Ctl)
+                        Next
                         txtScriptOnStart.Text = .ScriptOnStart
                         txtScriptOnFinish.Text = .ScriptOnFinish
+                        dtpScriptWait.MaskInput = "{LOC}hh:mm"
                         dtpScriptWait.Value = Date.Today.AddSeconds(.ScriptWait)
                         FillSeverityCombo(comboScriptThreshold, .MaxErrorForScript)
                     End With
@@ -562,11 +578,13 @@ Partial Friend Class SyncSchedule
     Private Sub FillSeverityCombo(ByVal Combo As UltraComboEditor, ByVal Value As Integer)
         Combo.Items.Clear()
         Combo.SelectedItem = Combo.Items.Add(0, SPI_Msg(7))
-        For Each Level As SPICommonLib.SPICommon.EventSeverity In New SPICommonLib.SPICommon.EventSeverity() { _
-                SPICommonLib.SPICommon.EventSeverity.miWarning, SPICommonLib.SPICommon.EventSeverity.miError, SPICommonLib.SPICommon.EventSeverity.miCritcal, _
-                SPICommonLib.SPICommon.EventSeverity.miCatastrophic}
-            Dim Item As Infragistics.Win.ValueListItem = Combo.Items.Add(CInt(Level), Level.ToString)
-            If CInt(Level) = Value Then Combo.SelectedItem = Item
+        ' The levels by the texts the logging page gives them.
+        Dim Levels() As SPICommonLib.SPICommon.EventSeverity = {SPICommonLib.SPICommon.EventSeverity.miWarning, SPICommonLib.SPICommon.EventSeverity.miError, _
+                                                                 SPICommonLib.SPICommon.EventSeverity.miCritcal}
+        Dim Texts() As Integer = {854, 856, 861}
+        For i As Integer = 0 To Levels.Length - 1
+            Dim Item As Infragistics.Win.ValueListItem = Combo.Items.Add(CInt(Levels(i)), SPI_Msg(Texts(i)))
+            If CInt(Levels(i)) = Value Then Combo.SelectedItem = Item
         Next
     End Sub
 
@@ -782,6 +800,14 @@ Partial Friend Class SyncSchedule
                     Else
                         EnableRelationArrows(lstRelations)
                     End If
+                Case PropGroupOptions
+                    ' The size and the end date and time can be edited while their choices are on.
+                    If (CInt(m_EffectiveRights) And 2) <> 0 Then
+                        nudFilterFileSize.Enabled = (comboFilterFileSize.SelectedIndex > 0)
+                        dtpTerminate.Enabled = chkTerminate.Checked
+                        dtpTermTime.Enabled = chkTermTime.Checked
+                        chkCancelFileCopy.Enabled = chkTermTime.Checked
+                    End If
                 Case PropGroupFrequency
                     ' The four bases are offered while "on selected days" (item 1) is chosen.
                     If hWnd = optsFrequency.Handle AndAlso (CInt(m_EffectiveRights) And 2) <> 0 Then
@@ -801,6 +827,8 @@ Partial Friend Class SyncSchedule
                             chklistSchedMonths.SetItemChecked(i, hWnd = cmdMonthsSelectAll.Handle OrElse Not chklistSchedMonths.GetItemChecked(i))
                         Next
                     End If
+                Case PropGroupAlerts
+                    If hWnd = cmdAlertConfigure.Handle Then fDesktop.ConfigureAlerts()
                 Case PropGroupScripts
                     If hWnd = cmdScriptOnStart.Handle OrElse hWnd = cmdScriptOnFinish.Handle Then
                         Using Dialog As New OpenFileDialog
@@ -824,8 +852,9 @@ Partial Friend Class SyncSchedule
     ''' <summary>A control of the page changed: the desktop's Apply and Cancel come on.</summary>
     Private Sub StdPropClass_MonitorFormChange(ByVal hWnd As IntPtr, Optional ByVal FromClose As Boolean = False) Implements _StdPropClass.MonitorFormChange
         If pSkipEvents OrElse PropParentClass Is Nothing OrElse m_AsWizard Then Exit Sub
-        If FromClose Then
-            ' On closing, the page counts as changed only when its values differ from the rows read.
+        If FromClose OrElse hWnd = IntPtr.Zero Then
+            ' On closing, or when told of a change without a control (the security panel), the page
+            ' counts as changed only when its values differ from the rows read.
             If SchedulesRow Is Nothing OrElse SchedulesRow.RowState = DataRowState.Detached Then
                 PropParentClass.FormChanged = False
             Else

@@ -72,7 +72,7 @@ Friend Class AppInitialize
                 Dim doTraceWrap As Boolean = cSyncCommon.SyncControlValueGet("TraceWrap", False, #1/1/1900#)
                 ' When no control value is stored, the level defaults to 50, cast to
                 ' EventSeverity.
-                cSyncCommon.NTLogLevel = CType(cSyncCommon.SyncControlValueGet("NTLogLevel", 50, #1/1/1900#), SPICommonLib.SPICommon.EventSeverity)
+                cSyncCommon.NTLogLevel = CType(cSyncCommon.SyncControlValueGet("WinLogLevel", 50, #1/1/1900#), SPICommonLib.SPICommon.EventSeverity)
 
                 ' A log already open from the command line keeps the /P folder it was started
                 ' with. Otherwise the traced folder comes from the saved options.

@@ -50,7 +50,7 @@ Partial Public Class SyncOptions
         cSyncDBAccess = New SyncDBLib.SyncDBAccess(clsSPI, cAdoNet)
     End Sub
 
-    ''' <summary>Shows the dialog, on the page shown last, until OK or Cancel closes it.</summary>
+    ''' <summary>Shows the dialog, on its first page, until OK or Cancel closes it.</summary>
     Public Sub DisplayOptionsForm()
         Dim RoutineIndex As Integer
         Try
@@ -59,8 +59,7 @@ Partial Public Class SyncOptions
             PropForm.Initialize(Me)
             LoadDBTables()
             LoadOptions()
-            PropForm.TabStrip.SelectedTab = PropForm.TabStrip.Tabs(LastPropGroup)
-            DisplayProperties(LastPropGroup)
+            DisplayProperties(PropGroups.PropGroupGeneral)
             PropForm.cmdApply.Enabled = False
             PropForm.ShowDialog()
         Catch ex As Exception
@@ -68,6 +67,7 @@ Partial Public Class SyncOptions
         Finally
             cSPI.SPI_RoutinePop(RoutineIndex)
             Dispose()
+            cAdoNet.CloseDB(False)
         End Try
     End Sub
 

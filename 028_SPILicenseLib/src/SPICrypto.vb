@@ -18,8 +18,8 @@ Public Class SPICrypto
             x10 = 10
         End Enum
 
-        ' "*5" marks the current format: Base64 of IV (16 bytes), AES-256-CBC text and the first
-        ' 16 bytes of an HMAC-SHA256 over IV and text.
+        ' "*5" marks the current format: Base64 of IV (16 bytes of an HMAC-SHA256 over the plain
+        ' text), AES-256-CBC text and the first 16 bytes of an HMAC-SHA256 over IV and text.
         Private Const FormatPrefix As String = "*5"
         Private Const MacLength As Integer = 16
         Private Shared ReadOnly KeyCache As New Dictionary(Of Integer, Byte())
@@ -30,8 +30,10 @@ Public Class SPICrypto
             Dim KeyBytes As Byte() = KeyFor(Key)
             Using Aes As New AesManaged
                 Aes.Key = KeyBytes.Take(32).ToArray
-                Aes.GenerateIV()
                 Dim Plain As Byte() = Encoding.UTF8.GetBytes(Text)
+                ' The IV comes from the text, so the same text gives the same value (callers compare
+                ' stored values with TranslateTo of what was entered).
+                Aes.IV = Mac(KeyBytes, Plain)
                 Dim Cipher As Byte()
                 Using Enc As ICryptoTransform = Aes.CreateEncryptor
                     Cipher = Enc.TransformFinalBlock(Plain, 0, Plain.Length)

@@ -193,7 +193,7 @@ namespace Infragistics.Win.UltraWinEditors
 
         public new object Value
         {
-            get { return NumericType == NumericType.Integer ? (object)(int)base.Value : NumericType == NumericType.Double ? (object)(double)base.Value : base.Value; }
+            get { if (ContainsFocus) ValidateEditText(); return NumericType == NumericType.Integer ? (object)(int)base.Value : NumericType == NumericType.Double ? (object)(double)base.Value : base.Value; }
             set
             {
                 decimal d = value == null || value is DBNull ? 0 : Convert.ToDecimal(value);
@@ -222,6 +222,9 @@ namespace Infragistics.Win.UltraWinEditors
             base.OnValueChanged(e);
             if (ValueChanged != null) ValueChanged(this, e);
         }
+
+        /// <summary>Typed digits count once the editor is left (Mono's NumericUpDown keeps them as text only).</summary>
+        protected override void OnLeave(EventArgs e) { ValidateEditText(); base.OnLeave(e); }
 
         public void BeginInit() { }
         public void EndInit() { }

@@ -28,7 +28,9 @@ namespace Infragistics.Win.UltraWinTree
     {
         private Infragistics.Win.Appearance nodeAppearance, selectedAppearance;
         internal event EventHandler ImageChanged;
-        public NodeStyle NodeStyle { get; set; }
+        private NodeStyle nodeStyle;
+        internal event EventHandler StyleChanged;
+        public NodeStyle NodeStyle { get { return nodeStyle; } set { nodeStyle = value; if (StyleChanged != null) StyleChanged(this, EventArgs.Empty); } }
         public SortType Sort { get; set; }
         public TreeEnums.SelectType SelectionType { get; set; }
         public DefaultableBoolean HotTracking { get; set; }
@@ -220,7 +222,10 @@ namespace Infragistics.Win.UltraWinTree
         private readonly TreeColumnSettings columnSettings = new TreeColumnSettings();
         private int updating;
 
-        public UltraTree() { HideSelection = false; }
+        public UltraTree() { HideSelection = false; treeOverride.StyleChanged += OverrideStyleChanged; }
+        private void OverrideStyleChanged(object sender, EventArgs e) { if (sender == treeOverride) CheckBoxes = treeOverride.NodeStyle == NodeStyle.CheckBox; }
+        /// <summary>Click is raised once the clicked node is selected (the TreeView selects on mouse up, after Click).</summary>
+        protected override void OnClick(EventArgs e) { if (IsHandleCreated) BeginInvoke((MethodInvoker)delegate { base.OnClick(e); }); else base.OnClick(e); }
 
         public new event BeforeNodeChangedEventHandler BeforeExpand;
         public new event AfterNodeChangedEventHandler AfterExpand;
@@ -238,6 +243,7 @@ namespace Infragistics.Win.UltraWinTree
             set
             {
                 treeOverride = value ?? new Override();
+                treeOverride.StyleChanged += OverrideStyleChanged;
                 CheckBoxes = treeOverride.NodeStyle == NodeStyle.CheckBox;
                 HotTracking = treeOverride.HotTracking == DefaultableBoolean.True;
             }
@@ -245,7 +251,8 @@ namespace Infragistics.Win.UltraWinTree
         public ViewStyle ViewStyle { get; set; }
         public string SettingsKey { get; set; }
         public bool IsUpdating { get { return updating > 0; } }
-        public Infragistics.Win.Appearance Appearance { get; set; }
+        private Infragistics.Win.Appearance appearance;
+        public Infragistics.Win.Appearance Appearance { get { return appearance ?? (appearance = new Infragistics.Win.Appearance()); } set { appearance = value; } }
 
         public UltraTreeNode ActiveNode
         {
@@ -285,6 +292,7 @@ namespace Infragistics.Win.UltraWinTree
         {
             base.OnAfterExpand(e);
             if (AfterExpand != null) AfterExpand(this, new NodeEventArgs(UltraTreeNode.From(e.Node)));
+            Invalidate(); // children filled in on expanding are drawn anew
         }
 
         protected override void OnBeforeSelect(TreeViewCancelEventArgs e)
@@ -308,6 +316,6 @@ namespace Infragistics.Win.UltraWinTree
         }
 
         public void BeginInit() { }
-        public void EndInit() { if (Appearance != null) Appearance.ApplyTo(this); }
+        public void EndInit() { if (appearance != null) appearance.ApplyTo(this); }
     }
 }

@@ -1,0 +1,385 @@
+Imports System.Data
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Infragistics.Win.UltraWinEditors
+Imports Infragistics.Win.UltraWinTree
+Imports Xunit
+
+''' <summary>
+''' The desktop's schedule, monitor, group folder, archive rule and security jobs (009 EvriNor) against
+''' the SQL Server stand-in, under Xvfb, on the database and desktop EvriNorTests makes (relation Docs,
+''' schedule Nightly running it, monitor Watch). Pages are driven as a user drives them: their controls
+''' are set, then the desktop's own handlers run (tab change, Apply, Cancel, wizard Next, menu items);
+''' the dialogs a job opens are answered through their controls.
+''' </summary>
+<Collection("ConfigDB")>
+Public Class EvriNorScheduleMonitorTests
+	Private Shared ReadOnly Asm As Assembly = Assembly.Load("EvriNor")
+	Private Shared ReadOnly Globals As Type = Asm.GetType("EvriNor.MSPIDesktop")
+	Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
+	Private Const Inherit As Integer = &H100000 ' rights inherited from the folder
+
+	' While a job runs, each modal dialog is answered: a message box with its first button (Yes, OK),
+	' another form once by the action given for its type.
+	Private Class Replies
+		Implements IDisposable
+		Private WithEvents Tmr As New Timer With {.Interval = 150}
+		Private ReadOnly Actions As New Dictionary(Of String, Action(Of Form))
+		Public Boxes As Integer
+		Public Sub New(ByVal ParamArray Pairs() As Object)
+			For i As Integer = 0 To Pairs.Length - 2 Step 2
+				Actions(CStr(Pairs(i))) = CType(Pairs(i + 1), Action(Of Form))
+			Next
+			Tmr.Start()
+		End Sub
+		Private Sub Tick(ByVal s As Object, ByVal e As EventArgs) Handles Tmr.Tick
+			For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse.ToArray
+				If Not f.Visible OrElse Not f.Modal Then Continue For
+				Dim Act As Action(Of Form) = Nothing
+				If f.GetType.Name.Contains("MessageBox") Then
+					Boxes += 1
+					f.BeginInvoke(New MethodInvoker(AddressOf Flatten(f).OfType(Of Button).First.PerformClick))
+				ElseIf Actions.TryGetValue(f.GetType.Name, Act) Then
+					Actions.Remove(f.GetType.Name)
+					f.BeginInvoke(New MethodInvoker(Sub() Act(f)))
+				End If
+				Exit Sub
+			Next
+		End Sub
+		Public Shared Function Flatten(ByVal c As Control) As List(Of Control)
+			Dim L As New List(Of Control)
+			For Each Child As Control In c.Controls
+				L.Add(Child)
+				L.AddRange(Flatten(Child))
+			Next
+			Return L
+		End Function
+		Public Sub Dispose() Implements IDisposable.Dispose
+			Tmr.Dispose()
+		End Sub
+	End Class
+
+	' A field or property of an object, or of a module when Target is its Type.
+	Private Shared Function Member(ByVal Target As Object, ByVal Name As String) As Object
+		Dim Obj As Object = If(TypeOf Target Is Type, Nothing, Target)
+		Dim T As Type = If(Obj Is Nothing, CType(Target, Type), Target.GetType)
+		Do While T IsNot Nothing
+			Dim P As PropertyInfo = T.GetProperty(Name, AnyMember Or BindingFlags.DeclaredOnly)
+			If P IsNot Nothing Then Return P.GetValue(Obj)
+			Dim F As FieldInfo = T.GetField(Name, AnyMember Or BindingFlags.DeclaredOnly)
+			If F IsNot Nothing Then Return F.GetValue(Obj)
+			T = T.BaseType
+		Loop
+		Throw New MissingMemberException(Name)
+	End Function
+
+	Private Shared Function Run(ByVal Target As Object, ByVal Name As String, ByVal ParamArray Args() As Object) As Object
+		Return Target.GetType.GetMethod(Name, AnyMember).Invoke(Target, Args)
+	End Function
+
+	' The helpers of EvriNorTests that make the database and the desktop.
+	Private Shared Function Harness(ByVal Name As String, ByVal ParamArray Args() As Object) As Object
+		Return GetType(EvriNorTests).GetMethod(Name, AnyMember).Invoke(Nothing, Args)
+	End Function
+
+	' A desktop on a new database; Sql (statements apart by ";") runs on the database before the desktop reads it.
+	Private Shared Function NewDesktop(ByVal Root As String, ByRef DB As String, ByRef Relation As Integer, Optional ByVal Sql As String = "") As Form
+		Dim Args() As Object = {Root, ""}
+		Relation = CInt(Harness("NewDB", Args))
+		DB = CStr(Args(1))
+		If Sql <> "" Then
+			Dim AdoNet As SPIDBLib.SPIAdoNet = CType(Harness("Open", DB), SPIDBLib.SPIAdoNet)
+			For Each Statement As String In Sql.Split(";"c)
+				AdoNet.ExecuteCmd(Statement)
+			Next
+			AdoNet.Dispose()
+		End If
+		Return CType(Harness("Desktop", DB), Form)
+	End Function
+
+	Private Shared Function Rows(ByVal DB As String, ByVal Sql As String) As DataRow()
+		Return CType(Harness("Query", DB, Sql), DataRow())
+	End Function
+
+	' Selects the node of the object named Name (the first node when Name is ""), which opens its page.
+	Private Shared Sub Pick(ByVal Desk As Form, ByVal Name As String)
+		Dim Tree As UltraTree = CType(Member(Desk, "TreeView"), UltraTree)
+		Harness("Pick", Desk, If(Name = "", Tree.Nodes(0), Harness("FindNode", Tree.Nodes, Name)))
+	End Sub
+
+	' The handler of the page the desktop (or with Wizard, the wizard) shows.
+	Private Shared Function Page(ByVal Desk As Form, Optional ByVal Wizard As Boolean = False) As Object
+		Return Member(If(Wizard, Member(Globals, "WizPropertyMgr"), Member(Desk, "PropertyMgr")), "PropClass")
+	End Function
+
+	Private Shared Sub ShowTab(ByVal Desk As Form, ByVal Key As String)
+		Dim Tabs As Object = Member(Desk, "TabStrip")
+		Tabs.SelectedTab = Tabs.Tabs(Key)
+	End Sub
+
+	Private Shared Sub Click(ByVal Target As Object, ByVal Handler As String)
+		Run(Target, Handler, Target, EventArgs.Empty)
+	End Sub
+
+	<Fact>
+	Public Sub ScheduleWizard_WritesTheCalendarAndTheJobSteps()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evsw", DB, Rel)
+		Pick(Desk, "")
+		Run(Desk, "BuildSchedule")
+		Dim Wiz As Object = Page(Desk, True)
+		Dim NextPage As Action = Sub() Run(Wiz, "StdPropClass_WizardNext")
+		Member(Wiz, "txtName").Text = "Weekly"
+		NextPage()
+		Member(Wiz, "optsRun").CheckedIndex = 1
+		NextPage()
+		CType(Member(Wiz, "lstRelations"), CheckedListBox).SetItemChecked(0, True)
+		NextPage()
+		NextPage()
+		Member(Wiz, "optsFrequency").CheckedIndex = 1
+		Member(Wiz, "chkRunByWeekday").Checked = True
+		NextPage()
+		CType(Member(Wiz, "chklistWeekdays"), CheckedListBox).SetItemChecked(1, True)
+		NextPage()
+		' The run date ends the wizard; going back gives Next its caption again.
+		Dim NextButton As Control = CType(Member(Member(Globals, "frmWizard"), "cmdNext"), Control)
+		Assert.NotEqual("Next", NextButton.Text)
+		Run(Wiz, "StdPropClass_WizardPrior")
+		Assert.Equal("Next", NextButton.Text)
+		NextPage()
+		NextPage()
+		Dim Row As DataRow = Rows(DB, "SELECT * FROM Schedules WHERE ScheduleName = 'Weekly'").Single
+		Assert.Equal({"1", "0100000", "", "", ""}, {"SchedInterval", "Weekdays", "Weeks", "Days", "Months"}.Select(Function(c) CStr(Row(c))))
+		Assert.Equal(DayOfWeek.Monday, CDate(Row("NextExecution")).DayOfWeek)
+		Dim Steps() As DataRow = Rows(DB, "SELECT JobStep, RelationId FROM JobDefinitions WHERE ScheduleId = " & CInt(Row("ScheduleId")))
+		Assert.Equal({1, Rel}, {CInt(Steps.Single()("JobStep")), CInt(Steps.Single()("RelationId"))})
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub ScheduleDays_ApplyReschedulesAndCancelKeepsTheJobSteps()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evsd", DB, Rel)
+		Pick(Desk, "Nightly")
+		ShowTab(Desk, "Frequency")
+		Dim Sched As Object = Page(Desk)
+		Member(Sched, "optsFrequency").CheckedIndex = 1
+		Member(Sched, "chkRunByDay").Checked = True
+		ShowTab(Desk, "Days")
+		CType(Member(Sched, "chklistSchedDaysOfMth"), CheckedListBox).SetItemChecked(14, True)
+		Click(Desk, "cmdApply_Click")
+		Dim Row As DataRow = Rows(DB, "SELECT Weekdays, Days, NextExecution FROM Schedules WHERE ScheduleName = 'Nightly'").Single
+		Assert.Equal("", CStr(Row("Weekdays")))
+		Assert.Equal(New String("0"c, 14) & "1" & New String("0"c, 17), CStr(Row("Days")))
+		Assert.Equal(15, CDate(Row("NextExecution")).Day)
+		' Leaving Contents without Docs takes its step away only until Cancel.
+		ShowTab(Desk, "Contents")
+		CType(Member(Page(Desk), "lstRelations"), CheckedListBox).SetItemChecked(0, False)
+		ShowTab(Desk, "Options")
+		Click(Desk, "cmdCancel_Click")
+		Assert.Single(Rows(DB, "SELECT * FROM JobDefinitions WHERE RelationId = " & Rel))
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub ScheduleContents_NumbersReorderedStepsFromOne()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evso", DB, Rel, "INSERT INTO RelationRoots (RelationId, RelationName, DesktopFolderId, Flags) VALUES (99, 'Pics', 0, 1048576);" &
+		                              "INSERT INTO JobDefinitions (ScheduleId, JobStep, RelationId, Flags) SELECT ScheduleId, 2, 99, 0 FROM Schedules WHERE ScheduleName = 'Nightly'")
+		Pick(Desk, "Nightly")
+		ShowTab(Desk, "Contents")
+		Dim Sched As Object = Page(Desk)
+		CType(Member(Sched, "lstRelations"), CheckedListBox).SelectedIndex = 1
+		Run(Sched, "StdPropClass_ControlClick", Member(Sched, "gcmdUp").Handle)
+		Click(Desk, "cmdApply_Click")
+		Dim Steps() As DataRow = Rows(DB, "SELECT JobStep, RelationId FROM JobDefinitions ORDER BY JobStep")
+		Assert.Equal({"1:99", "2:" & Rel}, Steps.Select(Function(r) r("JobStep") & ":" & r("RelationId")))
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub ScheduleGeneral_KeepsTheChosenRunAndItsTime()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evsg", DB, Rel)
+		Pick(Desk, "Nightly")
+		Dim Sched As Object = Page(Desk)
+		Dim Chosen As Date = Date.Today.AddDays(3).AddHours(14.5)
+		Member(Sched, "pickNextRunDate").Value = Chosen.Date
+		Member(Sched, "pickNextRunTime").Value = Chosen
+		Click(Desk, "cmdApply_Click")
+		Dim Row As DataRow = Rows(DB, "SELECT NextExecution, RunTime FROM Schedules WHERE ScheduleName = 'Nightly'").Single
+		Assert.Equal(Chosen, CDate(Row("NextExecution")))
+		Assert.Equal(52200.0, CDbl(Row("RunTime")))
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub ScheduleCopyPasteAndDelete()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evsc", DB, Rel)
+		Pick(Desk, "Nightly")
+		Run(Desk, "mnuEditCopy")
+		Pick(Desk, "")
+		Using New Replies
+			Run(Desk, "mnuEditPaste")
+		End Using
+		Dim Copy As DataRow = Rows(DB, "SELECT ScheduleId, Status FROM Schedules WHERE ScheduleName = 'Nightly (2)'").Single
+		Assert.Equal("H", CStr(Copy("Status")))
+		Assert.Single(Rows(DB, "SELECT * FROM JobDefinitions WHERE RelationId = " & Rel & " AND ScheduleId = " & CInt(Copy("ScheduleId"))))
+		Pick(Desk, "Nightly (2)")
+		Using New Replies
+			Run(Desk, "mnuEditDelete")
+		End Using
+		Assert.Empty(Rows(DB, "SELECT * FROM Schedules WHERE ScheduleName = 'Nightly (2)'"))
+		Assert.Empty(Rows(DB, "SELECT * FROM JobDefinitions WHERE ScheduleId = " & CInt(Copy("ScheduleId"))))
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub MonitorWizard_WritesTheMonitorItsRelationsAndInterval()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evmw", DB, Rel)
+		Pick(Desk, "")
+		Run(Desk, "BuildMonitor")
+		Dim Wiz As Object = Page(Desk, True)
+		Dim NextPage As Action = Sub() Run(Wiz, "StdPropClass_WizardNext")
+		Member(Wiz, "txtName").Text = "Guard"
+		NextPage()
+		CType(Member(Wiz, "lstRelations"), CheckedListBox).SetItemChecked(0, True)
+		NextPage()
+		' The interval editor: weekdays only, skipping files over 100 KB (the size box opens off).
+		Dim SizeOff As Boolean, SizeOn As Boolean
+		Using New Replies("FMonitorInterval", Sub(f)
+			                                       Dim Days As CheckedListBox = CType(Member(f, "chkWeekdays"), CheckedListBox)
+			                                       Days.SetItemChecked(0, False)
+			                                       Days.SetItemChecked(6, False)
+			                                       SizeOff = Not CType(Member(f, "nudFilterFileSize"), Control).Enabled
+			                                       Member(f, "comboFilterFileSize").Value = 1
+			                                       SizeOn = CType(Member(f, "nudFilterFileSize"), Control).Enabled
+			                                       Member(f, "nudFilterFileSize").Value = 100
+			                                       Run(f, "nudFilterFileSize_Validating", f, New System.ComponentModel.CancelEventArgs)
+			                                       Click(f, "cmdOK_Click")
+		                                       End Sub)
+			Run(Wiz, "StdPropClass_ControlClick", Member(Wiz, "cmdAddInterval").Handle)
+		End Using
+		Assert.True(SizeOff AndAlso SizeOn)
+		NextPage()
+		NextPage()
+		Dim Id As Integer = CInt(Rows(DB, "SELECT ScheduleId FROM Schedules WHERE ScheduleName = 'Guard' AND ScheduleType = 1").Single()(0))
+		Dim Interval As DataRow = Rows(DB, "SELECT Weekdays, FilterFileSize FROM MonitorIntervals WHERE ScheduleId = " & Id).Single
+		Assert.Equal("0111110", CStr(Interval("Weekdays")))
+		Assert.Equal(102400.0, CDbl(Interval("FilterFileSize")))
+		Assert.Single(Rows(DB, "SELECT * FROM JobDefinitions WHERE ScheduleId = " & Id & " AND RelationId = " & Rel))
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub Monitor_RenameHoldApplyThenDelete()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evmd", DB, Rel)
+		Pick(Desk, "Watch")
+		Member(Desk, "txtObjectName").Text = "Watcher"
+		Member(Page(Desk), "chkGenMonitorOnHold").Checked = True
+		Click(Desk, "cmdApply_Click")
+		Assert.Equal("H", CStr(Rows(DB, "SELECT Status FROM Schedules WHERE ScheduleName = 'Watcher'").Single()(0)))
+		Pick(Desk, "Watcher")
+		Using New Replies
+			Run(Desk, "mnuEditDelete")
+		End Using
+		Assert.Empty(Rows(DB, "SELECT * FROM Schedules WHERE ScheduleType = 1"))
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub GroupFolder_CreateRenameDelete()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evgf", DB, Rel)
+		Pick(Desk, "")
+		Using New Replies("InputForm", Sub(f)
+			                                Replies.Flatten(f).OfType(Of TextBox).First.Text = "Team"
+			                                Replies.Flatten(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
+		                                End Sub)
+			Run(Desk, "BuildGroupFolder")
+		End Using
+		Assert.Single(Rows(DB, "SELECT * FROM DesktopFolders WHERE FolderName = 'Team'"))
+		Pick(Desk, "Team")
+		Member(Desk, "txtObjectName").Text = "Team B"
+		Click(Desk, "cmdApply_Click")
+		Assert.Single(Rows(DB, "SELECT * FROM DesktopFolders WHERE FolderName = 'Team B'"))
+		Pick(Desk, "Team B")
+		Using New Replies
+			Run(Desk, "mnuEditDelete")
+		End Using
+		Assert.Empty(Rows(DB, "SELECT * FROM DesktopFolders WHERE FolderName LIKE 'Team%'"))
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub ArchiveRules_NewIntervalsRenameDelete()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evar", DB, Rel)
+		Dim Dlg As Form = CType(Activator.CreateInstance(Asm.GetType("EvriNor.FArchiveRule"), True), Form)
+		Dlg.Show()
+		Dim Name As Func(Of String, Action(Of Form)) = Function(Text) Sub(f)
+			                                                          Member(f, "txtRuleName").Text = Text
+			                                                          Click(f, "cmdSave_Click")
+		                                                          End Sub
+		Using New Replies("FArchiveRuleName", Name("Keep"), "FArchiveRuleInterval", Sub(f)
+			                                                                         Member(f, "nudCount").Value = 2
+			                                                                         Member(f, "nudMaxVersions").Value = 3
+			                                                                         Click(f, "cmdOK_Click")
+		                                                                         End Sub)
+			Click(Dlg, "cmdNewRule_Click")
+		End Using
+		Using New Replies("FArchiveRuleInterval", Sub(f)
+			                                          Member(f, "chkNeverEnds").Checked = True
+			                                          Click(f, "cmdOK_Click")
+		                                          End Sub)
+			Click(Dlg, "cmdNewInterval_Click")
+		End Using
+		Assert.Equal({"172800:3", "5983891200:2"}, Rows(DB, "SELECT IntervalEnd, MaxVersions FROM ArchiveRules WHERE ArchiveRuleName = 'Keep' ORDER BY IntervalEnd").Select(Function(r) CLng(r(0)) & ":" & r(1)))
+		' The never-ending interval opens as one and stays one.
+		Dim Forever As Boolean
+		CType(Member(Dlg, "lvwIntervals"), ListView).Items(1).Selected = True
+		Using New Replies("FArchiveRuleInterval", Sub(f)
+			                                          Forever = CType(Member(f, "chkNeverEnds"), CheckBox).Checked
+			                                          Click(f, "cmdOK_Click")
+		                                          End Sub)
+			Click(Dlg, "cmdEditInterval_Click")
+		End Using
+		Assert.True(Forever)
+		Using New Replies("FArchiveRuleName", Name("Kept"))
+			Click(Dlg, "cmdRenameRule_Click")
+		End Using
+		Click(Dlg, "cmdSave_Click")
+		Assert.Equal(2, Rows(DB, "SELECT * FROM ArchiveRules WHERE ArchiveRuleName = 'Kept' AND IntervalEnd IN (172800, 5983891200)").Length)
+		Using New Replies
+			Click(Dlg, "cmdDeleteRule_Click")
+		End Using
+		Assert.Empty(Rows(DB, "SELECT * FROM ArchiveRules"))
+		Dlg.Close()
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
+	Public Sub Security_InheritanceOffCopiesTheFolderEntriesAndOnDropsThem()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evsi", DB, Rel)
+		Pick(Desk, "Nightly")
+		Dim Id As Integer = CInt(Rows(DB, "SELECT ScheduleId FROM Schedules WHERE ScheduleName = 'Nightly'").Single()(0))
+		Dim Folder As Integer = Rows(DB, "SELECT * FROM Security WHERE ScheduleId = 0 AND RelationId = 0").Length
+		For Each Inherited As Boolean In {False, True}
+			ShowTab(Desk, "Security")
+			Dim Panel As Object = Member(Member(Desk, "PropertyMgr"), "m_frmSecurity")
+			' As a click does: the box takes its new state, then Click is raised.
+			Member(Panel, "chkInheritSecurity").Checked = Inherited
+			Using New Replies
+				Run(Panel, "chkInheritSecurity_Click", Panel, EventArgs.Empty)
+			End Using
+			Click(Desk, "cmdApply_Click")
+			Assert.Equal(If(Inherited, 0, Folder), Rows(DB, "SELECT * FROM Security WHERE ScheduleId = " & Id).Length)
+			Assert.Equal(Inherited, (CInt(Rows(DB, "SELECT Flags FROM Schedules WHERE ScheduleId = " & Id).Single()(0)) And Inherit) <> 0)
+		Next
+		Desk.Dispose()
+	End Sub
+End Class
