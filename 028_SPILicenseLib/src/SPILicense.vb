@@ -70,6 +70,21 @@ Public Class SPILicense
         End Property
     End Class
 
+    ''' <summary>
+    ''' The products of a licence. A product it does not name reads as a summary with no seats and no
+    ''' expiry (the list itself is not changed, so it still counts as unlicensed).
+    ''' </summary>
+    Public Class LicenseSummaryList
+        Inherits Dictionary(Of ProductIds, SPI_LicenseSummary)
+        Default Public Shadows ReadOnly Property Item(ByVal ProductId As ProductIds) As SPI_LicenseSummary
+            Get
+                Dim Summary As SPI_LicenseSummary = Nothing
+                If TryGetValue(ProductId, Summary) Then Return Summary
+                Return New SPI_LicenseSummary With {.Expiration = #1/1/1900#}
+            End Get
+        End Property
+    End Class
+
     ''' <summary>Seats, expiry and usage of one product.</summary>
     Public Class SPI_LicenseSummary
         Public ActiveMachines As Dictionary(Of String, SPI_ActiveMachine)
@@ -108,7 +123,7 @@ Public Class SPILicense
     Private Const LicenseKeyExponent As String = "AQAB"
 
     Private cSPI As SPICommon
-    Private m_Summaries As New Dictionary(Of ProductIds, SPI_LicenseSummary)
+    Private m_Summaries As New LicenseSummaryList
     Private m_Loaded As Boolean
     Private m_PrimaryXML As String = ""
     Private m_OrgId As Integer
@@ -138,7 +153,7 @@ Public Class SPILicense
     End Property
 
     ''' <summary>The products of the loaded licence; empty while no valid licence is loaded.</summary>
-    Public ReadOnly Property LicenseSummaries() As Dictionary(Of ProductIds, SPI_LicenseSummary)
+    Public ReadOnly Property LicenseSummaries() As LicenseSummaryList
         Get
             Return m_Summaries
         End Get
@@ -313,7 +328,7 @@ Public Class SPILicense
                     If Guid.TryParse(MachineNode.GetAttribute("ActivationId"), Id) Then Machine.ActivationId = Id
                     Summary.ActiveMachines(Machine.Key) = Machine
                 Next
-                m_Summaries(ProductId) = Summary
+                CType(m_Summaries, Dictionary(Of ProductIds, SPI_LicenseSummary))(ProductId) = Summary
             Next
             If Not m_Summaries.ContainsKey(m_PrimaryProductId) Then
                 Throw New ApplicationException("The licence names no primary product. ")
