@@ -38,6 +38,7 @@ Partial Public Class SyncCommon
         cSPI = clsSPI
         m_EventsToDatabase = EventsToDatabase
         m_SyncDBAccess = DBAccess
+        If DBAccess IsNot Nothing Then MSyncCommon.cSyncDBAccess = DBAccess
     End Sub
 
     Public ReadOnly Property cSyncDBAccess As SyncDBAccess

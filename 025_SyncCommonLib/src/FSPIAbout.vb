@@ -1,4 +1,4 @@
-Friend Class FSPIAbout
+Public Class FSPIAbout
 
     Public Sub DisplayAbout(ByVal ParentForm As Form, ByRef ProdName As String, ByRef ProdDesc As String, _
                                 ByRef CopyrightYears As String, ByRef Version As String, ByRef CustName As String, _
