@@ -19,28 +19,30 @@ Public Class EvriNorScheduleMonitorTests
 	Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
 	Private Const Inherit As Integer = &H100000 ' rights inherited from the folder
 
-	' While a job runs, each modal dialog is answered: a message box with its first button (Yes, OK),
-	' another form once by the action given for its type.
+	' While a test runs, each modal dialog is answered: a message box with its first button (Yes, OK),
+	' another form by the next action given for its type.
 	Private Class Replies
 		Implements IDisposable
 		Private WithEvents Tmr As New Timer With {.Interval = 150}
-		Private ReadOnly Actions As New Dictionary(Of String, Action(Of Form))
-		Public Boxes As Integer
-		Public Sub New(ByVal ParamArray Pairs() As Object)
-			For i As Integer = 0 To Pairs.Length - 2 Step 2
-				Actions(CStr(Pairs(i))) = CType(Pairs(i + 1), Action(Of Form))
-			Next
+		Private ReadOnly Actions As New Dictionary(Of String, Queue(Of Action(Of Form)))
+		Private Last As Form
+		Public Sub New()
 			Tmr.Start()
+		End Sub
+		Public Sub [On](ByVal Name As String, ByVal Act As Action(Of Form))
+			If Not Actions.ContainsKey(Name) Then Actions(Name) = New Queue(Of Action(Of Form))
+			Actions(Name).Enqueue(Act)
 		End Sub
 		Private Sub Tick(ByVal s As Object, ByVal e As EventArgs) Handles Tmr.Tick
 			For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse.ToArray
 				If Not f.Visible OrElse Not f.Modal Then Continue For
-				Dim Act As Action(Of Form) = Nothing
+				If f Is Last Then Exit Sub
 				If f.GetType.Name.Contains("MessageBox") Then
-					Boxes += 1
+					Last = f
 					f.BeginInvoke(New MethodInvoker(AddressOf Flatten(f).OfType(Of Button).First.PerformClick))
-				ElseIf Actions.TryGetValue(f.GetType.Name, Act) Then
-					Actions.Remove(f.GetType.Name)
+				ElseIf Actions.ContainsKey(f.GetType.Name) AndAlso Actions(f.GetType.Name).Count > 0 Then
+					Last = f
+					Dim Act As Action(Of Form) = Actions(f.GetType.Name).Dequeue
 					f.BeginInvoke(New MethodInvoker(Sub() Act(f)))
 				End If
 				Exit Sub
@@ -114,7 +116,22 @@ Public Class EvriNorScheduleMonitorTests
 
 	Private Shared Sub ShowTab(ByVal Desk As Form, ByVal Key As String)
 		Dim Tabs As Object = Member(Desk, "TabStrip")
+		Dim Window As IntPtr = CType(Tabs, Control).Handle ' a tab control without a window changes its tab silently
 		Tabs.SelectedTab = Tabs.Tabs(Key)
+	End Sub
+
+	' Opens a wizard from the folder's node (Build is the desktop's routine), names the object and goes on.
+	Private Shared Function StartWizard(ByVal Desk As Form, ByVal Build As String, ByVal Name As String) As Object
+		Pick(Desk, "")
+		Run(Desk, Build)
+		Dim Wiz As Object = Page(Desk, True)
+		Member(Wiz, "txtName").Text = Name
+		NextPage(Wiz)
+		Return Wiz
+	End Function
+
+	Private Shared Sub NextPage(ByVal Wiz As Object)
+		Run(Wiz, "StdPropClass_WizardNext")
 	End Sub
 
 	Private Shared Sub Click(ByVal Target As Object, ByVal Handler As String)
@@ -125,29 +142,26 @@ Public Class EvriNorScheduleMonitorTests
 	Public Sub ScheduleWizard_WritesTheCalendarAndTheJobSteps()
 		Dim DB As String = "", Rel As Integer
 		Dim Desk As Form = NewDesktop("/tmp/evsw", DB, Rel)
-		Pick(Desk, "")
-		Run(Desk, "BuildSchedule")
-		Dim Wiz As Object = Page(Desk, True)
-		Dim NextPage As Action = Sub() Run(Wiz, "StdPropClass_WizardNext")
-		Member(Wiz, "txtName").Text = "Weekly"
-		NextPage()
-		Member(Wiz, "optsRun").CheckedIndex = 1
-		NextPage()
-		CType(Member(Wiz, "lstRelations"), CheckedListBox).SetItemChecked(0, True)
-		NextPage()
-		NextPage()
-		Member(Wiz, "optsFrequency").CheckedIndex = 1
-		Member(Wiz, "chkRunByWeekday").Checked = True
-		NextPage()
-		CType(Member(Wiz, "chklistWeekdays"), CheckedListBox).SetItemChecked(1, True)
-		NextPage()
-		' The run date ends the wizard; going back gives Next its caption again.
-		Dim NextButton As Control = CType(Member(Member(Globals, "frmWizard"), "cmdNext"), Control)
-		Assert.NotEqual("Next", NextButton.Text)
-		Run(Wiz, "StdPropClass_WizardPrior")
-		Assert.Equal("Next", NextButton.Text)
-		NextPage()
-		NextPage()
+		Using New Replies
+			Dim Wiz As Object = StartWizard(Desk, "BuildSchedule", "Weekly")
+			Member(Wiz, "optsRun").CheckedIndex = 1
+			NextPage(Wiz)
+			CType(Member(Wiz, "lstRelations"), CheckedListBox).SetItemChecked(0, True)
+			NextPage(Wiz)
+			NextPage(Wiz)
+			Member(Wiz, "optsFrequency").CheckedIndex = 1
+			Member(Wiz, "chkRunByWeekday").Checked = True
+			NextPage(Wiz)
+			CType(Member(Wiz, "chklistWeekdays"), CheckedListBox).SetItemChecked(1, True)
+			NextPage(Wiz)
+			' The run date ends the wizard; going back gives Next its caption again.
+			Dim NextButton As Control = CType(Member(Member(Globals, "frmWizard"), "cmdNext"), Control)
+			Assert.NotEqual("Next", NextButton.Text)
+			Run(Wiz, "StdPropClass_WizardPrior")
+			Assert.Equal("Next", NextButton.Text)
+			NextPage(Wiz)
+			NextPage(Wiz)
+		End Using
 		Dim Row As DataRow = Rows(DB, "SELECT * FROM Schedules WHERE ScheduleName = 'Weekly'").Single
 		Assert.Equal({"1", "0100000", "", "", ""}, {"SchedInterval", "Weekdays", "Weeks", "Days", "Months"}.Select(Function(c) CStr(Row(c))))
 		Assert.Equal(DayOfWeek.Monday, CDate(Row("NextExecution")).DayOfWeek)
@@ -160,23 +174,25 @@ Public Class EvriNorScheduleMonitorTests
 	Public Sub ScheduleDays_ApplyReschedulesAndCancelKeepsTheJobSteps()
 		Dim DB As String = "", Rel As Integer
 		Dim Desk As Form = NewDesktop("/tmp/evsd", DB, Rel)
-		Pick(Desk, "Nightly")
-		ShowTab(Desk, "Frequency")
-		Dim Sched As Object = Page(Desk)
-		Member(Sched, "optsFrequency").CheckedIndex = 1
-		Member(Sched, "chkRunByDay").Checked = True
-		ShowTab(Desk, "Days")
-		CType(Member(Sched, "chklistSchedDaysOfMth"), CheckedListBox).SetItemChecked(14, True)
-		Click(Desk, "cmdApply_Click")
-		Dim Row As DataRow = Rows(DB, "SELECT Weekdays, Days, NextExecution FROM Schedules WHERE ScheduleName = 'Nightly'").Single
-		Assert.Equal("", CStr(Row("Weekdays")))
-		Assert.Equal(New String("0"c, 14) & "1" & New String("0"c, 17), CStr(Row("Days")))
-		Assert.Equal(15, CDate(Row("NextExecution")).Day)
-		' Leaving Contents without Docs takes its step away only until Cancel.
-		ShowTab(Desk, "Contents")
-		CType(Member(Page(Desk), "lstRelations"), CheckedListBox).SetItemChecked(0, False)
-		ShowTab(Desk, "Options")
-		Click(Desk, "cmdCancel_Click")
+		Using New Replies
+			Pick(Desk, "Nightly")
+			ShowTab(Desk, "Frequency")
+			Dim Sched As Object = Page(Desk)
+			Member(Sched, "optsFrequency").CheckedIndex = 1
+			Member(Sched, "chkRunByDay").Checked = True
+			ShowTab(Desk, "Days")
+			CType(Member(Sched, "chklistSchedDaysOfMth"), CheckedListBox).SetItemChecked(14, True)
+			Click(Desk, "cmdApply_Click")
+			Dim Row As DataRow = Rows(DB, "SELECT Weekdays, Days, NextExecution FROM Schedules WHERE ScheduleName = 'Nightly'").Single
+			Assert.Equal("", CStr(Row("Weekdays")))
+			Assert.Equal(New String("0"c, 14) & "1" & New String("0"c, 17), CStr(Row("Days")))
+			Assert.Equal(15, CDate(Row("NextExecution")).Day)
+			' Leaving Contents without Docs takes its step away only until Cancel.
+			ShowTab(Desk, "Contents")
+			CType(Member(Page(Desk), "lstRelations"), CheckedListBox).SetItemChecked(0, False)
+			ShowTab(Desk, "Options")
+			Click(Desk, "cmdCancel_Click")
+		End Using
 		Assert.Single(Rows(DB, "SELECT * FROM JobDefinitions WHERE RelationId = " & Rel))
 		Desk.Dispose()
 	End Sub
@@ -186,12 +202,14 @@ Public Class EvriNorScheduleMonitorTests
 		Dim DB As String = "", Rel As Integer
 		Dim Desk As Form = NewDesktop("/tmp/evso", DB, Rel, "INSERT INTO RelationRoots (RelationId, RelationName, DesktopFolderId, Flags) VALUES (99, 'Pics', 0, 1048576);" &
 		                              "INSERT INTO JobDefinitions (ScheduleId, JobStep, RelationId, Flags) SELECT ScheduleId, 2, 99, 0 FROM Schedules WHERE ScheduleName = 'Nightly'")
-		Pick(Desk, "Nightly")
-		ShowTab(Desk, "Contents")
-		Dim Sched As Object = Page(Desk)
-		CType(Member(Sched, "lstRelations"), CheckedListBox).SelectedIndex = 1
-		Run(Sched, "StdPropClass_ControlClick", Member(Sched, "gcmdUp").Handle)
-		Click(Desk, "cmdApply_Click")
+		Using New Replies
+			Pick(Desk, "Nightly")
+			ShowTab(Desk, "Contents")
+			Dim Sched As Object = Page(Desk)
+			CType(Member(Sched, "lstRelations"), CheckedListBox).SelectedIndex = 1
+			Run(Sched, "StdPropClass_ControlClick", CType(Member(Sched, "gcmdUp"), Control).Handle)
+			Click(Desk, "cmdApply_Click")
+		End Using
 		Dim Steps() As DataRow = Rows(DB, "SELECT JobStep, RelationId FROM JobDefinitions ORDER BY JobStep")
 		Assert.Equal({"1:99", "2:" & Rel}, Steps.Select(Function(r) r("JobStep") & ":" & r("RelationId")))
 		Desk.Dispose()
@@ -201,12 +219,14 @@ Public Class EvriNorScheduleMonitorTests
 	Public Sub ScheduleGeneral_KeepsTheChosenRunAndItsTime()
 		Dim DB As String = "", Rel As Integer
 		Dim Desk As Form = NewDesktop("/tmp/evsg", DB, Rel)
-		Pick(Desk, "Nightly")
-		Dim Sched As Object = Page(Desk)
 		Dim Chosen As Date = Date.Today.AddDays(3).AddHours(14.5)
-		Member(Sched, "pickNextRunDate").Value = Chosen.Date
-		Member(Sched, "pickNextRunTime").Value = Chosen
-		Click(Desk, "cmdApply_Click")
+		Using New Replies
+			Pick(Desk, "Nightly")
+			Dim Sched As Object = Page(Desk)
+			Member(Sched, "pickNextRunDate").Value = Chosen.Date
+			Member(Sched, "pickNextRunTime").Value = Chosen
+			Click(Desk, "cmdApply_Click")
+		End Using
 		Dim Row As DataRow = Rows(DB, "SELECT NextExecution, RunTime FROM Schedules WHERE ScheduleName = 'Nightly'").Single
 		Assert.Equal(Chosen, CDate(Row("NextExecution")))
 		Assert.Equal(52200.0, CDbl(Row("RunTime")))
@@ -217,17 +237,16 @@ Public Class EvriNorScheduleMonitorTests
 	Public Sub ScheduleCopyPasteAndDelete()
 		Dim DB As String = "", Rel As Integer
 		Dim Desk As Form = NewDesktop("/tmp/evsc", DB, Rel)
-		Pick(Desk, "Nightly")
-		Run(Desk, "mnuEditCopy")
-		Pick(Desk, "")
+		Dim Copy As DataRow
 		Using New Replies
+			Pick(Desk, "Nightly")
+			Run(Desk, "mnuEditCopy")
+			Pick(Desk, "")
 			Run(Desk, "mnuEditPaste")
-		End Using
-		Dim Copy As DataRow = Rows(DB, "SELECT ScheduleId, Status FROM Schedules WHERE ScheduleName = 'Nightly (2)'").Single
-		Assert.Equal("H", CStr(Copy("Status")))
-		Assert.Single(Rows(DB, "SELECT * FROM JobDefinitions WHERE RelationId = " & Rel & " AND ScheduleId = " & CInt(Copy("ScheduleId"))))
-		Pick(Desk, "Nightly (2)")
-		Using New Replies
+			Copy = Rows(DB, "SELECT ScheduleId, Status FROM Schedules WHERE ScheduleName = 'Nightly (2)'").Single
+			Assert.Equal("H", CStr(Copy("Status")))
+			Assert.Single(Rows(DB, "SELECT * FROM JobDefinitions WHERE RelationId = " & Rel & " AND ScheduleId = " & CInt(Copy("ScheduleId"))))
+			Pick(Desk, "Nightly (2)")
 			Run(Desk, "mnuEditDelete")
 		End Using
 		Assert.Empty(Rows(DB, "SELECT * FROM Schedules WHERE ScheduleName = 'Nightly (2)'"))
@@ -239,32 +258,28 @@ Public Class EvriNorScheduleMonitorTests
 	Public Sub MonitorWizard_WritesTheMonitorItsRelationsAndInterval()
 		Dim DB As String = "", Rel As Integer
 		Dim Desk As Form = NewDesktop("/tmp/evmw", DB, Rel)
-		Pick(Desk, "")
-		Run(Desk, "BuildMonitor")
-		Dim Wiz As Object = Page(Desk, True)
-		Dim NextPage As Action = Sub() Run(Wiz, "StdPropClass_WizardNext")
-		Member(Wiz, "txtName").Text = "Guard"
-		NextPage()
-		CType(Member(Wiz, "lstRelations"), CheckedListBox).SetItemChecked(0, True)
-		NextPage()
-		' The interval editor: weekdays only, skipping files over 100 KB (the size box opens off).
 		Dim SizeOff As Boolean, SizeOn As Boolean
-		Using New Replies("FMonitorInterval", Sub(f)
-			                                       Dim Days As CheckedListBox = CType(Member(f, "chkWeekdays"), CheckedListBox)
-			                                       Days.SetItemChecked(0, False)
-			                                       Days.SetItemChecked(6, False)
-			                                       SizeOff = Not CType(Member(f, "nudFilterFileSize"), Control).Enabled
-			                                       Member(f, "comboFilterFileSize").Value = 1
-			                                       SizeOn = CType(Member(f, "nudFilterFileSize"), Control).Enabled
-			                                       Member(f, "nudFilterFileSize").Value = 100
-			                                       Run(f, "nudFilterFileSize_Validating", f, New System.ComponentModel.CancelEventArgs)
-			                                       Click(f, "cmdOK_Click")
-		                                       End Sub)
-			Run(Wiz, "StdPropClass_ControlClick", Member(Wiz, "cmdAddInterval").Handle)
+		Using Reply As New Replies
+			Dim Wiz As Object = StartWizard(Desk, "BuildMonitor", "Guard")
+			CType(Member(Wiz, "lstRelations"), CheckedListBox).SetItemChecked(0, True)
+			NextPage(Wiz)
+			' The interval editor: weekdays only, skipping files over 100 KB (the size box opens off).
+			Reply.On("FMonitorInterval", Sub(f)
+				                             Dim Days As CheckedListBox = CType(Member(f, "chkWeekdays"), CheckedListBox)
+				                             Days.SetItemChecked(0, False)
+				                             Days.SetItemChecked(6, False)
+				                             SizeOff = Not CType(Member(f, "nudFilterFileSize"), Control).Enabled
+				                             Member(f, "comboFilterFileSize").Value = 1
+				                             SizeOn = CType(Member(f, "nudFilterFileSize"), Control).Enabled
+				                             Member(f, "nudFilterFileSize").Value = 100
+				                             Run(f, "nudFilterFileSize_Validating", f, New System.ComponentModel.CancelEventArgs)
+				                             Click(f, "cmdOK_Click")
+			                             End Sub)
+			Run(Wiz, "StdPropClass_ControlClick", CType(Member(Wiz, "cmdAddInterval"), Control).Handle)
+			NextPage(Wiz)
+			NextPage(Wiz)
 		End Using
 		Assert.True(SizeOff AndAlso SizeOn)
-		NextPage()
-		NextPage()
 		Dim Id As Integer = CInt(Rows(DB, "SELECT ScheduleId FROM Schedules WHERE ScheduleName = 'Guard' AND ScheduleType = 1").Single()(0))
 		Dim Interval As DataRow = Rows(DB, "SELECT Weekdays, FilterFileSize FROM MonitorIntervals WHERE ScheduleId = " & Id).Single
 		Assert.Equal("0111110", CStr(Interval("Weekdays")))
@@ -277,13 +292,13 @@ Public Class EvriNorScheduleMonitorTests
 	Public Sub Monitor_RenameHoldApplyThenDelete()
 		Dim DB As String = "", Rel As Integer
 		Dim Desk As Form = NewDesktop("/tmp/evmd", DB, Rel)
-		Pick(Desk, "Watch")
-		Member(Desk, "txtObjectName").Text = "Watcher"
-		Member(Page(Desk), "chkGenMonitorOnHold").Checked = True
-		Click(Desk, "cmdApply_Click")
-		Assert.Equal("H", CStr(Rows(DB, "SELECT Status FROM Schedules WHERE ScheduleName = 'Watcher'").Single()(0)))
-		Pick(Desk, "Watcher")
 		Using New Replies
+			Pick(Desk, "Watch")
+			Member(Desk, "txtObjectName").Text = "Watcher"
+			Member(Page(Desk), "chkGenMonitorOnHold").Checked = True
+			Click(Desk, "cmdApply_Click")
+			Assert.Equal("H", CStr(Rows(DB, "SELECT Status FROM Schedules WHERE ScheduleName = 'Watcher'").Single()(0)))
+			Pick(Desk, "Watcher")
 			Run(Desk, "mnuEditDelete")
 		End Using
 		Assert.Empty(Rows(DB, "SELECT * FROM Schedules WHERE ScheduleType = 1"))
@@ -294,20 +309,19 @@ Public Class EvriNorScheduleMonitorTests
 	Public Sub GroupFolder_CreateRenameDelete()
 		Dim DB As String = "", Rel As Integer
 		Dim Desk As Form = NewDesktop("/tmp/evgf", DB, Rel)
-		Pick(Desk, "")
-		Using New Replies("InputForm", Sub(f)
-			                                Replies.Flatten(f).OfType(Of TextBox).First.Text = "Team"
-			                                Replies.Flatten(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
-		                                End Sub)
+		Using Reply As New Replies
+			Pick(Desk, "")
+			Reply.On("Form", Sub(f) ' the input box
+				                      Replies.Flatten(f).OfType(Of TextBox).First.Text = "Team"
+				                      Replies.Flatten(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
+			                      End Sub)
 			Run(Desk, "BuildGroupFolder")
-		End Using
-		Assert.Single(Rows(DB, "SELECT * FROM DesktopFolders WHERE FolderName = 'Team'"))
-		Pick(Desk, "Team")
-		Member(Desk, "txtObjectName").Text = "Team B"
-		Click(Desk, "cmdApply_Click")
-		Assert.Single(Rows(DB, "SELECT * FROM DesktopFolders WHERE FolderName = 'Team B'"))
-		Pick(Desk, "Team B")
-		Using New Replies
+			Assert.Single(Rows(DB, "SELECT * FROM DesktopFolders WHERE FolderName = 'Team'"))
+			Pick(Desk, "Team")
+			Member(Desk, "txtObjectName").Text = "Team B"
+			Click(Desk, "cmdApply_Click")
+			Assert.Single(Rows(DB, "SELECT * FROM DesktopFolders WHERE FolderName = 'Team B'"))
+			Pick(Desk, "Team B")
 			Run(Desk, "mnuEditDelete")
 		End Using
 		Assert.Empty(Rows(DB, "SELECT * FROM DesktopFolders WHERE FolderName LIKE 'Team%'"))
@@ -319,45 +333,44 @@ Public Class EvriNorScheduleMonitorTests
 		Dim DB As String = "", Rel As Integer
 		Dim Desk As Form = NewDesktop("/tmp/evar", DB, Rel)
 		Dim Dlg As Form = CType(Activator.CreateInstance(Asm.GetType("EvriNor.FArchiveRule"), True), Form)
-		Dlg.Show()
+		Dim Forever As Boolean
 		Dim Name As Func(Of String, Action(Of Form)) = Function(Text) Sub(f)
 			                                                          Member(f, "txtRuleName").Text = Text
 			                                                          Click(f, "cmdSave_Click")
 		                                                          End Sub
-		Using New Replies("FArchiveRuleName", Name("Keep"), "FArchiveRuleInterval", Sub(f)
-			                                                                         Member(f, "nudCount").Value = 2
-			                                                                         Member(f, "nudMaxVersions").Value = 3
-			                                                                         Click(f, "cmdOK_Click")
-		                                                                         End Sub)
+		Using Reply As New Replies
+			Dlg.Show()
+			Reply.On("FArchiveRuleName", Name("Keep"))
+			Reply.On("FArchiveRuleInterval", Sub(f)
+				                                 Member(f, "nudCount").Value = 2
+				                                 Member(f, "nudMaxVersions").Text = "3" ' typed, then taken
+				                                 Member(f, "nudMaxVersions").Value = 3
+				                                 Click(f, "cmdOK_Click")
+			                                 End Sub)
 			Click(Dlg, "cmdNewRule_Click")
-		End Using
-		Using New Replies("FArchiveRuleInterval", Sub(f)
-			                                          Member(f, "chkNeverEnds").Checked = True
-			                                          Click(f, "cmdOK_Click")
-		                                          End Sub)
+			Reply.On("FArchiveRuleInterval", Sub(f)
+				                                 Member(f, "chkNeverEnds").Checked = True
+				                                 Click(f, "cmdOK_Click")
+			                                 End Sub)
 			Click(Dlg, "cmdNewInterval_Click")
-		End Using
-		Assert.Equal({"172800:3", "5983891200:2"}, Rows(DB, "SELECT IntervalEnd, MaxVersions FROM ArchiveRules WHERE ArchiveRuleName = 'Keep' ORDER BY IntervalEnd").Select(Function(r) CLng(r(0)) & ":" & r(1)))
-		' The never-ending interval opens as one and stays one.
-		Dim Forever As Boolean
-		CType(Member(Dlg, "lvwIntervals"), ListView).Items(1).Selected = True
-		Using New Replies("FArchiveRuleInterval", Sub(f)
-			                                          Forever = CType(Member(f, "chkNeverEnds"), CheckBox).Checked
-			                                          Click(f, "cmdOK_Click")
-		                                          End Sub)
+			Assert.Equal({"172800:3", "5983891200:2"}, Rows(DB, "SELECT IntervalEnd, MaxVersions FROM ArchiveRules WHERE ArchiveRuleName = 'Keep' ORDER BY IntervalEnd").Select(Function(r) CLng(r(0)) & ":" & r(1)))
+			' The never-ending interval opens as one and stays one.
+			CType(Member(Dlg, "lvwIntervals"), ListView).Items(1).Selected = True
+			Reply.On("FArchiveRuleInterval", Sub(f)
+				                                 Forever = CType(Member(f, "chkNeverEnds"), CheckBox).Checked
+				                                 Click(f, "cmdOK_Click")
+			                                 End Sub)
 			Click(Dlg, "cmdEditInterval_Click")
-		End Using
-		Assert.True(Forever)
-		Using New Replies("FArchiveRuleName", Name("Kept"))
+			Assert.True(Forever)
+			Reply.On("FArchiveRuleName", Name("Kept"))
 			Click(Dlg, "cmdRenameRule_Click")
-		End Using
-		Click(Dlg, "cmdSave_Click")
-		Assert.Equal(2, Rows(DB, "SELECT * FROM ArchiveRules WHERE ArchiveRuleName = 'Kept' AND IntervalEnd IN (172800, 5983891200)").Length)
-		Using New Replies
+			Member(Dlg, "nudArchiveRetention").Value = 30
+			Click(Dlg, "cmdSave_Click")
+			Assert.Equal(2, Rows(DB, "SELECT * FROM ArchiveRules WHERE ArchiveRuleName = 'Kept' AND ArchiveRetention = 2592000").Length)
 			Click(Dlg, "cmdDeleteRule_Click")
+			Dlg.Close()
 		End Using
 		Assert.Empty(Rows(DB, "SELECT * FROM ArchiveRules"))
-		Dlg.Close()
 		Desk.Dispose()
 	End Sub
 
@@ -365,21 +378,21 @@ Public Class EvriNorScheduleMonitorTests
 	Public Sub Security_InheritanceOffCopiesTheFolderEntriesAndOnDropsThem()
 		Dim DB As String = "", Rel As Integer
 		Dim Desk As Form = NewDesktop("/tmp/evsi", DB, Rel)
-		Pick(Desk, "Nightly")
 		Dim Id As Integer = CInt(Rows(DB, "SELECT ScheduleId FROM Schedules WHERE ScheduleName = 'Nightly'").Single()(0))
 		Dim Folder As Integer = Rows(DB, "SELECT * FROM Security WHERE ScheduleId = 0 AND RelationId = 0").Length
-		For Each Inherited As Boolean In {False, True}
-			ShowTab(Desk, "Security")
-			Dim Panel As Object = Member(Member(Desk, "PropertyMgr"), "m_frmSecurity")
-			' As a click does: the box takes its new state, then Click is raised.
-			Member(Panel, "chkInheritSecurity").Checked = Inherited
-			Using New Replies
+		Using New Replies
+			Pick(Desk, "Nightly")
+			For Each Inherited As Boolean In {False, True}
+				ShowTab(Desk, "Security")
+				Dim Panel As Object = Member(Member(Desk, "PropertyMgr"), "m_frmSecurity")
+				' As a click does: the box takes its new state, then Click is raised.
+				Member(Panel, "chkInheritSecurity").Checked = Inherited
 				Run(Panel, "chkInheritSecurity_Click", Panel, EventArgs.Empty)
-			End Using
-			Click(Desk, "cmdApply_Click")
-			Assert.Equal(If(Inherited, 0, Folder), Rows(DB, "SELECT * FROM Security WHERE ScheduleId = " & Id).Length)
-			Assert.Equal(Inherited, (CInt(Rows(DB, "SELECT Flags FROM Schedules WHERE ScheduleId = " & Id).Single()(0)) And Inherit) <> 0)
-		Next
+				Click(Desk, "cmdApply_Click")
+				Assert.Equal(If(Inherited, 0, Folder), Rows(DB, "SELECT * FROM Security WHERE ScheduleId = " & Id).Length)
+				Assert.Equal(Inherited, (CInt(Rows(DB, "SELECT Flags FROM Schedules WHERE ScheduleId = " & Id).Single()(0)) And Inherit) <> 0)
+			Next
+		End Using
 		Desk.Dispose()
 	End Sub
 End Class

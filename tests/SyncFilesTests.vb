@@ -20,6 +20,8 @@ Public Class SyncFilesTests
 	Private ReadOnly DBName As String = NewDB()
 	Private ReadOnly Src As String = Path.Combine(Path.GetTempPath, "sf" & Guid.NewGuid.ToString("N"), "src")
 	Private ReadOnly Dst As String = Path.Combine(Path.GetDirectoryName(Src), "dst")
+	' RootPaths.Flags of the roots (512: an archive root).
+	Private SrcFlags As Integer, DstFlags As Integer
 
 	' A database with every table of the schema.
 	Private Shared Function NewDB() As String
@@ -56,8 +58,8 @@ Public Class SyncFilesTests
 		Directory.CreateDirectory(Dst)
 		Dim AdoNet As SPIAdoNet = Open()
 		Insert(AdoNet, "RelationRoots", "RelationId", 1, "RelationName", "rel", "DesktopFolderId", 0, "Flags", 0)
-		Insert(AdoNet, "RootPaths", "RelationId", 1, "RootNumber", 1, "RootPath", Src, "ServerId", 0, "AgentId", 0, "Flags", 0)
-		Insert(AdoNet, "RootPaths", "RelationId", 1, "RootNumber", 2, "RootPath", Dst, "ServerId", 0, "AgentId", 0, "Flags", 0)
+		Insert(AdoNet, "RootPaths", "RelationId", 1, "RootNumber", 1, "RootPath", Src, "ServerId", 0, "AgentId", 0, "Flags", SrcFlags)
+		Insert(AdoNet, "RootPaths", "RelationId", 1, "RootNumber", 2, "RootPath", Dst, "ServerId", 0, "AgentId", 0, "Flags", DstFlags)
 		Insert(AdoNet, "RelationRules", {"RelationId", 1, "RuleNumber", 1, "Method", CShort(Method), "SubDir", "", "FileMask", "*.*", "DoSubs", True}.
 			   Concat(Rule).ToArray)
 		Insert(AdoNet, "RelationRulePaths", "RelationId", 1, "RuleNumber", 1, "RootNumber", 1, "Action", 4, "Flags", 0)
@@ -71,13 +73,46 @@ Public Class SyncFilesTests
 		File.SetLastWriteTimeUtc(Name, If(Written = Nothing, Old, Written))
 	End Sub
 
+	Private Function StartSyncFiles(ByVal ParamArray More() As String) As Process
+		Return Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" /Q /C""{1}"" /R""rel"" /I""{2}"" /D""{3}"" {4}",
+																		Exe, Environment.MachineName, Server, DBName, String.Join(" ", More))) With {.UseShellExecute = False})
+	End Function
+
 	' Runs SyncFiles as the scheduler starts it and returns its exit code.
 	Private Function RunSyncFiles(ByVal ParamArray More() As String) As Integer
-		Dim p As Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" /Q /C""{1}"" /R""rel"" /I""{2}"" /D""{3}"" {4}",
-																				   Exe, Environment.MachineName, Server, DBName, String.Join(" ", More))) With {.UseShellExecute = False})
+		Dim p As Process = StartSyncFiles(More)
 		Assert.True(p.WaitForExit(120000), "SyncFiles did not end")
 		Return p.ExitCode
 	End Function
+
+	' Runs SyncFiles for a preview window (/XP and its agent /2 to /5) that the test plays: once the preview is
+	' ready, Window (given the window's messages and the job's agent) changes the saved actions as the window
+	' does; then the job is run from the preview. Returns the exit code.
+	Private Function RunFromPreview(ByVal Window As Action(Of SyncAsyncMsgs, Guid)) As Integer
+		Dim AdoNet As SPIAdoNet = Open()
+		Dim Msgs As New SyncAsyncMsgs(cSPI, New SyncCommon(cSPI, False, New SyncDBAccess(cSPI, AdoNet)))
+		Dim Ready As New Threading.ManualResetEventSlim, JobAgent As Guid
+		AddHandler Msgs.AsyncEventRecord, Sub(s, a, b, r, p)
+											  If r.RecType <> SyncAsyncMsgs.AgentMsg_RecType.recPreviewReady Then Exit Sub
+											  JobAgent = a.AgentConnect.AgentId.TargetGUID
+											  Ready.Set()
+										  End Sub
+		Dim Agent As SPIAgentSetLib.SPIAgentItem = Msgs.AsyncAgentSet.LocalAgent
+		Dim Job As Process = StartSyncFiles("/XP", "/2" & Agent.AgentConnect.AgentId.TargetGUID.ToString("B"), "/3" & Agent.AgentName, "/4127.0.0.1", "/5" & Agent.AgentConnect.AgentPort)
+		Assert.True(Ready.Wait(120000), "No preview")
+		Window(Msgs, JobAgent)
+		Assert.True(Msgs.ASyncMsgSend(SyncAsyncMsgs.AgentMsg_RecType.recRunFromPreview, IntPtr.Zero, JobAgent))
+		Assert.True(Job.WaitForExit(120000), "SyncFiles did not end")
+		Msgs.Dispose()
+		AdoNet.Dispose()
+		Return Job.ExitCode
+	End Function
+
+	Private Sub Execute(ByVal Sql As String)
+		Dim AdoNet As SPIAdoNet = Open()
+		AdoNet.ExecuteCmd(Sql)
+		AdoNet.Dispose()
+	End Sub
 
 	' The job log of the last run: category and file of each event.
 	Private Function LastLog() As List(Of String)
@@ -231,29 +266,147 @@ Public Class SyncFilesTests
 		Assert.False(Directory.Exists(Dst))
 	End Sub
 
-	' A CancelJob sent to the running job (found by its ExecId in AgentLogons) ends it before all files are copied.
+	' A CancelJob sent to the running job, by its ExecId, as soon as it starts its relation (its step header to the
+	' window that follows it, played by the test) ends it before all files are copied.
 	<Fact>
 	Public Sub CancelJob_StopsTheRun()
 		NewRelation(SyncCommon.RuleMethods.Synchronize_Clone)
 		For i As Integer = 1 To 400
 			WriteFile(Path.Combine(Src, "f" & i & ".txt"), New String("x"c, 1000))
 		Next
-		Dim Job As Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" /Q /R""rel"" /I""{1}"" /D""{2}""", Exe, Server, DBName)) With {.UseShellExecute = False})
 		Dim AdoNet As SPIAdoNet = Open()
-		Dim Common As New SyncCommon(cSPI, False, New SyncDBAccess(cSPI, AdoNet))
-		Dim Msgs As New SyncAsyncMsgs(cSPI, Common)
-		Dim ExecId As Object = Nothing
-		Do Until Job.HasExited OrElse (ExecId IsNot Nothing AndAlso Not IsDBNull(ExecId))
-			Threading.Thread.Sleep(50)
-			AdoNet.ExecuteCmd("SELECT MAX(ExecId) FROM AgentLogons WHERE AgentPgmID = 12", , , , , ExecId)
-		Loop
-		Assert.True(Msgs.SendCancel(Guid.Empty, 0, CInt(ExecId)))
+		Dim Msgs As New SyncAsyncMsgs(cSPI, New SyncCommon(cSPI, False, New SyncDBAccess(cSPI, AdoNet)))
+		Dim Sent As Boolean
+		AddHandler Msgs.AsyncEventRecord, Sub(s, a, b, r, p)
+											  If r.RecType = SyncAsyncMsgs.AgentMsg_RecType.recStepHdr Then Sent = s.SendCancel(Guid.Empty, 0, Runtime.InteropServices.Marshal.ReadInt32(p))
+										  End Sub
+		Dim Window As SPIAgentSetLib.SPIAgentItem = Msgs.AsyncAgentSet.LocalAgent
+		Dim Job As Process = StartSyncFiles("/2" & Window.AgentConnect.AgentId.TargetGUID.ToString("B"), "/3" & Window.AgentName, "/4127.0.0.1", "/5" & Window.AgentConnect.AgentPort)
 		Assert.True(Job.WaitForExit(120000))
 		Msgs.Dispose()
 		AdoNet.Dispose()
+		Assert.True(Sent)
 		Assert.Equal(2, Job.ExitCode)
 		Assert.True(Listing(Dst).Length < 400)
 		Assert.Contains("30/1", LastLog())
+	End Sub
+
+	' A trial run between two runs of a bidirectional relation changes nothing: the second run still takes the
+	' deletion made before the trial run.
+	<Fact>
+	Public Sub TrialRun_BetweenBidirectionalRunsKeepsTheChange()
+		NewRelation(SyncCommon.RuleMethods.Bidirectional_hold_on_conflict)
+		WriteFile(Path.Combine(Src, "a.txt"), "alpha")
+		WriteFile(Path.Combine(Src, "b.txt"), "beta")
+		Assert.Equal(0, RunSyncFiles())
+		File.Delete(Path.Combine(Src, "b.txt"))
+		Assert.Equal(0, RunSyncFiles("/XT"))
+		Assert.Equal({"a.txt", "b.txt"}, Listing(Dst))
+		Assert.Equal(0, RunSyncFiles())
+		Assert.Equal({"a.txt"}, Listing(Dst))
+		Assert.Equal({"a.txt"}, Listing(Src))
+	End Sub
+
+	' An archive root keeps the prior version of a file it replaces or deletes beside it ("name~NNNNX.~~A"),
+	' and the rule's archive rule thins them (here: one version kept).
+	<Fact>
+	Public Sub ArchiveRoot_KeepsPriorVersionsUnderTheArchiveRule()
+		DstFlags = 512
+		NewRelation(SyncCommon.RuleMethods.Mirror_Clone_Delete_all_Root_Paths_not_Selected_as_Destination, "ArchiveRuleId", 1)
+		Dim AdoNet As SPIAdoNet = Open()
+		Insert(AdoNet, "ArchiveRules", "ArchiveRuleId", 1, "IntervalEnd", 10000000000.0, "ArchiveRuleName", "one", "MaxVersions", 1, "MaxDailyVersions", 0, "ArchiveRetention", 0.0, "Flags", 1)
+		AdoNet.Dispose()
+		WriteFile(Path.Combine(Src, "a.txt"), "one")
+		WriteFile(Path.Combine(Src, "b.txt"), "bee")
+		Assert.Equal(0, RunSyncFiles())
+		WriteFile(Path.Combine(Src, "a.txt"), "two", Old.AddHours(2))
+		Assert.Equal(0, RunSyncFiles())
+		WriteFile(Path.Combine(Src, "a.txt"), "three", Old.AddHours(4))
+		File.Delete(Path.Combine(Src, "b.txt"))
+		Assert.Equal(0, RunSyncFiles())
+		Assert.Equal({"a.txt", "a.txt~0002F.~~A", "b.txt~0001D.~~A"}, Listing(Dst))
+		Assert.Equal({"three", "two", "bee"}, Listing(Dst).Select(Function(f) File.ReadAllText(Path.Combine(Dst, f))))
+		Assert.Contains("10/7 " & Dst & "/a.txt~0001F.~~A", LastLog())
+	End Sub
+
+	' ARCHIVE keeps, beside each file of its roots that is new or changed since the last run, a version of it.
+	<Fact>
+	Public Sub ArchiveMethod_KeepsAVersionOfEachChange()
+		NewRelation(SyncCommon.RuleMethods.ARCHIVE)
+		WriteFile(Path.Combine(Src, "a.txt"), "one")
+		Assert.Equal(0, RunSyncFiles())
+		Assert.Equal(0, RunSyncFiles())
+		WriteFile(Path.Combine(Src, "a.txt"), "two", Old.AddHours(2))
+		Assert.Equal(0, RunSyncFiles())
+		Assert.Equal({"a.txt", "a.txt~0001A.~~A", "a.txt~0002A.~~A"}, Listing(Src))
+		Assert.Equal({"two", "one", "two"}, Listing(Src).Select(Function(f) File.ReadAllText(Path.Combine(Src, f))))
+		Assert.Empty(Listing(Dst))
+	End Sub
+
+	' A restore relation copies from its archive root the version current at the rule's RestoreDate.
+	<Fact>
+	Public Sub Restore_CopiesTheVersionOfTheRestoreDate()
+		SrcFlags = 512
+		NewRelation(SyncCommon.RuleMethods.RestoreMS, "RestoreDate", Old.AddMinutes(90))
+		WriteFile(Path.Combine(Src, "a.txt~0001F.~~A"), "one")
+		WriteFile(Path.Combine(Src, "a.txt~0002F.~~A"), "two", Old.AddHours(1))
+		WriteFile(Path.Combine(Src, "a.txt"), "three", Old.AddHours(2))
+		WriteFile(Path.Combine(Dst, "a.txt"), "three", Old.AddHours(2))
+		Assert.Equal(0, RunSyncFiles())
+		Assert.Equal({"a.txt"}, Listing(Dst))
+		Assert.Equal("two", File.ReadAllText(Path.Combine(Dst, "a.txt")))
+		Assert.Equal(Old.AddHours(1), File.GetLastWriteTimeUtc(Path.Combine(Dst, "a.txt")))
+	End Sub
+
+	' The preview asks for a file's versions (recRequestVersions); the one it picks (saved as the preview saves
+	' it) is what the run from the preview copies.
+	<Fact>
+	Public Sub PreviewVersionPick_CopiesThePickedVersion()
+		SrcFlags = 512
+		NewRelation(SyncCommon.RuleMethods.RestoreMS)
+		WriteFile(Path.Combine(Src, "a.txt~0001F.~~A"), "one")
+		WriteFile(Path.Combine(Src, "a.txt"), "two", Old.AddHours(1))
+		WriteFile(Path.Combine(Dst, "a.txt"), "two", Old.AddHours(1))
+		Dim Versions As New List(Of SyncAsyncMsgs.AgentMsg_VersionsListRec)
+		Assert.Equal(0, RunFromPreview(Sub(Msgs, JobAgent)
+										   Dim Got As New Threading.ManualResetEventSlim
+										   AddHandler Msgs.AsyncEventRecord, Sub(s, a, b, r, p)
+																				 If r.RecType <> SyncAsyncMsgs.AgentMsg_RecType.recVersionsList Then Exit Sub
+																				 For i As Integer = 0 To Runtime.InteropServices.Marshal.ReadInt32(p) - 1
+																					 Versions.Add(CType(Runtime.InteropServices.Marshal.PtrToStructure(New IntPtr(p.ToInt64 + 4 + i * Runtime.InteropServices.Marshal.SizeOf(GetType(SyncAsyncMsgs.AgentMsg_VersionsListRec))),
+																															   GetType(SyncAsyncMsgs.AgentMsg_VersionsListRec)), SyncAsyncMsgs.AgentMsg_VersionsListRec))
+																				 Next
+																				 Got.Set()
+																			 End Sub
+										   Dim Request As New List(Of Byte)(BitConverter.GetBytes(1).Concat(BitConverter.GetBytes(1)).Concat(BitConverter.GetBytes(14)))
+										   Request.AddRange(Text.Encoding.Unicode.GetBytes("\a.txt" & ChrW(0)))
+										   Dim h As Runtime.InteropServices.GCHandle = Runtime.InteropServices.GCHandle.Alloc(Request.ToArray, Runtime.InteropServices.GCHandleType.Pinned)
+										   Assert.True(Msgs.ASyncMsgSend(SyncAsyncMsgs.AgentMsg_RecType.recRequestVersions, h.AddrOfPinnedObject, JobAgent, , , , , , , Request.Count))
+										   h.Free()
+										   Assert.True(Got.Wait(60000))
+										   Execute("UPDATE FileActions SET ArchiveVersion = 1 WHERE FileName = 'a.txt'")
+										   Execute("UPDATE FileHistory SET FileAction = 10 WHERE FileName = 'a.txt' AND RootNumber = 1")
+										   Execute("UPDATE FileHistory SET FileAction = 9 WHERE FileName = 'a.txt' AND RootNumber = 2")
+									   End Sub))
+		Assert.Equal({"0 P 3", "1 F 3"}, Versions.Select(Function(v) v.VersionNumber & " " & v.EntryType & " " & v.FileSize))
+		Assert.Equal("one", File.ReadAllText(Path.Combine(Dst, "a.txt")))
+	End Sub
+
+	' Compare (a preview override) replaces a target only where its contents differ from the source's, as the
+	' agents' CRCs tell, whatever the sizes and times say.
+	<Fact>
+	Public Sub PreviewCompare_CopiesOnlyDifferingContents()
+		NewRelation(SyncCommon.RuleMethods.Synchronize_Clone)
+		WriteFile(Path.Combine(Src, "same.txt"), "abc")
+		WriteFile(Path.Combine(Dst, "same.txt"), "abc", Old.AddDays(1))
+		WriteFile(Path.Combine(Src, "diff.txt"), "abc")
+		WriteFile(Path.Combine(Dst, "diff.txt"), "abd")
+		Assert.Equal(0, RunFromPreview(Sub(Msgs, JobAgent)
+										   Execute("UPDATE FileHistory SET FileAction = 5 WHERE RootNumber = 1")
+										   Execute("UPDATE FileHistory SET FileAction = 22 WHERE RootNumber = 2")
+									   End Sub))
+		Assert.Equal(Old.AddDays(1), File.GetLastWriteTimeUtc(Path.Combine(Dst, "same.txt")))
+		Assert.Equal("abc", File.ReadAllText(Path.Combine(Dst, "diff.txt")))
 	End Sub
 
 End Class

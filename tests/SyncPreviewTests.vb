@@ -253,6 +253,36 @@ Public Class SyncPreviewTests
 		Assert.Contains("rel run from the preview.", Query("SELECT EventDesc FROM JobLog").Cast(Of DataRow).Select(Function(r) CStr(r(0))))
 	End Sub
 
+	' Pick an archive version: the window lists the versions SyncFiles finds on the archive root (Src here) for the
+	' file, saves the one picked, and the run from the preview copies that version.
+	<Fact>
+	Public Sub ArchiveVersion_ThePickedVersionIsCopied()
+		File.WriteAllText(Path.Combine(Src, "c.txt~0001F.~~A"), "gamma 1")
+		Dim AdoNet As SPIAdoNet = OpenDB()
+		AdoNet.ExecuteCmd("UPDATE RootPaths SET Flags = 512 WHERE RootNumber = 1")
+		AdoNet.Dispose()
+		OpenPreview()
+		ShowRoot("c.txt")
+		Dim Answer As New System.Windows.Forms.Timer With {.Interval = 200}
+		AddHandler Answer.Tick, Sub()
+									For Each Dialog As Form In Application.OpenForms.Cast(Of Form).ToList
+										Dim Control As Func(Of String, Object) = Function(n) Dialog.GetType.GetProperty(n, AnyMember).GetValue(Dialog, Nothing)
+										If Dialog.GetType.Name = "FSyncOverride" Then CType(Control("cmdOK"), Button).PerformClick()
+										If Dialog.GetType.Name = "FSelectVersion" AndAlso CType(Control("listVersions"), ListView).Enabled Then
+											CType(Control("listVersions"), ListView).Items(0).Selected = True
+											CType(Control("cmdSelect"), Button).PerformClick()
+										End If
+									Next
+								End Sub
+		Answer.Start()
+		Override(8, True)
+		Answer.Stop()
+		Assert.Equal("10/0 9/0", Actions("c.txt"))
+		Run("RunSynchronization")
+		Assert.Equal(0, EndJob())
+		Assert.Equal("gamma 1", File.ReadAllText(Path.Combine(Dst, "c.txt")))
+	End Sub
+
 	' Cancel: the job ends without copying anything.
 	<Fact>
 	Public Sub Cancel_EndsTheJob()

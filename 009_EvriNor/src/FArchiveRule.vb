@@ -221,6 +221,8 @@ Routine_Exit:
 
             rtn = cSPI.SPI_RoutinePush(RoutineName)
             tmpSelRuleId = SelRuleId
+            ' Only a saved name sets SelRuleId again, however the dialog is closed.
+            SelRuleId = 0
             ' Get name of new rule from user
             RuleNameForm = New FArchiveRuleName
             IsInitialized = RuleNameForm.Initialize(NewRuleName, 0, Me, RuleSet)
@@ -691,10 +693,10 @@ Clean:
 
     ''' <summary>
     ''' Edits go into the in-memory rule at once and are not written to the database until a save or
-    ''' close. A value of 0 is stored here, but Save refuses it.
+    ''' close. A value of 0, which Save refuses, is not stored.
     ''' </summary>
     Private Sub nudArchiveRetention_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles nudArchiveRetention.ValueChanged
-        If Me.SelRuleId > 0 Then _
+        If Me.SelRuleId > 0 AndAlso CInt(Me.nudArchiveRetention.Value) > 0 Then _
          RuleSet.Item(SelRuleId).ArchiveRetention = CInt(Me.nudArchiveRetention.Value) * SECONDS_PER_DAY
         UpdateButtonState()
     End Sub

@@ -203,6 +203,8 @@ Friend Class FArchiveRuleInterval
                 CurrentUnit = ArchiveRuleItem.Item(CurrentInterval).Units
                 CurrentCount = ArchiveRuleItem.Item(CurrentInterval).NumberUnits
                 CurrentMaxVer = ArchiveRuleItem.Item(CurrentInterval).MaxVersions
+                ' An interval without a unit never ends.
+                ForeverInterval = (CurrentUnit = ArchiveRuleFlags.None)
             Else
                 'This is a new interval, set some of the fields on the form to defaults
                 comboUnits.SelectedIndex = 0

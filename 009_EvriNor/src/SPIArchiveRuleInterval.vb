@@ -230,6 +230,7 @@ Friend Class SPIArchiveRuleInterval
             ' Marked changed so the first WriteArchiveRulesInterval adds the new row even if no
             ' property is set afterwards. The parent rule is not marked here.
             ClassChanged = True
+            cSPI.SPI_RoutinePop(Rtn)
         Catch Ex As Exception
             AssertDebugNotify(Ex, "", MsgBoxStyle.Critical)
         End Try
@@ -239,7 +240,7 @@ Friend Class SPIArchiveRuleInterval
         'Returns the number of Ending Age units
         Dim Rtn As Integer
 
-        Rtn = cSPI.SPI_RoutinePush("SPIArchiveRuleInterval.NewRuleInterval", -2)
+        Rtn = cSPI.SPI_RoutinePush("SPIArchiveRuleInterval.DisplayEndingAge", -2)
 
         If m_IntervalEnd < New DateTime(659104992000000000).Subtract(New DateTime(1900, 1, 1)).TotalSeconds Then
             If m_Flags And SyncCommonLib.SyncCommon.ArchiveRuleFlags.Days Then

@@ -106,7 +106,7 @@ Partial Friend Class SyncRelation
 
                 If RootPathListChanged(bChanged) Then Exit Try
                 If bChanged Then Exit Try
-                If cSyncDBAccess.Tables.HasChanges Then Exit Try
+                If TablesChanged() Then Exit Try ' a value set again unchanged counts not
             End With
 
             PropParentClass.FormChanged = False

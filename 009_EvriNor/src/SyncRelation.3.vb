@@ -98,6 +98,7 @@ Partial Friend Class SyncRelation
     Private dtpRetryFileWait As UltraDateTimeEditor
     Private lblLastRunHdr, lblLastRun, lblLastDurationHdr, lblLastDuration, lblLastNumFilesHdr, lblLastNumFiles As Label
     Private lblLastNumScannedHdr, lblLastNumScanned, lblLastModifiedHdr, lblLastModified, lblLastAlterUserHdr, lblLastAlterUser As Label
+    Private layoutRelStats As TableLayoutPanel
 #End Region
 
     ''' <summary>Reads the relation's rows; a wizard starts a new relation in the folder.</summary>
@@ -236,7 +237,7 @@ Partial Friend Class SyncRelation
                 BindPageControls(Me, PropParentClass, "listSchedulesUsing")
             Case PropGroupStatistics
                 BindPageControls(Me, PropParentClass, "lblLastRunHdr", "lblLastRun", "lblLastDurationHdr", "lblLastDuration", "lblLastNumFilesHdr", "lblLastNumFiles", _
-                                 "lblLastNumScannedHdr", "lblLastNumScanned", "lblLastModifiedHdr", "lblLastModified", "lblLastAlterUserHdr", "lblLastAlterUser")
+                                 "lblLastNumScannedHdr", "lblLastNumScanned", "lblLastModifiedHdr", "lblLastModified", "lblLastAlterUserHdr", "lblLastAlterUser", "layoutRelStats")
             Case Else
                 PropParentClass.ResetControls()
         End Select
@@ -295,7 +296,14 @@ Partial Friend Class SyncRelation
                 Case PropGroupStatistics
                     ApplyLayout(GetType(FLayoutRelationStatistics), Me, PropParentClass, "lblLastRunHdr", "lblLastRun", "lblLastDurationHdr", "lblLastDuration", _
                                 "lblLastNumFilesHdr", "lblLastNumFiles", "lblLastNumScannedHdr", "lblLastNumScanned", "lblLastModifiedHdr", "lblLastModified", _
-                                "lblLastAlterUserHdr", "lblLastAlterUser")
+                                "lblLastAlterUserHdr", "lblLastAlterUser", "layoutRelStats")
+                    ' The layout's table: a heading and its value on each row.
+                    Dim Cells() As Label = {lblLastRunHdr, lblLastRun, lblLastDurationHdr, lblLastDuration, lblLastNumFilesHdr, lblLastNumFiles, _
+                                            lblLastNumScannedHdr, lblLastNumScanned, lblLastModifiedHdr, lblLastModified, lblLastAlterUserHdr, lblLastAlterUser}
+                    layoutRelStats.ColumnCount = 2
+                    For i As Integer = 0 To Cells.Length - 1
+                        layoutRelStats.Controls.Add(Cells(i), i Mod 2, i \ 2)
+                    Next
                     With RelationRow
                         lblLastRun.Text = If(.IsNull("LastExecuted"), "", .LastExecuted.ToLocalTime.ToString("g"))
                         lblLastDuration.Text = If(.IsNull("LastDuration"), "", TimeSpan.FromSeconds(.LastDuration).ToString)
@@ -399,24 +407,33 @@ Partial Friend Class SyncRelation
         Dim RuleA As Short = CShort(listRules.Items(Index).Tag)
         Dim RuleB As Short = CShort(listRules.Items(Other).Tag)
         With cSyncDBAccess.Tables
-            ' The two rules trade numbers through a number no rule has.
-            Dim Spare As Short = Short.MaxValue
-            For Each T As DataTable In New DataTable() {.RelationRulePaths, .RelationRules}
-                Dim RowsA() As DataRow = T.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & RuleA)
-                Dim RowsB() As DataRow = T.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & RuleB)
-                For Each Row As DataRow In RowsA : Row("RuleNumber") = Spare : Next
-                For Each Row As DataRow In RowsB : Row("RuleNumber") = RuleA : Next
-                For Each Row As DataRow In RowsA : Row("RuleNumber") = RuleB : Next
+            ' The two rules trade their settings and paths' actions, keeping their numbers: saved
+            ' row by row, renumbered rules would meet each other's key in the database.
+            SwapValues(.RelationRules.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & RuleA)(0), _
+                       .RelationRules.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & RuleB)(0), "RelationId", "RuleNumber")
+            For Each PathA As DataRow In .RelationRulePaths.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & RuleA)
+                Dim PathB() As DataRow = .RelationRulePaths.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & RuleB & " AND RootNumber=" & CInt(PathA("RootNumber")))
+                If PathB.Length = 1 Then SwapValues(PathA, PathB(0), "RelationId", "RuleNumber", "RootNumber")
             Next
         End With
         m_RulesRowsChanged = True
         RulesRows = CType(cSyncDBAccess.Tables.RelationRules.Select("RelationId=" & m_RelationId, "RuleNumber"), DBTables.RelationRulesRow())
         DisplayPropGroupRules()
         For Each Item As ListViewItem In listRules.Items
-            Item.Selected = (CShort(Item.Tag) = RuleA)
+            Item.Selected = (CShort(Item.Tag) = RuleB) ' the moved rule has its neighbour's number now
         Next
         EnableRuleArrows()
         MonitorFormChange(IntPtr.Zero)
+    End Sub
+
+    ''' <summary>A and B trade the values of every column but the key columns.</summary>
+    Private Shared Sub SwapValues(ByVal A As DataRow, ByVal B As DataRow, ByVal ParamArray Keys() As String)
+        For Each Column As DataColumn In A.Table.Columns
+            If Array.IndexOf(Keys, Column.ColumnName) >= 0 Then Continue For
+            Dim Value As Object = A(Column)
+            A(Column) = B(Column)
+            B(Column) = Value
+        Next
     End Sub
 
     Private Sub StdPropClass_ControlClick(ByVal hWnd As IntPtr) Implements _StdPropClass.ControlClick

@@ -351,13 +351,49 @@ Partial Friend Class SyncRule
                     SetIfChanged(RuleRow, "ExcludeAttr", AttributeBits(chkExcludeNormal, chkExcludeReadOnly, chkExcludeHidden, chkExcludeSystem, chkExcludeDirectory, chkExcludeArchive, chkExcludeOffline, chkExcludeSymLink, chkExcludeIndexed))
                     SetIfChanged(RuleRow, "ForceAttrOn", AttributeBits(Nothing, chkForceOnReadOnly, chkForceOnHidden, Nothing, Nothing, chkForceOnArchive, Nothing, Nothing, Nothing))
                     SetIfChanged(RuleRow, "ForceAttrOff", AttributeBits(Nothing, chkForceOffReadOnly, chkForceOffHidden, Nothing, Nothing, chkForceOffArchive, Nothing, Nothing, Nothing))
+                    SetFlag(&H4, chkAttrOnCopies.Checked)
+                    SetFlag(&H40, chkClearSourceArchive.Checked)
+                    SetFlag2(&H100000, chkUseFolderAttr.Checked)
+                Case PropGroupOptions
+                    SetFlag(RelRuleFlags.MustExist, chkFileMustExist.Checked)
+                    SetFlag(RelRuleFlags.FoldersMustExist, chkFolderMustExist.Checked)
+                    SetFlag(RelRuleFlags.ExpndAttrPropNW, chkNetwareExtendAttr.Checked)
+                    SetFlag2(RelRuleFlags2.DeselectStreamCopy, Not chkCopyStreams.Checked)
+                    SetFlag2(RelRuleFlags2.CopyReparsePoints, chkCopyReparsePoints.Checked)
+                    SetIfChanged(RuleRow, "DeleteFileSize", If(chkOptDeleteFiles.Checked, CDec(nudDeleteFileSize.Value) * 1024, 0D))
+                    If frameSizeDiffDateSame.Visible Then
+                        ' As the page shows them: 0 neither flag, 1 NoContentComp, 2 both, 3 NoSizeDate.
+                        SetFlag(RelRuleFlags.NoContentComp, optsFileDiff.CheckedIndex = 1 OrElse optsFileDiff.CheckedIndex = 2)
+                        SetFlag(RelRuleFlags.NoSizeDate, optsFileDiff.CheckedIndex = 2 OrElse optsFileDiff.CheckedIndex = 3)
+                    End If
+                Case PropGroupPermissions
+                    SetFlag(SyncDBLib.eRule.Permissions, chkPermissions.Checked)
+                    SetFlag(SyncDBLib.eRule.Auditing, chkAuditing.Checked)
+                    SetFlag(SyncDBLib.eRule.Owner, chkOwnership.Checked)
+                    SetFlag(SyncDBLib.eRule.PreserveOnReplace, chkPreserveOnReplace.Checked)
+                    SetFlag(SyncDBLib.eRule.SecurityExistingFolders, chkExistingFolders.Checked)
+                    SetFlag(SyncDBLib.eRule.CopySubtreeStructure, chkSetSecurityNoFileCopy.Checked)
+                    SetFlag(SyncDBLib.eRule.NetwareGroups, chkNetwareTrustees.Checked)
                 Case PropGroupArchive
                     If comboArchiveRule.SelectedItem IsNot Nothing Then SetIfChanged(RuleRow, "ArchiveRuleId", CInt(comboArchiveRule.SelectedItem.DataValue))
+                    SetFlag(RelRuleFlags.NewArchCopyRights, chkArchivePermissions.Checked)
+                    ' The page shows "data and rights" also when neither bit is set.
+                    Dim Shown As Integer = If((RuleRow.Flags And RelRuleFlags.ArchDataAndPerm) = 0 AndAlso (RuleRow.Flags And RelRuleFlags.ArchDataOnly) <> 0, 1, 0)
+                    If optsArchivePermissions.CheckedIndex <> Shown Then
+                        SetFlag(RelRuleFlags.ArchDataAndPerm, optsArchivePermissions.CheckedIndex = 0)
+                        SetFlag(RelRuleFlags.ArchDataOnly, optsArchivePermissions.CheckedIndex = 1)
+                    End If
                 Case PropGroupRestoreOptions
-                    If dtpRestorePointDate.Visible Then SetIfChanged(RuleRow, "RestoreDate", CDate(dtpRestorePointDate.Value).Date.Add(CDate(dtpRestorePointTime.Value).TimeOfDay).ToUniversalTime)
+                    ' Option 0 restores the latest versions (no point in time, 1/1/1900).
+                    SetIfChanged(RuleRow, "RestoreDate", If(optsRestDates.CheckedIndex = 0, #1/1/1900#, CDate(dtpRestorePointDate.Value).Date.Add(CDate(dtpRestorePointTime.Value).TimeOfDay).ToUniversalTime))
+                    SetFlag(RelRuleFlags.RestoreCopyRights, chkRestorePermissions.Checked)
                 Case PropGroupOpenFiles
                     SetIfChanged(RuleRow, "RetryBusyCount", CShort(nudRetryBusyCount.Value))
                     SetIfChanged(RuleRow, "RetryBusyWait", CDate(dtpRetryBusyWait.Value).TimeOfDay.TotalSeconds)
+                    SetFlag(SyncDBLib.eRule.CopyOpen, chkCopyOpen.Checked)
+                    SetFlag(SyncDBLib.eRule.ForceDestSelfClose, chkForceDestClosed.Checked)
+                    If chkAdvOpenFile.Enabled Then SetFlag(SyncDBLib.eRule.AdvOpenFiles, chkAdvOpenFile.Checked) ' not offered without an open-file seat
+                    SetFlag(SyncDBLib.eRule.AlwaysOpenFiles, chkAdvOpenFileAlways.Checked AndAlso chkAdvOpenFile.Checked)
             End Select
             Return True
         Catch ex As Exception
@@ -390,6 +426,10 @@ Partial Friend Class SyncRule
         SetIfChanged(RuleRow, "Flags", If(IsSet, RuleRow.Flags Or Bit, RuleRow.Flags And Not Bit))
     End Sub
 
+    Private Sub SetFlag2(ByVal Bit As Integer, ByVal IsSet As Boolean)
+        SetIfChanged(RuleRow, "Flags2", If(IsSet, RuleRow.Flags2 Or Bit, RuleRow.Flags2 And Not Bit))
+    End Sub
+
     ''' <summary>The compare choice of a combo (MD5, size and date, signature) into the rule's flags.</summary>
     Private Sub SetCompare(ByVal Combo As UltraComboEditor)
         If Combo.SelectedItem Is Nothing Then Exit Sub
@@ -409,12 +449,12 @@ Partial Friend Class SyncRule
         Return Result
     End Function
 
-    ''' <summary>The security options follow the copy-permissions box.</summary>
+    ''' <summary>The security options follow the copy boxes (as the page first shows them): folders and no-copy any of them, preserve the permissions box.</summary>
     Private Sub EnableSecurityControls()
-        Dim Copying As Boolean = chkPermissions.Checked
+        Dim Copying As Boolean = chkPermissions.Checked OrElse chkAuditing.Checked OrElse chkOwnership.Checked
         chkExistingFolders.Enabled = Copying
         chkSetSecurityNoFileCopy.Enabled = Copying
-        chkPreserveOnReplace.Enabled = Copying
+        chkPreserveOnReplace.Enabled = chkPermissions.Checked
     End Sub
 #End Region
 
@@ -535,7 +575,20 @@ Partial Friend Class SyncRule
                         Browser.Dispose()
                     End If
                 Case PropGroupPermissions
-                    If hWnd = chkPermissions.Handle Then EnableSecurityControls()
+                    If hWnd = chkPermissions.Handle OrElse hWnd = chkAuditing.Handle OrElse hWnd = chkOwnership.Handle Then EnableSecurityControls()
+                Case PropGroupDates
+                    ' The two option sets are one choice: none or range, or relative.
+                    If hWnd = optsDates.Handle AndAlso optsDates.CheckedIndex >= 0 Then optsDateRelative.CheckedIndex = -1
+                    If hWnd = optsDateRelative.Handle AndAlso optsDateRelative.CheckedIndex >= 0 Then optsDates.CheckedIndex = -1
+                    EnablePropGroupDates()
+                Case PropGroupOptions
+                    nudDeleteFileSize.Enabled = chkOptDeleteFiles.Checked
+                    lblDeleteFileSize.Enabled = chkOptDeleteFiles.Checked
+                Case PropGroupOpenFiles
+                    chkAdvOpenFileAlways.Enabled = chkAdvOpenFile.Checked
+                Case PropGroupRestoreOptions
+                    dtpRestorePointDate.Enabled = (optsRestDates.CheckedIndex = 1)
+                    dtpRestorePointTime.Enabled = (optsRestDates.CheckedIndex = 1)
                 Case PropGroupArchive
                     If hWnd = cmdUpdateArchiveRules.Handle Then
                         Using Rules As New FArchiveRule

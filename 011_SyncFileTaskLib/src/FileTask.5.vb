@@ -160,8 +160,24 @@ Partial Public Class FileTask
                 Exit Sub
             End If
             Opened.Add(Src)
+            Dim Compare As Boolean = (m_TaskRequest.Flags And FileTaskRequest.RequestFlags.CompareOneCRC) <> 0
+            Dim SrcCrc As Integer
+            If Compare AndAlso Not CalculateFileCRC(SrcCrc, 0) Then Compare = False
             For Each ap As FileTaskRequest.ActionPath In BusyDestinations().ToList
                 m_CurActionPath = ap
+                ' A compared destination that holds the same data is left as it is.
+                If Compare AndAlso SameContents(SrcCrc) Then
+                    ap.ActionResult = FileTaskRequest.ActionResults.NoAction
+                    Continue For
+                End If
+                If ap.DestinationTypeFlag = FileTaskRequest.DestinationTypeFlags.IsArchive Then
+                    ' An archive copy in place: the source's next version beside it.
+                    Dim VersionName As String = NextArchiveName(FullPath(Src), SyncCommonLib.SyncCommon.ArchInternalTypes.ArchAsIs)
+                    If Len(VersionName) = 0 Then Continue For
+                    ap.FileName = SPIMsgManager.cSPI.SPI_GetFileFromPath(VersionName)
+                ElseIf (ap.Flags And FileTaskRequest.ActionPathFlags.IsArchivePath) <> 0 AndAlso Not ArchivePriorVersion(SyncCommonLib.SyncCommon.ArchInternalTypes.ArchFile) Then
+                    Continue For
+                End If
                 If Not MakeNestedDirs() Then
                     CreatePathEvent(ap, SPICommon.EventSeverity.Error, SPICommon.EventCategory.CreateDirectory, "", SPIMsgManager.cSPI.SPIErr_LastException)
                     Continue For
@@ -225,6 +241,11 @@ Partial Public Class FileTask
             m_CurActionPath = ap
             If m_TaskRequest.IsFolder Then
                 RemoveDirectory()
+                Continue For
+            End If
+            ' On an archive path the file is kept as its deleted version.
+            If (ap.Flags And FileTaskRequest.ActionPathFlags.IsArchivePath) <> 0 AndAlso Not ap.IsFTP Then
+                ArchivePriorVersion(SyncCommonLib.SyncCommon.ArchInternalTypes.ArchDeleted)
                 Continue For
             End If
             Try
@@ -296,6 +317,39 @@ Partial Public Class FileTask
         If m_AgentSet(m_CurActionPath.AgentIdx).SPIAgent_CreateDirectory(FolderPath, IntPtr.Zero, lErr) Then Return True
         CreatePathEvent(m_CurActionPath, SPICommon.EventSeverity.Error, SPICommon.EventCategory.CreateDirectory, "", SPIMsgManager.cSPI.SPIErr_LastException)
         Return False
+    End Function
+
+    ''' <summary>True when the file of the current path holds the data whose CRC the source has.</summary>
+    Private Function SameContents(ByVal SrcCrc As Integer) As Boolean
+        Dim Handle As IntPtr, Fetch As Boolean, Crc As Integer
+        If Not OpenFile(Handle, Fetch, TransferPath(m_CurActionPath), AccessFlags.genericread, IntPtr.Zero, IntPtr.Zero, ShareFlags.Read, CreationFlags.Open_Existing, FileFlags.None, SPI_File_Request_Flags.DoCopy) Then Return False
+        Try
+            Return CalculateFileCRC(Crc, 0) AndAlso Crc = SrcCrc
+        Finally
+            CloseFile(False, True)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The full name of the next free version of SourcePath on the current (agent) path, or "". Its number
+    ''' goes to ArchiveVersion (the one before to ArchiveVersionPrior), its name to ArchAttrFileName.
+    ''' </summary>
+    Private Function NextArchiveName(ByVal SourcePath As String, ByVal ArchiveType As SyncCommonLib.SyncCommon.ArchInternalTypes) As String
+        Dim Version As Integer = m_CurActionPath.ArchiveVersion
+        Dim Name As String = ArchiveBuildUniqueName(SourcePath, ArchiveType, Version)
+        If Len(Name) = 0 OrElse m_CurActionPath.ActionResult = FileTaskRequest.ActionResults.Failure Then Return ""
+        m_CurActionPath.ArchiveVersionPrior = m_CurActionPath.ArchiveVersion
+        m_CurActionPath.ArchiveVersion = Version
+        m_CurActionPath.ArchAttrFileName = SPIMsgManager.cSPI.SPI_GetFileFromPath(Name)
+        Return Name
+    End Function
+
+    ''' <summary>Before the file of the current archive path is replaced or deleted, it becomes its next version.</summary>
+    Private Function ArchivePriorVersion(ByVal ArchiveType As SyncCommonLib.SyncCommon.ArchInternalTypes) As Boolean
+        Dim Name As String = FullPath(m_CurActionPath)
+        If m_CurActionPath.IsFTP OrElse Not m_AgentSet(m_CurActionPath.AgentIdx).SPIAgent_FileExists(Name) Then Return True
+        Dim VersionName As String = NextArchiveName(Name, ArchiveType)
+        Return Len(VersionName) > 0 AndAlso RenameFile(Name, VersionName)
     End Function
 
     ''' <summary>Archive paths keep no folder records here.</summary>

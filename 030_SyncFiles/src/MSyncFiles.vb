@@ -319,13 +319,15 @@ Module MSyncFiles
 
     ''' <summary>
     ''' CancelJob: RelationId 0 (or no body, as SyncCmd and the preview send it) cancels the job, another relation
-    ''' id skips that relation. The preview window asks to run the job (recRunFromPreview); a window that
-    ''' connects (the status window started from the preview) gets the status, one that disconnects no more.
+    ''' id skips that relation. The preview window asks to run the job (recRunFromPreview) or for the versions of
+    ''' a file (recRequestVersions); a window that connects (the status window started from the preview) gets
+    ''' the status, one that disconnects no more.
     ''' </summary>
     Private Sub cSyncAsyncMsgs_AsyncEventRecord(ByVal Sender As SyncAsyncMsgs, ByVal Agent As SPIAgentItem, ByVal BlkPrefix As AgentMsgBlockPrefix,
                                                 ByVal RecPrefix As AgentMsgRecordPrefix, ByVal ptrRec As IntPtr) Handles cSyncAsyncMsgs.AsyncEventRecord
         Select Case RecPrefix.RecType
             Case AgentMsg_RecType.recRunFromPreview : RunFromPreview = True
+            Case AgentMsg_RecType.recRequestVersions : SendVersions(Sender, Agent, ptrRec)
             Case AgentMsg_RecType.Connect : m_StatusAgent = Agent.AgentConnect.AgentId.TargetGUID
             Case AgentMsg_RecType.Disconnect
                 If Agent.AgentConnect.AgentId.TargetGUID = m_StatusAgent Then m_StatusAgent = Guid.Empty
@@ -341,6 +343,28 @@ Module MSyncFiles
         Try
             Marshal.StructureToPtr(Reply, p, False)
             Sender.ASyncMsgSend(AgentMsg_RecType.CmdProcessedStatus, p, , Agent, , , , , , Marshal.SizeOf(Reply))
+        Finally
+            Marshal.FreeHGlobal(p)
+        End Try
+    End Sub
+
+    ''' <summary>Answers recRequestVersions: the versions of the file on the root (recVersionsList, a header and a record a version).</summary>
+    Private Sub SendVersions(ByVal Sender As SyncAsyncMsgs, ByVal Agent As SPIAgentItem, ByVal ptrRec As IntPtr)
+        Dim Request As AgentMsg_RequestVersions = CType(Marshal.PtrToStructure(ptrRec, GetType(AgentMsg_RequestVersions)), AgentMsg_RequestVersions)
+        Dim FilePath As String = Marshal.PtrToStringUni(New IntPtr(ptrRec.ToInt64 + Marshal.SizeOf(Request)))
+        Dim Relation As DBTables.RelationRootsRow = cSyncDBAccess.Tables.RelationRoots.FindByRelationId(Request.RelationId)
+        If Relation Is Nothing Then Exit Sub
+        Dim Versions As List(Of RelationSync.Version) = New RelationSync(Relation, 0).ListVersions(Request.RootNumber, FilePath)
+        Dim HdrSize As Integer = Marshal.SizeOf(GetType(AgentMsg_VersionsListHdr)), RecSize As Integer = Marshal.SizeOf(GetType(AgentMsg_VersionsListRec))
+        Dim p As IntPtr = Marshal.AllocHGlobal(HdrSize + Versions.Count * RecSize)
+        Try
+            Marshal.StructureToPtr(New AgentMsg_VersionsListHdr With {.RecCnt = Versions.Count}, p, False)
+            For i As Integer = 0 To Versions.Count - 1
+                Dim v As RelationSync.Version = Versions(i)
+                Marshal.StructureToPtr(New AgentMsg_VersionsListRec With {.VersionNumber = v.Number, .EntryType = v.Letter, .Attributes = v.State.Attributes,
+                                       .FileSize = v.State.Size, .CreateDate = v.State.Time, .ModDate = v.State.Time}, New IntPtr(p.ToInt64 + HdrSize + i * RecSize), False)
+            Next
+            Sender.ASyncMsgSend(AgentMsg_RecType.recVersionsList, p, , Agent, , , , , , HdrSize + Versions.Count * RecSize)
         Finally
             Marshal.FreeHGlobal(p)
         End Try

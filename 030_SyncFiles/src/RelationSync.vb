@@ -12,7 +12,10 @@ Imports SyncFileTaskLib
 ''' root through what the last run recorded of it), works out each item's action on each root from the
 ''' first rule that takes it, and hands the actions to the queue manager (a trial run only logs them).
 ''' The results go to the job log, the relation's node, file action and file history rows, and its
-''' statistics.
+''' statistics. A file's archived versions lie beside it as "name~NNNNX.~~A" (FileTask's ArchiveBuildName):
+''' an archive root (RootPaths.Flags 512) keeps the prior version of a file it replaces or deletes, the
+''' methods ARCHIVE and ARCHIVESELECT add one for each file that changed, the restore methods copy the
+''' version current at the rule's RestoreDate, and the rule's archive rule thins them.
 ''' </summary>
 Friend Class RelationSync
 
@@ -23,6 +26,16 @@ Friend Class RelationSync
         Public ServerName As String = ""
         Public Ftp As SPIFtpProperties
         Public Online As Boolean
+        Public IsArchive As Boolean
+    End Class
+
+    ''' <summary>An archived version of a file on a root (Number 0: the file itself).</summary>
+    Friend Class Version
+        Public Number As Integer
+        Public Letter As Char
+        Public FileName As String
+        Public Root As Integer
+        Public State As FileState
     End Class
 
     ''' <summary>A file or folder as a root holds it: size, last write time (FILETIME, UTC) and attributes.</summary>
@@ -46,6 +59,10 @@ Friend Class RelationSync
         Public InPreview As Boolean
         ''' <summary>The source goes once its copies are made.</summary>
         Public Moved As Boolean
+        Public Versions As New List(Of Version)
+        ''' <summary>The version of the source that is copied (Nothing: the file itself); PickedVersion is the preview's pick.</summary>
+        Public Version As Version
+        Public PickedVersion As Integer
     End Class
 
     Friend Class Rule
@@ -91,7 +108,12 @@ Friend Class RelationSync
             For Each it As Item In m_Items.Values
                 If it.InPreview Then TakePreview(it) Else Decide(it)
             Next
-            If TrialRun Then LogPlanned() Else CarryOut()
+            If TrialRun Then
+                LogPlanned()
+            Else
+                CarryOut()
+                ThinArchives()
+            End If
             SaveHistory()
         Catch ex As Exception
             NumErrors += 1
@@ -110,9 +132,10 @@ Friend Class RelationSync
     Private Function Load() As Boolean
         Dim Tables As DBTables = cSyncDBAccess.Tables
         Dim Id As Object() = {RelationId}, IdName As String() = {"@RelationId"}
-        For Each t As DataTable In {Tables.RootPaths, Tables.RelationRules, Tables.RelationRulePaths, Tables.FileHistory, Tables.FileActions, Tables.Nodes, Tables.Queue}
+        For Each t As DataTable In {Tables.RootPaths, Tables.RelationRules, Tables.RelationRulePaths, Tables.FileHistory, Tables.FileActions, Tables.Nodes, Tables.Queue, Tables.ArchiveRules}
             t.Clear()
         Next
+        cAdoNet.FillDataTable("SELECT * FROM ArchiveRules", Nothing, , , , , False, Tables.ArchiveRules)
         cAdoNet.FillDataTable("SELECT * FROM RootPaths WHERE RelationId = @RelationId ORDER BY RootNumber", Nothing, , , Id, IdName, False, Tables.RootPaths)
         cAdoNet.FillDataTable("SELECT * FROM RelationRules WHERE RelationId = @RelationId ORDER BY RuleNumber", Nothing, , , Id, IdName, False, Tables.RelationRules)
         cAdoNet.FillDataTable("SELECT * FROM RelationRulePaths WHERE RelationId = @RelationId", Nothing, , , Id, IdName, False, Tables.RelationRulePaths)
@@ -170,7 +193,7 @@ Friend Class RelationSync
 
     ''' <summary>An FTP root gets its connection from its profile (or its path); any other root the agent of its server.</summary>
     Private Function OpenRoot(ByVal Row As DBTables.RootPathsRow) As Root
-        Dim r As New Root With {.Row = Row, .Path = Row.RootPath}
+        Dim r As New Root With {.Row = Row, .Path = Row.RootPath, .IsArchive = (Col(Row, "Flags", 0) And 512) <> 0}
         If Not r.Path.EndsWith("\") AndAlso Not r.Path.EndsWith("/") Then r.Path &= "\"
         Try
             If r.Path.StartsWith("ftp:", StringComparison.OrdinalIgnoreCase) Then
@@ -219,7 +242,10 @@ Friend Class RelationSync
         Return r
     End Function
 
-    ''' <summary>What the last run left on each root (FileHistory), by the item's path.</summary>
+    ''' <summary>
+    ''' What the last run left on each root (FileHistory), by the item's path: OrigDate and OrigAttr hold the
+    ''' state the last run that synchronised left (Prior); AlterDate, FileSize and Attributes the state last seen.
+    ''' </summary>
     Private Sub LoadHistory()
         Dim Folders As New Dictionary(Of Integer, String)
         Dim Nodes As DBTables.NodesDataTable = cSyncDBAccess.Tables.Nodes
@@ -239,11 +265,15 @@ Friend Class RelationSync
                 If RunFromPreview Then
                     GetItem(Key).Saved(Idx) = CType(If(Key.EndsWith("\"), Hist.DirAction, Hist.FileAction), SyncActions)
                     GetItem(Key).InPreview = True
+                    GetItem(Key).PickedVersion = Col(Action, "ArchiveVersion", 0)
                 End If
-                If Col(Hist, "AlterDate", 0D) = 0 Then Continue For
-                Dim it As Item = GetItem(Key)
-                it.Prior(Idx) = New FileState With {.Size = CLng(Col(Hist, "FileSize", 0D)), .Time = CLng(Hist.AlterDate * 1000), .Attributes = Col(Hist, "Attributes", 0)}
-                If m_Roots(Idx).Ftp IsNot Nothing Then it.State(Idx) = it.Prior(Idx)
+                Dim Size As Long = CLng(Col(Hist, "FileSize", 0D))
+                If Col(Hist, "OrigDate", 0D) <> 0 Then
+                    GetItem(Key).Prior(Idx) = New FileState With {.Size = Size, .Time = CLng(Hist.OrigDate * 1000), .Attributes = Col(Hist, "OrigAttr", 0)}
+                End If
+                If m_Roots(Idx).Ftp IsNot Nothing AndAlso Col(Hist, "AlterDate", 0D) <> 0 Then
+                    GetItem(Key).State(Idx) = New FileState With {.Size = Size, .Time = CLng(Hist.AlterDate * 1000), .Attributes = Col(Hist, "Attributes", 0)}
+                End If
             Next
         Next
     End Sub
@@ -297,6 +327,62 @@ Friend Class RelationSync
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Lists the entries of a folder of an agent root that fit Pattern into the items (an archived version
+    ''' into the versions of its file) and returns its subfolders.
+    ''' </summary>
+    Private Function ListFolder(ByVal Idx As Integer, ByVal Subfolder As String, ByVal Pattern As String) As List(Of String)
+        Dim Agent As SPIAgentItem = AgentSet(m_Roots(Idx).AgentIdx)
+        Dim Folders As New List(Of String)
+        Dim ReleasePtr As IntPtr, Size As Integer
+        Dim Entry As IntPtr = Agent.SPIAgent_FindFirstFile(m_Roots(Idx).Path & Subfolder & Pattern, ReleasePtr, 0, Size)
+        Do While Entry <> IntPtr.Zero
+            Dim Head As SPI_FIND_DATA = CType(Runtime.InteropServices.Marshal.PtrToStructure(ReleasePtr, GetType(SPI_FIND_DATA)), SPI_FIND_DATA)
+            Dim EntrySize As Integer = Runtime.InteropServices.Marshal.SizeOf(GetType(SPI_FIND_DATA_MEMBER))
+            For i As Integer = 0 To Head.NumEntries - 1
+                Dim fd As SPI_FIND_DATA_MEMBER = CType(Runtime.InteropServices.Marshal.PtrToStructure(New IntPtr(Entry.ToInt64 + i * EntrySize), GetType(SPI_FIND_DATA_MEMBER)), SPI_FIND_DATA_MEMBER)
+                If fd.cFileName = "." OrElse fd.cFileName = ".." Then Continue For
+                Dim IsFolder As Boolean = (fd.dwFileAttributes And &H10) <> 0
+                Dim State As New FileState With {.Size = SPICommon.SPI_IntegersToLong(fd.nFileSizeHigh, fd.nFileSizeLow), .Time = fd.ftLastWriteTime, .Attributes = fd.dwFileAttributes}
+                Dim BaseName As String = ""
+                Dim v As Version = If(IsFolder, Nothing, ParseVersion(fd.cFileName, BaseName))
+                If v IsNot Nothing Then
+                    v.Root = Idx : v.State = State
+                    GetItem(Subfolder & BaseName).Versions.Add(v)
+                    Continue For
+                End If
+                GetItem(Subfolder & fd.cFileName & If(IsFolder, "\", "")).State(Idx) = State
+                If IsFolder Then Folders.Add(Subfolder & fd.cFileName & "\") Else FilesScanned += 1
+            Next
+            Entry = Agent.SPIAgent_FindNextFile(ReleasePtr, Size)
+        Loop
+        Return Folders
+    End Function
+
+    ''' <summary>The version an archived file's name ("name~NNNNX.~~A") stands for, or Nothing; BaseName gets the file's name.</summary>
+    Friend Shared Function ParseVersion(ByVal FileName As String, ByRef BaseName As String) As Version
+        Dim m As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(FileName, "^(.+)~(\d{4,})([A-Z]?)\.~~A$")
+        If Not m.Success Then Return Nothing
+        BaseName = m.Groups(1).Value
+        Return New Version With {.Number = CInt(m.Groups(2).Value), .Letter = If(m.Groups(3).Value = "", " "c, m.Groups(3).Value(0)), .FileName = FileName}
+    End Function
+
+    ''' <summary>
+    ''' The versions of a file (FilePath below the root) on one of the relation's roots, for the preview's
+    ''' version list: the file itself as version 0 ("P"), then its archived versions.
+    ''' </summary>
+    Friend Function ListVersions(ByVal RootNumber As Integer, ByVal FilePath As String) As List(Of Version)
+        Dim Paths As New DBTables.RootPathsDataTable
+        cAdoNet.FillDataTable("SELECT * FROM RootPaths WHERE RelationId = @RelationId AND RootNumber = @RootNumber", Nothing, , ,
+                              {RelationId, RootNumber}, {"@RelationId", "@RootNumber"}, False, Paths)
+        If Paths.Count > 0 Then m_Roots.Add(OpenRoot(Paths(0)))
+        Dim it As Item = GetItem(FilePath.TrimStart("\"c))
+        If m_Roots.Count > 0 AndAlso m_Roots(0).Online AndAlso m_Roots(0).Ftp Is Nothing Then ListFolder(0, it.Subfolder, it.Name & "*")
+        Dim List As List(Of Version) = it.Versions.OrderBy(Function(v) v.Number).ToList
+        List.Insert(0, New Version With {.Letter = "P"c, .State = If(it.State.FirstOrDefault, New FileState)})
+        Return List
+    End Function
+
     ''' <summary>Lists a folder of an agent root and, where a rule takes its subfolders, those too.</summary>
     Private Sub ScanRoot(ByVal Idx As Integer, ByVal Subfolder As String)
         Dim r As Root = m_Roots(Idx)
@@ -310,26 +396,8 @@ Friend Class RelationSync
             End Try
             Exit Sub
         End If
-        Dim Agent As SPIAgentItem = AgentSet(r.AgentIdx)
-        Dim Folders As New List(Of String)
-        Dim ReleasePtr As IntPtr, Size As Integer
         SendProgress(0, 0, "\" & Subfolder, m_Relation.RelationName, 0, m_Started, 0)
-        Dim Entry As IntPtr = Agent.SPIAgent_FindFirstFile(r.Path & Subfolder & "*", ReleasePtr, 0, Size)
-        Do While Entry <> IntPtr.Zero
-            Dim Head As SPI_FIND_DATA = CType(Runtime.InteropServices.Marshal.PtrToStructure(ReleasePtr, GetType(SPI_FIND_DATA)), SPI_FIND_DATA)
-            Dim EntrySize As Integer = Runtime.InteropServices.Marshal.SizeOf(GetType(SPI_FIND_DATA_MEMBER))
-            For i As Integer = 0 To Head.NumEntries - 1
-                Dim fd As SPI_FIND_DATA_MEMBER = CType(Runtime.InteropServices.Marshal.PtrToStructure(New IntPtr(Entry.ToInt64 + i * EntrySize), GetType(SPI_FIND_DATA_MEMBER)), SPI_FIND_DATA_MEMBER)
-                If fd.cFileName = "." OrElse fd.cFileName = ".." Then Continue For
-                Dim IsFolder As Boolean = (fd.dwFileAttributes And &H10) <> 0
-                Dim it As Item = GetItem(Subfolder & fd.cFileName & If(IsFolder, "\", ""))
-                it.State(Idx) = New FileState With {.Size = SPICommon.SPI_IntegersToLong(fd.nFileSizeHigh, fd.nFileSizeLow), .Time = fd.ftLastWriteTime,
-                                                    .Attributes = fd.dwFileAttributes}
-                If IsFolder Then Folders.Add(Subfolder & fd.cFileName & "\") Else FilesScanned += 1
-            Next
-            Entry = Agent.SPIAgent_FindNextFile(ReleasePtr, Size)
-        Loop
-        For Each Folder As String In Folders
+        For Each Folder As String In ListFolder(Idx, Subfolder, "*")
             m_FoldersScanned += 1
             Dim Lower As String = ("\" & Folder).ToLower
             If m_Rules.Any(Function(x) x.Masks.MaskIncludesSubfolder(Lower) OrElse x.Masks.AnySubfolderMasks(Lower)) Then ScanRoot(Idx, Folder)
@@ -395,38 +463,78 @@ Friend Class RelationSync
                     it.Action(p) = SyncActions.cExcludeFile
                 Next
                 Exit Sub
-            Case RuleMethods.ARCHIVE, RuleMethods.ARCHIVESELECT, RuleMethods.RestoreBU, RuleMethods.RestoreMR, RuleMethods.RestoreMS
-                If Not it.Rule.Warned Then
-                    it.Rule.Warned = True
-                    LogJob(EventSeverity.Warning, EventCategory.UserInput, String.Format("Rule {0}: the method {1} needs archive paths; its files are skipped.",
-                           it.Rule.Row.RuleNumber, cSyncCommon.MethodName(CType(Method, RuleMethods), False)), , RelationId)
-                End If
+            Case RuleMethods.ARCHIVE, RuleMethods.ARCHIVESELECT
+                ' Each root of the rule keeps a version of every file that is new or changed since the last run.
                 For Each p As Integer In Paths
-                    it.Action(p) = SyncActions.cSkip
+                    If Not it.IsFolder AndAlso Differs(it.State(p), it.Prior(p)) AndAlso it.State(p) IsNot Nothing Then it.Action(p) = SyncActions.cArchiveCopy
                 Next
                 Exit Sub
+            Case RuleMethods.RestoreBU, RuleMethods.RestoreMR, RuleMethods.RestoreMS
+                If Not it.IsFolder Then
+                    DecideRestore(it, Paths, Method)
+                    Exit Sub
+                End If
         End Select
         If IsPeerMethod(Method) Then DecidePeers(it, Paths, Method) Else DecideOneWay(it, Paths, Method)
+        ' An archive root keeps the files of a folder deleted elsewhere (each as its deleted version).
+        For Each p As Integer In Paths
+            If m_Roots(p).IsArchive AndAlso it.IsFolder AndAlso it.Action(p) = SyncActions.cDelete Then it.Action(p) = SyncActions.cArchiveIgnoredDelete
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Restores from the rule's source (an archive root) the version current at the rule's RestoreDate (none
+    ''' set: the newest), the file itself or an archived one. A root that lacks the file gets it; one whose
+    ''' copy differs gets it when the version is newer or smaller (RestoreBU), older or larger (RestoreMR), or
+    ''' always (RestoreMS).
+    ''' </summary>
+    Private Sub DecideRestore(ByVal it As Item, ByVal Paths As List(Of Integer), ByVal Method As Short)
+        Dim Src As Integer = it.Rule.Source
+        If Not Paths.Contains(Src) Then Exit Sub
+        Dim RestoreDate As Date = Col(it.Rule.Row, "RestoreDate", #1/1/1900#)
+        Dim Latest As Long = If(RestoreDate <= #1/1/1900#, Long.MaxValue, RestoreDate.ToFileTimeUtc)
+        Dim Candidates As List(Of Version) = it.Versions.Where(Function(v) v.Root = Src).ToList
+        If it.State(Src) IsNot Nothing Then Candidates.Add(New Version With {.Root = Src, .State = it.State(Src)})
+        Dim Pick As Version = Candidates.Where(Function(v) v.State.Time <= Latest).OrderByDescending(Function(v) v.State.Time).ThenBy(Function(v) v.Number).FirstOrDefault
+        If Pick Is Nothing Then Exit Sub
+        it.Source = Src
+        it.Version = If(Pick.Number = 0, Nothing, Pick)
+        Dim s As FileState = Pick.State
+        For Each p As Integer In Paths
+            If p = Src Then Continue For
+            Dim d As FileState = it.State(p)
+            If d Is Nothing Then
+                it.Action(p) = SyncActions.cCopy
+            ElseIf Differs(s, d) AndAlso (Method = RuleMethods.RestoreMS OrElse
+                    If(Method = RuleMethods.RestoreBU, s.Time > d.Time OrElse s.Size < d.Size, s.Time < d.Time OrElse s.Size > d.Size)) Then
+                it.Action(p) = SyncActions.cSyncFileToOlder
+            End If
+        Next
     End Sub
 
     ''' <summary>
     ''' The actions of the preview the job runs from, as the preview records them: the root marked to copy (or
-    ''' move) from is the source, cSyncFileToNewer and cSyncFileToOlder take a copy, a compared file one when
-    ''' it differs from the source, cDelete is deleted; the other roots are left as they are.
+    ''' move) from is the source (of the version picked, if one was), cSyncFileToNewer and cSyncFileToOlder
+    ''' take a copy, a compared file one when its contents differ from the source's, cDelete is deleted, an
+    ''' archive root's actions are those of the others; the other roots are left as they are.
     ''' </summary>
     Private Sub TakePreview(ByVal it As Item)
         it.Rule = FindRule(it)
         For p As Integer = 0 To it.Action.Length - 1
             it.Action(p) = SyncActions.cNoFileAction
             Select Case it.Saved(p)
-                Case SyncActions.cCopy, SyncActions.cArchive : it.Source = p
+                Case SyncActions.cCopy, SyncActions.cArchive
+                    it.Source = p
+                    it.Version = it.Versions.FirstOrDefault(Function(v) v.Root = p AndAlso v.Number = it.PickedVersion AndAlso it.PickedVersion <> 0)
                 Case SyncActions.cMove : it.Source = p : it.Moved = True
                 Case SyncActions.cSyncFileToNewer : it.Action(p) = SyncActions.cCopy
-                Case SyncActions.cSyncFileToOlder, SyncActions.cDelete : it.Action(p) = it.Saved(p)
+                Case SyncActions.cSyncFileToOlder, SyncActions.cArchiveOverwritten : it.Action(p) = SyncActions.cSyncFileToOlder
+                Case SyncActions.cDelete, SyncActions.cDeleteToArchive : it.Action(p) = SyncActions.cDelete
+                Case SyncActions.cArchiveCopy : it.Action(p) = it.Saved(p)
             End Select
         Next
         For p As Integer = 0 To it.Action.Length - 1
-            If it.Saved(p) = SyncActions.cOverrideCompare AndAlso it.Source >= 0 AndAlso Differs(it.State(it.Source), it.State(p)) Then it.Action(p) = SyncActions.cSyncFileToOlder
+            If it.Saved(p) = SyncActions.cOverrideCompare AndAlso it.Source >= 0 Then it.Action(p) = If(it.State(p) Is Nothing, SyncActions.cCopy, SyncActions.cOverrideCompare)
         Next
         it.Moved = it.Moved AndAlso it.Action.Any(AddressOf IsCopy)
     End Sub
@@ -508,26 +616,58 @@ Friend Class RelationSync
 #End Region
 
 #Region "Carrying out"
+    ''' <summary>The request that carries out an action on a root: 1 a copy, 2 a delete, 3 a copy where the contents differ, 4 an archive copy in place; 0 none.</summary>
+    Private Shared Function Kind(ByVal a As SyncActions) As Integer
+        Select Case a
+            Case SyncActions.cCopy, SyncActions.cSyncFileToOlder : Return 1
+            Case SyncActions.cDelete : Return 2
+            Case SyncActions.cOverrideCompare : Return 3
+            Case SyncActions.cArchiveCopy : Return 4
+        End Select
+        Return 0
+    End Function
+
+    Private Shared Function KindOf(ByVal Req As FileTaskRequest) As Integer
+        If Req.FileAction = ActionRequests.DeleteFile Then Return 2
+        If (Req.Flags And FileTaskRequest.RequestFlags.CompareOneCRC) <> 0 Then Return 3
+        Return If(Req.ActionPaths.Any(Function(ap) ap.DestinationTypeFlag = FileTaskRequest.DestinationTypeFlags.IsArchive), 4, 1)
+    End Function
+
     Private Shared Function IsCopy(ByVal a As SyncActions) As Boolean
-        Return a = SyncActions.cCopy OrElse a = SyncActions.cSyncFileToOlder
+        Return Kind(a) = 1 OrElse Kind(a) = 3
     End Function
 
     Private Shared Function Category(ByVal it As Item, ByVal a As SyncActions) As EventCategory
-        If a = SyncActions.cDelete Then Return EventCategory.ecRemoveFile
-        If a = SyncActions.cSyncFileToOlder Then Return EventCategory.ecReplaceFile
+        Select Case Kind(a)
+            Case 2 : Return EventCategory.ecRemoveFile
+            Case 4 : Return EventCategory.ecArchiveFile
+        End Select
+        If a <> SyncActions.cCopy Then Return EventCategory.ecReplaceFile
         Return If(it.IsFolder, EventCategory.CreateDirectory, EventCategory.ecAddFile)
     End Function
 
     Private Function ActionText(ByVal a As SyncActions) As String
         Select Case a
             Case SyncActions.cDelete : Return If(TrialRun, "Would delete", "Deleted")
-            Case SyncActions.cSyncFileToOlder : Return If(TrialRun, "Would replace", "Replaced")
-            Case Else : Return If(TrialRun, "Would add", "Added")
+            Case SyncActions.cCopy : Return If(TrialRun, "Would add", "Added")
+            Case SyncActions.cArchiveCopy : Return If(TrialRun, "Would archive", "Archived")
+            Case Else : Return If(TrialRun, "Would replace", "Replaced")
         End Select
     End Function
 
     Private Function FullName(ByVal it As Item, ByVal Idx As Integer) As String
         Return m_Roots(Idx).Path & it.Subfolder & it.Name
+    End Function
+
+    ''' <summary>Where a copy of the item comes from: its source, or the version of it being restored.</summary>
+    Private Function SourceText(ByVal it As Item) As String
+        If it.Source < 0 Then Return ""
+        Return " from " & m_Roots(it.Source).Path & it.Subfolder & If(it.Version Is Nothing, it.Name, it.Version.FileName)
+    End Function
+
+    Private Shared Function SourceState(ByVal it As Item) As FileState
+        If it.Version IsNot Nothing Then Return it.Version.State
+        Return If(it.Source >= 0, it.State(it.Source), Nothing)
     End Function
 
     ''' <summary>Counts an action done (or, in a trial run, to be done) by its kind.</summary>
@@ -537,7 +677,8 @@ Friend Class RelationSync
             Case it.Action(p) = SyncActions.cDelete AndAlso it.IsFolder : m_FoldersRemoved += 1
             Case it.Action(p) = SyncActions.cDelete : m_Removed += 1
             Case it.IsFolder : m_FoldersAdded += 1
-            Case it.Action(p) = SyncActions.cSyncFileToOlder : m_Replaced += 1
+            Case it.Action(p) = SyncActions.cArchiveCopy
+            Case it.Action(p) <> SyncActions.cCopy : m_Replaced += 1
             Case Else : m_Added += 1
         End Select
     End Sub
@@ -552,50 +693,66 @@ Friend Class RelationSync
     Private Sub LogPlanned()
         For Each it As Item In m_Items.Values
             For p As Integer = 0 To m_Roots.Count - 1
-                If IsCopy(it.Action(p)) OrElse it.Action(p) = SyncActions.cDelete Then
+                If Kind(it.Action(p)) <> 0 Then
                     Tally(it, p)
-                    If IsCopy(it.Action(p)) AndAlso it.Source >= 0 AndAlso it.State(it.Source) IsNot Nothing Then BytesCopied += it.State(it.Source).Size
-                    LogJob(EventSeverity.Information, Category(it, it.Action(p)), ActionText(it.Action(p)) & If(it.Source >= 0 AndAlso IsCopy(it.Action(p)), " from " & FullName(it, it.Source), ""),
+                    If IsCopy(it.Action(p)) AndAlso SourceState(it) IsNot Nothing Then BytesCopied += SourceState(it).Size
+                    LogJob(EventSeverity.Information, Category(it, it.Action(p)), ActionText(it.Action(p)) & If(IsCopy(it.Action(p)), SourceText(it), ""),
                            FullName(it, p), RelationId)
                 End If
             Next
         Next
     End Sub
 
-    ''' <summary>A request for the item: a copy from its source, or a delete, to the roots that take that action.</summary>
-    Private Function NewRequest(ByVal it As Item, ByVal Delete As Boolean) As FileTaskRequest
-        Dim Req As New FileTaskRequest(cSPI, m_Roots.Count)
-        For p As Integer = 0 To m_Roots.Count - 1
-            With Req.ActionPaths(p)
-                .IdxPath = p
+    ''' <summary>
+    ''' A request of one kind (see Kind) for the item, to the roots whose action it carries out: from its
+    ''' source (a copy), or, for an archive copy in place, from root InPlace to a new version beside it.
+    ''' On an archive root the file replaced or deleted is kept as a version.
+    ''' </summary>
+    Private Function NewRequest(ByVal it As Item, ByVal RequestKind As Integer, Optional ByVal InPlace As Integer = -1) As FileTaskRequest
+        Dim Roots As Integer() = If(InPlace < 0, Enumerable.Range(0, m_Roots.Count).ToArray, {InPlace, InPlace})
+        Dim Req As New FileTaskRequest(cSPI, Roots.Length)
+        For i As Integer = 0 To Roots.Length - 1
+            Dim p As Integer = Roots(i)
+            With Req.ActionPaths(i)
+                .IdxPath = i
                 .RootIndex = m_Roots(p).Row.RootNumber
                 .RootPath = m_Roots(p).Path
                 .AgentIdx = m_Roots(p).AgentIdx
                 .ServerName = m_Roots(p).ServerName
                 .IsFTP = m_Roots(p).Ftp IsNot Nothing
                 .FtpProperties = m_Roots(p).Ftp
-                .IsSourcePath = Not Delete AndAlso p = it.Source
-                If .IsSourcePath OrElse (If(Delete, it.Action(p) = SyncActions.cDelete, IsCopy(it.Action(p)))) Then .ActionResult = FileTaskRequest.ActionResults.Busy
-                If Delete AndAlso it.IsFolder Then .Flags = FileTaskRequest.ActionPathFlags.DeleteContents
-                If .IsSourcePath AndAlso it.State(p) IsNot Nothing Then
-                    .SuperOpenParams.CurFileSize = it.State(p).Size
-                    .SuperOpenParams.CurLastWriteTime = it.State(p).Time
-                    .SuperOpenParams.CurAttributes = it.State(p).Attributes
+                .IsSourcePath = RequestKind <> 2 AndAlso If(InPlace < 0, p = it.Source, i = 0)
+                If .IsSourcePath OrElse Kind(it.Action(p)) = RequestKind Then .ActionResult = FileTaskRequest.ActionResults.Busy
+                .ArchiveVersion = it.Versions.Where(Function(v) v.Root = p).Select(Function(v) v.Number).DefaultIfEmpty(0).Max
+                .ArchiveVersionPrior = .ArchiveVersion
+                If InPlace >= 0 AndAlso i = 1 Then
+                    .DestinationTypeFlag = FileTaskRequest.DestinationTypeFlags.IsArchive
+                ElseIf m_Roots(p).IsArchive Then
+                    .Flags = FileTaskRequest.ActionPathFlags.IsArchivePath
+                End If
+                If RequestKind = 2 AndAlso it.IsFolder Then .Flags = .Flags Or FileTaskRequest.ActionPathFlags.DeleteContents
+                Dim s As FileState = If(InPlace < 0, SourceState(it), it.State(p))
+                If .IsSourcePath AndAlso s IsNot Nothing Then
+                    .SuperOpenParams.CurFileSize = s.Size
+                    .SuperOpenParams.CurLastWriteTime = s.Time
+                    .SuperOpenParams.CurAttributes = s.Attributes
                 End If
                 Req.HasFtpActionPath = Req.HasFtpActionPath OrElse (.IsFTP AndAlso .ActionResult = FileTaskRequest.ActionResults.Busy)
             End With
         Next
         With Req
-            .FileAction = If(Delete, ActionRequests.DeleteFile, ActionRequests.CopyFile)
+            .FileAction = If(RequestKind = 2, ActionRequests.DeleteFile, ActionRequests.CopyFile)
             .IsFolder = it.IsFolder
             .Subfolder = it.Subfolder
             .PrimaryFileName = it.Name
-            .SourcePathIdx = If(Delete, -1, it.Source)
+            .SourcePathIdx = If(RequestKind = 2, -1, If(InPlace < 0, it.Source, 0))
+            If RequestKind = 3 Then .Flags = .Flags Or FileTaskRequest.RequestFlags.CompareOneCRC
             .IdxRel = m_IdxRel
             .NodeItemId = m_IdxRel & "|" & it.Subfolder.ToUpper
             .RuleNum = If(it.Rule Is Nothing, 0S, it.Rule.Row.RuleNumber)
             .WhenToProcess = DateTime.UtcNow
         End With
+        If it.Version IsNot Nothing AndAlso InPlace < 0 AndAlso RequestKind <> 2 Then Req.ActionPaths(it.Source).FileName = it.Version.FileName
         Return Req
     End Function
 
@@ -603,8 +760,12 @@ Friend Class RelationSync
     Private Sub CarryOut()
         Dim Items As New Dictionary(Of FileTaskRequest, Item)
         For Each it As Item In m_Items.Values
-            If it.Action.Any(AddressOf IsCopy) Then Items.Add(NewRequest(it, False), it)
-            If it.Action.Contains(SyncActions.cDelete) Then Items.Add(NewRequest(it, True), it)
+            For Each RequestKind As Integer In it.Action.Select(AddressOf Kind).Where(Function(k) k <> 0 AndAlso k <> 4).Distinct
+                Items.Add(NewRequest(it, RequestKind), it)
+            Next
+            For p As Integer = 0 To m_Roots.Count - 1
+                If Kind(it.Action(p)) = 4 Then Items.Add(NewRequest(it, 4, p), it)
+            Next
         Next
         For Each Req As FileTaskRequest In Items.Keys.ToList
             QMgr.QueueFileTaskRequest(Req)
@@ -626,11 +787,11 @@ Friend Class RelationSync
                     Done += 1
                     Completed(Req, Items(Req))
                     Dim it As Item = Items(Req)
-                    If it.Moved AndAlso Req.FileAction = ActionRequests.CopyFile AndAlso
+                    If it.Moved AndAlso KindOf(Req) = 1 AndAlso
                         Req.ActionPaths.All(Function(ap) ap.IsSourcePath OrElse ap.ActionResult <> FileTaskRequest.ActionResults.Failure) Then
                         it.Moved = False
                         it.Action(it.Source) = SyncActions.cDelete
-                        Dim Delete As FileTaskRequest = NewRequest(it, True)
+                        Dim Delete As FileTaskRequest = NewRequest(it, 2)
                         Items.Add(Delete, it)
                         QMgr.QueueFileTaskRequest(Delete)
                     End If
@@ -645,11 +806,25 @@ Friend Class RelationSync
         Loop
     End Sub
 
-    ''' <summary>Records the result of each path of a finished request and what the root now holds.</summary>
+    ''' <summary>
+    ''' Records the result of each path of a finished request, the version an archive root now keeps, and
+    ''' what the root now holds. A compared file found to hold the source's data is left as it is.
+    ''' </summary>
     Private Sub Completed(ByVal Req As FileTaskRequest, ByVal it As Item)
+        Dim RequestKind As Integer = KindOf(Req)
         For Each ap As FileTaskRequest.ActionPath In Req.ActionPaths
-            Dim p As Integer = ap.IdxPath
-            If ap.IsSourcePath OrElse it.Action(p) = SyncActions.cNoFileAction OrElse IsCopy(it.Action(p)) = (Req.FileAction = ActionRequests.DeleteFile) Then Continue For
+            Dim p As Integer = m_Roots.FindIndex(Function(x) x.Row.RootNumber = ap.RootIndex)
+            If ap.IsSourcePath OrElse Kind(it.Action(p)) <> RequestKind Then Continue For
+            If ap.ActionResult = FileTaskRequest.ActionResults.NoAction Then
+                it.Action(p) = SyncActions.cNoFileAction
+                Continue For
+            End If
+            Dim BaseName As String = ""
+            Dim Kept As Version = If(ap.ArchiveVersion = ap.ArchiveVersionPrior, Nothing, ParseVersion(If(ap.ArchAttrFileName, ""), BaseName))
+            If Kept IsNot Nothing Then
+                Kept.Root = p : Kept.State = it.State(p)
+                it.Versions.Add(Kept)
+            End If
             If ap.ActionResult = FileTaskRequest.ActionResults.Success Then
                 Tally(it, p)
                 BytesCopied += ap.BytesCopied
@@ -657,14 +832,14 @@ Friend Class RelationSync
                     it.State(p) = Nothing
                 ElseIf it.IsFolder Then
                     it.State(p) = New FileState With {.Time = DateTime.UtcNow.ToFileTimeUtc, .Attributes = &H10}
-                Else
-                    it.State(p) = it.State(it.Source)
+                ElseIf RequestKind <> 4 Then
+                    it.State(p) = SourceState(it)
                 End If
-                LogJob(EventSeverity.Information, Category(it, it.Action(p)), ActionText(it.Action(p)) & If(it.Source >= 0 AndAlso IsCopy(it.Action(p)), " from " & FullName(it, it.Source), ""),
+                LogJob(EventSeverity.Information, Category(it, it.Action(p)), ActionText(it.Action(p)) & If(RequestKind = 4, " as " & ap.FileName, If(IsCopy(it.Action(p)), SourceText(it), "")),
                        FullName(it, p), RelationId, , ap.BytesCopied, (Req.TaskFinishTime - Req.TaskStartTime).TotalSeconds, m_Roots(p).ServerName)
             Else
                 NumErrors += 1
-                it.Action(p) = If(IsCopy(it.Action(p)), SyncActions.SyncAction_Add_Error, SyncActions.SyncAction_Delete_Error)
+                it.Action(p) = If(RequestKind = 2, SyncActions.SyncAction_Delete_Error, SyncActions.SyncAction_Add_Error)
                 Dim ex As SPIException = If(ap.ResultEx, Req.ex)
                 LogJob(If(ex IsNot Nothing AndAlso ex.EventSeverity > EventSeverity.Error, ex.EventSeverity, EventSeverity.Error),
                        If(ex IsNot Nothing AndAlso ex.EventCategory <> EventCategory.None, ex.EventCategory, EventCategory.OpenFileAccess),
@@ -672,13 +847,54 @@ Friend Class RelationSync
             End If
         Next
     End Sub
+
+    ''' <summary>
+    ''' Thins the versions of each file under its rule's archive rule (ArchiveRules, one row an interval): the
+    ''' newest, as many as the first interval's MaxDailyVersions (the recent versions), are kept; of the
+    ''' others each interval keeps its newest MaxVersions whose data is at most IntervalEnd seconds old (and
+    ''' older than the interval before allows); none older than the last interval is kept.
+    ''' </summary>
+    Private Sub ThinArchives()
+        For Each it As Item In m_Items.Values
+            If it.Versions.Count = 0 OrElse it.Rule Is Nothing Then Continue For
+            Dim RuleId As Integer = Col(it.Rule.Row, "ArchiveRuleId", 0)
+            Dim Intervals As List(Of DBTables.ArchiveRulesRow) = cSyncDBAccess.Tables.ArchiveRules.Where(Function(r) r.ArchiveRuleId = RuleId).OrderBy(Function(r) r.IntervalEnd).ToList
+            If Intervals.Count = 0 Then Continue For
+            For Each OnRoot As IGrouping(Of Integer, Version) In it.Versions.GroupBy(Function(v) v.Root).ToList
+                If m_Roots(OnRoot.Key).Ftp IsNot Nothing Then Continue For
+                Dim Kept(Intervals.Count - 1) As Integer
+                Dim Newest As List(Of Version) = OnRoot.OrderByDescending(Function(v) v.State.Time).ThenByDescending(Function(v) v.Number).ToList
+                For i As Integer = Math.Max(Col(Intervals(0), "MaxDailyVersions", 0), 0) To Newest.Count - 1
+                    Dim Age As Double = (DateTime.UtcNow - DateTime.FromFileTimeUtc(Newest(i).State.Time)).TotalSeconds
+                    Dim n As Integer = Intervals.FindIndex(Function(r) Age <= r.IntervalEnd)
+                    If n >= 0 AndAlso Kept(n) < Col(Intervals(n), "MaxVersions", 0) Then
+                        Kept(n) += 1
+                        Continue For
+                    End If
+                    Dim Name As String = m_Roots(OnRoot.Key).Path & it.Subfolder & Newest(i).FileName
+                    If AgentSet(m_Roots(OnRoot.Key).AgentIdx).SPIAgent_DeleteFile(Name) Then
+                        it.Versions.Remove(Newest(i))
+                        LogJob(EventSeverity.Information, EventCategory.ecUnarchiveFile, "Removed by the archive rule", Name, RelationId)
+                    Else
+                        NumErrors += 1
+                        LogJob(EventSeverity.Error, EventCategory.ecUnarchiveFile, cSPI.SPIErr_Description, Name, RelationId)
+                    End If
+                Next
+            Next
+        Next
+    End Sub
 #End Region
 
 #Region "Recording"
-    ''' <summary>An action as the preview reads it: the source of a copy records cCopy, a root that gets a new copy cSyncFileToNewer.</summary>
-    Private Shared Function Recorded(ByVal it As Item, ByVal p As Integer) As SyncActions
+    ''' <summary>
+    ''' An action as the preview reads it: the source of a copy records cCopy, a root that gets a new copy
+    ''' cSyncFileToNewer; an archive root's replaced file cArchiveOverwritten, its deleted one cDeleteToArchive.
+    ''' </summary>
+    Private Function Recorded(ByVal it As Item, ByVal p As Integer) As SyncActions
         If p = it.Source AndAlso it.Action.Any(AddressOf IsCopy) Then Return SyncActions.cCopy
         If it.Action(p) = SyncActions.cCopy Then Return SyncActions.cSyncFileToNewer
+        If m_Roots(p).IsArchive AndAlso it.Action(p) = SyncActions.cSyncFileToOlder Then Return SyncActions.cArchiveOverwritten
+        If m_Roots(p).IsArchive AndAlso it.Action(p) = SyncActions.cDelete Then Return SyncActions.cDeleteToArchive
         Return it.Action(p)
     End Function
 
@@ -691,8 +907,10 @@ Friend Class RelationSync
     End Sub
 
     ''' <summary>
-    ''' Replaces the relation's nodes, file actions and file history with this run's: each item and, per
-    ''' root, its action and what the root holds after the run (AlterDate 0 where it is absent).
+    ''' Replaces the relation's nodes, file actions and file history with this run's: each item (with the
+    ''' version it copies from) and, per root, its action and what the root holds after the run (AlterDate 0
+    ''' where it is absent). OrigDate and OrigAttr keep what the last run that synchronised left: a trial run
+    ''' or preview changes nothing, so it hands on the prior state it found.
     ''' </summary>
     Private Sub SaveHistory()
         Dim Tables As DBTables = cSyncDBAccess.Tables
@@ -714,22 +932,23 @@ Friend Class RelationSync
                  End Function
         Dim FileId As Integer = 0
         For Each it As Item In m_Items.Values
-            If it.State.All(Function(s) s Is Nothing) AndAlso it.Action.All(Function(a) a <> SyncActions.cDelete AndAlso a < SyncActions.cError) Then Continue For
+            If it.State.All(Function(s) s Is Nothing) AndAlso it.Versions.Count = 0 AndAlso it.Action.All(Function(a) a <> SyncActions.cDelete AndAlso a < SyncActions.cError) Then Continue For
             If it.IsFolder Then NodeOf(it.Subfolder & it.Name & "\")
             Dim NodeId As Integer = NodeOf(it.Subfolder)
             FileId += 1
             Dim HasActions As Boolean = it.Action.Any(Function(a) IsCopy(a) OrElse a = SyncActions.cDelete OrElse a >= SyncActions.cError)
             AddRow(Tables.FileActions, "RelationId", RelationId, "FileId", FileId, "NodeId", NodeId, "FileName", it.Name,
                    "Method", CByte(If(it.Rule Is Nothing, 0, it.Rule.Row.Method)), "RuleNumber", CShort(If(it.Rule Is Nothing, 0, it.Rule.Row.RuleNumber)),
-                   "SaveHistory", it.Rule IsNot Nothing AndAlso Col(it.Rule.Row, "SaveHistory", False), "ArchiveVersion", 0, "ExecId", ExecId,
+                   "SaveHistory", it.Rule IsNot Nothing AndAlso Col(it.Rule.Row, "SaveHistory", False), "ArchiveVersion", If(it.Version Is Nothing, 0, it.Version.Number), "ExecId", ExecId,
                    "Flags", If(it.IsFolder, FileTaskRequest.FileActionsFlags.Folder, 0) Or If(HasActions, FileTaskRequest.FileActionsFlags.Actions, 0))
             For p As Integer = 0 To m_Roots.Count - 1
-                Dim s As FileState = it.State(p)
+                Dim s As FileState = it.State(p), o As FileState = If(TrialRun, it.Prior(p), s)
                 Dim Action As Byte = CByte(Recorded(it, p))
                 AddRow(Tables.FileHistory, "RelationId", RelationId, "FileId", FileId, "RootNumber", m_Roots(p).Row.RootNumber, "NodeId", NodeId,
                        "FileName", it.Name, "FileAction", If(it.IsFolder, CByte(0), Action), "OrigFileAction", CByte(0), "DirAction", If(it.IsFolder, Action, CByte(0)),
-                       "OrigDirAction", CByte(0), "Attributes", If(s Is Nothing, If(it.IsFolder, &H10, 0), s.Attributes), "OrigAttr", 0, "FileSize", If(s Is Nothing, 0D, CDec(s.Size)),
-                       "AlterDate", If(s Is Nothing, 0D, CDec(s.Time) / 1000), "OrigDate", 0D, "CreateDate", 0D, "Flags", 0)
+                       "OrigDirAction", CByte(0), "Attributes", If(s Is Nothing, If(it.IsFolder, &H10, 0), s.Attributes), "OrigAttr", If(o Is Nothing, 0, o.Attributes),
+                       "FileSize", If(s Is Nothing, 0D, CDec(s.Size)), "AlterDate", If(s Is Nothing, 0D, CDec(s.Time) / 1000), "OrigDate", If(o Is Nothing, 0D, CDec(o.Time) / 1000),
+                       "CreateDate", 0D, "Flags", 0)
             Next
         Next
         For Each t As DataTable In {Tables.Nodes, Tables.FileActions, Tables.FileHistory}
