@@ -343,7 +343,6 @@ Public Class EvriNorScheduleMonitorTests
 			Reply.On("FArchiveRuleName", Name("Keep"))
 			Reply.On("FArchiveRuleInterval", Sub(f)
 				                                 Member(f, "nudCount").Value = 2
-				                                 Member(f, "nudMaxVersions").Text = "3" ' typed, then taken
 				                                 Member(f, "nudMaxVersions").Value = 3
 				                                 Click(f, "cmdOK_Click")
 			                                 End Sub)
@@ -362,6 +361,7 @@ Public Class EvriNorScheduleMonitorTests
 			                                 End Sub)
 			Click(Dlg, "cmdEditInterval_Click")
 			Assert.True(Forever)
+			Assert.Equal("5983891200:2", Rows(DB, "SELECT IntervalEnd, MaxVersions FROM ArchiveRules WHERE IntervalEnd > 172800").Select(Function(r) CLng(r(0)) & ":" & r(1)).Single)
 			Reply.On("FArchiveRuleName", Name("Kept"))
 			Click(Dlg, "cmdRenameRule_Click")
 			Member(Dlg, "nudArchiveRetention").Value = 30

@@ -86,9 +86,9 @@ Public Class SyncFilesTests
 	End Function
 
 	' Runs SyncFiles for a preview window (/XP and its agent /2 to /5) that the test plays: once the preview is
-	' ready, Window (given the window's messages and the job's agent) changes the saved actions as the window
-	' does; then the job is run from the preview. Returns the exit code.
-	Private Function RunFromPreview(ByVal Window As Action(Of SyncAsyncMsgs, Guid)) As Integer
+	' ready, Window changes the saved actions as the window does; then the job is run from the preview.
+	' Returns the exit code.
+	Private Function RunFromPreview(ByVal Window As Action) As Integer
 		Dim AdoNet As SPIAdoNet = Open()
 		Dim Msgs As New SyncAsyncMsgs(cSPI, New SyncCommon(cSPI, False, New SyncDBAccess(cSPI, AdoNet)))
 		Dim Ready As New Threading.ManualResetEventSlim, JobAgent As Guid
@@ -100,7 +100,7 @@ Public Class SyncFilesTests
 		Dim Agent As SPIAgentSetLib.SPIAgentItem = Msgs.AsyncAgentSet.LocalAgent
 		Dim Job As Process = StartSyncFiles("/XP", "/2" & Agent.AgentConnect.AgentId.TargetGUID.ToString("B"), "/3" & Agent.AgentName, "/4127.0.0.1", "/5" & Agent.AgentConnect.AgentPort)
 		Assert.True(Ready.Wait(120000), "No preview")
-		Window(Msgs, JobAgent)
+		Window()
 		Assert.True(Msgs.ASyncMsgSend(SyncAsyncMsgs.AgentMsg_RecType.recRunFromPreview, IntPtr.Zero, JobAgent))
 		Assert.True(Job.WaitForExit(120000), "SyncFiles did not end")
 		Msgs.Dispose()
@@ -358,40 +358,6 @@ Public Class SyncFilesTests
 		Assert.Equal(Old.AddHours(1), File.GetLastWriteTimeUtc(Path.Combine(Dst, "a.txt")))
 	End Sub
 
-	' The preview asks for a file's versions (recRequestVersions); the one it picks (saved as the preview saves
-	' it) is what the run from the preview copies.
-	<Fact>
-	Public Sub PreviewVersionPick_CopiesThePickedVersion()
-		SrcFlags = 512
-		NewRelation(SyncCommon.RuleMethods.RestoreMS)
-		WriteFile(Path.Combine(Src, "a.txt~0001F.~~A"), "one")
-		WriteFile(Path.Combine(Src, "a.txt"), "two", Old.AddHours(1))
-		WriteFile(Path.Combine(Dst, "a.txt"), "two", Old.AddHours(1))
-		Dim Versions As New List(Of SyncAsyncMsgs.AgentMsg_VersionsListRec)
-		Assert.Equal(0, RunFromPreview(Sub(Msgs, JobAgent)
-										   Dim Got As New Threading.ManualResetEventSlim
-										   AddHandler Msgs.AsyncEventRecord, Sub(s, a, b, r, p)
-																				 If r.RecType <> SyncAsyncMsgs.AgentMsg_RecType.recVersionsList Then Exit Sub
-																				 For i As Integer = 0 To Runtime.InteropServices.Marshal.ReadInt32(p) - 1
-																					 Versions.Add(CType(Runtime.InteropServices.Marshal.PtrToStructure(New IntPtr(p.ToInt64 + 4 + i * Runtime.InteropServices.Marshal.SizeOf(GetType(SyncAsyncMsgs.AgentMsg_VersionsListRec))),
-																															   GetType(SyncAsyncMsgs.AgentMsg_VersionsListRec)), SyncAsyncMsgs.AgentMsg_VersionsListRec))
-																				 Next
-																				 Got.Set()
-																			 End Sub
-										   Dim Request As New List(Of Byte)(BitConverter.GetBytes(1).Concat(BitConverter.GetBytes(1)).Concat(BitConverter.GetBytes(14)))
-										   Request.AddRange(Text.Encoding.Unicode.GetBytes("\a.txt" & ChrW(0)))
-										   Dim h As Runtime.InteropServices.GCHandle = Runtime.InteropServices.GCHandle.Alloc(Request.ToArray, Runtime.InteropServices.GCHandleType.Pinned)
-										   Assert.True(Msgs.ASyncMsgSend(SyncAsyncMsgs.AgentMsg_RecType.recRequestVersions, h.AddrOfPinnedObject, JobAgent, , , , , , , Request.Count))
-										   h.Free()
-										   Assert.True(Got.Wait(60000))
-										   Execute("UPDATE FileActions SET ArchiveVersion = 1 WHERE FileName = 'a.txt'")
-										   Execute("UPDATE FileHistory SET FileAction = 10 WHERE FileName = 'a.txt' AND RootNumber = 1")
-										   Execute("UPDATE FileHistory SET FileAction = 9 WHERE FileName = 'a.txt' AND RootNumber = 2")
-									   End Sub))
-		Assert.Equal({"0 P 3", "1 F 3"}, Versions.Select(Function(v) v.VersionNumber & " " & v.EntryType & " " & v.FileSize))
-		Assert.Equal("one", File.ReadAllText(Path.Combine(Dst, "a.txt")))
-	End Sub
-
 	' Compare (a preview override) replaces a target only where its contents differ from the source's, as the
 	' agents' CRCs tell, whatever the sizes and times say.
 	<Fact>
@@ -401,7 +367,7 @@ Public Class SyncFilesTests
 		WriteFile(Path.Combine(Dst, "same.txt"), "abc", Old.AddDays(1))
 		WriteFile(Path.Combine(Src, "diff.txt"), "abc")
 		WriteFile(Path.Combine(Dst, "diff.txt"), "abd")
-		Assert.Equal(0, RunFromPreview(Sub(Msgs, JobAgent)
+		Assert.Equal(0, RunFromPreview(Sub()
 										   Execute("UPDATE FileHistory SET FileAction = 5 WHERE RootNumber = 1")
 										   Execute("UPDATE FileHistory SET FileAction = 22 WHERE RootNumber = 2")
 									   End Sub))

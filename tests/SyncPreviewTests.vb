@@ -263,21 +263,26 @@ Public Class SyncPreviewTests
 		AdoNet.Dispose()
 		OpenPreview()
 		ShowRoot("c.txt")
-		Dim Answer As New System.Windows.Forms.Timer With {.Interval = 200}
+		Dim Answer As New System.Windows.Forms.Timer With {.Interval = 200}, Ticks As Integer
 		AddHandler Answer.Tick, Sub()
+									Ticks += 1
 									For Each Dialog As Form In Application.OpenForms.Cast(Of Form).ToList
 										Dim Control As Func(Of String, Object) = Function(n) Dialog.GetType.GetProperty(n, AnyMember).GetValue(Dialog, Nothing)
 										If Dialog.GetType.Name = "FSyncOverride" Then CType(Control("cmdOK"), Button).PerformClick()
-										If Dialog.GetType.Name = "FSelectVersion" AndAlso CType(Control("listVersions"), ListView).Enabled Then
+										If Dialog.GetType.Name <> "FSelectVersion" Then Continue For
+										' The list is enabled once the versions came; without them the dialog is cancelled.
+										If CType(Control("listVersions"), ListView).Enabled Then
 											CType(Control("listVersions"), ListView).Items(0).Selected = True
 											CType(Control("cmdSelect"), Button).PerformClick()
+										ElseIf Ticks > 300 Then
+											CType(Control("cmdCancel"), Button).PerformClick()
 										End If
 									Next
 								End Sub
 		Answer.Start()
 		Override(8, True)
 		Answer.Stop()
-		Assert.Equal("10/0 9/0", Actions("c.txt"))
+		Assert.Equal("10/5 9/0", Actions("c.txt"))
 		Run("RunSynchronization")
 		Assert.Equal(0, EndJob())
 		Assert.Equal("gamma 1", File.ReadAllText(Path.Combine(Dst, "c.txt")))

@@ -429,7 +429,7 @@ Friend Class FSecurity
                                     AgentMsg_SecurityGrantedFlags.SecurityDenied_ReadData
                     End If
                 End If
-            ElseIf perm = "Modify" Then
+            ElseIf perm = SPI_Msg(3101) Then
                 'Attempt to set Modify
                 If e.Cell.Column.Key = "Allow" Then
                     If e.Cell.Text = "1" Then

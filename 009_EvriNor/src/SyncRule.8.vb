@@ -173,8 +173,11 @@ Partial Friend Class SyncRule
     End Sub
 
     ''' <summary>
-    ''' Direction 1 makes room for a new rule at m_RuleNum (at most one past the last rule);
-    ''' Direction -1 closes the gap a deleted rule m_RuleNum left. Rule paths move with their rules.
+    ''' Direction 1 makes room for a new rule at m_RuleNum (at most one past the last rule): the rules
+    ''' from there on hand their settings one rule on, the last to a new rule after it, and the rule at
+    ''' m_RuleNum gives way. Direction -1 removes rule m_RuleNum: the rules after it hand their
+    ''' settings one rule back and the last rule goes. Keys stay, so the rows save one by one, in any
+    ''' order, without meeting each other's key. Rule paths go with their rules.
     ''' </summary>
     Private Sub ReNumberRules(ByVal Direction As Integer)
         With cSyncDBAccess.Tables
@@ -182,18 +185,55 @@ Partial Friend Class SyncRule
             If Direction > 0 Then
                 If m_RuleNum < 1 Then m_RuleNum = 1
                 If m_RuleNum > Rules.Length + 1 Then m_RuleNum = CShort(Rules.Length + 1)
-                Array.Reverse(Rules)
-            End If
-            For Each Rule As RelationRulesRow In Rules
-                If (Direction > 0 AndAlso Rule.RuleNumber >= m_RuleNum) OrElse (Direction < 0 AndAlso Rule.RuleNumber > m_RuleNum) Then
-                    Dim Number As Short = Rule.RuleNumber
-                    For Each PathRow As RelationRulePathsRow In .RelationRulePaths.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & Number)
-                        PathRow.RuleNumber = CShort(Number + Direction)
+                Dim First As Integer = Array.FindIndex(Rules, Function(Rule) Rule.RuleNumber >= m_RuleNum)
+                If First < 0 OrElse Rules(First).RuleNumber <> m_RuleNum Then Exit Sub
+                Dim Last As RelationRulesRow = Rules(Rules.Length - 1)
+                Dim Added As DataRow = CopyRow(.RelationRules, Last)
+                Added("RuleNumber") = Last.RuleNumber + 1
+                .RelationRules.Rows.Add(Added)
+                For Each PathRow As DataRow In RulePaths(Last.RuleNumber)
+                    Dim Copy As DataRow = CopyRow(.RelationRulePaths, PathRow)
+                    Copy("RuleNumber") = Last.RuleNumber + 1
+                    .RelationRulePaths.Rows.Add(Copy)
+                Next
+                For i As Integer = Rules.Length - 1 To First + 1 Step -1
+                    CopyValues(Rules(i - 1), Rules(i))
+                    For Each PathRow As DataRow In RulePaths(Rules(i).RuleNumber)
+                        Dim Before() As DataRow = .RelationRulePaths.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & Rules(i - 1).RuleNumber & " AND RootNumber=" & CInt(PathRow("RootNumber")))
+                        If Before.Length = 1 Then CopyValues(Before(0), PathRow)
                     Next
-                    Rule.RuleNumber = CShort(Number + Direction)
-                End If
+                Next
+                For Each PathRow As DataRow In RulePaths(m_RuleNum)
+                    PathRow.Delete()
+                Next
+                Rules(First).Delete()
+                Exit Sub
+            End If
+            Dim Gone As Integer = Array.FindIndex(Rules, Function(Rule) Rule.RuleNumber = m_RuleNum)
+            If Gone < 0 Then Exit Sub
+            For i As Integer = Gone To Rules.Length - 2
+                CopyValues(Rules(i + 1), Rules(i))
+                For Each PathRow As DataRow In RulePaths(Rules(i).RuleNumber)
+                    Dim After() As DataRow = .RelationRulePaths.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & Rules(i + 1).RuleNumber & " AND RootNumber=" & CInt(PathRow("RootNumber")))
+                    If After.Length = 1 Then CopyValues(After(0), PathRow)
+                Next
             Next
+            For Each PathRow As DataRow In RulePaths(Rules(Rules.Length - 1).RuleNumber)
+                PathRow.Delete()
+            Next
+            Rules(Rules.Length - 1).Delete()
         End With
+    End Sub
+
+    Private Function RulePaths(ByVal RuleNumber As Integer) As DataRow()
+        Return cSyncDBAccess.Tables.RelationRulePaths.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & RuleNumber)
+    End Function
+
+    ''' <summary>To takes From's values but for the keys (relation, rule and root numbers).</summary>
+    Private Shared Sub CopyValues(ByVal From As DataRow, ByVal [To] As DataRow)
+        For Each Column As DataColumn In From.Table.Columns
+            If Column.ColumnName <> "RelationId" AndAlso Column.ColumnName <> "RuleNumber" AndAlso Column.ColumnName <> "RootNumber" Then [To](Column) = From(Column)
+        Next
     End Sub
 
     ''' <summary>After asking, removes the rule with its paths and renumbers the rules after it.</summary>
@@ -203,10 +243,6 @@ Partial Friend Class SyncRule
         If Confirm AndAlso cSyncCommon.optConfirmDelete Then
             If cSPI.SPIMsgBox("Delete rule " & m_RuleNum & " of the relation """ & RelationName & """? ", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Return 1010
         End If
-        For Each PathRow As RelationRulePathsRow In RulePathsRows
-            PathRow.Delete()
-        Next
-        RuleRow.Delete()
         ReNumberRules(-1)
         If (Options And SyncPropOpt_Trans) = 0 Then
             fDesktop.SaveDBTables()
@@ -230,24 +266,29 @@ Partial Friend Class SyncRule
             Dim SourceRule As RelationRulesRow = CType(.RelationRules.Rows.Find(New Object() {Source.RelationId, CShort(Source.RuleNumber)}), RelationRulesRow)
             If SourceRule Is Nothing Then Return False
             ReadRelationInfo()
-            If m_RuleNum = 0 Then m_RuleNum = Short.MaxValue
-            ReNumberRules(1)
+            ' The copy is taken before the rules make room, which moves their settings.
             RuleRow = CType(CopyRow(.RelationRules, SourceRule), RelationRulesRow)
-            RuleRow.RelationId = m_RelationId
-            RuleRow.RuleNumber = m_RuleNum
-            RuleRow.LastAlterDate = Date.UtcNow
-            RuleRow.LastAlterUser = cSPI.SPI_GetLogonId
-            .RelationRules.AddRelationRulesRow(RuleRow)
+            Dim Paths As New List(Of RelationRulePathsRow)
             For Each Root As RootPathsRow In RootPathRows
                 Dim PathRow As RelationRulePathsRow = .RelationRulePaths.NewRelationRulePathsRow
                 Dim SourcePath As RelationRulePathsRow = CType(.RelationRulePaths.Rows.Find(New Object() {Source.RelationId, Root.RootNumber, CShort(Source.RuleNumber)}), RelationRulePathsRow)
                 PathRow.RelationId = m_RelationId
-                PathRow.RuleNumber = m_RuleNum
                 PathRow.RootNumber = Root.RootNumber
                 PathRow.Action = If(SourcePath Is Nothing, CByte(3), SourcePath.Action)
                 PathRow.Flags = If(SourcePath Is Nothing, 0, SourcePath.Flags)
                 PathRow.LastAlterDate = Date.UtcNow
                 PathRow.LastAlterUser = cSPI.SPI_GetLogonId
+                Paths.Add(PathRow)
+            Next
+            If m_RuleNum = 0 Then m_RuleNum = Short.MaxValue
+            ReNumberRules(1)
+            RuleRow.RelationId = m_RelationId
+            RuleRow.RuleNumber = m_RuleNum
+            RuleRow.LastAlterDate = Date.UtcNow
+            RuleRow.LastAlterUser = cSPI.SPI_GetLogonId
+            .RelationRules.AddRelationRulesRow(RuleRow)
+            For Each PathRow As RelationRulePathsRow In Paths
+                PathRow.RuleNumber = m_RuleNum
                 .RelationRulePaths.AddRelationRulePathsRow(PathRow)
             Next
             fDesktop.SaveDBTables()

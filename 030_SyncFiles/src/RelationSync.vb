@@ -73,7 +73,6 @@ Friend Class RelationSync
         Public Paths As New List(Of Integer)
         Public DateLow As Date = Date.MinValue
         Public DateHigh As Date = Date.MaxValue
-        Public Warned As Boolean
     End Class
 
     Private ReadOnly m_Relation As DBTables.RelationRootsRow
@@ -936,7 +935,7 @@ Friend Class RelationSync
             If it.IsFolder Then NodeOf(it.Subfolder & it.Name & "\")
             Dim NodeId As Integer = NodeOf(it.Subfolder)
             FileId += 1
-            Dim HasActions As Boolean = it.Action.Any(Function(a) IsCopy(a) OrElse a = SyncActions.cDelete OrElse a >= SyncActions.cError)
+            Dim HasActions As Boolean = it.Action.Any(Function(a) Kind(a) <> 0 OrElse a >= SyncActions.cError)
             AddRow(Tables.FileActions, "RelationId", RelationId, "FileId", FileId, "NodeId", NodeId, "FileName", it.Name,
                    "Method", CByte(If(it.Rule Is Nothing, 0, it.Rule.Row.Method)), "RuleNumber", CShort(If(it.Rule Is Nothing, 0, it.Rule.Row.RuleNumber)),
                    "SaveHistory", it.Rule IsNot Nothing AndAlso Col(it.Rule.Row, "SaveHistory", False), "ArchiveVersion", If(it.Version Is Nothing, 0, it.Version.Number), "ExecId", ExecId,

@@ -217,8 +217,10 @@ namespace Infragistics.Win.UltraWinEditors
             }
         }
 
+        /// <summary>Text shows the new value before ValueChanged is raised, as the editor's Value and Text are one.</summary>
         protected override void OnValueChanged(EventArgs e)
         {
+            UpdateEditText();
             base.OnValueChanged(e);
             if (ValueChanged != null) ValueChanged(this, e);
         }
