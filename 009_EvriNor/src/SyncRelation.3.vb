@@ -169,6 +169,7 @@ Partial Friend Class SyncRelation
                 Case SyncProperties.PropertyActions.PropAction_SaveChanges
                     Return If(StdPropClass_SaveChanges(), 0, 1010)
                 Case SyncProperties.PropertyActions.PropAction_Delete
+                    pSkipEvents = True ' the page shown holds the rows going; the tree refresh must not check them
                     Return If(DeleteRelation(), 0, 1010)
                 Case SyncProperties.PropertyActions.PropAction_CopyProp
                     Return If(CopyRelation(CopyParams), 0, 1010)
