@@ -1221,13 +1221,13 @@ FOUND_PATH:
             'At this point, we have Entire network loaded and expanded
             'the Tree view
             '******************************************************************************
-            CurNode = StartNode.Nodes(0)
             FoundDomain = False
 
             If StartNode.HasNodes = False Then
                 GetShareNode = Nothing
                 Exit Function
             End If
+            CurNode = StartNode.Nodes(0)
 
             StartNode = CurNode
             clsBrowse.EnumFolder(TreeView, StartNode, False)

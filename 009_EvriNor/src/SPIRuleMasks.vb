@@ -84,6 +84,7 @@ Friend Class SPIRuleMasks
                 End If
 
                 pFileMasks(NumMasks).mask = Trim(cSPI.SPI_ParseDelimitedString(MaskList, "|"))
+                pFileMasks(NumMasks).Exclude = False ' the slot of a rejected mask is used again
                 If Left(pFileMasks(NumMasks).mask, 1) = "-" Then
                     pFileMasks(NumMasks).Exclude = True
                     pFileMasks(NumMasks).mask = Trim(Mid(pFileMasks(NumMasks).mask, 2))
@@ -139,6 +140,7 @@ Friend Class SPIRuleMasks
                 End If
 
                 pDirMasks(NumDirMasks).SubDirMask = Trim(cSPI.SPI_ParseDelimitedString(DirList, "|"))
+                pDirMasks(NumDirMasks).Exclude = False ' the slot of a rejected mask is used again
                 If Left(pDirMasks(NumDirMasks).SubDirMask, 1) = "-" Then
                     pDirMasks(NumDirMasks).Exclude = True
                     pDirMasks(NumDirMasks).SubDirMask = Mid(pDirMasks(NumDirMasks).SubDirMask, 2)

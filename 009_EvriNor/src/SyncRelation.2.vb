@@ -586,8 +586,9 @@ CheckRules:
                                     If Not Quiet Then
                                         cSPI.SPIMsgBox(SPI_Msg(3680) & SPI_Msg(2976))
                                     End If
-                                    listPaths.Focus()
+                                    listGenPaths.Focus()
                                     RowErr = True
+                                    Exit For
                             End Select
                         Next
                     End If

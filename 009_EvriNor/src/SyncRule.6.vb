@@ -205,6 +205,7 @@ Partial Class SyncRule
             chkOptDeleteFiles.Visible = True
             chkNetwareExtendAttr.Visible = True
             chkCopyStreams.Visible = True
+            chkCopyReparsePoints.Visible = True
             nudDeleteFileSize.Visible = True
 
             With RuleRow

@@ -251,7 +251,7 @@ Partial Friend Class SyncRule
             If netwareCount > 1 Then chkNetwareTrustees.Visible = True Else chkNetwareTrustees.Visible = False
 
             'disable the entire permissions property if source of all selected agents is NetWare
-            If netwareCount >= UBound(RootPathRows) Then
+            If netwareCount >= RootPathRows.Length Then
                 chkPermissions.Enabled = False
                 chkAuditing.Enabled = False
                 chkOwnership.Enabled = False
