@@ -66,18 +66,13 @@ Public Class EvriNorRelationRuleTests
 		End Sub
 	End Class
 
-	' A field or property of an object, or of a module when Target is its Type.
+	' The helpers EvriNorScheduleMonitorTests drives the pages with.
+	Private Shared Function Pages(ByVal Name As String, ByVal ParamArray Args() As Object) As Object
+		Return GetType(EvriNorScheduleMonitorTests).GetMethod(Name, AnyMember).Invoke(Nothing, Args)
+	End Function
+
 	Private Shared Function Member(ByVal Target As Object, ByVal Name As String) As Object
-		Dim Obj As Object = If(TypeOf Target Is Type, Nothing, Target)
-		Dim T As Type = If(Obj Is Nothing, CType(Target, Type), Target.GetType)
-		Do While T IsNot Nothing
-			Dim P As PropertyInfo = T.GetProperty(Name, AnyMember Or BindingFlags.DeclaredOnly)
-			If P IsNot Nothing Then Return P.GetValue(Obj)
-			Dim F As FieldInfo = T.GetField(Name, AnyMember Or BindingFlags.DeclaredOnly)
-			If F IsNot Nothing Then Return F.GetValue(Obj)
-			T = T.BaseType
-		Loop
-		Throw New MissingMemberException(Name)
+		Return Pages("Member", Target, Name)
 	End Function
 
 	Private Shared Function Run(ByVal Target As Object, ByVal Name As String, ByVal ParamArray Args() As Object) As Object
@@ -121,17 +116,15 @@ Public Class EvriNorRelationRuleTests
 	End Sub
 
 	Private Shared Function Page(ByVal Desk As Form, Optional ByVal Wizard As Boolean = False) As Object
-		Return Member(If(Wizard, Member(Globals, "WizPropertyMgr"), Member(Desk, "PropertyMgr")), "PropClass")
+		Return Pages("Page", Desk, Wizard)
 	End Function
 
 	Private Shared Sub ShowTab(ByVal Desk As Form, ByVal Key As String)
-		Dim Tabs As Object = Member(Desk, "TabStrip")
-		Dim Window As IntPtr = CType(Tabs, Control).Handle ' a tab control without a window changes its tab silently
-		Tabs.SelectedTab = Tabs.Tabs(Key)
+		Pages("ShowTab", Desk, Key)
 	End Sub
 
 	Private Shared Sub Click(ByVal Target As Object, ByVal Handler As String)
-		Run(Target, Handler, Target, EventArgs.Empty)
+		Pages("Click", Target, Handler)
 	End Sub
 
 	Private Shared Sub ClickOn(ByVal Handler As Object, ByVal Name As String)
@@ -153,7 +146,7 @@ Public Class EvriNorRelationRuleTests
 		Dim Port As Integer = CType(Probe.LocalEndpoint, Net.IPEndPoint).Port
 		Probe.Stop()
 		Dim Lock As String = Path.Combine(Path.GetTempPath, "evrbagent" & Port & ".lock")
-		Dim Start As New ProcessStartInfo("mono-service", "-d:""" & Path.GetDirectoryName(Asm.Location) & """ -l:" & Lock & " SPIAgentService.exe") With {.UseShellExecute = False}
+		Dim Start As New ProcessStartInfo("mono-service", "-d:""" & Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(EvriNorRelationRuleTests).Assembly.Location), "..", "..", "bin")) & """ -l:" & Lock & " SPIAgentService.exe") With {.UseShellExecute = False}
 		Start.EnvironmentVariables("SPI_AGENT_PORT") = CStr(Port)
 		Process.Start(Start).WaitForExit()
 		Environment.SetEnvironmentVariable("SPI_AGENT_PORT", CStr(Port))
@@ -260,7 +253,9 @@ Public Class EvriNorRelationRuleTests
 			Pick(Desk, Node(Desk))
 			ShowTab(Desk, "Rules")
 			Dim Rel As Object = Page(Desk)
-			CType(Member(Rel, "listRules"), ListView).Items(1).Selected = True
+			Dim Rules As ListView = CType(Member(Rel, "listRules"), ListView)
+			Dim Window As IntPtr = Rules.Handle ' a list without a window keeps no selection
+			Rules.Items(1).Selected = True
 			ClickOn(Rel, "gcmdUp")
 			Click(Desk, "cmdApply_Click")
 		End Using
@@ -357,7 +352,7 @@ Public Class EvriNorRelationRuleTests
 			Click(Desk, "cmdApply_Click")
 			Dim Saved As DataRow = Row(DB, "SELECT * FROM RelationRules")
 			Assert.Equal({"2", "*.txt | -*.tmp", "2", CStr(&H800 Or 1 Or &H80), "1048576", "10240", "3"},
-			             {"Method", "FileMask", "IncludeAttr", "Flags", "Flags2", "DeleteFileSize", "RetryBusyCount"}.Select(Function(c) CStr(Saved(c))))
+			             {"Method", "FileMask", "IncludeAttr", "Flags", "Flags2", "DeleteFileSize", "RetryBusyCount"}.Select(Function(c) If(TypeOf Saved(c) Is Decimal, CStr(CDbl(Saved(c))), CStr(Saved(c)))))
 			Assert.Equal(#1/8/1900#, CDate(Saved("DateLow")).Date)
 			Pick(Desk, Node(Desk, 0))
 			ShowTab(Desk, "File Masks")
