@@ -351,7 +351,7 @@ Public Class EvriNorRelationRuleTests
 			Member(Rule, "nudRetryBusyCount").Value = 3
 			Click(Desk, "cmdApply_Click")
 			Dim Saved As DataRow = Row(DB, "SELECT * FROM RelationRules")
-			Assert.Equal({"2", "*.txt | -*.tmp", "2", CStr(&H800 Or 1 Or &H80), "1048576", "10240", "3"},
+			Assert.Equal({"2", "*.txt | -*.tmp", "2", CStr(SyncDBLib.RelRuleFlags.MustExist Or SyncDBLib.eRule.Permissions Or SyncDBLib.eRule.CopyOpen), "1048576", "10240", "3"},
 			             {"Method", "FileMask", "IncludeAttr", "Flags", "Flags2", "DeleteFileSize", "RetryBusyCount"}.Select(Function(c) If(TypeOf Saved(c) Is Decimal, CStr(CDbl(Saved(c))), CStr(Saved(c)))))
 			Assert.Equal(#1/8/1900#, CDate(Saved("DateLow")).Date)
 			Pick(Desk, Node(Desk, 0))
@@ -427,7 +427,7 @@ Public Class EvriNorRelationRuleTests
 
 	<Fact>
 	Public Sub RuleMasks_ARejectedExclusionLeavesTheNextMaskIncluded()
-		Dim Masks As Object = Activator.CreateInstance(Asm.GetType("EvriNor.SPIRuleMasks"), True)
+		Dim Masks As Object = New SyncCommonLib.SPIRuleMasks
 		Masks.Initialize("\", "-a:b | *.doc", True, False, False, False)
 		Assert.Equal("a:b", Masks.BadFileMasks)
 		Assert.Equal("*.doc", Masks.AllFileMasks)

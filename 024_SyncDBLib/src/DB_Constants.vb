@@ -50,19 +50,22 @@ Public Enum eRuleGroupPermissions
     Change = SecurityPermissionBits.SecurityGranted_Modify
 End Enum
 
-''' <summary>RelationRules.Flags: the security and open-file options of a rule.</summary>
+''' <summary>
+''' RelationRules.Flags: the security and open-file options of a rule (clear of the bits the rule pages
+''' test by number: &amp;H4 attributes on copies, &amp;H8, &amp;H40 clear the source's archive bit).
+''' </summary>
 Public Enum eRule
     Permissions = &H1
     Auditing = &H2
-    Owner = &H4
-    PreserveOnReplace = &H8
-    SecurityExistingFolders = &H10
-    CopySubtreeStructure = &H20
-    NetwareGroups = &H40
-    CopyOpen = &H80
-    ForceDestSelfClose = &H100
-    AdvOpenFiles = &H200
-    AlwaysOpenFiles = &H400
+    Owner = &H10
+    PreserveOnReplace = &H20
+    SecurityExistingFolders = &H80
+    CopySubtreeStructure = &H100
+    NetwareGroups = &H200
+    CopyOpen = &H400
+    ForceDestSelfClose = &H1000000
+    AdvOpenFiles = &H2000000
+    AlwaysOpenFiles = &H4000000
 End Enum
 
 ''' <summary>RelationRules.Method values whose root paths all take the same action (the values of SyncCommon.RuleMethods).</summary>

@@ -371,11 +371,6 @@ Module MSyncFiles
     End Sub
 #End Region
 
-    ''' <summary>Reports an error of the rule masks (SPIRuleMasks) the way the desktop does.</summary>
-    Friend Sub AssertDebugNotify(Optional ByVal Exception As Exception = Nothing, Optional ByVal OptMsg As String = "", Optional ByVal OptIcon As MsgBoxStyle = MsgBoxStyle.Critical)
-        cSyncCommon.DebugNotify(Exception, OptMsg, OptIcon)
-    End Sub
-
     Private Sub Terminate()
         Try
             If QMgr IsNot Nothing Then QMgr.CancelJob(False)

@@ -3,7 +3,7 @@
 ''' answers include and exclude questions against them. Wherever several masks match, the last one
 ''' in list order decides.
 ''' </summary>
-Friend Class SPIRuleMasks
+Public Class SPIRuleMasks
     Private Const ModuleName As String = "SPIRuleMasks"
     Public ProcessSubDirs As Boolean
     Private Const MaskChunks As Short = 10
