@@ -315,6 +315,8 @@ Public Class EvriNorRelationRuleTests
 			Member(Wiz, "mtxtFileMasks").Text = "*.txt"
 			Run(Wiz, "StdPropClass_WizardNext")
 		End Using
+		' The relation's rules in the tree are read again right after Finish.
+		Assert.Equal({"*.txt", "*.*", "*.doc"}, Node(Desk).Nodes.Cast(Of UltraTreeNode).Select(Function(n) n.Text.Split("\"c).Last))
 		Assert.Equal({"1:2:*.txt", "2:1:*.*", "3:2:*.doc"}, Rows(DB, "SELECT RuleNumber, Method, FileMask FROM RelationRules ORDER BY RuleNumber"))
 		Assert.Equal({"2:1:4", "2:2:5", "3:1:5", "3:2:5"}, Rows(DB, "SELECT RuleNumber, RootNumber, Action FROM RelationRulePaths WHERE RuleNumber > 1 ORDER BY RuleNumber, RootNumber"))
 		Desk.Dispose()
@@ -373,6 +375,7 @@ Public Class EvriNorRelationRuleTests
 			Pick(Desk, Node(Desk, 0))
 			Run(Desk, "mnuEditPaste")
 			Assert.Equal({"1:*.doc", "2:*.*", "3:*.doc"}, Rows(DB, "SELECT RuleNumber, FileMask FROM RelationRules ORDER BY RuleNumber"))
+			Assert.Equal(3, Node(Desk).Nodes.Count)
 			Pick(Desk, Node(Desk, 0))
 			Run(Desk, "mnuEditDelete")
 		End Using

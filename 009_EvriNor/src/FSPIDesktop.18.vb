@@ -73,7 +73,9 @@ Partial Friend Class FSPIDesktop
         Dim Image As ImageIndexes = If(Tag.PropPageType = PropertyPageTypes.Relation, ImageIndexes.Relation, ImageIndexes.Restore)
         If Not Row.IsNull("BusyScheduleId") AndAlso Row.BusyScheduleId <> 0 Then Image = ImageIndexes.Run
         Dim HasRules As Boolean = cSyncDBAccess.Tables.RelationRules.Select("RelationId=" & Row.RelationId).Length > 0
-        MergeTreeNode(Parent, NodeNext, Tag, Row.RelationName, Image, HasRules)
+        Dim Node As UltraTreeNode = MergeTreeNode(Parent, NodeNext, Tag, Row.RelationName, Image, HasRules)
+        ' A kept node whose rules are loaded gets them again, so inserted, pasted or deleted rules show.
+        If Node.HasNodes AndAlso Len(Node.Nodes(0).Text) > 0 Then LoadRuleNodes(Node)
     End Sub
 
     ''' <summary>A schedule or monitor node under a folder's Schedules or Monitors branch, captioned with its state.</summary>
@@ -109,7 +111,8 @@ Partial Friend Class FSPIDesktop
             Image = ImageIndexes.ScheduleComplete
         End If
         Dim HasJobs As Boolean = cSyncDBAccess.Tables.JobDefinitions.Select("ScheduleId=" & Row.ScheduleId).Length > 0
-        MergeTreeNode(Parent, NodeNext, Tag, Text, Image, HasJobs)
+        Dim Node As UltraTreeNode = MergeTreeNode(Parent, NodeNext, Tag, Text, Image, HasJobs)
+        If Node.HasNodes AndAlso Len(Node.Nodes(0).Text) > 0 Then LoadRelationNodes(Node)
     End Sub
 
     ''' <summary>The rules of a relation or restore node, in rule order.</summary>
