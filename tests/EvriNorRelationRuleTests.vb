@@ -235,7 +235,7 @@ Public Class EvriNorRelationRuleTests
 			ShowTab(Desk, "Schedules")
 			Assert.Equal("Nightly", CType(Member(Rel, "listSchedulesUsing"), ListView).Items(0).Text)
 			Click(Desk, "cmdApply_Click")
-			Assert.Equal({"Docs 2:papers:500:" & (&H100000 Or 8 Or 1)}, Rows(DB, "SELECT RelationName, RelationDesc, MaxDeletesCancel, Flags FROM RelationRoots"))
+			Assert.Equal({"Docs 2:papers:500:" & (SyncDBLib.DBRelationFlags.Rel_Flags_INHERIT_SECURITY Or 8 Or 1)}, Rows(DB, "SELECT RelationName, RelationDesc, MaxDeletesCancel, Flags FROM RelationRoots"))
 			Pick(Desk, Nothing)
 			Pick(Desk, CType(Harness("FindNode", CType(Member(Desk, "TreeView"), UltraTree).Nodes, "Docs 2"), UltraTreeNode))
 			Member(Page(Desk), "mtxtGenDescription").Text = "scraps"

@@ -17,7 +17,7 @@ Public Class EvriNorScheduleMonitorTests
 	Private Shared ReadOnly Asm As Assembly = Assembly.Load("EvriNor")
 	Private Shared ReadOnly Globals As Type = Asm.GetType("EvriNor.MSPIDesktop")
 	Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
-	Private Const Inherit As Integer = &H100000 ' rights inherited from the folder
+	Private Const Inherit As Integer = SyncDBLib.dbSchedFlags.Sched_Flags_INHERIT_SECURITY ' rights inherited from the folder
 
 	' While a test runs, each modal dialog is answered: a message box with its first button (Yes, OK),
 	' another form by the next action given for its type.
@@ -200,7 +200,7 @@ Public Class EvriNorScheduleMonitorTests
 	<Fact>
 	Public Sub ScheduleContents_NumbersReorderedStepsFromOne()
 		Dim DB As String = "", Rel As Integer
-		Dim Desk As Form = NewDesktop("/tmp/evso", DB, Rel, "INSERT INTO RelationRoots (RelationId, RelationName, DesktopFolderId, Flags) VALUES (99, 'Pics', 0, 1048576);" &
+		Dim Desk As Form = NewDesktop("/tmp/evso", DB, Rel, "INSERT INTO RelationRoots (RelationId, RelationName, DesktopFolderId, Flags) VALUES (99, 'Pics', 0, 2048);" &
 		                              "INSERT INTO JobDefinitions (ScheduleId, JobStep, RelationId, Flags) SELECT ScheduleId, 2, 99, 0 FROM Schedules WHERE ScheduleName = 'Nightly'")
 		Using New Replies
 			Pick(Desk, "Nightly")

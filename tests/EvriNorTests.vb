@@ -21,7 +21,8 @@ Public Class EvriNorTests
 	Private Shared ReadOnly Globals As Type = Asm.GetType("EvriNor.MSPIDesktop")
 	Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
 	Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SPI_SQL_PORT"), "14333")
-	Private Const RelFlags As Integer = &H100000 ' rights inherited from the folder
+	Private Const RelFlags As Integer = SyncDBLib.DBRelationFlags.Rel_Flags_INHERIT_SECURITY ' rights inherited from the folder
+	Private Const SchedFlags As Integer = SyncDBLib.dbSchedFlags.Sched_Flags_INHERIT_SECURITY
 
 	' While a job runs: a message box gets its first button (Yes, OK), a file dialog the file File.
 	Private Class Answers
@@ -126,9 +127,9 @@ Public Class EvriNorTests
 		AddRow(Access, "RelationRules", "RelationId", Rel, "RuleNumber", 1S, "Method", 1, "SubDir", "\", "FileMask", "*.*")
 		AddRow(Access, "RelationRulePaths", "RelationId", Rel, "RuleNumber", 1S, "RootNumber", 1S, "Action", 4)
 		AddRow(Access, "RelationRulePaths", "RelationId", Rel, "RuleNumber", 1S, "RootNumber", 2S, "Action", 5)
-		AddRow(Access, "Schedules", "ScheduleId", Sched, "ScheduleName", "Nightly", "Status", "W", "Flags", RelFlags, "SchedInterval", 1, "NextExecution", Date.Today.AddDays(1))
+		AddRow(Access, "Schedules", "ScheduleId", Sched, "ScheduleName", "Nightly", "Status", "W", "Flags", SchedFlags, "SchedInterval", 1, "NextExecution", Date.Today.AddDays(1))
 		AddRow(Access, "JobDefinitions", "ScheduleId", Sched, "JobStep", 1S, "RelationId", Rel)
-		AddRow(Access, "Schedules", "ScheduleId", Access.AdoNet.ControlNumIncrement("ScheduleId"), "ScheduleName", "Watch", "ScheduleType", 1, "Status", "W", "Flags", RelFlags)
+		AddRow(Access, "Schedules", "ScheduleId", Access.AdoNet.ControlNumIncrement("ScheduleId"), "ScheduleName", "Watch", "ScheduleType", 1, "Status", "W", "Flags", SchedFlags)
 		Access.AdoNet.Dispose()
 		Return Rel
 	End Function

@@ -14,9 +14,9 @@ Public Module DB_Constants
 
 End Module
 
-''' <summary>Schedules.Flags: the schedule takes the security of its desktop folder.</summary>
+''' <summary>Schedules.Flags: the schedule takes the security of its desktop folder (bit 8, as the scheduler and the preview test it).</summary>
 Public Enum dbSchedFlags
-    Sched_Flags_INHERIT_SECURITY = &H100000
+    Sched_Flags_INHERIT_SECURITY = &H8
 End Enum
 
 ''' <summary>
@@ -26,7 +26,7 @@ End Enum
 Public Enum DBRelationFlags
     History = &H1000
     Snapshot = &H4000
-    Rel_Flags_INHERIT_SECURITY = &H100000
+    Rel_Flags_INHERIT_SECURITY = &H800    ' as the scheduler and the preview test it; pre-5.0 relations get it on upgrade
 End Enum
 
 ''' <summary>Security.Permissions: granted rights in the low word, the same rights denied in the high word.</summary>
