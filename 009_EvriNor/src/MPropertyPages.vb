@@ -143,6 +143,29 @@ Friend Module MPropertyPages
     End Sub
 
     ''' <summary>
+    ''' The wizard's Next: the page after the one shown; on the last page, or once Finish is offered,
+    ''' the save, after which the wizard closes without a check of the saved (reloaded) rows.
+    ''' </summary>
+    Friend Sub ShowNextWizardPage(ByVal Pages() As String, ByVal Handler As _StdPropClass, ByVal Parent As SyncProperties)
+        Dim Index As Integer = Array.IndexOf(Pages, Parent.LastPropGroup)
+        If Index >= Pages.Length - 1 OrElse frmWizard.Finish Then
+            If Handler.SaveChanges() Then Handler.SkipEvents = True : frmWizard.Close()
+            Exit Sub
+        End If
+        frmWizard.cmdBack.Enabled = True
+        Parent.DisplayProperties(Pages(Index + 1), Handler)
+    End Sub
+
+    ''' <summary>The wizard's Back: the page before the one shown; Back goes off on the first page.</summary>
+    Friend Sub ShowPriorWizardPage(ByVal Pages() As String, ByVal Handler As _StdPropClass, ByVal Parent As SyncProperties)
+        Dim Index As Integer = Array.IndexOf(Pages, Parent.LastPropGroup)
+        If Index <= 0 Then Exit Sub
+        frmWizard.Finish = False
+        frmWizard.cmdBack.Enabled = Index - 1 > 0
+        Parent.DisplayProperties(Pages(Index - 1), Handler)
+    End Sub
+
+    ''' <summary>
     ''' Tells the desktop (and through it the schedulers and other desktops) that an object was
     ''' created, changed or deleted, so the tree is refreshed.
     ''' </summary>
@@ -157,6 +180,20 @@ Friend Module MPropertyPages
         Change.PropertyType = PropType
         If Len(cSyncCommon.GetDatabaseGUID(False)) > 0 Then Change.DBGuid = New Guid(cSyncCommon.GetDatabaseGUID(False))
         fDesktop.PropertyUpdated(Change, Name, SysPropType, FolderId, ScheduleId)
+    End Sub
+
+    ''' <summary>
+    ''' A page's change check: a control that changed turns the desktop's Apply on. On closing, or
+    ''' when told of a change without a control (the security panel), the page counts as changed
+    ''' only when its values differ from the rows read; Row, the object's own, unsaved counts not.
+    ''' </summary>
+    Friend Sub MonitorPageChange(ByVal Handler As _StdPropClass, ByVal Parent As SyncProperties, ByVal Row As DataRow, ByVal hWnd As IntPtr, ByVal FromClose As Boolean)
+        If Handler.SkipEvents OrElse Parent Is Nothing OrElse Handler.AsWizard Then Exit Sub
+        If FromClose OrElse hWnd = IntPtr.Zero Then
+            Parent.FormChanged = Row IsNot Nothing AndAlso Row.RowState <> DataRowState.Detached AndAlso (Not Handler.ValidProperties(IntPtr.Zero, True) OrElse TablesChanged())
+        Else
+            Parent.FormChanged = True
+        End If
     End Sub
 
     ''' <summary>True when a row was added or deleted, or a column holds another value than was read (a value set again unchanged counts not).</summary>

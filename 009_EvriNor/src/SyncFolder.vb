@@ -18,11 +18,6 @@ Friend Class SyncFolder
     Private Const PropGroupSecurity As String = "Security"
 
     Private PropParentClass As SyncProperties
-    Private pSkipEvents As Boolean
-    Private m_AsWizard As Boolean
-    Private m_FolderId, m_ScheduleId, m_RelationId, m_RuleNum As Integer
-    Private m_PropType As PropertyPageTypes
-    Private m_EffectiveRights As AgentMsg_SecurityGrantedFlags
     Private FolderRow As DesktopFoldersRow
 
     Private lblFolderDescription As Label
@@ -30,76 +25,13 @@ Friend Class SyncFolder
 
 #Region "Identity"
     Public Property AsWizard() As Boolean Implements _StdPropClass.AsWizard
-        Get
-            Return m_AsWizard
-        End Get
-        Set(ByVal Value As Boolean)
-            m_AsWizard = Value
-        End Set
-    End Property
-
     Public Property FolderId() As Integer Implements _StdPropClass.FolderId
-        Get
-            Return m_FolderId
-        End Get
-        Set(ByVal Value As Integer)
-            m_FolderId = Value
-        End Set
-    End Property
-
     Public Property ScheduleId() As Integer Implements _StdPropClass.ScheduleId
-        Get
-            Return m_ScheduleId
-        End Get
-        Set(ByVal Value As Integer)
-            m_ScheduleId = Value
-        End Set
-    End Property
-
     Public Property RelationId() As Integer Implements _StdPropClass.RelationId
-        Get
-            Return m_RelationId
-        End Get
-        Set(ByVal Value As Integer)
-            m_RelationId = Value
-        End Set
-    End Property
-
     Public Property RuleNum() As Integer Implements _StdPropClass.RuleNum
-        Get
-            Return m_RuleNum
-        End Get
-        Set(ByVal Value As Integer)
-            m_RuleNum = Value
-        End Set
-    End Property
-
     Public Property SkipEvents() As Boolean Implements _StdPropClass.SkipEvents
-        Get
-            Return pSkipEvents
-        End Get
-        Set(ByVal Value As Boolean)
-            pSkipEvents = Value
-        End Set
-    End Property
-
     Public Property PropType() As PropertyPageTypes Implements _StdPropClass.PropType
-        Get
-            Return m_PropType
-        End Get
-        Set(ByVal Value As PropertyPageTypes)
-            m_PropType = Value
-        End Set
-    End Property
-
     Public Property EffectiveRights() As AgentMsg_SecurityGrantedFlags Implements _StdPropClass.EffectiveRights
-        Get
-            Return m_EffectiveRights
-        End Get
-        Set(ByVal Value As AgentMsg_SecurityGrantedFlags)
-            m_EffectiveRights = Value
-        End Set
-    End Property
 #End Region
 
     Private Function StdPropClass_PerformAction(ByVal Action As SyncProperties.PropertyActions, ByVal Options As Integer, ByVal ParentClass As SyncProperties, _
@@ -122,16 +54,16 @@ Friend Class SyncFolder
 
             If RunWizard Then
                 ' A new folder needs only its name; it is written at once and the desktop page stays as it was.
-                m_AsWizard = False
+                AsWizard = False
                 Return If(NewFolder(), 0, 1010)
             End If
 
             fDesktop.Initialize(Me)
-            If m_PropType = PropertyPageTypes.DesktopFolder Then
-                FolderRow = cSyncDBAccess.Tables.DesktopFolders.FindByDesktopFolderId(m_FolderId)
-                If FolderRow Is Nothing Then Throw New Exception("Desktop folder " & m_FolderId & " was not found. ")
+            If PropType = PropertyPageTypes.DesktopFolder Then
+                FolderRow = cSyncDBAccess.Tables.DesktopFolders.FindByDesktopFolderId(FolderId)
+                If FolderRow Is Nothing Then Throw New Exception("Desktop folder " & FolderId & " was not found. ")
                 fDesktop.txtObjectName.Text = FolderRow.FolderName
-                fDesktop.txtObjectName.Enabled = (CInt(m_EffectiveRights) And FPSecurity.Update) <> 0
+                fDesktop.txtObjectName.Enabled = (CInt(Me.EffectiveRights) And FPSecurity.Update) <> 0
                 fDesktop.lblObjType.Text = "Folder"
                 fDesktop.imagePropertyType.Image = fDesktop.Images24x24.Images(MSPIDesktop.ImageIndexes.FolderClosed)
                 ShowDesktopTabs(PropGroupGeneral, PropGroupGeneral, PropGroupSecurity, PropGroupSecurity)
@@ -197,28 +129,28 @@ Friend Class SyncFolder
             FolderRow.NextSecurityId = 2
         End With
         fDesktop.SaveDBTables()
-        m_FolderId = FolderRow.DesktopFolderId
-        NotifyPropertyChange(PropertyPageTypes.DesktopFolder, SyncPropFlags.spNewFile, FolderRow.FolderName, m_FolderId, 0, 0, 0, PropertyPageTypes.DesktopFolder)
+        FolderId = FolderRow.DesktopFolderId
+        NotifyPropertyChange(PropertyPageTypes.DesktopFolder, SyncPropFlags.spNewFile, FolderRow.FolderName, FolderId, 0, 0, 0, PropertyPageTypes.DesktopFolder)
         Return True
     End Function
 
     ''' <summary>After asking, removes an empty folder with its rights; a folder that still holds objects stays.</summary>
     Private Function DeleteFolder() As Boolean
         With cSyncDBAccess.Tables
-            Dim Row As DesktopFoldersRow = .DesktopFolders.FindByDesktopFolderId(m_FolderId)
-            If Row Is Nothing OrElse m_PropType <> PropertyPageTypes.DesktopFolder Then Return False
-            If .RelationRoots.Select("DesktopFolderId=" & m_FolderId).Length > 0 OrElse .Schedules.Select("DesktopFolderId=" & m_FolderId).Length > 0 Then
+            Dim Row As DesktopFoldersRow = .DesktopFolders.FindByDesktopFolderId(FolderId)
+            If Row Is Nothing OrElse PropType <> PropertyPageTypes.DesktopFolder Then Return False
+            If .RelationRoots.Select("DesktopFolderId=" & FolderId).Length > 0 OrElse .Schedules.Select("DesktopFolderId=" & FolderId).Length > 0 Then
                 cSPI.SPIMsgBox("The folder """ & Row.FolderName & """ still holds relations or schedules; delete or move them first. ", MsgBoxStyle.OkOnly)
                 Return False
             End If
             If cSyncCommon.optConfirmDelete AndAlso cSPI.SPIMsgBox("Delete the folder """ & Row.FolderName & """? ", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Return False
             Dim Name As String = Row.FolderName
-            For Each Right As DataRow In .Security.Select("DesktopFolderId=" & m_FolderId)
+            For Each Right As DataRow In .Security.Select("DesktopFolderId=" & FolderId)
                 Right.Delete()
             Next
             Row.Delete()
             fDesktop.SaveDBTables()
-            NotifyPropertyChange(PropertyPageTypes.DesktopFolder, SyncPropFlags.spDeletedFile, Name, m_FolderId, 0, 0, 0, PropertyPageTypes.DesktopFolder)
+            NotifyPropertyChange(PropertyPageTypes.DesktopFolder, SyncPropFlags.spDeletedFile, Name, FolderId, 0, 0, 0, PropertyPageTypes.DesktopFolder)
         End With
         Return True
     End Function
@@ -233,12 +165,12 @@ Friend Class SyncFolder
 
     Private Sub StdPropClass_DisplayProperties(ByVal PropGroup As String) Implements _StdPropClass.DisplayProperties
         Try
-            pSkipEvents = True
+            SkipEvents = True
             If PropGroup = PropGroupGeneral Then
                 ApplyLayout(GetType(FLayoutFolder), Me, PropParentClass, "lblFolderDescription", "mtxtFolderDescription")
                 mtxtFolderDescription.Multiline = True
                 mtxtFolderDescription.Text = If(FolderRow.IsNull("FolderDescription"), "", FolderRow.FolderDescription)
-                mtxtFolderDescription.Enabled = (CInt(m_EffectiveRights) And FPSecurity.Update) <> 0
+                mtxtFolderDescription.Enabled = (CInt(EffectiveRights) And FPSecurity.Update) <> 0
                 MSPIDesktop.HelpTopicId = "86"
             ElseIf PropGroup = PropGroupSecurity Then
                 PropParentClass.SecurityDisplay()
@@ -246,13 +178,13 @@ Friend Class SyncFolder
         Catch ex As Exception
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
         Finally
-            pSkipEvents = False
+            SkipEvents = False
         End Try
     End Sub
 
     Private Function StdPropClass_ValidProperties(ByVal hWnd As IntPtr, Optional ByVal Quiet As Boolean = False) As Boolean Implements _StdPropClass.ValidProperties
         ' The security panel refills DesktopFolders when it numbers a new entry: take the row anew.
-        If FolderRow IsNot Nothing AndAlso FolderRow.RowState = DataRowState.Detached Then FolderRow = cSyncDBAccess.Tables.DesktopFolders.FindByDesktopFolderId(m_FolderId)
+        If FolderRow IsNot Nothing AndAlso FolderRow.RowState = DataRowState.Detached Then FolderRow = cSyncDBAccess.Tables.DesktopFolders.FindByDesktopFolderId(FolderId)
         If FolderRow Is Nothing Then Return True
         Dim Name As String = Trim(fDesktop.txtObjectName.Text)
         If Len(Name) = 0 Then
@@ -274,12 +206,12 @@ Friend Class SyncFolder
         FolderRow.LastAlterUser = cSPI.SPI_GetLogonId
         fDesktop.SaveDBTables()
         PropParentClass.FormChanged = False
-        NotifyPropertyChange(PropertyPageTypes.DesktopFolder, If(Renamed, SyncPropFlags.spNameChanged, SyncPropFlags.None), FolderRow.FolderName, m_FolderId, 0, 0, 0, PropertyPageTypes.DesktopFolder)
+        NotifyPropertyChange(PropertyPageTypes.DesktopFolder, If(Renamed, SyncPropFlags.spNameChanged, SyncPropFlags.None), FolderRow.FolderName, FolderId, 0, 0, 0, PropertyPageTypes.DesktopFolder)
         Return True
     End Function
 
     Private Sub StdPropClass_MonitorFormChange(ByVal hWnd As IntPtr, Optional ByVal FromClose As Boolean = False) Implements _StdPropClass.MonitorFormChange
-        If pSkipEvents OrElse PropParentClass Is Nothing OrElse FolderRow Is Nothing OrElse m_AsWizard Then Exit Sub
+        If SkipEvents OrElse PropParentClass Is Nothing OrElse FolderRow Is Nothing OrElse AsWizard Then Exit Sub
         If FromClose OrElse hWnd = IntPtr.Zero Then
             ' On closing, or when told of a change without a control (the security panel), the page
             ' counts as changed only when its values differ from the rows read.
@@ -312,7 +244,7 @@ Friend Class SyncFolder
     End Sub
 
     Private Sub StdPropClass_FormClosed() Implements _StdPropClass.FormClosed
-        If PropParentClass IsNot Nothing AndAlso Not m_AsWizard Then PropParentClass.FormChanged = False
+        If PropParentClass IsNot Nothing AndAlso Not AsWizard Then PropParentClass.FormChanged = False
     End Sub
 
     Private Sub StdPropClass_WizardNext() Implements _StdPropClass.WizardNext
@@ -323,7 +255,7 @@ Friend Class SyncFolder
 
     Private Sub StdPropClass_Refresh() Implements _StdPropClass.Refresh
         If FolderRow Is Nothing OrElse PropParentClass Is Nothing Then Exit Sub
-        FolderRow = cSyncDBAccess.Tables.DesktopFolders.FindByDesktopFolderId(m_FolderId)
+        FolderRow = cSyncDBAccess.Tables.DesktopFolders.FindByDesktopFolderId(FolderId)
         If FolderRow IsNot Nothing Then PropParentClass.DisplayProperties(PropParentClass.LastPropGroup, Me)
     End Sub
 

@@ -26,11 +26,6 @@ Friend Class SyncMonitor
 
     Private PropParentClass As SyncProperties
     Private ToolTip As ToolTip
-    Private pSkipEvents As Boolean
-    Private m_AsWizard As Boolean
-    Private m_FolderId, m_ScheduleId, m_RelationId, m_RuleNum As Integer
-    Private m_PropType As PropertyPageTypes
-    Private m_EffectiveRights As AgentMsg_SecurityGrantedFlags
     Private MonitorRow As SchedulesRow
     ''' <summary>The interval row FMonitorInterval edits (Nothing for a new one).</summary>
     Private EditIntervalRow As MonitorIntervalsRow
@@ -49,100 +44,37 @@ Friend Class SyncMonitor
 
 #Region "Identity"
     Public Property AsWizard() As Boolean Implements _StdPropClass.AsWizard
-        Get
-            Return m_AsWizard
-        End Get
-        Set(ByVal Value As Boolean)
-            m_AsWizard = Value
-        End Set
-    End Property
-
     Public Property FolderId() As Integer Implements _StdPropClass.FolderId
-        Get
-            Return m_FolderId
-        End Get
-        Set(ByVal Value As Integer)
-            m_FolderId = Value
-        End Set
-    End Property
-
     Public Property ScheduleId() As Integer Implements _StdPropClass.ScheduleId
-        Get
-            Return m_ScheduleId
-        End Get
-        Set(ByVal Value As Integer)
-            m_ScheduleId = Value
-        End Set
-    End Property
-
     Public Property RelationId() As Integer Implements _StdPropClass.RelationId
-        Get
-            Return m_RelationId
-        End Get
-        Set(ByVal Value As Integer)
-            m_RelationId = Value
-        End Set
-    End Property
-
     Public Property RuleNum() As Integer Implements _StdPropClass.RuleNum
-        Get
-            Return m_RuleNum
-        End Get
-        Set(ByVal Value As Integer)
-            m_RuleNum = Value
-        End Set
-    End Property
-
     Public Property SkipEvents() As Boolean Implements _StdPropClass.SkipEvents
-        Get
-            Return pSkipEvents
-        End Get
-        Set(ByVal Value As Boolean)
-            pSkipEvents = Value
-        End Set
-    End Property
-
     Public Property PropType() As PropertyPageTypes Implements _StdPropClass.PropType
-        Get
-            Return m_PropType
-        End Get
-        Set(ByVal Value As PropertyPageTypes)
-            m_PropType = Value
-        End Set
-    End Property
-
     Public Property EffectiveRights() As AgentMsg_SecurityGrantedFlags Implements _StdPropClass.EffectiveRights
-        Get
-            Return m_EffectiveRights
-        End Get
-        Set(ByVal Value As AgentMsg_SecurityGrantedFlags)
-            m_EffectiveRights = Value
-        End Set
-    End Property
 #End Region
 
     ''' <summary>The monitor's row; a wizard starts a new held monitor in the folder.</summary>
     Private Sub ReadProperties()
         With cSyncDBAccess.Tables
-            If m_AsWizard Then
+            If AsWizard Then
                 MonitorRow = .Schedules.NewSchedulesRow
                 InitRow(MonitorRow)
                 MonitorRow.ScheduleId = cAdoNet.ControlNumIncrement("ScheduleId", 1, False, 0, 0)
                 MonitorRow.ScheduleType = 1
                 MonitorRow.Status = "W"
                 MonitorRow.SchedInterval = 1
-                MonitorRow.DesktopFolderId = m_FolderId
+                MonitorRow.DesktopFolderId = FolderId
                 MonitorRow.Flags = SyncDBLib.dbSchedFlags.Sched_Flags_INHERIT_SECURITY
                 MonitorRow.NextSecurityId = 1
                 MonitorRow.NextExecution = Date.Now
                 MonitorRow.Terminate = #1/1/1900#
                 MonitorRow.RetryCount = 3
                 MonitorRow.RetryWait = 60
-                m_ScheduleId = MonitorRow.ScheduleId
+                ScheduleId = MonitorRow.ScheduleId
             Else
-                MonitorRow = .Schedules.FindByScheduleId(m_ScheduleId)
-                If MonitorRow Is Nothing Then Throw New Exception(SPI_Msg(3096) & m_ScheduleId)
-                m_FolderId = MonitorRow.DesktopFolderId
+                MonitorRow = .Schedules.FindByScheduleId(ScheduleId)
+                If MonitorRow Is Nothing Then Throw New Exception(SPI_Msg(3096) & ScheduleId)
+                FolderId = MonitorRow.DesktopFolderId
             End If
         End With
     End Sub
@@ -156,23 +88,22 @@ Friend Class SyncMonitor
             PropParentClass = ParentClass
             Select Case Action
                 Case SyncProperties.PropertyActions.PropAction_Close, SyncProperties.PropertyActions.PropAction_ForceClose
-                    If m_AsWizard AndAlso frmWizard IsNot Nothing Then frmWizard.Close()
+                    If AsWizard AndAlso frmWizard IsNot Nothing Then frmWizard.Close()
                     Return 0
                 Case SyncProperties.PropertyActions.PropAction_SaveChanges
                     Return If(StdPropClass_SaveChanges(), 0, 1010)
-                Case SyncProperties.PropertyActions.PropAction_Delete
-                    Return If(DeleteMonitor(), 0, 1010)
-                Case SyncProperties.PropertyActions.PropAction_CopyProp
-                    ' A monitor is copied like a schedule: the row with its job steps and intervals.
-                    Dim Copier As New SyncSchedule
-                    Copier.FolderId = m_FolderId
-                    Return CType(Copier, _StdPropClass).PerformAction(Action, Options, ParentClass, False, EffectiveRights, CopyParams)
+                Case SyncProperties.PropertyActions.PropAction_Delete, SyncProperties.PropertyActions.PropAction_CopyProp
+                    ' A monitor is deleted and copied like a schedule: the row with its job steps and intervals.
+                    Dim Schedule As New SyncSchedule
+                    Schedule.FolderId = FolderId
+                    Schedule.ScheduleId = ScheduleId
+                    Return CType(Schedule, _StdPropClass).PerformAction(Action, Options, ParentClass, False, EffectiveRights, CopyParams)
             End Select
 
-            m_AsWizard = RunWizard
+            AsWizard = RunWizard
             ReadProperties()
-            pSkipEvents = True
-            If m_AsWizard Then
+            SkipEvents = True
+            If AsWizard Then
                 ToolTip = frmWizard.ToolTip
                 frmWizard.Initialize(Me, PropParentClass)
                 frmWizard.Text = "New Monitor"
@@ -180,20 +111,20 @@ Friend Class SyncMonitor
                 frmWizard.cmdBack.Enabled = False
                 frmWizard.Show()
                 PropParentClass.LastPropGroup = PropGroupName
-                pSkipEvents = False
+                SkipEvents = False
                 PropParentClass.DisplayProperties(PropGroupName, Me)
             Else
                 ToolTip = fDesktop.ToolTip
                 fDesktop.Initialize(Me)
                 fDesktop.txtObjectName.Text = MonitorRow.ScheduleName
-                fDesktop.txtObjectName.Enabled = (CInt(m_EffectiveRights) And FPSecurity.Update) <> 0
+                fDesktop.txtObjectName.Enabled = (CInt(Me.EffectiveRights) And FPSecurity.Update) <> 0
                 fDesktop.lblObjType.Text = "Monitor"
                 fDesktop.imagePropertyType.Image = fDesktop.Images24x24.Images(MSPIDesktop.ImageIndexes.Monitor)
                 ShowDesktopTabs(PropGroupGeneral, PropGroupGeneral, PropGroupContents, PropGroupContents, PropGroupIntervals, PropGroupIntervals, _
                                 PropGroupOptions, PropGroupOptions, PropGroupScripts, PropGroupScripts, PropGroupAlerts, PropGroupAlerts, PropGroupSecurity, PropGroupSecurity)
                 PropParentClass.LastPropGroup = PropGroupGeneral
                 PropParentClass.FormChanged = False
-                pSkipEvents = False
+                SkipEvents = False
                 PropParentClass.DisplayProperties(PropGroupGeneral, Me)
             End If
             Return 0
@@ -201,7 +132,7 @@ Friend Class SyncMonitor
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
             Return 1010
         Finally
-            pSkipEvents = False
+            SkipEvents = False
             cSPI.SPI_RoutinePop(RoutineIdx)
         End Try
     End Function
@@ -261,20 +192,14 @@ Friend Class SyncMonitor
                         nudMonRetryCount.Value = .RetryCount
                         dtpMonRetryWait.MaskInput = "{LOC}hh:mm"
                         dtpMonRetryWait.Value = Date.Today.AddSeconds(.RetryWait)
-                        If m_AsWizard Then frmWizard.Finish = True
+                        If AsWizard Then frmWizard.Finish = True
                     Case PropGroupContents
                         ApplyLayout(GetType(FLayoutMonitorContents), Me, PropParentClass, "lblRelations", "lstRelations")
                         lstRelations.DisplayMember = "RelationName"
                         lstRelations.BackColor = System.Drawing.SystemColors.Window
                         lstRelations.CheckOnClick = True
-                        lstRelations.Items.Clear()
-                        For Each Job As JobDefinitionsRow In cSyncDBAccess.Tables.JobDefinitions.Select("ScheduleId=" & m_ScheduleId, "JobStep")
-                            Dim Relation As RelationRootsRow = cSyncDBAccess.Tables.RelationRoots.FindByRelationId(Job.RelationId)
-                            If Relation IsNot Nothing Then lstRelations.SetItemChecked(lstRelations.Items.Add(Relation), True)
-                        Next
-                        For Each Relation As RelationRootsRow In cSyncDBAccess.Tables.RelationRoots.Select("", "RelationName")
-                            If Not lstRelations.Items.Contains(Relation) Then lstRelations.Items.Add(Relation)
-                        Next
+                        SyncSchedule.FillRelationsUsedList(ScheduleId, lstRelations)
+                        SyncSchedule.FillRelationsList(lstRelations)
                         lstRelations.Enabled = (.Status <> "B" AndAlso .Status <> "M")
                     Case PropGroupIntervals
                         ApplyLayout(GetType(FLayoutMonitorIntervalList), Me, PropParentClass, "lblIntervalDirections", "lvwIntervals", "cmdAddInterval", "cmdEditInterval", "cmdRemoveInterval")
@@ -311,8 +236,8 @@ Friend Class SyncMonitor
                         PropParentClass.SecurityDisplay()
                 End Select
             End With
-            If m_AsWizard Then frmWizard.framePropContainer.Text = PropGroup
-            If (CInt(m_EffectiveRights) And FPSecurity.Update) = 0 AndAlso Not m_AsWizard Then
+            If AsWizard Then frmWizard.framePropContainer.Text = PropGroup
+            If (CInt(EffectiveRights) And FPSecurity.Update) = 0 AndAlso Not AsWizard Then
                 For Each Ctl As Control In fDesktop.panelPropContainer.Controls
                     If Not TypeOf Ctl Is Label Then Ctl.Enabled = False
                 Next
@@ -333,7 +258,7 @@ Friend Class SyncMonitor
             .Columns.Add("Days", 120)
             .Columns.Add("From", 80)
             .Columns.Add("To", 80)
-            For Each Row As MonitorIntervalsRow In cSyncDBAccess.Tables.MonitorIntervals.Select("ScheduleId=" & m_ScheduleId, "IntervalId")
+            For Each Row As MonitorIntervalsRow In cSyncDBAccess.Tables.MonitorIntervals.Select("ScheduleId=" & ScheduleId, "IntervalId")
                 Dim Days As New System.Text.StringBuilder
                 For i As Integer = 1 To Math.Min(Len(Row.Weekdays), 7)
                     If Mid(Row.Weekdays, i, 1) <> "0" Then Days.Append(Globalization.CultureInfo.CurrentCulture.DateTimeFormat.AbbreviatedDayNames(i - 1) & " ")
@@ -352,9 +277,9 @@ Friend Class SyncMonitor
         Dim Row As MonitorIntervalsRow = EditIntervalRow
         If Row Is Nothing Then
             Row = cSyncDBAccess.Tables.MonitorIntervals.NewMonitorIntervalsRow
-            Row.ScheduleId = m_ScheduleId
+            Row.ScheduleId = ScheduleId
             Dim Last As Integer = 0
-            For Each Other As MonitorIntervalsRow In cSyncDBAccess.Tables.MonitorIntervals.Select("ScheduleId=" & m_ScheduleId)
+            For Each Other As MonitorIntervalsRow In cSyncDBAccess.Tables.MonitorIntervals.Select("ScheduleId=" & ScheduleId)
                 If Other.IntervalId > Last Then Last = Other.IntervalId
             Next
             Row.IntervalId = Last + 1
@@ -373,7 +298,7 @@ Friend Class SyncMonitor
         Row.LastAlterUser = cSPI.SPI_GetLogonId
         If Row.RowState = DataRowState.Detached Then cSyncDBAccess.Tables.MonitorIntervals.AddMonitorIntervalsRow(Row)
         FillIntervalList()
-        If Not m_AsWizard Then PropParentClass.FormChanged = True
+        If Not AsWizard Then PropParentClass.FormChanged = True
         Return True
     End Function
 
@@ -398,16 +323,16 @@ Friend Class SyncMonitor
         End If
         Using Editor As New FMonitorInterval
             Editor.Initialize(Interval, Me)
-            Editor.ShowDialog(If(m_AsWizard, CType(frmWizard, Form), fDesktop))
+            Editor.ShowDialog(If(AsWizard, CType(frmWizard, Form), fDesktop))
         End Using
     End Sub
 
     Private Function StdPropClass_ValidProperties(ByVal hWnd As IntPtr, Optional ByVal Quiet As Boolean = False) As Boolean Implements _StdPropClass.ValidProperties
-        If pSkipEvents Then Return False
+        If SkipEvents Then Return False
         Try
-            pSkipEvents = True
+            SkipEvents = True
             With MonitorRow
-                If Not m_AsWizard AndAlso (hWnd = IntPtr.Zero OrElse hWnd = fDesktop.txtObjectName.Handle) Then
+                If Not AsWizard AndAlso (hWnd = IntPtr.Zero OrElse hWnd = fDesktop.txtObjectName.Handle) Then
                     If Len(Trim(fDesktop.txtObjectName.Text)) = 0 Then
                         If Not Quiet Then cSPI.SPIMsgBox(SPI_Msg(1535), MsgBoxStyle.OkOnly)
                         Return False
@@ -443,12 +368,12 @@ Friend Class SyncMonitor
                         For Each Relation As RelationRootsRow In lstRelations.CheckedItems
                             Wanted.Add(Relation.RelationId)
                         Next
-                        For Each Job As JobDefinitionsRow In cSyncDBAccess.Tables.JobDefinitions.Select("ScheduleId=" & m_ScheduleId)
+                        For Each Job As JobDefinitionsRow In cSyncDBAccess.Tables.JobDefinitions.Select("ScheduleId=" & ScheduleId)
                             If Not Wanted.Remove(Job.RelationId) Then Job.Delete()
                         Next
                         For Each Id As Integer In Wanted
                             Dim Job As JobDefinitionsRow = cSyncDBAccess.Tables.JobDefinitions.NewJobDefinitionsRow
-                            Job.ScheduleId = m_ScheduleId
+                            Job.ScheduleId = ScheduleId
                             Job.JobStep = 0
                             Job.RelationId = Id
                             Job.Flags = 0
@@ -478,7 +403,7 @@ Friend Class SyncMonitor
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
             Return False
         Finally
-            pSkipEvents = False
+            SkipEvents = False
         End Try
     End Function
 
@@ -493,8 +418,8 @@ Friend Class SyncMonitor
             MonitorRow.LastAlterDate = Date.UtcNow
             MonitorRow.LastAlterUser = cSPI.SPI_GetLogonId
             fDesktop.SaveDBTables()
-            If Not m_AsWizard Then PropParentClass.FormChanged = False
-            NotifyPropertyChange(PropertyPageTypes.Monitor, Flags, MonitorRow.ScheduleName, m_FolderId, m_ScheduleId, 0, 0, PropertyPageTypes.Monitors)
+            If Not AsWizard Then PropParentClass.FormChanged = False
+            NotifyPropertyChange(PropertyPageTypes.Monitor, Flags, MonitorRow.ScheduleName, FolderId, ScheduleId, 0, 0, PropertyPageTypes.Monitors)
             Return True
         Catch ex As Exception
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
@@ -502,55 +427,20 @@ Friend Class SyncMonitor
         End Try
     End Function
 
-    ''' <summary>After asking, removes the monitor with its job steps, intervals and rights (not while it runs).</summary>
-    Private Function DeleteMonitor() As Boolean
-        Dim Row As SchedulesRow = cSyncDBAccess.Tables.Schedules.FindByScheduleId(m_ScheduleId)
-        If Row Is Nothing Then Return False
-        If Row.Status = "B" OrElse Row.Status = "M" Then
-            cSPI.SPIMsgBox("The monitor is running and cannot be deleted now. ", MsgBoxStyle.OkOnly)
-            Return False
-        End If
-        If cSyncCommon.optConfirmDelete AndAlso cSPI.SPIMsgBox("Delete the monitor """ & Row.ScheduleName & """? ", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Return False
-        Dim Name As String = Row.ScheduleName
-        Dim FolderId As Integer = Row.DesktopFolderId
-        For Each T As DataTable In New DataTable() {cSyncDBAccess.Tables.JobDefinitions, cSyncDBAccess.Tables.MonitorIntervals, cSyncDBAccess.Tables.Security}
-            For Each Child As DataRow In T.Select("ScheduleId=" & m_ScheduleId)
-                Child.Delete()
-            Next
-        Next
-        Row.Delete()
-        fDesktop.SaveDBTables()
-        NotifyPropertyChange(PropertyPageTypes.Monitor, SyncPropFlags.spDeletedFile, Name, FolderId, m_ScheduleId, 0, 0, PropertyPageTypes.Monitors)
-        Return True
-    End Function
-
     Private Function WizardPages() As String()
         Return New String() {PropGroupName, PropGroupContents, PropGroupIntervals, PropGroupOptions}
     End Function
 
     Private Sub StdPropClass_WizardNext() Implements _StdPropClass.WizardNext
-        If Not StdPropClass_ValidProperties(IntPtr.Zero, False) Then Exit Sub
-        Dim Pages() As String = WizardPages()
-        Dim Index As Integer = Array.IndexOf(Pages, PropParentClass.LastPropGroup)
-        If Index >= Pages.Length - 1 Then
-            If StdPropClass_SaveChanges() Then pSkipEvents = True : frmWizard.Close() ' the saved rows were reloaded: no check on closing
-            Exit Sub
-        End If
-        frmWizard.cmdBack.Enabled = True
-        PropParentClass.DisplayProperties(Pages(Index + 1), Me)
+        If StdPropClass_ValidProperties(IntPtr.Zero, False) Then ShowNextWizardPage(WizardPages(), Me, PropParentClass)
     End Sub
 
     Private Sub StdPropClass_WizardPrior() Implements _StdPropClass.WizardPrior
-        Dim Pages() As String = WizardPages()
-        Dim Index As Integer = Array.IndexOf(Pages, PropParentClass.LastPropGroup)
-        If Index <= 0 Then Exit Sub
-        frmWizard.Finish = False
-        frmWizard.cmdBack.Enabled = Index - 1 > 0
-        PropParentClass.DisplayProperties(Pages(Index - 1), Me)
+        ShowPriorWizardPage(WizardPages(), Me, PropParentClass)
     End Sub
 
     Private Sub StdPropClass_ControlClick(ByVal hWnd As IntPtr) Implements _StdPropClass.ControlClick
-        If pSkipEvents Then Exit Sub
+        If SkipEvents Then Exit Sub
         Try
             Select Case PropParentClass.LastPropGroup
                 Case PropGroupIntervals
@@ -580,30 +470,19 @@ Friend Class SyncMonitor
     End Sub
 
     Private Sub StdPropClass_ControlDoubleClick(ByVal hWnd As IntPtr) Implements _StdPropClass.ControlDoubleClick
-        If Not pSkipEvents AndAlso PropParentClass.LastPropGroup = PropGroupIntervals Then EditInterval(False)
+        If Not SkipEvents AndAlso PropParentClass.LastPropGroup = PropGroupIntervals Then EditInterval(False)
     End Sub
 
     Private Sub StdPropClass_ControlChange(ByVal hWnd As IntPtr) Implements _StdPropClass.ControlChange
-        If Not pSkipEvents Then StdPropClass_MonitorFormChange(hWnd)
+        If Not SkipEvents Then StdPropClass_MonitorFormChange(hWnd)
     End Sub
 
     Private Sub StdPropClass_MonitorFormChange(ByVal hWnd As IntPtr, Optional ByVal FromClose As Boolean = False) Implements _StdPropClass.MonitorFormChange
-        If pSkipEvents OrElse PropParentClass Is Nothing OrElse m_AsWizard Then Exit Sub
-        If FromClose OrElse hWnd = IntPtr.Zero Then
-            ' On closing, or when told of a change without a control (the security panel), the page
-            ' counts as changed only when its values differ from the rows read.
-            If MonitorRow Is Nothing OrElse MonitorRow.RowState = DataRowState.Detached Then
-                PropParentClass.FormChanged = False
-            Else
-                PropParentClass.FormChanged = Not StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse TablesChanged()
-            End If
-            Exit Sub
-        End If
-        If hWnd <> IntPtr.Zero Then PropParentClass.FormChanged = True
+        MonitorPageChange(Me, PropParentClass, MonitorRow, hWnd, FromClose)
     End Sub
 
     Private Sub StdPropClass_ControlItemChecked(ByVal hWnd As IntPtr, ByVal eventArgs As ItemCheckedEventArgs) Implements _StdPropClass.ControlItemChecked
-        If Not pSkipEvents Then StdPropClass_MonitorFormChange(hWnd)
+        If Not SkipEvents Then StdPropClass_MonitorFormChange(hWnd)
     End Sub
 
     Private Sub StdPropClass_ControlItemClick(ByVal hWnd As IntPtr, ByVal Item As ListViewItem) Implements _StdPropClass.ControlItemClick
@@ -616,12 +495,12 @@ Friend Class SyncMonitor
     End Sub
 
     Private Sub StdPropClass_FormClosed() Implements _StdPropClass.FormClosed
-        If Not m_AsWizard AndAlso PropParentClass IsNot Nothing Then PropParentClass.FormChanged = False
+        If Not AsWizard AndAlso PropParentClass IsNot Nothing Then PropParentClass.FormChanged = False
     End Sub
 
     Private Sub StdPropClass_Refresh() Implements _StdPropClass.Refresh
-        If m_AsWizard OrElse PropParentClass Is Nothing Then Exit Sub
-        If cSyncDBAccess.Tables.Schedules.FindByScheduleId(m_ScheduleId) Is Nothing Then Exit Sub
+        If AsWizard OrElse PropParentClass Is Nothing Then Exit Sub
+        If cSyncDBAccess.Tables.Schedules.FindByScheduleId(ScheduleId) Is Nothing Then Exit Sub
         ReadProperties()
         PropParentClass.DisplayProperties(PropParentClass.LastPropGroup, Me)
     End Sub

@@ -8,13 +8,14 @@ Imports SyncAsyncMsgsLib.SyncAsyncMsgs
 Partial Friend Class SyncRelation
 
 #Region "Identity"
-    Private m_FolderId As Integer
-    Private m_ScheduleId As Integer
-    Private m_RelationId As Integer
-    Private m_RuleNum As Integer
-    Private m_PropType As PropertyPageTypes
-    Private m_EffectiveRights As AgentMsg_SecurityGrantedFlags
+    Public Property FolderId() As Integer Implements _StdPropClass.FolderId
+    Public Property ScheduleId() As Integer Implements _StdPropClass.ScheduleId
+    Public Property RelationId() As Integer Implements _StdPropClass.RelationId
+    Public Property RuleNum() As Integer Implements _StdPropClass.RuleNum
+    Public Property PropType() As PropertyPageTypes Implements _StdPropClass.PropType
+    Public Property EffectiveRights() As AgentMsg_SecurityGrantedFlags Implements _StdPropClass.EffectiveRights
 
+    ' Over the fields the class's other files use.
     Public Property AsWizard() As Boolean Implements _StdPropClass.AsWizard
         Get
             Return m_AsWizard
@@ -24,66 +25,12 @@ Partial Friend Class SyncRelation
         End Set
     End Property
 
-    Public Property FolderId() As Integer Implements _StdPropClass.FolderId
-        Get
-            Return m_FolderId
-        End Get
-        Set(ByVal Value As Integer)
-            m_FolderId = Value
-        End Set
-    End Property
-
-    Public Property ScheduleId() As Integer Implements _StdPropClass.ScheduleId
-        Get
-            Return m_ScheduleId
-        End Get
-        Set(ByVal Value As Integer)
-            m_ScheduleId = Value
-        End Set
-    End Property
-
-    Public Property RelationId() As Integer Implements _StdPropClass.RelationId
-        Get
-            Return m_RelationId
-        End Get
-        Set(ByVal Value As Integer)
-            m_RelationId = Value
-        End Set
-    End Property
-
-    Public Property RuleNum() As Integer Implements _StdPropClass.RuleNum
-        Get
-            Return m_RuleNum
-        End Get
-        Set(ByVal Value As Integer)
-            m_RuleNum = Value
-        End Set
-    End Property
-
     Public Property SkipEvents() As Boolean Implements _StdPropClass.SkipEvents
         Get
             Return pSkipEvents
         End Get
         Set(ByVal Value As Boolean)
             pSkipEvents = Value
-        End Set
-    End Property
-
-    Public Property PropType() As PropertyPageTypes Implements _StdPropClass.PropType
-        Get
-            Return m_PropType
-        End Get
-        Set(ByVal Value As PropertyPageTypes)
-            m_PropType = Value
-        End Set
-    End Property
-
-    Public Property EffectiveRights() As AgentMsg_SecurityGrantedFlags Implements _StdPropClass.EffectiveRights
-        Get
-            Return m_EffectiveRights
-        End Get
-        Set(ByVal Value As AgentMsg_SecurityGrantedFlags)
-            m_EffectiveRights = Value
         End Set
     End Property
 #End Region
@@ -111,9 +58,9 @@ Partial Friend Class SyncRelation
                     .RelationId = cAdoNet.ControlNumIncrement("RelationId", 1, False, 0, 0)
                     .RelationName = ""
                     .RelationDesc = ""
-                    .DesktopFolderId = m_FolderId
+                    .DesktopFolderId = FolderId
                     .PriorityId = 0
-                    .Flags = If(m_PropType = PropertyPageTypes.Restore, 256, 0) Or SyncDBLib.dbRelationFlags.Rel_Flags_INHERIT_SECURITY
+                    .Flags = If(PropType = PropertyPageTypes.Restore, 256, 0) Or SyncDBLib.dbRelationFlags.Rel_Flags_INHERIT_SECURITY
                     .Compression = 0
                     .Encryption = 0
                     .MaxDeletesCancel = 0
@@ -127,11 +74,11 @@ Partial Friend Class SyncRelation
                     .LastAlterDate = Date.UtcNow
                     .LastAlterUser = cSPI.SPI_GetLogonId
                 End With
-                m_RelationId = RelationRow.RelationId
+                RelationId = RelationRow.RelationId
             Else
-                RelationRow = .RelationRoots.FindByRelationId(m_RelationId)
-                If RelationRow Is Nothing Then Throw New Exception(SPI_Msg(3097) & m_RelationId)
-                m_FolderId = RelationRow.DesktopFolderId
+                RelationRow = .RelationRoots.FindByRelationId(RelationId)
+                If RelationRow Is Nothing Then Throw New Exception(SPI_Msg(3097) & RelationId)
+                FolderId = RelationRow.DesktopFolderId
             End If
             IsRestoreRel = (RelationRow.Flags And 256) <> 0
             ReadChildRows()
@@ -140,10 +87,10 @@ Partial Friend Class SyncRelation
 
     Private Sub ReadChildRows()
         With cSyncDBAccess.Tables
-            RootPathsRows = CType(.RootPaths.Select("RelationId=" & m_RelationId, "RootNumber"), DBTables.RootPathsRow())
-            RulesRows = CType(.RelationRules.Select("RelationId=" & m_RelationId, "RuleNumber"), DBTables.RelationRulesRow())
+            RootPathsRows = CType(.RootPaths.Select("RelationId=" & RelationId, "RootNumber"), DBTables.RootPathsRow())
+            RulesRows = CType(.RelationRules.Select("RelationId=" & RelationId, "RuleNumber"), DBTables.RelationRulesRow())
             Dim Schedules As New List(Of DBTables.SchedulesRow)
-            For Each Job As DBTables.JobDefinitionsRow In .JobDefinitions.Select("RelationId=" & m_RelationId)
+            For Each Job As DBTables.JobDefinitionsRow In .JobDefinitions.Select("RelationId=" & RelationId)
                 Dim Sched As DBTables.SchedulesRow = .Schedules.FindByScheduleId(Job.ScheduleId)
                 If Sched IsNot Nothing AndAlso Not Schedules.Contains(Sched) Then Schedules.Add(Sched)
             Next
@@ -192,7 +139,7 @@ Partial Friend Class SyncRelation
                 ToolTip = fDesktop.ToolTip
                 fDesktop.Initialize(Me)
                 fDesktop.txtObjectName.Text = RelationRow.RelationName
-                fDesktop.txtObjectName.Enabled = (CInt(m_EffectiveRights) And 2) <> 0
+                fDesktop.txtObjectName.Enabled = (CInt(Me.EffectiveRights) And 2) <> 0
                 fDesktop.lblObjType.Text = If(IsRestoreRel, "Restore", "Relation")
                 fDesktop.imagePropertyType.Image = fDesktop.Images24x24.Images(If(IsRestoreRel, MSPIDesktop.ImageIndexes.Restore, MSPIDesktop.ImageIndexes.Relation))
                 ShowDesktopTabs(PropGroupGeneral, PropGroupGeneral, PropGroupOptions, PropGroupOptions, PropGroupPerformance, PropGroupPerformance, _
@@ -256,7 +203,7 @@ Partial Friend Class SyncRelation
                     PropParentClass.FocusControl = txtName
                 Case PropGroupRestSource
                     ApplyLayout(GetType(FLayoutRestoreSource), Me, PropParentClass, "lblSourceDirections", "listSourcePath", "cmdAddSourcePath", "cmdEditSourcePath", "cmdRemoveSourcePath")
-                    FillRootPathList(listSourcePath, CType(cSyncDBAccess.Tables.RootPaths.Select("RelationId=" & m_RelationId & " AND RootNumber=" & Math.Max(RestSourcePathId, 1)), DBTables.RootPathsRow()))
+                    FillRootPathList(listSourcePath, CType(cSyncDBAccess.Tables.RootPaths.Select("RelationId=" & RelationId & " AND RootNumber=" & Math.Max(RestSourcePathId, 1)), DBTables.RootPathsRow()))
                     frmWizard.framePropContainer.Text = PropGroupRestSource
                 Case PropGroupRoots
                     ApplyLayout(GetType(FLayoutRelationRoots), Me, PropParentClass, "lblRootDirections", "listPaths", "cmdAddPath", "cmdEditPath", "cmdRemovePath")
@@ -323,7 +270,7 @@ Partial Friend Class SyncRelation
 
     ''' <summary>Controls stay disabled for a user without the right to change settings (a wizard's new relation is the user's own).</summary>
     Private Sub EnableForRights(ByVal ParamArray Controls() As Control)
-        If m_AsWizard OrElse (CInt(m_EffectiveRights) And 2) <> 0 Then Exit Sub
+        If m_AsWizard OrElse (CInt(EffectiveRights) And 2) <> 0 Then Exit Sub
         For Each Ctl As Control In Controls
             Ctl.Enabled = False
         Next
@@ -332,7 +279,7 @@ Partial Friend Class SyncRelation
     ''' <summary>True (and Changed True) when root paths of the relation were added, changed or removed since the last save.</summary>
     Private Function RootPathListChanged(ByRef Changed As Boolean) As Boolean
         Changed = False
-        For Each Row As DBTables.RootPathsRow In cSyncDBAccess.Tables.RootPaths.Select("RelationId=" & m_RelationId, "", DataViewRowState.Added Or DataViewRowState.ModifiedCurrent Or DataViewRowState.Deleted)
+        For Each Row As DBTables.RootPathsRow In cSyncDBAccess.Tables.RootPaths.Select("RelationId=" & RelationId, "", DataViewRowState.Added Or DataViewRowState.ModifiedCurrent Or DataViewRowState.Deleted)
             Changed = True
         Next
         Return Changed
@@ -410,15 +357,15 @@ Partial Friend Class SyncRelation
         With cSyncDBAccess.Tables
             ' The two rules trade their settings and paths' actions, keeping their numbers: saved
             ' row by row, renumbered rules would meet each other's key in the database.
-            SwapValues(.RelationRules.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & RuleA)(0), _
-                       .RelationRules.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & RuleB)(0), "RelationId", "RuleNumber")
-            For Each PathA As DataRow In .RelationRulePaths.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & RuleA)
-                Dim PathB() As DataRow = .RelationRulePaths.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & RuleB & " AND RootNumber=" & CInt(PathA("RootNumber")))
+            SwapValues(.RelationRules.Select("RelationId=" & RelationId & " AND RuleNumber=" & RuleA)(0), _
+                       .RelationRules.Select("RelationId=" & RelationId & " AND RuleNumber=" & RuleB)(0), "RelationId", "RuleNumber")
+            For Each PathA As DataRow In .RelationRulePaths.Select("RelationId=" & RelationId & " AND RuleNumber=" & RuleA)
+                Dim PathB() As DataRow = .RelationRulePaths.Select("RelationId=" & RelationId & " AND RuleNumber=" & RuleB & " AND RootNumber=" & CInt(PathA("RootNumber")))
                 If PathB.Length = 1 Then SwapValues(PathA, PathB(0), "RelationId", "RuleNumber", "RootNumber")
             Next
         End With
         m_RulesRowsChanged = True
-        RulesRows = CType(cSyncDBAccess.Tables.RelationRules.Select("RelationId=" & m_RelationId, "RuleNumber"), DBTables.RelationRulesRow())
+        RulesRows = CType(cSyncDBAccess.Tables.RelationRules.Select("RelationId=" & RelationId, "RuleNumber"), DBTables.RelationRulesRow())
         DisplayPropGroupRules()
         For Each Item As ListViewItem In listRules.Items
             Item.Selected = (CShort(Item.Tag) = RuleB) ' the moved rule has its neighbour's number now
@@ -471,12 +418,12 @@ Partial Friend Class SyncRelation
     Private Sub RootButtonClick(ByVal hWnd As IntPtr, ByVal List As ListView, ByVal cmdAdd As Control, ByVal cmdEdit As Control, ByVal cmdRemove As Control)
         Dim Owner As Form = If(m_AsWizard, CType(frmWizard, Form), fDesktop)
         If hWnd = cmdAdd.Handle Then
-            If BrowseRootPath(m_RelationId, Nothing, Owner) Is Nothing Then Exit Sub
+            If BrowseRootPath(RelationId, Nothing, Owner) Is Nothing Then Exit Sub
         ElseIf hWnd = cmdEdit.Handle AndAlso List.SelectedItems.Count > 0 Then
-            BrowseRootPath(m_RelationId, CType(List.SelectedItems(0).Tag, DBTables.RootPathsRow), Owner)
+            BrowseRootPath(RelationId, CType(List.SelectedItems(0).Tag, DBTables.RootPathsRow), Owner)
         ElseIf hWnd = cmdRemove.Handle AndAlso List.SelectedItems.Count > 0 Then
             Dim Row As DBTables.RootPathsRow = CType(List.SelectedItems(0).Tag, DBTables.RootPathsRow)
-            For Each RulePath As DataRow In cSyncDBAccess.Tables.RelationRulePaths.Select("RelationId=" & m_RelationId & " AND RootNumber=" & Row.RootNumber)
+            For Each RulePath As DataRow In cSyncDBAccess.Tables.RelationRulePaths.Select("RelationId=" & RelationId & " AND RootNumber=" & Row.RootNumber)
                 RulePath.Delete()
             Next
             Row.Delete()
@@ -537,7 +484,7 @@ Partial Friend Class SyncRelation
             fDesktop.SaveDBTables()
             m_RulesRowsChanged = False
             If Not m_AsWizard Then PropParentClass.FormChanged = False
-            NotifyPropertyChange(m_PropType, Flags, RelationRow.RelationName, m_FolderId, m_ScheduleId, m_RelationId, 0, If(IsRestoreRel, PropertyPageTypes.Restores, PropertyPageTypes.Relations))
+            NotifyPropertyChange(PropType, Flags, RelationRow.RelationName, FolderId, ScheduleId, RelationId, 0, If(IsRestoreRel, PropertyPageTypes.Restores, PropertyPageTypes.Relations))
             Return True
         Catch ex As Exception
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
@@ -549,7 +496,7 @@ Partial Friend Class SyncRelation
 
     ''' <summary>After asking, removes the relation with its roots, rules, job steps and rights.</summary>
     Private Function DeleteRelation() As Boolean
-        Dim Row As DBTables.RelationRootsRow = cSyncDBAccess.Tables.RelationRoots.FindByRelationId(m_RelationId)
+        Dim Row As DBTables.RelationRootsRow = cSyncDBAccess.Tables.RelationRoots.FindByRelationId(RelationId)
         If Row Is Nothing Then Return False
         If Not Row.IsNull("BusyScheduleId") AndAlso Row.BusyScheduleId <> 0 Then
             cSPI.SPIMsgBox("The relation is running and cannot be deleted now. ", MsgBoxStyle.OkOnly)
@@ -561,9 +508,9 @@ Partial Friend Class SyncRelation
         Dim Name As String = Row.RelationName
         Dim FolderId As Integer = Row.DesktopFolderId
         Dim WasRestore As Boolean = (Row.Flags And 256) <> 0
-        DeleteRelationRows(m_RelationId)
+        DeleteRelationRows(RelationId)
         fDesktop.SaveDBTables()
-        NotifyPropertyChange(m_PropType, SyncPropFlags.spDeletedFile, Name, FolderId, 0, m_RelationId, 0, If(WasRestore, PropertyPageTypes.Restores, PropertyPageTypes.Relations))
+        NotifyPropertyChange(PropType, SyncPropFlags.spDeletedFile, Name, FolderId, 0, RelationId, 0, If(WasRestore, PropertyPageTypes.Restores, PropertyPageTypes.Relations))
         Return True
     End Function
 
@@ -571,7 +518,7 @@ Partial Friend Class SyncRelation
     Private Function CopyRelation(ByVal CopyParams As String) As Boolean
         Dim Source As TreeViewTag = CopySourceTag(CopyParams)
         If Source Is Nothing OrElse Source.RelationId = 0 Then Return False
-        Dim FolderId As Integer = m_FolderId
+        Dim FolderId As Integer = Me.FolderId
         If FolderId = 0 Then FolderId = Source.DesktopFolderId
         Dim NewRow As DBTables.RelationRootsRow = CopyRelationRows(Source.RelationId, FolderId)
         If NewRow Is Nothing Then Return False
@@ -592,30 +539,17 @@ Partial Friend Class SyncRelation
     End Function
 
     Private Sub StdPropClass_WizardNext() Implements _StdPropClass.WizardNext
-        If Not StdPropClass_ValidProperties(IntPtr.Zero, False) Then Exit Sub
-        Dim Pages() As String = WizardPages()
-        Dim Index As Integer = Array.IndexOf(Pages, PropParentClass.LastPropGroup)
-        If Index >= Pages.Length - 1 Then
-            If StdPropClass_SaveChanges() Then pSkipEvents = True : frmWizard.Close() ' the saved rows were reloaded: no check on closing
-            Exit Sub
-        End If
-        frmWizard.cmdBack.Enabled = True
-        PropParentClass.DisplayProperties(Pages(Index + 1), Me)
+        If StdPropClass_ValidProperties(IntPtr.Zero, False) Then ShowNextWizardPage(WizardPages(), Me, PropParentClass)
     End Sub
 
     Private Sub StdPropClass_WizardPrior() Implements _StdPropClass.WizardPrior
-        Dim Pages() As String = WizardPages()
-        Dim Index As Integer = Array.IndexOf(Pages, PropParentClass.LastPropGroup)
-        If Index <= 0 Then Exit Sub
-        frmWizard.Finish = False
-        frmWizard.cmdBack.Enabled = Index - 1 > 0
-        PropParentClass.DisplayProperties(Pages(Index - 1), Me)
+        ShowPriorWizardPage(WizardPages(), Me, PropParentClass)
     End Sub
 
     ''' <summary>Shows the current page again from the rows (after another program changed them).</summary>
     Private Sub StdPropClass_Refresh() Implements _StdPropClass.Refresh
         If m_AsWizard OrElse PropParentClass Is Nothing Then Exit Sub
-        RelationRow = cSyncDBAccess.Tables.RelationRoots.FindByRelationId(m_RelationId)
+        RelationRow = cSyncDBAccess.Tables.RelationRoots.FindByRelationId(RelationId)
         If RelationRow Is Nothing Then Exit Sub
         ReadChildRows()
         PropParentClass.DisplayProperties(PropParentClass.LastPropGroup, Me)

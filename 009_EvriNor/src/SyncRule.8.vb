@@ -9,14 +9,6 @@ Imports SyncDBLib.DBTables
 
 Partial Friend Class SyncRule
 
-#Region "State"
-    Private m_FolderId As Integer
-    Private m_ScheduleId As Integer
-    Private m_RelationId As Integer
-    Private m_PropType As PropertyPageTypes
-    Private m_EffectiveRights As AgentMsg_SecurityGrantedFlags
-#End Region
-
 #Region "Controls of the attribute and migrate pages"
     Private lblAttrHeader As Label
     Private lblForceOff As Label
@@ -73,39 +65,19 @@ Partial Friend Class SyncRule
 #End Region
 
 #Region "Identity"
+    Public Property FolderId() As Integer Implements _StdPropClass.FolderId
+    Public Property ScheduleId() As Integer Implements _StdPropClass.ScheduleId
+    Public Property RelationId() As Integer Implements _StdPropClass.RelationId
+    Public Property PropType() As PropertyPageTypes Implements _StdPropClass.PropType
+    Public Property EffectiveRights() As AgentMsg_SecurityGrantedFlags Implements _StdPropClass.EffectiveRights
+
+    ' Over the fields the class's other files use.
     Public Property AsWizard() As Boolean Implements _StdPropClass.AsWizard
         Get
             Return m_AsWizard
         End Get
         Set(ByVal Value As Boolean)
             m_AsWizard = Value
-        End Set
-    End Property
-
-    Public Property FolderId() As Integer Implements _StdPropClass.FolderId
-        Get
-            Return m_FolderId
-        End Get
-        Set(ByVal Value As Integer)
-            m_FolderId = Value
-        End Set
-    End Property
-
-    Public Property ScheduleId() As Integer Implements _StdPropClass.ScheduleId
-        Get
-            Return m_ScheduleId
-        End Get
-        Set(ByVal Value As Integer)
-            m_ScheduleId = Value
-        End Set
-    End Property
-
-    Public Property RelationId() As Integer Implements _StdPropClass.RelationId
-        Get
-            Return m_RelationId
-        End Get
-        Set(ByVal Value As Integer)
-            m_RelationId = Value
         End Set
     End Property
 
@@ -126,34 +98,16 @@ Partial Friend Class SyncRule
             pSkipEvents = Value
         End Set
     End Property
-
-    Public Property PropType() As PropertyPageTypes Implements _StdPropClass.PropType
-        Get
-            Return m_PropType
-        End Get
-        Set(ByVal Value As PropertyPageTypes)
-            m_PropType = Value
-        End Set
-    End Property
-
-    Public Property EffectiveRights() As AgentMsg_SecurityGrantedFlags Implements _StdPropClass.EffectiveRights
-        Get
-            Return m_EffectiveRights
-        End Get
-        Set(ByVal Value As AgentMsg_SecurityGrantedFlags)
-            m_EffectiveRights = Value
-        End Set
-    End Property
 #End Region
 
 #Region "Reading and writing the rule"
     ''' <summary>The relation the rule belongs to: its name, its roots, whether it archives or restores.</summary>
     Private Sub ReadRelationInfo()
-        Dim Relation As RelationRootsRow = cSyncDBAccess.Tables.RelationRoots.FindByRelationId(m_RelationId)
-        If Relation Is Nothing Then Throw New Exception(SPI_Msg(3097) & m_RelationId)
+        Dim Relation As RelationRootsRow = cSyncDBAccess.Tables.RelationRoots.FindByRelationId(RelationId)
+        If Relation Is Nothing Then Throw New Exception(SPI_Msg(3097) & RelationId)
         RelationName = Relation.RelationName
         If (Relation.Flags And 256) <> 0 Then IsRestoreRel = True
-        RootPathRows = CType(cSyncDBAccess.Tables.RootPaths.Select("RelationId=" & m_RelationId, "RootNumber"), RootPathsRow())
+        RootPathRows = CType(cSyncDBAccess.Tables.RootPaths.Select("RelationId=" & RelationId, "RootNumber"), RootPathsRow())
         ArchivePathExists = False
         NumNonArchivePaths = 0
         For Each Root As RootPathsRow In RootPathRows
@@ -163,9 +117,9 @@ Partial Friend Class SyncRule
 
     ''' <summary>The rule's row and its rule paths, one per root of the relation.</summary>
     Private Sub ReadProperties()
-        RuleRow = CType(cSyncDBAccess.Tables.RelationRules.Rows.Find(New Object() {m_RelationId, m_RuleNum}), RelationRulesRow)
+        RuleRow = CType(cSyncDBAccess.Tables.RelationRules.Rows.Find(New Object() {RelationId, m_RuleNum}), RelationRulesRow)
         If RuleRow Is Nothing Then Throw New Exception("Rule " & m_RuleNum & " of relation " & RelationName & " was not found. ")
-        RulePathsRows = CType(cSyncDBAccess.Tables.RelationRulePaths.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & m_RuleNum, "RootNumber"), RelationRulePathsRow())
+        RulePathsRows = CType(cSyncDBAccess.Tables.RelationRulePaths.Select("RelationId=" & RelationId & " AND RuleNumber=" & m_RuleNum, "RootNumber"), RelationRulePathsRow())
         SourceRootNum = 0
         For Each PathRow As RelationRulePathsRow In RulePathsRows
             If PathRow.Action = 4 Then SourceRootNum = PathRow.RootNumber
@@ -181,7 +135,7 @@ Partial Friend Class SyncRule
     ''' </summary>
     Private Sub ReNumberRules(ByVal Direction As Integer)
         With cSyncDBAccess.Tables
-            Dim Rules() As RelationRulesRow = CType(.RelationRules.Select("RelationId=" & m_RelationId, "RuleNumber"), RelationRulesRow())
+            Dim Rules() As RelationRulesRow = CType(.RelationRules.Select("RelationId=" & RelationId, "RuleNumber"), RelationRulesRow())
             If Direction > 0 Then
                 If m_RuleNum < 1 Then m_RuleNum = 1
                 If m_RuleNum > Rules.Length + 1 Then m_RuleNum = CShort(Rules.Length + 1)
@@ -199,7 +153,7 @@ Partial Friend Class SyncRule
                 For i As Integer = Rules.Length - 1 To First + 1 Step -1
                     CopyValues(Rules(i - 1), Rules(i))
                     For Each PathRow As DataRow In RulePaths(Rules(i).RuleNumber)
-                        Dim Before() As DataRow = .RelationRulePaths.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & Rules(i - 1).RuleNumber & " AND RootNumber=" & CInt(PathRow("RootNumber")))
+                        Dim Before() As DataRow = .RelationRulePaths.Select("RelationId=" & RelationId & " AND RuleNumber=" & Rules(i - 1).RuleNumber & " AND RootNumber=" & CInt(PathRow("RootNumber")))
                         If Before.Length = 1 Then CopyValues(Before(0), PathRow)
                     Next
                 Next
@@ -214,7 +168,7 @@ Partial Friend Class SyncRule
             For i As Integer = Gone To Rules.Length - 2
                 CopyValues(Rules(i + 1), Rules(i))
                 For Each PathRow As DataRow In RulePaths(Rules(i).RuleNumber)
-                    Dim After() As DataRow = .RelationRulePaths.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & Rules(i + 1).RuleNumber & " AND RootNumber=" & CInt(PathRow("RootNumber")))
+                    Dim After() As DataRow = .RelationRulePaths.Select("RelationId=" & RelationId & " AND RuleNumber=" & Rules(i + 1).RuleNumber & " AND RootNumber=" & CInt(PathRow("RootNumber")))
                     If After.Length = 1 Then CopyValues(After(0), PathRow)
                 Next
             Next
@@ -226,7 +180,7 @@ Partial Friend Class SyncRule
     End Sub
 
     Private Function RulePaths(ByVal RuleNumber As Integer) As DataRow()
-        Return cSyncDBAccess.Tables.RelationRulePaths.Select("RelationId=" & m_RelationId & " AND RuleNumber=" & RuleNumber)
+        Return cSyncDBAccess.Tables.RelationRulePaths.Select("RelationId=" & RelationId & " AND RuleNumber=" & RuleNumber)
     End Function
 
     ''' <summary>To takes From's values but for the keys (relation, rule and root numbers).</summary>
@@ -246,7 +200,7 @@ Partial Friend Class SyncRule
         ReNumberRules(-1)
         If (Options And SyncPropOpt_Trans) = 0 Then
             fDesktop.SaveDBTables()
-            NotifyPropertyChange(PropertyPageTypes.Rule, SyncPropFlags.spDeletedFile, RelationName, m_FolderId, m_ScheduleId, m_RelationId, m_RuleNum, PropertyPageTypes.Relation)
+            NotifyPropertyChange(PropertyPageTypes.Rule, SyncPropFlags.spDeletedFile, RelationName, FolderId, ScheduleId, RelationId, m_RuleNum, PropertyPageTypes.Relation)
         End If
         If FreeTempObjs Then
             RuleRow = Nothing
@@ -272,7 +226,7 @@ Partial Friend Class SyncRule
             For Each Root As RootPathsRow In RootPathRows
                 Dim PathRow As RelationRulePathsRow = .RelationRulePaths.NewRelationRulePathsRow
                 Dim SourcePath As RelationRulePathsRow = CType(.RelationRulePaths.Rows.Find(New Object() {Source.RelationId, Root.RootNumber, CShort(Source.RuleNumber)}), RelationRulePathsRow)
-                PathRow.RelationId = m_RelationId
+                PathRow.RelationId = RelationId
                 PathRow.RootNumber = Root.RootNumber
                 PathRow.Action = If(SourcePath Is Nothing, CByte(3), SourcePath.Action)
                 PathRow.Flags = If(SourcePath Is Nothing, 0, SourcePath.Flags)
@@ -282,7 +236,7 @@ Partial Friend Class SyncRule
             Next
             If m_RuleNum = 0 Then m_RuleNum = Short.MaxValue
             ReNumberRules(1)
-            RuleRow.RelationId = m_RelationId
+            RuleRow.RelationId = RelationId
             RuleRow.RuleNumber = m_RuleNum
             RuleRow.LastAlterDate = Date.UtcNow
             RuleRow.LastAlterUser = cSPI.SPI_GetLogonId
@@ -293,7 +247,7 @@ Partial Friend Class SyncRule
             Next
             fDesktop.SaveDBTables()
         End With
-        NotifyPropertyChange(PropertyPageTypes.Rule, SyncPropFlags.spNewFile, RelationName, m_FolderId, m_ScheduleId, m_RelationId, m_RuleNum, PropertyPageTypes.Relation)
+        NotifyPropertyChange(PropertyPageTypes.Rule, SyncPropFlags.spNewFile, RelationName, FolderId, ScheduleId, RelationId, m_RuleNum, PropertyPageTypes.Relation)
         Return True
     End Function
 
@@ -315,7 +269,7 @@ Partial Friend Class SyncRule
             RuleRow.LastAlterUser = cSPI.SPI_GetLogonId
             fDesktop.SaveDBTables()
             If Not m_AsWizard Then PropParentClass.FormChanged = False
-            NotifyPropertyChange(PropertyPageTypes.Rule, Flags, fDesktop.CreateRuleName(RuleRow, ArchivePathExists), m_FolderId, m_ScheduleId, m_RelationId, m_RuleNum, PropertyPageTypes.Relation)
+            NotifyPropertyChange(PropertyPageTypes.Rule, Flags, fDesktop.CreateRuleName(RuleRow, ArchivePathExists), FolderId, ScheduleId, RelationId, m_RuleNum, PropertyPageTypes.Relation)
             Return True
         Catch ex As Exception
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
@@ -550,9 +504,7 @@ Partial Friend Class SyncRule
                 BindPageControls(Me, PropParentClass, "lblRuleOptionInstux", "frameSecurity", "chkExistingFolders", "chkSetSecurityNoFileCopy", "chkNetwareTrustees", "chkPreserveOnReplace", "chkOwnership", "chkAuditing", "grpMMSecurity", "lblMMSecurity", "comboSecurSource", "chkPermissions")
             Case PropGroupOpenFiles
                 BindPageControls(Me, PropParentClass, "lblForceDestClosed", "lblRetryBusyCount", "lblRetryBusyWait", "chkCopyOpen", "chkAdvOpenFile", "chkForceDestClosed", "nudRetryBusyCount", "chkAdvOpenFileAlways", "dtpRetryBusyWait")
-            Case PropGroupMigrateUsers
-                BindPageControls(Me, PropParentClass, "lblMigrateUsersDescription", "frameUserConflictResolution", "lblUserConflictDescription", "lblPassword", "chkCopyLocalUsers", "chkSetPassword", "txtPassword", "txtUserPrefix", "txtUserSuffix", "optsUserConflictResolution")
-            Case PropGroupMigrateShares, PropGroupMigrateGroups, PropGroupMigrateOptions
+            Case PropGroupMigrateUsers, PropGroupMigrateShares, PropGroupMigrateGroups, PropGroupMigrateOptions
                 BindPageControls(Me, PropParentClass, "lblMigrateUsersDescription", "frameUserConflictResolution", "lblUserConflictDescription", "lblPassword", "chkCopyLocalUsers", "chkSetPassword", "txtPassword", "txtUserPrefix", "txtUserSuffix", "optsUserConflictResolution")
             Case Else
                 PropParentClass.ResetControls()
@@ -571,24 +523,11 @@ Partial Friend Class SyncRule
     End Function
 
     Private Sub StdPropClass_WizardNext() Implements _StdPropClass.WizardNext
-        If Not StdPropClass_ValidProperties(IntPtr.Zero, False) Then Exit Sub
-        Dim Pages() As String = WizardPages()
-        Dim Index As Integer = Array.IndexOf(Pages, PropParentClass.LastPropGroup)
-        If Index >= Pages.Length - 1 OrElse frmWizard.Finish Then
-            If StdPropClass_SaveChanges() Then pSkipEvents = True : frmWizard.Close() ' the saved rows were reloaded: no check on closing
-            Exit Sub
-        End If
-        frmWizard.cmdBack.Enabled = True
-        PropParentClass.DisplayProperties(Pages(Index + 1), Me)
+        If StdPropClass_ValidProperties(IntPtr.Zero, False) Then ShowNextWizardPage(WizardPages(), Me, PropParentClass)
     End Sub
 
     Private Sub StdPropClass_WizardPrior() Implements _StdPropClass.WizardPrior
-        Dim Pages() As String = WizardPages()
-        Dim Index As Integer = Array.IndexOf(Pages, PropParentClass.LastPropGroup)
-        If Index <= 0 Then Exit Sub
-        frmWizard.Finish = False
-        frmWizard.cmdBack.Enabled = Index - 1 > 0
-        PropParentClass.DisplayProperties(Pages(Index - 1), Me)
+        ShowPriorWizardPage(WizardPages(), Me, PropParentClass)
     End Sub
 #End Region
 
@@ -676,7 +615,7 @@ Partial Friend Class SyncRule
 
     Private Sub StdPropClass_Refresh() Implements _StdPropClass.Refresh
         If m_AsWizard OrElse PropParentClass Is Nothing Then Exit Sub
-        If CType(cSyncDBAccess.Tables.RelationRules.Rows.Find(New Object() {m_RelationId, m_RuleNum}), RelationRulesRow) Is Nothing Then Exit Sub
+        If CType(cSyncDBAccess.Tables.RelationRules.Rows.Find(New Object() {RelationId, m_RuleNum}), RelationRulesRow) Is Nothing Then Exit Sub
         ReadRelationInfo()
         ReadProperties()
         PropParentClass.DisplayProperties(PropParentClass.LastPropGroup, Me)

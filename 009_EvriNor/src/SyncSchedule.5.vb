@@ -29,12 +29,7 @@ Partial Friend Class SyncSchedule
 
 #Region "State"
     Private pSkipEvents As Boolean
-    Private m_FolderId As Integer
     Private m_ScheduleId As Integer
-    Private m_RelationId As Integer
-    Private m_RuleNum As Integer
-    Private m_PropType As PropertyPageTypes
-    Private m_EffectiveRights As AgentMsg_SecurityGrantedFlags
     Private JobDefsRows() As SyncDBLib.DBTables.JobDefinitionsRow
     Private m_NeedReschedule As Boolean
     Private Shared ReadOnly CalendarColumnNames() As String = {"Weekdays", "Weeks", "Days", "Months"}
@@ -109,21 +104,19 @@ Partial Friend Class SyncSchedule
 #End Region
 
 #Region "Identity"
+    Public Property FolderId() As Integer Implements _StdPropClass.FolderId
+    Public Property RelationId() As Integer Implements _StdPropClass.RelationId
+    Public Property RuleNum() As Integer Implements _StdPropClass.RuleNum
+    Public Property PropType() As PropertyPageTypes Implements _StdPropClass.PropType
+    Public Property EffectiveRights() As AgentMsg_SecurityGrantedFlags Implements _StdPropClass.EffectiveRights
+
+    ' Over the fields the class's other files use.
     Public Property AsWizard() As Boolean Implements _StdPropClass.AsWizard
         Get
             Return m_AsWizard
         End Get
         Set(ByVal Value As Boolean)
             m_AsWizard = Value
-        End Set
-    End Property
-
-    Public Property FolderId() As Integer Implements _StdPropClass.FolderId
-        Get
-            Return m_FolderId
-        End Get
-        Set(ByVal Value As Integer)
-            m_FolderId = Value
         End Set
     End Property
 
@@ -136,48 +129,12 @@ Partial Friend Class SyncSchedule
         End Set
     End Property
 
-    Public Property RelationId() As Integer Implements _StdPropClass.RelationId
-        Get
-            Return m_RelationId
-        End Get
-        Set(ByVal Value As Integer)
-            m_RelationId = Value
-        End Set
-    End Property
-
-    Public Property RuleNum() As Integer Implements _StdPropClass.RuleNum
-        Get
-            Return m_RuleNum
-        End Get
-        Set(ByVal Value As Integer)
-            m_RuleNum = Value
-        End Set
-    End Property
-
     Public Property SkipEvents() As Boolean Implements _StdPropClass.SkipEvents
         Get
             Return pSkipEvents
         End Get
         Set(ByVal Value As Boolean)
             pSkipEvents = Value
-        End Set
-    End Property
-
-    Public Property PropType() As PropertyPageTypes Implements _StdPropClass.PropType
-        Get
-            Return m_PropType
-        End Get
-        Set(ByVal Value As PropertyPageTypes)
-            m_PropType = Value
-        End Set
-    End Property
-
-    Public Property EffectiveRights() As AgentMsg_SecurityGrantedFlags Implements _StdPropClass.EffectiveRights
-        Get
-            Return m_EffectiveRights
-        End Get
-        Set(ByVal Value As AgentMsg_SecurityGrantedFlags)
-            m_EffectiveRights = Value
         End Set
     End Property
 #End Region
@@ -195,7 +152,7 @@ Partial Friend Class SyncSchedule
                     .Description = ""
                     .ScheduleType = 0
                     .Status = "W"
-                    .DesktopFolderId = m_FolderId
+                    .DesktopFolderId = FolderId
                     .PriorityId = 0
                     .Flags = SyncDBLib.dbSchedFlags.Sched_Flags_INHERIT_SECURITY
                     .SchedInterval = 1
@@ -231,13 +188,13 @@ Partial Friend Class SyncSchedule
                 End With
                 m_ScheduleId = SchedulesRow.ScheduleId
                 ' The desktop passes no rights to a wizard: the new schedule has those it inherits from its folder.
-                m_EffectiveRights = cObjSecurity.EffectiveRights(m_FolderId, m_ScheduleId, 0, .Security, True, CurUserSecurityGroups)
+                EffectiveRights = cObjSecurity.EffectiveRights(FolderId, m_ScheduleId, 0, .Security, True, CurUserSecurityGroups)
                 ' In the table from the start (the checks look it up there); the wizard's close rejects it unless saved.
                 .Schedules.AddSchedulesRow(SchedulesRow)
             Else
                 SchedulesRow = .Schedules.FindByScheduleId(m_ScheduleId)
                 If SchedulesRow Is Nothing Then Throw New Exception(SPI_Msg(3096) & m_ScheduleId)
-                m_FolderId = SchedulesRow.DesktopFolderId
+                FolderId = SchedulesRow.DesktopFolderId
             End If
             JobDefsRows = CType(.JobDefinitions.Select("ScheduleId=" & m_ScheduleId, "JobStep"), SyncDBLib.DBTables.JobDefinitionsRow())
         End With
@@ -328,7 +285,7 @@ Partial Friend Class SyncSchedule
             fDesktop.SaveDBTables()
             OrigSchedRec = ReadSchedRec(SchedulesRow)
             If Not m_AsWizard Then PropParentClass.FormChanged = False
-            NotifyPropertyChange(PropertyPageTypes.Schedule, Flags, SchedulesRow.ScheduleName, m_FolderId, m_ScheduleId, 0, 0, PropertyPageTypes.Schedules)
+            NotifyPropertyChange(PropertyPageTypes.Schedule, Flags, SchedulesRow.ScheduleName, FolderId, m_ScheduleId, 0, 0, PropertyPageTypes.Schedules)
             Return True
         Catch ex As Exception
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
@@ -338,16 +295,18 @@ Partial Friend Class SyncSchedule
         End Try
     End Function
 
-    ''' <summary>After asking, removes the schedule with its job steps, intervals and rights (not while it runs).</summary>
+    ''' <summary>After asking, removes the schedule or monitor with its job steps, intervals and rights (not while it runs).</summary>
     Private Function DeleteSchedule() As Boolean
         Dim Row As SyncDBLib.DBTables.SchedulesRow = cSyncDBAccess.Tables.Schedules.FindByScheduleId(m_ScheduleId)
         If Row Is Nothing Then Return False
+        Dim IsMonitor As Boolean = (Row.ScheduleType = 1)
+        Dim Kind As String = If(IsMonitor, "monitor", "schedule")
         If Row.Status = "B" OrElse Row.Status = "M" Then
-            cSPI.SPIMsgBox("The schedule is running and cannot be deleted now. ", MsgBoxStyle.OkOnly)
+            cSPI.SPIMsgBox("The " & Kind & " is running and cannot be deleted now. ", MsgBoxStyle.OkOnly)
             Return False
         End If
         If cSyncCommon.optConfirmDelete Then
-            If cSPI.SPIMsgBox("Delete the schedule """ & Row.ScheduleName & """? ", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Return False
+            If cSPI.SPIMsgBox("Delete the " & Kind & " """ & Row.ScheduleName & """? ", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Return False
         End If
         Dim Name As String = Row.ScheduleName
         Dim FolderId As Integer = Row.DesktopFolderId
@@ -360,7 +319,8 @@ Partial Friend Class SyncSchedule
         End With
         Row.Delete()
         fDesktop.SaveDBTables()
-        NotifyPropertyChange(PropertyPageTypes.Schedule, SyncPropFlags.spDeletedFile, Name, FolderId, m_ScheduleId, 0, 0, PropertyPageTypes.Schedules)
+        NotifyPropertyChange(If(IsMonitor, PropertyPageTypes.Monitor, PropertyPageTypes.Schedule), SyncPropFlags.spDeletedFile, Name, FolderId, m_ScheduleId, 0, 0, _
+                             If(IsMonitor, PropertyPageTypes.Monitors, PropertyPageTypes.Schedules))
         Return True
     End Function
 
@@ -374,7 +334,7 @@ Partial Friend Class SyncSchedule
             Dim NewRow As SyncDBLib.DBTables.SchedulesRow = CType(CopyRow(.Schedules, SourceRow), SyncDBLib.DBTables.SchedulesRow)
             NewRow.ScheduleId = cAdoNet.ControlNumIncrement("ScheduleId", 1, False, 0, 0)
             NewRow.ScheduleName = UniqueName(.Schedules, "ScheduleName", SourceRow.ScheduleName)
-            NewRow.DesktopFolderId = If(m_FolderId <> 0, m_FolderId, SourceRow.DesktopFolderId)
+            NewRow.DesktopFolderId = If(FolderId <> 0, FolderId, SourceRow.DesktopFolderId)
             NewRow.Status = "H"
             NewRow.ExecId = 0
             NewRow.BusyProcessId = 0
@@ -432,7 +392,7 @@ Partial Friend Class SyncSchedule
                 ToolTip = fDesktop.ToolTip
                 fDesktop.Initialize(Me)
                 fDesktop.txtObjectName.Text = SchedulesRow.ScheduleName
-                fDesktop.txtObjectName.Enabled = (CInt(m_EffectiveRights) And FPSecurity.Update) <> 0
+                fDesktop.txtObjectName.Enabled = (CInt(Me.EffectiveRights) And FPSecurity.Update) <> 0
                 fDesktop.lblObjType.Text = "Schedule"
                 fDesktop.imagePropertyType.Image = fDesktop.Images24x24.Images(MSPIDesktop.ImageIndexes.Schedule)
                 Dim Tabs As New List(Of String)(New String() {PropGroupGeneral, PropGroupGeneral})
@@ -589,7 +549,7 @@ Partial Friend Class SyncSchedule
     End Sub
 
     Private Sub EnableForRights(ByVal ParamArray Controls() As Control)
-        If (CInt(m_EffectiveRights) And FPSecurity.Update) <> 0 Then Exit Sub
+        If (CInt(EffectiveRights) And FPSecurity.Update) <> 0 Then Exit Sub
         For Each Ctl As Control In Controls
             Ctl.Enabled = False
         Next
@@ -703,8 +663,8 @@ Partial Friend Class SyncSchedule
 #End Region
 
 #Region "Job steps"
-    ''' <summary>The schedule's relations, checked, in job step order.</summary>
-    Private Sub FillRelationsUsedList(ByVal SchedId As Integer, ByVal List As CheckedListBox)
+    ''' <summary>The schedule's (or monitor's) relations, checked, in job step order.</summary>
+    Friend Shared Sub FillRelationsUsedList(ByVal SchedId As Integer, ByVal List As CheckedListBox)
         List.Items.Clear()
         For Each Job As SyncDBLib.DBTables.JobDefinitionsRow In cSyncDBAccess.Tables.JobDefinitions.Select("ScheduleId=" & SchedId, "JobStep")
             Dim Relation As SyncDBLib.DBTables.RelationRootsRow = cSyncDBAccess.Tables.RelationRoots.FindByRelationId(Job.RelationId)
@@ -713,7 +673,7 @@ Partial Friend Class SyncSchedule
     End Sub
 
     ''' <summary>The other relations, unchecked, by name.</summary>
-    Private Sub FillRelationsList(ByVal List As CheckedListBox)
+    Friend Shared Sub FillRelationsList(ByVal List As CheckedListBox)
         For Each Relation As SyncDBLib.DBTables.RelationRootsRow In cSyncDBAccess.Tables.RelationRoots.Select("", "RelationName")
             If Not List.Items.Contains(Relation) Then List.Items.Add(Relation)
         Next
@@ -802,7 +762,7 @@ Partial Friend Class SyncSchedule
                     End If
                 Case PropGroupOptions
                     ' The size and the end date and time can be edited while their choices are on.
-                    If (CInt(m_EffectiveRights) And 2) <> 0 Then
+                    If (CInt(EffectiveRights) And 2) <> 0 Then
                         nudFilterFileSize.Enabled = (comboFilterFileSize.SelectedIndex > 0)
                         dtpTerminate.Enabled = chkTerminate.Checked
                         dtpTermTime.Enabled = chkTermTime.Checked
@@ -810,7 +770,7 @@ Partial Friend Class SyncSchedule
                     End If
                 Case PropGroupFrequency
                     ' The four bases are offered while "on selected days" (item 1) is chosen.
-                    If hWnd = optsFrequency.Handle AndAlso (CInt(m_EffectiveRights) And 2) <> 0 Then
+                    If hWnd = optsFrequency.Handle AndAlso (CInt(EffectiveRights) And 2) <> 0 Then
                         For Each Basis As UltraCheckEditor In New UltraCheckEditor() {chkRunByWeekday, chkRunByWeek, chkRunByDay, chkRunByMonth}
                             Basis.Enabled = (optsFrequency.CheckedIndex = 1)
                         Next
@@ -851,18 +811,7 @@ Partial Friend Class SyncSchedule
 
     ''' <summary>A control of the page changed: the desktop's Apply and Cancel come on.</summary>
     Private Sub StdPropClass_MonitorFormChange(ByVal hWnd As IntPtr, Optional ByVal FromClose As Boolean = False) Implements _StdPropClass.MonitorFormChange
-        If pSkipEvents OrElse PropParentClass Is Nothing OrElse m_AsWizard Then Exit Sub
-        If FromClose OrElse hWnd = IntPtr.Zero Then
-            ' On closing, or when told of a change without a control (the security panel), the page
-            ' counts as changed only when its values differ from the rows read.
-            If SchedulesRow Is Nothing OrElse SchedulesRow.RowState = DataRowState.Detached Then
-                PropParentClass.FormChanged = False
-            Else
-                PropParentClass.FormChanged = Not _StdPropClass_ValidProperties(IntPtr.Zero, True) OrElse TablesChanged()
-            End If
-            Exit Sub
-        End If
-        If hWnd <> IntPtr.Zero Then PropParentClass.FormChanged = True
+        MonitorPageChange(Me, PropParentClass, SchedulesRow, hWnd, FromClose)
     End Sub
 
     Private Sub StdPropClass_ControlDoubleClick(ByVal hWnd As IntPtr) Implements _StdPropClass.ControlDoubleClick
