@@ -77,14 +77,13 @@ Public Class SyncStatusDTests
 		Return Member(M, "g_StartCmdOperands").ToString
 	End Function
 
-	' A job started from the status window (InitializeForm hands our agent to SyncFiles with /2 to /5): the
-	' records of the running SyncFiles become the job's values the window shows.
-	<Fact>
-	Public Sub RunningJob_ItsRecordsBecomeTheWindowsJobValues()
-		Dim Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SPI_SQL_PORT"), "14333")
+	Private ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SPI_SQL_PORT"), "14333")
+
+	' A new configuration database whose relation "rel" copies a folder (a.txt, sub/b.txt) to Dst.
+	Private Function RelationDB(ByRef Dst As String) As String
 		Dim DBName As String = SyncUtilTests.NewConfigDB("status")
 		Dim Src As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, "st" & Guid.NewGuid.ToString("N"), "src", "sub")).Parent.FullName
-		Dim Dst As String = Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(Src), "dst")).FullName
+		Dst = Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(Src), "dst")).FullName
 		File.WriteAllText(Path.Combine(Src, "a.txt"), "a")
 		File.WriteAllText(Path.Combine(Src, "sub", "b.txt"), "b")
 		Dim AdoNet As New SPIAdoNet(SPIMsgManager.cSPI)
@@ -99,11 +98,24 @@ Public Class SyncStatusDTests
 			AdoNet.ExecuteCmd(Sql, , , {Src, Dst}, {"@Src", "@Dst"})
 		Next
 		AdoNet.Dispose()
+		Return DBName
+	End Function
 
+	' SyncFiles on the relation, started as the status window starts it (InitializeForm hands our agent to it with /2 to /5).
+	Private Function StartJob(ByVal DBName As String, Optional ByVal More As String = "") As Process
 		Dim Ops As String = ProcessCommandLine(String.Format("/R""rel"" /I""{0}"" /D""{1}"" /C""{2}"" /U""tester"" /Q", Server, DBName, Environment.MachineName))
 		Dim Local As SPIAgentSetLib.SPIAgentItem = Msgs.AsyncAgentSet.LocalAgent
 		Ops &= String.Format(" /2""{0}"" /3""{1}"" /4""{2}"" /5""{3}""", Local.AgentConnect.AgentId.TargetGUID.ToString("B"), Local.AgentName, Local.AgentAccessName, Local.AgentConnect.AgentPort)
-		Dim p As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Bin, "SyncFiles.exe") & """" & Ops) With {.UseShellExecute = False})
+		Return Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Bin, "SyncFiles.exe") & """" & Ops & More) With {.UseShellExecute = False})
+	End Function
+
+	' A job started from the status window: the records of the running SyncFiles become the job's values the
+	' window shows, and its database the one the window's job log opens.
+	<Fact>
+	Public Sub RunningJob_ItsRecordsBecomeTheWindowsJobValues()
+		Dim Dst As String = Nothing
+		Dim DBName As String = RelationDB(Dst)
+		Dim p As Process = StartJob(DBName)
 		Assert.True(p.WaitForExit(120000))
 		Assert.Equal(0, p.ExitCode)
 		Assert.True(WaitUntil(Function() CShort(Member(M, "JobPctComplete")) = 100, 10))
@@ -116,6 +128,45 @@ Public Class SyncStatusDTests
 		Dim Counts As AgentMsg_Counters = CType(Member(M, "JobCounts"), AgentMsg_Counters)
 		Assert.Equal(2, Counts.NumFiles(0))
 		Assert.True(File.Exists(Path.Combine(Dst, "sub", "b.txt")))
+		Assert.Equal("", Member(M, "JetDBName"))
+		Assert.Equal(Server, Member(M, "SQLDBServer"))
+		Assert.Equal(DBName, Member(M, "SQLDBName"))
+	End Sub
+
+	' Enterprise Status connects to every running job too (as a scheduler's JobOpenStatus record makes it): it
+	' gets the job's database, and the status window that follows the job keeps getting the job's records.
+	<Fact>
+	Public Sub EnterpriseStatusOnTheJob_GetsItsDatabase_TheStatusStaysWithTheWindow()
+		Dim Dst As String = Nothing
+		Dim DBName As String = RelationDB(Dst)
+		SetMember(M, "JobPctComplete", 0S)
+		Dim p As Process = StartJob(DBName, " /XP")
+		Dim S6 As Type = Host("SyncStatus6", "MSyncStatus", SPICommon.AgentPgmIDs.SyncStatus)
+		Try
+			' A preview run: the job shows its actions, then waits for the window to ask it to run them.
+			Assert.True(WaitUntil(Function() CShort(Member(M, "JobPctComplete")) = 100, 60))
+			Dim Job As Guid = CType(Member(M, "JobAgentGUID"), Guid)
+			Dim Status As Object = Activator.CreateInstance(S6.Assembly.GetType("SyncStatus6.StatusCommunication"), True)
+			Assert.True(CBool(Invoke(Status.GetType, Status, "StartStatus", Member(M, "JobServerName"), 0, Job, Member(M, "JobAgentPort"), Member(M, "g_JobAgentAccessName"))))
+			Dim AdoNet As New SPIAdoNet(SPIMsgManager.cSPI)
+			AdoNet.SaveConnectionInfo("", Server, DBName)
+			Assert.Equal(0, AdoNet.OpenDatabase("", False, True))
+			Dim DBGuid As New Guid(CStr(AdoNet.ControlValueGet("DatabaseGUID", "")))
+			AdoNet.Dispose()
+			Dim Locations As IDictionary = CType(Member(S6, "m_DBLocations"), IDictionary)
+			Assert.True(WaitUntil(Function() Locations.Contains(DBGuid), 10))
+			Assert.Equal(DBName, Locations(DBGuid).GetType.GetField("SQLDBName").GetValue(Locations(DBGuid)))
+
+			SetMember(M, "JobPctComplete", 0S)
+			Assert.True(Msgs.ASyncMsgSend(AgentMsg_RecType.recRunFromPreview, IntPtr.Zero, Job))
+			Assert.True(p.WaitForExit(120000))
+			Assert.Equal(0, p.ExitCode)
+			Assert.True(WaitUntil(Function() CShort(Member(M, "JobPctComplete")) = 100, 10))
+			Assert.True(File.Exists(Path.Combine(Dst, "sub", "b.txt")))
+		Finally
+			CType(Member(S6, "cSyncAsyncMsgs"), SyncAsyncMsgs).Dispose()
+			If Not p.HasExited Then p.Kill()
+		End Try
 	End Sub
 
 	' A file copy status record as TaskQueueManager builds it: the structure, the source path, the destinations.
@@ -220,7 +271,7 @@ Public Class SyncStatus6Tests
 	End Class
 
 	' Enterprise Status connects to a scheduler (as ConnectToSchedulers does) and asks it for status: the
-	' schedules it sends become the rows of the grid, with their state, icon and the user's rights.
+	' schedules it sends become the rows of the grid, with their state, icon and the user's rights, and its database.
 	<Fact>
 	Public Sub SchedulerRecords_BecomeJobRows()
 		Dim Msgs As SyncAsyncMsgs = CType(Member(M, "cSyncAsyncMsgs"), SyncAsyncMsgs)
@@ -238,6 +289,11 @@ Public Class SyncStatus6Tests
 		Dim Rights As Integer = CInt(Jobs.Row("CmdStart")("SecGranted"))
 		Assert.NotEqual(0, Rights And AgentMsg_SecurityGrantedFlags.CanStartJob)
 		Assert.Equal(0, CInt(Jobs.Row("Refused")("SecGranted")) And AgentMsg_SecurityGrantedFlags.CanStartJob)
+		' The scheduler's database, which the commands on the rows (start, stop, status, job log) open.
+		Dim Location As Object = CType(Member(M, "m_DBLocations"), IDictionary)(Fx.DBGuid)
+		Assert.NotNull(Location)
+		Assert.Equal(Fx.Server, Location.GetType.GetField("SQLServer").GetValue(Location))
+		Assert.Equal(Fx.DBName, Location.GetType.GetField("SQLDBName").GetValue(Location))
 	End Sub
 
 	' A scheduler that drops takes its waiting rows with it; its running jobs and other schedulers' rows stay.

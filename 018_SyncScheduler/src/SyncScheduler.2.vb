@@ -196,10 +196,11 @@ Partial Public Class SyncScheduler
     End Function
 
     ''' <summary>
-    ''' The JobOpenStatus records for the status window MonitoredAgents(IdxStatus): for one that asked us to
-    ''' start jobs, those jobs once they run (their SyncFiles found in AgentLogons by ExecId); for any other,
-    ''' every schedule and monitor. Each holds the schedule's state and times (seconds since 1 Jan 2004), the
-    ''' user's rights on it and the agent of its running job.
+    ''' The status records for the status window MonitoredAgents(IdxStatus): first a DatabaseInfo record with our
+    ''' database (Jet path, SQL server, database name), which the window's commands open; then the JobOpenStatus
+    ''' records: for one that asked us to start jobs, those jobs once they run (their SyncFiles found in
+    ''' AgentLogons by ExecId); for any other, every schedule and monitor. Each holds the schedule's state and
+    ''' times (seconds since 1 Jan 2004), the user's rights on it and the agent of its running job.
     ''' </summary>
     Private Sub GetStatusRecords(ByVal Records As List(Of StatusRec), ByVal IdxStatus As Integer)
         Dim Requestor As MonitoredAgent = cSyncAsyncMsgs.MonitoredAgents(IdxStatus)
@@ -207,7 +208,10 @@ Partial Public Class SyncScheduler
         Dim objSyncObjSecurity As New SyncObjSecurityLib.SyncObjSecurity(cSPI, cSyncCommon)
         Dim Rec As AgentMsg_Schedule
         Dim Logons() As DataRow
+        Dim DBInfo As New AgentMsg_DatabaseInfo With {.DBGuid = m_OurDBGUID, .JetPathLen = StringBytes(cAdoNet.JetPath),
+            .SQLServerLen = StringBytes(cAdoNet.SQLServerName), .SQLDBNameLen = StringBytes(cAdoNet.SQLDBName)}
 
+        Records.Add(NewStatusRec(AgentMsg_RecType.DatabaseInfo, DBInfo, cAdoNet.JetPath, cAdoNet.SQLServerName, cAdoNet.SQLDBName))
         cSyncDBAccess.DataAdapterInit(cSyncDBAccess.Tables.Security, False)
         cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.Security)
         For Each Schedule As DBTables.SchedulesRow In cSyncDBAccess.Tables.Schedules.Rows

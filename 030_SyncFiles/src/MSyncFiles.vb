@@ -43,6 +43,7 @@ Module MSyncFiles
     Private m_Computer As String = ""
     Private m_EventNum As Integer
     Private m_StatusAgent As Guid
+    Private m_DBGuid As Guid
     Private m_StatusName As String = "", m_StatusAccess As String = "", m_StatusPort As Integer
 
     Public Function Main() As Integer
@@ -56,6 +57,7 @@ Module MSyncFiles
             cSyncAsyncMsgs = New SyncAsyncMsgs(cSPI, cSyncCommon)
             QMgr = New TaskQueueManager(cSPI, AgentSet, False)
             ExecId = cAdoNet.ControlNumIncrement("ExecId")
+            m_DBGuid = New Guid(cSyncCommon.GetDatabaseGUID)
             cSyncAsyncMsgs.IdentifySelfInDB(ExecId)
             ConnectToScheduler()
             If m_StatusAgent <> Guid.Empty AndAlso
@@ -271,7 +273,12 @@ Module MSyncFiles
     ''' ValueType: VB hands an Object holding a structure on as a copy, which would lose the lengths set.
     ''' </summary>
     Friend Sub SendStatus(ByVal RecType As AgentMsg_RecType, ByVal Rec As ValueType, ParamArray Texts() As String)
-        If m_StatusAgent = Guid.Empty Then Exit Sub
+        SendStatusTo(m_StatusAgent, RecType, Rec, Texts)
+    End Sub
+
+    ''' <summary>Sends a status record as SendStatus does, to the window Target.</summary>
+    Private Sub SendStatusTo(ByVal Target As Guid, ByVal RecType As AgentMsg_RecType, ByVal Rec As ValueType, ByVal Texts() As String)
+        If Target = Guid.Empty Then Exit Sub
         Try
             Dim Lens = Rec.GetType.GetFields.Where(Function(f) f.Name.StartsWith("Len")).ToArray
             For i As Integer = 0 To Math.Min(Lens.Length, Texts.Length) - 1
@@ -285,7 +292,7 @@ Module MSyncFiles
             Dim h As GCHandle = GCHandle.Alloc(Body.ToArray, GCHandleType.Pinned)
             Try
                 Marshal.StructureToPtr(Rec, h.AddrOfPinnedObject, False)
-                cSyncAsyncMsgs.ASyncMsgSend(RecType, h.AddrOfPinnedObject, m_StatusAgent, , , , , , , Body.Count)
+                cSyncAsyncMsgs.ASyncMsgSend(RecType, h.AddrOfPinnedObject, Target, , , , , , , Body.Count)
             Finally
                 h.Free()
             End Try
@@ -320,15 +327,20 @@ Module MSyncFiles
     ''' <summary>
     ''' CancelJob: RelationId 0 (or no body, as SyncCmd and the preview send it) cancels the job, another relation
     ''' id skips that relation. The preview window asks to run the job (recRunFromPreview) or for the versions of
-    ''' a file (recRequestVersions); a window that connects (the status window started from the preview) gets
-    ''' the status, one that disconnects no more.
+    ''' a file (recRequestVersions). A window that connects gets the job's database (DatabaseInfo), and the one
+    ''' that follows the job (the status window started from the preview) the status, until it disconnects;
+    ''' Enterprise Status (SyncStatus6) connects to every running job and takes only the database from it.
     ''' </summary>
     Private Sub cSyncAsyncMsgs_AsyncEventRecord(ByVal Sender As SyncAsyncMsgs, ByVal Agent As SPIAgentItem, ByVal BlkPrefix As AgentMsgBlockPrefix,
                                                 ByVal RecPrefix As AgentMsgRecordPrefix, ByVal ptrRec As IntPtr) Handles cSyncAsyncMsgs.AsyncEventRecord
         Select Case RecPrefix.RecType
             Case AgentMsg_RecType.recRunFromPreview : RunFromPreview = True
             Case AgentMsg_RecType.recRequestVersions : SendVersions(Sender, Agent, ptrRec)
-            Case AgentMsg_RecType.Connect : m_StatusAgent = Agent.AgentConnect.AgentId.TargetGUID
+            Case AgentMsg_RecType.Connect
+                If Agent.agPgmID <> cSyncCommon.ProgIdStatus Then m_StatusAgent = Agent.AgentConnect.AgentId.TargetGUID
+                Dim DB() As String = {cAdoNet.JetPath, cAdoNet.SQLServerName, cAdoNet.SQLDBName}
+                SendStatusTo(Agent.AgentConnect.AgentId.TargetGUID, AgentMsg_RecType.DatabaseInfo, New AgentMsg_DatabaseInfo With {.DBGuid = m_DBGuid,
+                             .JetPathLen = (Len(DB(0)) + 1) * 2, .SQLServerLen = (Len(DB(1)) + 1) * 2, .SQLDBNameLen = (Len(DB(2)) + 1) * 2}, DB)
             Case AgentMsg_RecType.Disconnect
                 If Agent.AgentConnect.AgentId.TargetGUID = m_StatusAgent Then m_StatusAgent = Guid.Empty
         End Select
