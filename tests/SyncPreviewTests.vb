@@ -213,6 +213,25 @@ Public Class SyncPreviewTests
 		EndJob()
 	End Sub
 
+	' A file's history is the child band of its row: the "+" of the row shows a row per root path under it, and
+	' the relation is no column of the file list.
+	<Fact>
+	Public Sub FileHistory_ExpandingAFileShowsItsHistoryRows()
+		OpenPreview()
+		ShowRoot()
+		Dim Grid As Infragistics.Win.UltraWinGrid.UltraGrid = CType(Member("FileGrid"), Infragistics.Win.UltraWinGrid.UltraGrid)
+		Dim View As DataGridView = Grid
+		Assert.DoesNotContain("FileActionsFileHistory", View.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.Name))
+		Dim Row As Integer = Enumerable.Range(0, Grid.Rows.Count).First(Function(i) CStr(Grid.Rows(i).Cells("FileName").Value) = "c.txt")
+		' A click on the row's "+", its row header.
+		Dim Plus As Drawing.Rectangle = View.GetCellDisplayRectangle(-1, Row, False)
+		GetType(Control).GetMethod("OnMouseClick", AnyMember).Invoke(Grid, {New MouseEventArgs(MouseButtons.Left, 1, Plus.X + Plus.Width \ 2, Plus.Y + Plus.Height \ 2, 0)})
+		Assert.Equal(Grid.Rows.Count + 2, View.RowCount)
+		Assert.Equal({Src, Dst}, {1, 2}.Select(Function(i) View.Rows(Row + i).Cells("RootPathCalc").FormattedValue))
+		Run("FSyncPreview_FormClosed", Form, Nothing)
+		EndJob()
+	End Sub
+
 	' An override is saved to the file history (the original action kept for undo) and undone again.
 	<Fact>
 	Public Sub Override_SkipIsSavedAndUndone()
