@@ -258,6 +258,28 @@ Public Class EvriNorTests
 		Assert.Equal({"/tmp/evlist/a", "/tmp/evlist/c"}, Query(DB, "SELECT RootPath FROM RootPaths WHERE RelationId = " & Rel & " ORDER BY RootNumber").Select(Function(r) CStr(r(0))))
 		Desk.Dispose()
 	End Sub
+	' The scheduler service running here as README starts it: the desktop counts it active and leaves its logon.
+	<Fact>
+	Public Sub RunningSchedulerService_IsActiveAndStaysLoggedOn()
+		Dim DB As String = ""
+		NewDB("/tmp/evsched", DB)
+		Using Service As New RegisteredService(Path.GetDirectoryName(Asm.Location), "EvriNorScheduler", String.Format("SyncScheduler.exe /I{0} /D{1}", Server, DB))
+			Service.Run()
+			Dim Until As Date = Date.UtcNow.AddSeconds(60)
+			Do While Query(DB, "SELECT * FROM AgentLogons WHERE AgentPgmID = 3").Length = 0 AndAlso Date.UtcNow < Until
+				Threading.Thread.Sleep(500)
+			Loop
+			Dim Desk As Form = Desktop(DB)
+			Using New Answers
+				Assert.True(CBool(Invoke(Desk, "AnySchedulerIsActive")))
+			End Using
+			Dim Row As DataRow = Query(DB, "SELECT * FROM AgentLogons WHERE AgentPgmID = 3").Single()
+			Assert.NotEqual("", CStr(Row("AgentGUID")))
+			Assert.True(Row.IsNull("Logoff"))
+			Desk.Dispose()
+		End Using
+	End Sub
+
 	<Fact>
 	Public Sub Paste_RefusesWhatAnotherProgramCopied()
 		Dim DB As String = ""

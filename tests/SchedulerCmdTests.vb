@@ -78,9 +78,9 @@ Public Class SchedulerFixture
 		AdoNet.Dispose()
 	End Function
 
-	Public Function Open(ByVal cSPI As SPICommon) As SPIAdoNet
+	Public Function Open(ByVal cSPI As SPICommon, Optional ByVal DB As String = Nothing) As SPIAdoNet
 		Open = New SPIAdoNet(cSPI)
-		Open.SaveConnectionInfo("", Server, DBName)
+		Open.SaveConnectionInfo("", Server, If(DB, DBName))
 		Assert.Equal(0, Open.OpenDatabase("", False, True))
 	End Function
 
@@ -106,9 +106,9 @@ Public Class SchedulerFixture
 		Return T.Rows(0)
 	End Function
 
-	' The scheduler's row in AgentLogons, Nothing while it has none.
-	Public Function Scheduler() As DataRow
-		Dim AdoNet As SPIAdoNet = Open(NewSPI(SPICommon.AgentPgmIDs.cNone))
+	' The scheduler's row in AgentLogons (of DB, else the fixture's database), Nothing while it has none.
+	Public Function Scheduler(Optional ByVal DB As String = Nothing) As DataRow
+		Dim AdoNet As SPIAdoNet = Open(NewSPI(SPICommon.AgentPgmIDs.cNone), DB)
 		Dim T As New DataTable
 		AdoNet.FillDataTable("SELECT * FROM AgentLogons WHERE AgentPgmID = @Pgm", Nothing, CommandType.Text, 600, {3}, {"@Pgm"}, False, T)
 		AdoNet.Dispose()
@@ -119,6 +119,59 @@ Public Class SchedulerFixture
 		Dim Lock As String = Path.Combine(Folder, "sched.lock")
 		If File.Exists(Lock) Then Process.Start("kill", File.ReadAllText(Lock).Trim).WaitForExit()
 		If Not Sink.HasExited Then Sink.Kill()
+	End Sub
+End Class
+
+' A service of the suite registered here as README says: <ServiceName>.cmdline beside the programs (Folder) holds
+' its command line, and it runs under mono-service with the lock file <ServiceName>.lock in the temp folder.
+' Dispose ends it and takes the registration away.
+Public Class RegisteredService
+	Implements IDisposable
+	Private ReadOnly Folder As String, CmdLine As String, Lock As String
+
+	Public Sub New(ByVal Folder As String, ByVal Name As String, ByVal Line As String)
+		Me.Folder = Folder
+		CmdLine = Path.Combine(Folder, Name & ".cmdline")
+		Lock = Path.Combine(Path.GetTempPath, Name & ".lock")
+		File.WriteAllText(CmdLine, Line)
+	End Sub
+
+	' The service's process named in the lock file, 0 while there is none.
+	Public Function Pid() As Integer
+		Dim Id As Integer
+		If File.Exists(Lock) Then Integer.TryParse(File.ReadAllText(Lock).Trim, Id)
+		Return Id
+	End Function
+
+	' Started as README starts it, with Port as the agent port; returns once its process is up.
+	Public Sub Run(Optional ByVal Port As Integer = 0)
+		Dim Start As New ProcessStartInfo("mono-service", String.Format("-d:""{0}"" -l:""{1}"" {2}", Folder, Lock, File.ReadAllText(CmdLine))) With {.UseShellExecute = False}
+		If Port > 0 Then Start.EnvironmentVariables("SPI_AGENT_PORT") = CStr(Port)
+		Process.Start(Start).WaitForExit()
+		For i As Integer = 1 To 300
+			If Pid() <> 0 Then Exit Sub
+			Threading.Thread.Sleep(100)
+		Next
+	End Sub
+
+	Public Shared Function Ended(ByVal Id As Integer) As Boolean
+		Try
+			Return Process.GetProcessById(Id).HasExited
+		Catch ex As ArgumentException
+			Return True
+		End Try
+	End Function
+
+	' A service killed before mono-service has set up its signals leaves its lock file behind.
+	Public Sub Dispose() Implements IDisposable.Dispose
+		File.Delete(CmdLine)
+		Dim Id As Integer = Pid()
+		If Id <> 0 Then Process.Start("kill", CStr(Id)).WaitForExit()
+		For i As Integer = 1 To 100
+			If Id = 0 OrElse Ended(Id) Then Exit For
+			Threading.Thread.Sleep(100)
+		Next
+		File.Delete(Lock)
 	End Sub
 End Class
 
@@ -307,6 +360,26 @@ Public Class SchedulerCmdTests
 	Public Sub SyncCmd_XStart_HasTheSchedulerStartTheJob()
 		Assert.Equal(0, SyncCmd("/XStart /S""CmdStart"""))
 		Assert.NotNull(StartedRow(9, 1))
+	End Sub
+
+	' /A starts the services registered here and /B stops them: the scheduler comes up on its own database,
+	' logs on there, and its process ends again.
+	<Fact>
+	Public Sub SyncCmd_AStartsAndBStopsTheSchedulerService()
+		Dim DB As String = SyncUtilTests.NewConfigDB("svc")
+		Using Service As New RegisteredService(SchedulerFixture.Bin, "EvriNorScheduler", String.Format("SyncScheduler.exe /I{0} /D{1}", fx.Server, DB))
+			SyncCmd("/A")
+			Dim Pid As Integer = Service.Pid()
+			Assert.NotEqual(0, Pid)
+			Dim Until As Date = Date.UtcNow.AddSeconds(60)
+			Do While fx.Scheduler(DB) Is Nothing AndAlso Date.UtcNow < Until
+				Threading.Thread.Sleep(500)
+			Loop
+			Assert.NotNull(fx.Scheduler(DB))
+			SyncCmd("/B")
+			Assert.Equal(0, Service.Pid())
+			Assert.True(RegisteredService.Ended(Pid))
+		End Using
 	End Sub
 
 	<Fact>

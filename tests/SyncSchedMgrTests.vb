@@ -150,12 +150,35 @@ Public Class SyncSchedMgrTests
 		Assert.Empty(ReadBack(Name))
 	End Sub
 
-	' Mono has no service control manager: each command reports the failure and returns.
+	' The scheduler service registered here: Start brings it up (it logs on to its database), Status shows
+	' it running, Stop ends its process and Status shows it stopped.
 	<Fact>
-	Public Sub ServiceCommands_ReportWhatTheServiceControllerCannotDo()
+	Public Sub ServiceCommands_StartStopAndShowTheScheduler()
 		Start()
-		Dim Args() As Object = {Environment.MachineName, Nothing}
+		Dim DB As String = SyncUtilTests.NewConfigDB("schedsvc")
 		Dim StatusArgs() As Object = {Environment.MachineName, Nothing, ""}
+		Using Service As New RegisteredService(Path.GetDirectoryName(Asm.Location), "EvriNorScheduler", String.Format("SyncScheduler.exe /I{0} /D{1}", Server, DB))
+			Assert.Empty(Shown(Sub() Assert.True(CBool(Run(ModuleType, "SchedulerStart", Environment.MachineName, Nothing)))))
+			Assert.Equal(4, CInt(Run(ModuleType, "SchedulerStatus", StatusArgs)))
+			Assert.Equal(SPIMsgManager.SPI_Msg(2854), StatusArgs(2))
+			Dim Until As Date = Date.UtcNow.AddSeconds(60)
+			Do While ReadBack(DB).Length = 0 AndAlso Date.UtcNow < Until
+				Threading.Thread.Sleep(500)
+			Loop
+			Assert.Equal(Environment.MachineName, ReadBack(DB).Single()("Computer"))
+			Dim Pid As Integer = Service.Pid()
+			Assert.True(CBool(Run(ModuleType, "SchedulerStop", Environment.MachineName, Nothing)))
+			Assert.True(RegisteredService.Ended(Pid))
+			Assert.Equal(1, CInt(Run(ModuleType, "SchedulerStatus", StatusArgs)))
+		End Using
+	End Sub
+
+	' Another machine's services can't be reached: each command reports that and returns.
+	<Fact>
+	Public Sub ServiceCommands_OnAnotherMachine_ReportTheFailure()
+		Start()
+		Dim Args() As Object = {"otherhost", Nothing}
+		Dim StatusArgs() As Object = {"otherhost", Nothing, ""}
 		Dim Messages() As String = Shown(Sub()
 			                                 Assert.False(CBool(Run(ModuleType, "SchedulerStart", Args)))
 			                                 Assert.False(CBool(Run(ModuleType, "SchedulerStop", Args)))

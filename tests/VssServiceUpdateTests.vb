@@ -77,7 +77,7 @@ Public Class VssServiceUpdateTests
 	End Function
 
 	<Fact>
-	Public Sub ServiceUpdate_CopiesUpdateFolderOverInstallFolder()
+	Public Sub ServiceUpdate_StopsTheAgentCopiesTheUpdateAndStartsItAgain()
 		Dim Work As String = Path.Combine(Path.GetTempPath(), "spiupdate_" & Guid.NewGuid().ToString("N"))
 		Dim Upd As String = Path.Combine(Work, "upd")
 		Dim Dst As String = Path.Combine(Work, "dst")
@@ -93,9 +93,19 @@ Public Class VssServiceUpdateTests
 		File.SetLastWriteTimeUtc(Path.Combine(Upd, "same.dll"), New Date(2020, 1, 2, 3, 4, 5, DateTimeKind.Utc))
 		File.SetLastWriteTimeUtc(Path.Combine(Dst, "same.dll"), New Date(2020, 1, 2, 3, 4, 5, DateTimeKind.Utc))
 		Try
-			' Under Mono the ServiceController calls fail; the services are skipped and the files copied.
-			Dim Update As Process = Process.Start("mono", String.Format("""{0}"" /U""{1}"" /D""{2}"" /N""spiagent6""", Path.Combine(Bin, "SPIServiceUpdate.exe"), Upd, Dst))
-			Assert.True(Update.WaitForExit(60000))
+			' The agent service runs here and is stopped for the copy and started again; the other services that
+			' /N"spiagent6" names are not registered here and are skipped.
+			Using Agent As New RegisteredService(Bin, "SPIAgent6", "SPIAgentService.exe")
+				Dim Port As Integer = SchedulerFixture.FreePort()
+				Agent.Run(Port)
+				Dim Pid As Integer = Agent.Pid()
+				Assert.NotEqual(0, Pid)
+				Dim Start As New ProcessStartInfo("mono", String.Format("""{0}"" /U""{1}"" /D""{2}"" /N""spiagent6""", Path.Combine(Bin, "SPIServiceUpdate.exe"), Upd, Dst)) With {.UseShellExecute = False}
+				Start.EnvironmentVariables("SPI_AGENT_PORT") = CStr(Port)
+				Assert.True(Process.Start(Start).WaitForExit(60000))
+				Assert.True(RegisteredService.Ended(Pid))
+				Assert.False(RegisteredService.Ended(Agent.Pid()))
+			End Using
 			Assert.Equal("new", File.ReadAllText(Path.Combine(Dst, "a.dll")))
 			Assert.Equal("new in a new folder", File.ReadAllText(Path.Combine(Dst, "lang", "b.dll")))
 			Assert.Equal("installed", File.ReadAllText(Path.Combine(Dst, "same.dll")))
