@@ -22,6 +22,7 @@ Public Class SyncFilesTests
 	Private ReadOnly Dst As String = Path.Combine(Path.GetDirectoryName(Src), "dst")
 	' RootPaths.Flags of the roots (512: an archive root).
 	Private SrcFlags As Integer, DstFlags As Integer
+	Private RelName As String = "rel"
 
 	' A database with every table of the schema.
 	Private Shared Function NewDB() As String
@@ -52,12 +53,12 @@ Public Class SyncFilesTests
 						  Values.ToArray, Names.Select(Function(n) "@" & n).ToArray)
 	End Sub
 
-	' Relation "rel" from Src (root 1, the source) to Dst (root 2) with one rule; Rule holds more rule columns.
+	' Relation RelName from Src (root 1, the source) to Dst (root 2) with one rule; Rule holds more rule columns.
 	Private Sub NewRelation(ByVal Method As SyncCommon.RuleMethods, ByVal ParamArray Rule() As Object)
 		Directory.CreateDirectory(Src)
 		Directory.CreateDirectory(Dst)
 		Dim AdoNet As SPIAdoNet = Open()
-		Insert(AdoNet, "RelationRoots", "RelationId", 1, "RelationName", "rel", "DesktopFolderId", 0, "Flags", 0)
+		Insert(AdoNet, "RelationRoots", "RelationId", 1, "RelationName", RelName, "DesktopFolderId", 0, "Flags", 0)
 		Insert(AdoNet, "RootPaths", "RelationId", 1, "RootNumber", 1, "RootPath", Src, "ServerId", 0, "AgentId", 0, "Flags", SrcFlags)
 		Insert(AdoNet, "RootPaths", "RelationId", 1, "RootNumber", 2, "RootPath", Dst, "ServerId", 0, "AgentId", 0, "Flags", DstFlags)
 		Insert(AdoNet, "RelationRules", {"RelationId", 1, "RuleNumber", 1, "Method", CShort(Method), "SubDir", "", "FileMask", "*.*", "DoSubs", True}.
@@ -74,8 +75,8 @@ Public Class SyncFilesTests
 	End Sub
 
 	Private Function StartSyncFiles(ByVal ParamArray More() As String) As Process
-		Return Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" /Q /C""{1}"" /R""rel"" /I""{2}"" /D""{3}"" {4}",
-																		Exe, Environment.MachineName, Server, DBName, String.Join(" ", More))) With {.UseShellExecute = False})
+		Return Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" /Q /C""{1}"" /R""{5}"" /I""{2}"" /D""{3}"" {4}",
+																		Exe, Environment.MachineName, Server, DBName, String.Join(" ", More), RelName)) With {.UseShellExecute = False})
 	End Function
 
 	' Runs SyncFiles as the scheduler starts it and returns its exit code.
@@ -123,6 +124,24 @@ Public Class SyncFilesTests
 		Return t.Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & "/" & r(1).ToString & If(Len(r(2).ToString) > 0, " " & r(2).ToString.Replace("\", "/"), "")).ToList
 	End Function
 
+	' A column of the relation's row (its last run's statistics, its busy ExecId).
+	Private Function RelationValue(ByVal Column As String) As Object
+		Dim AdoNet As SPIAdoNet = Open()
+		Dim t As DataTable = Nothing
+		AdoNet.FillDataTable("SELECT * FROM RelationRoots", t)
+		AdoNet.Dispose()
+		Return t.Rows(0)(Column)
+	End Function
+
+	' Seconds from the start of the last run to its first file action (the events that follow the start line).
+	Private Function SecondsToFirstAction() As Double
+		Dim AdoNet As SPIAdoNet = Open()
+		Dim t As DataTable = Nothing
+		AdoNet.FillDataTable("SELECT EventTime FROM JobLog WHERE ExecId = (SELECT MAX(ExecId) FROM JobLog) ORDER BY EventNum", t)
+		AdoNet.Dispose()
+		Return (CDate(t.Rows(1)(0)) - CDate(t.Rows(0)(0))).TotalSeconds
+	End Function
+
 	Private Function Listing(ByVal Folder As String) As String()
 		Return Directory.GetFileSystemEntries(Folder, "*", SearchOption.AllDirectories).Select(Function(f) f.Substring(Folder.Length + 1)).OrderBy(Function(f) f).ToArray
 	End Function
@@ -141,6 +160,16 @@ Public Class SyncFilesTests
 		Assert.Contains("10/5 " & Dst & "/a.txt", Log)
 		Assert.Contains("10/5 " & Dst & "/sub/b.txt", Log)
 		Assert.StartsWith("50/1", Log.Last)
+	End Sub
+
+	' A relation named with a space runs from /R"Rel One" (which Mono's Command() hands back as "/RRel One").
+	<Fact>
+	Public Sub NameWithASpace_RunsThatRelation()
+		RelName = "Rel One"
+		NewRelation(SyncCommon.RuleMethods.Synchronize_Clone)
+		WriteFile(Path.Combine(Src, "a.txt"), "alpha")
+		Assert.Equal(0, RunSyncFiles())
+		Assert.Equal({"a.txt"}, Listing(Dst))
 	End Sub
 
 	<Fact>
@@ -289,6 +318,45 @@ Public Class SyncFilesTests
 		Assert.Equal(2, Job.ExitCode)
 		Assert.True(Listing(Dst).Length < 400)
 		Assert.Contains("30/1", LastLog())
+	End Sub
+
+	' A stop while the job copies many files ends it at once, and the run counts what the target got.
+	<Fact>
+	Public Sub CancelJob_WhileCopying_EndsSoonWithTrueCounts()
+		NewRelation(SyncCommon.RuleMethods.Synchronize_Clone)
+		For i As Integer = 1 To 5000
+			WriteFile(Path.Combine(Src, "f" & i & ".txt"), "x")
+		Next
+		Dim AdoNet As SPIAdoNet = Open()
+		Dim Msgs As New SyncAsyncMsgs(cSPI, New SyncCommon(cSPI, False, New SyncDBAccess(cSPI, AdoNet)))
+		Dim Job As Process = StartSyncFiles()
+		Do Until Directory.EnumerateFiles(Dst).Any OrElse Job.HasExited
+			Threading.Thread.Sleep(20)
+		Loop
+		Assert.True(Msgs.SendCancel(Guid.Empty, 0, CInt(RelationValue("BusyExecId"))))
+		Assert.True(Job.WaitForExit(60000), "The job went on after the stop")
+		Msgs.Dispose()
+		AdoNet.Dispose()
+		Assert.Equal(2, Job.ExitCode)
+		Dim Copied As Integer = Listing(Dst).Length
+		Assert.InRange(Copied, 1, 4999)
+		Assert.Equal(Copied, CInt(RelationValue("LastNumFiles")))
+	End Sub
+
+	' The second run over many files takes the first run's history at once: it starts copying about as soon as
+	' the first run did.
+	<Fact>
+	Public Sub SecondRun_OverManyFiles_StartsCopyingSoon()
+		NewRelation(SyncCommon.RuleMethods.Synchronize_Clone)
+		For i As Integer = 1 To 5000
+			WriteFile(Path.Combine(Src, "f" & i & ".txt"), "x")
+		Next
+		Assert.Equal(0, RunSyncFiles())
+		Dim First As Double = SecondsToFirstAction()
+		WriteFile(Path.Combine(Src, "f1.txt"), "changed", Old.AddHours(1))
+		Assert.Equal(0, RunSyncFiles())
+		Assert.InRange(SecondsToFirstAction(), 0, First * 2 + 5)
+		Assert.Equal("changed", File.ReadAllText(Path.Combine(Dst, "f1.txt")))
 	End Sub
 
 	' A trial run between two runs of a bidirectional relation changes nothing: the second run still takes the

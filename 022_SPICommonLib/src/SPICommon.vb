@@ -734,8 +734,15 @@ Public Class SPICommon
         Loop
         List = If(i + 1 < List.Length, List.Substring(i + 1), "")
         ' Quotes stay inside an item (/U"a b" parses again later); they go only where they enclose it.
-        If Item.Length >= 2 AndAlso Item(0) = """"c AndAlso Item(Item.Length - 1) = """"c Then Return Item.ToString(1, Item.Length - 2)
-        Return Item.ToString()
+        If Item.Length < 2 OrElse Item(0) <> """"c OrElse Item(Item.Length - 1) <> """"c Then Return Item.ToString()
+        Dim Inner As String = Item.ToString(1, Item.Length - 2)
+        ' Mono's Command() hands an argument holding a space back enclosed as a whole ("/RRel One"), where
+        ' Windows gives /R"Rel One": a switch that is one of the program's arguments gets its value quoted
+        ' again, so the second parse of the value yields all of it.
+        If Inner.Length > 2 AndAlso Inner(0) = "/"c AndAlso Array.IndexOf(Environment.GetCommandLineArgs(), Inner, 1) > 0 Then
+            Return Inner.Substring(0, 2) & """" & Inner.Substring(2).Replace("""", """""") & """"
+        End If
+        Return Inner
     End Function
 
     ''' <summary>

@@ -80,6 +80,8 @@ Friend Class RelationSync
     Private ReadOnly m_Roots As New List(Of Root)
     Private ReadOnly m_Rules As New List(Of Rule)
     Private ReadOnly m_Items As New SortedDictionary(Of String, Item)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>Requests under way at most: what a stop finds done but not yet taken back stays few.</summary>
+    Private Const QueueWindow As Integer = 100
     Private m_Started As DateTime
 
     Public FilesDone As Integer, FilesScanned As Integer, NumErrors As Integer, BytesCopied As Long
@@ -104,6 +106,11 @@ Friend Class RelationSync
             For r As Integer = 0 To m_Roots.Count - 1
                 If m_Roots(r).Online Then ScanRoot(r, "")
             Next
+            ' Stopped while listing: nothing was done, the history of the last run stays.
+            If CancelRequested OrElse SkipRelationId = RelationId Then
+                LogStop()
+                Exit Try
+            End If
             For Each it As Item In m_Items.Values
                 If it.InPreview Then TakePreview(it) Else Decide(it)
             Next
@@ -256,9 +263,10 @@ Friend Class RelationSync
                        Folders(Id) = p
                        Return p
                    End Function
+        Dim History As ILookup(Of Integer, DBTables.FileHistoryRow) = cSyncDBAccess.Tables.FileHistory.ToLookup(Function(h) h.FileId)
         For Each Action As DBTables.FileActionsRow In cSyncDBAccess.Tables.FileActions
             Dim Key As String = NodePath(Action.NodeId) & Action.FileName & If((Col(Action, "Flags", 0) And FileTaskRequest.FileActionsFlags.Folder) <> 0, "\", "")
-            For Each Hist As DBTables.FileHistoryRow In cSyncDBAccess.Tables.FileHistory.Where(Function(h) h.FileId = Action.FileId)
+            For Each Hist As DBTables.FileHistoryRow In History(Action.FileId)
                 Dim Idx As Integer = m_Roots.FindIndex(Function(x) x.Row.RootNumber = Hist.RootNumber)
                 If Idx < 0 Then Continue For
                 If RunFromPreview Then
@@ -384,6 +392,7 @@ Friend Class RelationSync
 
     ''' <summary>Lists a folder of an agent root and, where a rule takes its subfolders, those too.</summary>
     Private Sub ScanRoot(ByVal Idx As Integer, ByVal Subfolder As String)
+        If CancelRequested OrElse SkipRelationId = RelationId Then Exit Sub
         Dim r As Root = m_Roots(Idx)
         If r.Ftp IsNot Nothing Then
             Try
@@ -755,7 +764,10 @@ Friend Class RelationSync
         Return Req
     End Function
 
-    ''' <summary>Queues the requests and takes back their results until all are done, the job is cancelled or the relation skipped.</summary>
+    ''' <summary>
+    ''' Queues the requests, QueueWindow at most under way at a time, and takes back their results until all are done,
+    ''' the job is cancelled or the relation skipped; a stop takes back the results of what was done before it.
+    ''' </summary>
     Private Sub CarryOut()
         Dim Items As New Dictionary(Of FileTaskRequest, Item)
         For Each it As Item In m_Items.Values
@@ -766,19 +778,16 @@ Friend Class RelationSync
                 If Kind(it.Action(p)) = 4 Then Items.Add(NewRequest(it, 4, p), it)
             Next
         Next
-        For Each Req As FileTaskRequest In Items.Keys.ToList
-            QMgr.QueueFileTaskRequest(Req)
-        Next
+        Dim Waiting As New Queue(Of FileTaskRequest)(Items.Keys)
         Dim LastProgress As DateTime = DateTime.MinValue
         Dim Done As Integer
         Do While Done < Items.Count
-            If CancelRequested OrElse SkipRelationId = RelationId Then
-                QMgr.CancelJob(Not CancelRequested)
-                LogJob(EventSeverity.Warning, EventCategory.Synchronization, If(CancelRequested, "The job was cancelled.", "The relation was skipped."), , RelationId)
-                If SkipRelationId = RelationId Then SkipRelationId = 0
-                Exit Do
-            End If
-            QMgr.CompletedRequestReady.WaitOne(500)
+            Dim Stopping As Boolean = CancelRequested OrElse SkipRelationId = RelationId
+            If Stopping Then QMgr.CancelJob(Not CancelRequested)
+            Do While Not Stopping AndAlso Waiting.Count > 0 AndAlso Items.Count - Waiting.Count - Done < QueueWindow
+                QMgr.QueueFileTaskRequest(Waiting.Dequeue)
+            Loop
+            QMgr.CompletedRequestReady.WaitOne(If(Stopping, 0, 500))
             Do
                 Dim Req As FileTaskRequest = QMgr.GetCompletedFileTskReq()
                 If Req Is Nothing Then Exit Do
@@ -786,7 +795,7 @@ Friend Class RelationSync
                     Done += 1
                     Completed(Req, Items(Req))
                     Dim it As Item = Items(Req)
-                    If it.Moved AndAlso KindOf(Req) = 1 AndAlso
+                    If it.Moved AndAlso Not Stopping AndAlso KindOf(Req) = 1 AndAlso
                         Req.ActionPaths.All(Function(ap) ap.IsSourcePath OrElse ap.ActionResult <> FileTaskRequest.ActionResults.Failure) Then
                         it.Moved = False
                         it.Action(it.Source) = SyncActions.cDelete
@@ -797,12 +806,19 @@ Friend Class RelationSync
                 End If
                 Req.Dispose()
             Loop
+            If Stopping Then LogStop() : Exit Do
             If (DateTime.UtcNow - LastProgress).TotalSeconds >= 2 Then
                 LastProgress = DateTime.UtcNow
                 SendProgress(QMgr.BusyActionCount, QMgr.RequestQueueCount, m_Relation.RelationName, "", CInt(100 * Done / Math.Max(Items.Count, 1)), m_Started, BytesCopied)
             End If
-            If QMgr.AllRequestsComplete AndAlso Not QMgr.CompletedRequestAvailable Then Exit Do
+            If Waiting.Count = 0 AndAlso QMgr.AllRequestsComplete AndAlso Not QMgr.CompletedRequestAvailable Then Exit Do
         Loop
+    End Sub
+
+    ''' <summary>Logs that the job was cancelled or the relation skipped (the skip is then done with).</summary>
+    Private Sub LogStop()
+        LogJob(EventSeverity.Warning, EventCategory.Synchronization, If(CancelRequested, "The job was cancelled.", "The relation was skipped."), , RelationId)
+        If SkipRelationId = RelationId Then SkipRelationId = 0
     End Sub
 
     ''' <summary>
