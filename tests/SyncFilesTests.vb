@@ -73,9 +73,12 @@ Public Class SyncFilesTests
 		File.SetLastWriteTimeUtc(Name, If(Written = Nothing, Old, Written))
 	End Sub
 
+	' The job: the relation, or (Monitor) the monitor "mon".
+	Private Monitor As Boolean
+
 	Private Function StartSyncFiles(ByVal ParamArray More() As String) As Process
-		Return Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" /Q /C""{1}"" /R""rel"" /I""{2}"" /D""{3}"" {4}",
-																		Exe, Environment.MachineName, Server, DBName, String.Join(" ", More))) With {.UseShellExecute = False})
+		Return Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" /Q /C""{1}"" {5} /I""{2}"" /D""{3}"" {4}",
+																		Exe, Environment.MachineName, Server, DBName, String.Join(" ", More), If(Monitor, "/M""mon""", "/R""rel"""))) With {.UseShellExecute = False})
 	End Function
 
 	' Runs SyncFiles as the scheduler starts it and returns its exit code.
@@ -121,6 +124,25 @@ Public Class SyncFilesTests
 		AdoNet.FillDataTable("SELECT EventSeverity, EventCategory, FileName FROM JobLog WHERE ExecId = (SELECT MAX(ExecId) FROM JobLog) ORDER BY EventNum", t)
 		AdoNet.Dispose()
 		Return t.Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & "/" & r(1).ToString & If(Len(r(2).ToString) > 0, " " & r(2).ToString.Replace("\", "/"), "")).ToList
+	End Function
+
+	' The first value of a query.
+	Private Function Value(ByVal Sql As String) As Object
+		Dim AdoNet As SPIAdoNet = Open()
+		Dim t As DataTable = Nothing
+		AdoNet.FillDataTable(Sql, t)
+		AdoNet.Dispose()
+		Return t.Rows(0)(0)
+	End Function
+
+	' Waits up to a minute for Done.
+	Private Shared Function Until(ByVal Done As Func(Of Boolean)) As Boolean
+		Dim Ends As Date = Date.UtcNow.AddMinutes(1)
+		Do Until Done()
+			If Date.UtcNow > Ends Then Return False
+			Threading.Thread.Sleep(250)
+		Loop
+		Return True
 	End Function
 
 	Private Function Listing(ByVal Folder As String) As String()
@@ -356,6 +378,49 @@ Public Class SyncFilesTests
 		Assert.Equal({"a.txt"}, Listing(Dst))
 		Assert.Equal("two", File.ReadAllText(Path.Combine(Dst, "a.txt")))
 		Assert.Equal(Old.AddHours(1), File.GetLastWriteTimeUtc(Path.Combine(Dst, "a.txt")))
+	End Sub
+
+	' A monitor (/M) whose window is open scans, then stays in monitor mode (status M): files added to the source
+	' are copied, a rename and a delete carried over as they happen, and its own copies bring no further run (each
+	' run of the relation adds a JobStatistics row). SyncCmd /XStop ends it; it waits for its next window.
+	<Fact>
+	Public Sub Monitor_CarriesOverTheChangesWhileItsWindowIsOpen()
+		Monitor = True
+		NewRelation(SyncCommon.RuleMethods.Mirror_Clone_Delete_all_Root_Paths_not_Selected_as_Destination)
+		WriteFile(Path.Combine(Src, "a.txt"), "alpha")
+		Dim AdoNet As SPIAdoNet = Open()
+		Insert(AdoNet, "Schedules", "ScheduleId", 1, "ScheduleName", "mon", "ScheduleType", 1, "Status", "W", "DesktopFolderId", 0, "SchedInterval", 1,
+			   "NextExecution", Date.Now, "ExecId", 0, "Flags", 0)
+		Insert(AdoNet, "JobDefinitions", "ScheduleId", 1, "JobStep", 1, "RelationId", 1)
+		' Every day, from midnight to the end of the next day: always open.
+		Insert(AdoNet, "MonitorIntervals", "ScheduleId", 1, "IntervalId", 1, "Weekdays", "1111111", "StartTime", 0.0, "EndTime", 172799.0, "PriorityId", 0,
+			   "FilterFileSize", 0D, "Flags", 0)
+		AdoNet.Dispose()
+		Dim Job As Process = StartSyncFiles()
+		Try
+			Assert.True(Until(Function() CStr(Value("SELECT Status FROM Schedules")) = "M"))
+			Assert.Equal({"a.txt"}, Listing(Dst))
+			WriteFile(Path.Combine(Src, "b.txt"), "beta")
+			WriteFile(Path.Combine(Src, "c.txt"), "gamma")
+			Assert.True(Until(Function() Listing(Dst).Length = 3))
+			Threading.Thread.Sleep(1500)
+			Dim Runs As Object = Value("SELECT COUNT(*) FROM JobStatistics")
+			Threading.Thread.Sleep(4000)
+			Assert.Equal(Runs, Value("SELECT COUNT(*) FROM JobStatistics"))
+			File.Move(Path.Combine(Src, "b.txt"), Path.Combine(Src, "b2.txt"))
+			File.Delete(Path.Combine(Src, "c.txt"))
+			Assert.True(Until(Function() Listing(Dst).SequenceEqual({"a.txt", "b2.txt"})))
+			Assert.Equal("beta", File.ReadAllText(Path.Combine(Dst, "b2.txt")))
+			Dim Cmd As Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" /XStop /M""mon"" /I{1} /D{2}", Path.Combine(Path.GetDirectoryName(Exe), "SyncCmd.exe"),
+																						   Server, DBName)) With {.UseShellExecute = False})
+			Assert.True(Cmd.WaitForExit(120000))
+			Assert.True(Job.WaitForExit(60000))
+		Finally
+			If Not Job.HasExited Then Job.Kill()
+		End Try
+		Assert.Equal(2, Job.ExitCode)
+		Assert.Equal("W", CStr(Value("SELECT Status FROM Schedules")))
+		Assert.Equal(Date.Today.AddDays(1), CDate(Value("SELECT NextExecution FROM Schedules")))
 	End Sub
 
 	' Compare (a preview override) replaces a target only where its contents differ from the source's, as the

@@ -758,8 +758,9 @@ Public Class FileTaskRequest : Implements IDisposable
       Postponed = 9 ' left for a later request of the same item
       DelayedDueToFolderIsBusy = 10
       FileAddRejected = 11 ' the root refused the new file
-      FileAddFolderCreate = 12 ' added; the change events it causes are our own
-      FileDeleteComplete = 13 ' deleted; the change events it causes are our own
+      ' An add or a delete FileTask carried out reports Success: the change events it causes are our own.
+      FileAddFolderCreate = Success
+      FileDeleteComplete = Success
    End Enum
 
 #End Region

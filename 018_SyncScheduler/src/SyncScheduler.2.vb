@@ -79,10 +79,11 @@ Partial Public Class SyncScheduler
                 cSyncDBAccess.Tables.Schedules.AcceptChanges()
                 cSyncDBAccess.DataAdapterInit(cSyncDBAccess.Tables.AgentLogons, False)
                 cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.AgentLogons)
-                'A job we started counts as just started until it shows up busy, for five minutes at most.
+                'A job we started counts as just started until it shows up busy or has finished, for five minutes at most.
                 m_StartedScheduleIds = (From Row As DBTables.SchedulesRow In cSyncDBAccess.Tables.Schedules.Rows
                                         Where m_StartedScheduleIds.Contains(Row.ScheduleId) AndAlso (Row.Status = "W" OrElse Row.Status = "R") _
-                                              AndAlso Row.LastStarted > DateTime.UtcNow.AddMinutes(-5) Select Row.ScheduleId).ToArray
+                                              AndAlso Row.LastStarted > DateTime.UtcNow.AddMinutes(-5) _
+                                              AndAlso (Row.IsNull("LastCompleted") OrElse Row.LastCompleted < Row.LastStarted) Select Row.ScheduleId).ToArray
                 ComputeSchedulerBalancing()
 
                 For Each dbrSchedule In cSyncDBAccess.Tables.Schedules.Rows
@@ -90,7 +91,10 @@ Partial Public Class SyncScheduler
                         With dbrSchedule
                             If .Status = "R" OrElse (.Status = "W" AndAlso .NextExecution <= Now) Then
                                 If IsJustStarted(dbrSchedule) OrElse m_AllowedSchedules <= 0 Then Continue For
-                                If .Status = "W" AndAlso Now.Subtract(.NextExecution).TotalMinutes > 1 Then
+                                If .Status = "W" AndAlso .ScheduleType <> 0 AndAlso cSyncCommon.MonitorWindowEnd(dbrSchedule, Now) = Date.MinValue Then
+                                    'A monitor runs inside its windows only; outside them it waits for the next to open.
+                                    MonitorWindowClosed(dbrSchedule)
+                                ElseIf .Status = "W" AndAlso .ScheduleType = 0 AndAlso Now.Subtract(.NextExecution).TotalMinutes > 1 Then
                                     ProcessMissedJobs(m_optMissedJob, m_optMissedJobMax, .NextExecution, dbrSchedule)
                                 Else
                                     RunJob(dbrSchedule)
@@ -118,6 +122,21 @@ Partial Public Class SyncScheduler
             SetNextScanTime(-1, NextScan)
             cSPI.SPI_RoutinePop(intRtnRoutine)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' A monitor due while none of its windows is open waits for the next to open: it missed its run when it
+    ''' was due more than a minute ago, else (as the desktop makes it: due at once) it is only moved on.
+    ''' </summary>
+    Private Sub MonitorWindowClosed(ByVal Monitor As DBTables.SchedulesRow)
+        If Now.Subtract(Monitor.NextExecution).TotalMinutes > 1 Then
+            ScheduleWasMissed(Monitor)
+        Else
+            cSyncCommon.Reschedule(Nothing, Nothing, Nothing, Monitor)
+            cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.Schedules)
+            QueueChange(Monitor)
+        End If
+        If Monitor.Status = "W" Then SetNextRunTime(Monitor.NextExecution, True, Monitor)
     End Sub
 
     ''' <summary>Queues a changed schedule row for the desktops; ProcessJobChange sends the queue after the scan.</summary>

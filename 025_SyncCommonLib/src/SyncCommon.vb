@@ -471,10 +471,10 @@ Partial Public Class SyncCommon
 
 #Region "Schedules"
     ''' <summary>
-    ''' Sets the next run of a recurring schedule after now (status W); a schedule that runs once
-    ''' keeps its status. With Missed, the event that tells of the missed run comes back in
-    ''' EventSeverity, EventCategory and EventDesc (else EventSeverity None). Returns True when a
-    ''' next run was set.
+    ''' Sets the next run of a recurring schedule after now (status W), of a monitor the opening of
+    ''' its next window; a schedule that runs once keeps its status. With Missed, the event that tells
+    ''' of the missed run comes back in EventSeverity, EventCategory and EventDesc (else EventSeverity
+    ''' None). Returns True when a next run was set.
     ''' </summary>
     Public Function Reschedule(ByRef EventSeverity As EventSeverity, ByRef EventCategory As EventCategory, ByRef EventDesc As String, _
                                ByVal Schedule As DBTables.SchedulesRow, Optional ByVal Missed As Boolean = False) As Boolean
@@ -483,7 +483,11 @@ Partial Public Class SyncCommon
         EventSeverity = EventSeverity.None
         EventCategory = EventCategory.None
         EventDesc = ""
-        If Field(Schedule, "SchedInterval", CByte(0)) <> 0 Then NextRun = NextScheduleRun(Schedule, Date.Now)
+        If Field(Schedule, "ScheduleType", CByte(0)) <> 0 Then
+            NextRun = MonitorWindows(Schedule, Date.Now).Select(Function(w) w.Key).Where(Function(Start) Start > Date.Now).DefaultIfEmpty(Date.MinValue).Min
+        ElseIf Field(Schedule, "SchedInterval", CByte(0)) <> 0 Then
+            NextRun = NextScheduleRun(Schedule, Date.Now)
+        End If
         If NextRun <> Date.MinValue Then
             Schedule.NextExecution = NextRun
             Schedule.Status = "W"
@@ -495,6 +499,41 @@ Partial Public Class SyncCommon
                         If(NextRun = Date.MinValue, "it is not run again.", "its next run is at " & NextRun.ToString & ".")
         End If
         Return NextRun <> Date.MinValue
+    End Function
+
+    ''' <summary>
+    ''' The windows of a monitor (its MonitorIntervals) from the day before At to a week after, as start and
+    ''' end: on each day its Weekdays (one digit a day, Sunday first) check, from StartTime to EndTime,
+    ''' seconds after midnight (an EndTime past 86400 ends on the next day).
+    ''' </summary>
+    Private Function MonitorWindows(ByVal Monitor As DBTables.SchedulesRow, ByVal At As Date) As List(Of KeyValuePair(Of Date, Date))
+        Dim Intervals As New DBTables.MonitorIntervalsDataTable
+        cAdoNet.FillDataTable("SELECT * FROM MonitorIntervals WHERE ScheduleId = @ScheduleId", Nothing, , , {Monitor.ScheduleId}, {"@ScheduleId"}, False, Intervals)
+        Dim Windows As New List(Of KeyValuePair(Of Date, Date))
+        For d As Integer = -1 To 8
+            Dim Day As Date = At.Date.AddDays(d)
+            For Each Interval As DBTables.MonitorIntervalsRow In Intervals
+                If DayIsChecked(Field(Interval, "Weekdays", ""), Weekday(Day)) Then
+                    Windows.Add(New KeyValuePair(Of Date, Date)(Day.AddSeconds(Interval.StartTime), Day.AddSeconds(Interval.EndTime)))
+                End If
+            Next
+        Next
+        Return Windows
+    End Function
+
+    ''' <summary>
+    ''' The end of the monitor's window open at At, run on through the windows that open before it ends;
+    ''' Date.MinValue when none is open.
+    ''' </summary>
+    Public Function MonitorWindowEnd(ByVal Monitor As DBTables.SchedulesRow, ByVal At As Date) As Date
+        Dim Windows As List(Of KeyValuePair(Of Date, Date)) = MonitorWindows(Monitor, At)
+        Dim WindowEnd As Date = Date.MinValue, Open As Date = At
+        Do
+            Dim t As Date = Open
+            Open = Windows.Where(Function(w) w.Key <= t AndAlso w.Value > t).Select(Function(w) w.Value).DefaultIfEmpty(Date.MinValue).Max
+            If Open <= WindowEnd Then Return WindowEnd
+            WindowEnd = Open
+        Loop
     End Function
 
     ''' <summary>The first run of a schedule after After (within five years), or Date.MinValue.</summary>

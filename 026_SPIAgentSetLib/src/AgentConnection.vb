@@ -13,6 +13,8 @@ Friend Class AgentConnection
     Friend Const KindRequest As Byte = 2
     Friend Const KindReply As Byte = 3
     Friend Const KindAsync As Byte = 4
+    ''' <summary>A change below a folder this end asked the other to monitor (SPIAgentItem.MonitorChange).</summary>
+    Friend Const KindChange As Byte = 5
 
     Friend Class Pending
         Public Done As New ManualResetEvent(False)
@@ -155,6 +157,8 @@ Friend Class AgentConnection
                             m_AsyncQueue.Enqueue(Body)
                             Monitor.Pulse(m_AsyncQueue)
                         End SyncLock
+                    Case KindChange
+                        Owner.OnMonitorChange(Item, AgentFileOps.UnpackChange(Body))
                 End Select
             Loop
         Catch ex As Exception

@@ -81,6 +81,21 @@ Friend Module AgentFileOps
         Return Results
     End Function
 
+    Friend Function PackChange(ByVal Change As SPIAgentItem.MonitorChange) As Byte()
+        Dim m As New MemoryStream
+        With Change
+            WriteValue(New BinaryWriter(m), New Object() {.RootPath, .SubPath, CInt(.ChangeEvent), CInt(.Reason), .FRN, .IsFolder, .EventTime.Ticks})
+        End With
+        Return m.ToArray
+    End Function
+
+    Friend Function UnpackChange(ByVal Body As Byte()) As SPIAgentItem.MonitorChange
+        Dim v As Object() = CType(ReadValue(New BinaryReader(New MemoryStream(Body))), Object())
+        Return New SPIAgentItem.MonitorChange With {.RootPath = CStr(v(0)), .SubPath = CStr(v(1)), .ChangeEvent = CType(v(2), SPIAgentItem.MonitorChangeEvents),
+                                                    .Reason = CType(v(3), SPIAgentItem.USN_ReasonCodes), .FRN = CLng(v(4)), .IsFolder = CBool(v(5)),
+                                                    .EventTime = New Date(CLng(v(6)), DateTimeKind.Utc)}
+    End Function
+
     ''' <summary>Serves one request that arrived on Conn: runs it here and packs the answer.</summary>
     Friend Function Execute(ByVal AgentSet As SPIAgentSet, ByVal Conn As AgentConnection, ByVal Body As Byte()) As Byte()
         Try
@@ -170,6 +185,7 @@ Friend Module AgentFileOps
                 Return New Object() {File.Exists(NativePath(CStr(a(0))))}
             Case "CreateDir"
                 Directory.CreateDirectory(NativePath(CStr(a(0))))
+                AgentMonitor.RecordOwnChange(NativePath(CStr(a(0))))
                 Return New Object() {True}
             Case "DeleteDir"
                 Dim p As String = NativePath(CStr(a(0)))
@@ -180,12 +196,14 @@ Friend Module AgentFileOps
                 Else
                     Throw New AgentException(3, "The path " & CStr(a(0)) & " was not found.")
                 End If
+                AgentMonitor.RecordOwnChange(p)
                 Return New Object() {True}
             Case "DeleteFile"
                 Dim p As String = NativePath(CStr(a(0)))
                 If Not File.Exists(p) Then Throw New AgentException(2, "The file " & CStr(a(0)) & " was not found.")
                 File.SetAttributes(p, FileAttributes.Normal)
                 File.Delete(p)
+                AgentMonitor.RecordOwnChange(p)
                 Return New Object() {True}
             Case "Rename"
                 Dim OldP As String = NativePath(CStr(a(0))), NewP As String = NativePath(CStr(a(1)))
@@ -195,6 +213,8 @@ Friend Module AgentFileOps
                     If (CInt(a(2)) And 1) <> 0 AndAlso File.Exists(NewP) AndAlso Not String.Equals(OldP, NewP, StringComparison.OrdinalIgnoreCase) Then File.Delete(NewP)
                     File.Move(OldP, NewP)
                 End If
+                AgentMonitor.RecordOwnChange(OldP)
+                AgentMonitor.RecordOwnChange(NewP)
                 Return New Object() {True}
             Case "Find"
                 ' The pattern is a folder plus a wildcard name, as FindFirstFile takes it.
@@ -220,6 +240,7 @@ Friend Module AgentFileOps
                 If CLng(a(2)) <> 0 Then File.SetCreationTimeUtc(p, DateTime.FromFileTimeUtc(CLng(a(2))))
                 If CLng(a(3)) <> 0 Then File.SetLastWriteTimeUtc(p, DateTime.FromFileTimeUtc(CLng(a(3))))
                 If CInt(a(1)) <> -1 Then File.SetAttributes(p, CType(CInt(a(1)) And FileAttrMask, FileAttributes))
+                AgentMonitor.RecordOwnChange(p)
                 Return New Object() {True}
             Case "Open"
                 ' Path, FileMode, FileAccess, FileShare; answers the handle and the file's find entry.
@@ -228,7 +249,10 @@ Friend Module AgentFileOps
                     File.SetAttributes(p, File.GetAttributes(p) And Not FileAttributes.ReadOnly)
                 End If
                 Dim Dir As String = Path.GetDirectoryName(p)
-                If CInt(a(1)) <> FileMode.Open AndAlso Not String.IsNullOrEmpty(Dir) Then Directory.CreateDirectory(Dir)
+                If CInt(a(1)) <> FileMode.Open AndAlso Not String.IsNullOrEmpty(Dir) AndAlso Not Directory.Exists(Dir) Then
+                    Directory.CreateDirectory(Dir)
+                    AgentMonitor.RecordOwnChange(Dir)
+                End If
                 Dim fs As New FileStream(p, CType(a(1), FileMode), CType(a(2), FileAccess), CType(a(3), FileShare))
                 Dim Id As Integer = AgentSet.AddHandle(fs, Conn, CType(a(4), Guid), CInt(a(5)))
                 Return New Object() {Id, FindEntry(New FileInfo(p))}
@@ -251,9 +275,15 @@ Friend Module AgentFileOps
                 fs.Close()
                 If CBool(a(1)) Then
                     File.Delete(p)
+                    AgentMonitor.RecordOwnChange(p)
                 Else
                     RunLocal(AgentSet, Conn, "SetInfo", New Object() {p, a(2), a(3), a(4)})
                 End If
+                Return New Object() {True}
+            Case "Monitor"
+                ' Path, start (False stops): the changes below it go to Conn (the agent set itself when Nothing).
+                If CBool(a(1)) AndAlso Not Directory.Exists(NativePath(CStr(a(0)))) Then Throw New AgentException(3, "The path " & CStr(a(0)) & " was not found.")
+                AgentSet.MonitorPath(Conn, CStr(a(0)), NativePath(CStr(a(0))), CBool(a(1)))
                 Return New Object() {True}
             Case "CloseAll"
                 AgentSet.CloseHandles(Conn)

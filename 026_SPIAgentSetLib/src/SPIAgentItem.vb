@@ -188,6 +188,20 @@ Partial Public Class SPIAgentItem
         ReNameNew = 4
     End Enum
 
+    ''' <summary>A change below a folder the agent monitors (SPIAgent_MonitorPath), as its file-system monitoring reports it.</summary>
+    Public Class MonitorChange
+        Public RootPath As String
+        ''' <summary>The item below the monitored folder, with "\" between its folders.</summary>
+        Public SubPath As String
+        Public ChangeEvent As MonitorChangeEvents
+        Public Reason As USN_ReasonCodes
+        ''' <summary>The file reference number: the old and the new name of a rename carry the same one (0: none).</summary>
+        Public FRN As Long
+        Public IsFolder As Boolean
+        ''' <summary>When the change was seen (UTC).</summary>
+        Public EventTime As Date
+    End Class
+
     <Flags()> Public Enum CopySecFlags As Integer
         None = 0
         Owner = 1
@@ -671,6 +685,14 @@ Partial Public Class SPIAgentItem
         AgentInfo.AgentPath = CStr(r(1))
         AgentInfo.Version = CStr(r(2))
         Return True
+    End Function
+
+    ''' <summary>
+    ''' Starts (Start True) or stops monitoring the folder Path and everything below it on the agent's machine: while
+    ''' it is monitored, the agent set raises MonitorChanged for each change there.
+    ''' </summary>
+    Public Function SPIAgent_MonitorPath(ByVal Path As String, ByVal Start As Boolean, Optional ByRef ErrCode As Integer = 0) As Boolean
+        Return TryInvoke(ErrCode, "Monitor", Path, Start) IsNot Nothing
     End Function
 
     ''' <summary>Starts SPIServiceUpdate.exe beside the agent on its machine, which installs the files staged in its Updates folder.</summary>

@@ -45,6 +45,10 @@ Public Class SPIAgentSet
     Public Event AgentSet_LogEvent(ByVal EventSeverity As SPICommon.EventSeverity, ByVal EventCategory As SPICommon.EventCategory, ByVal EventDesc As String, ByVal FileName As String, ByVal ForceEntry As Boolean, ByVal AgentName As String, ByVal SPIException As SPIException)
     ''' <summary>A message block arrived from Agent. ptrBlock holds Length bytes and is valid during the event only.</summary>
     Public Event AsyncMessage(ByVal Agent As SPIAgentItem, ByVal ptrBlock As IntPtr, ByVal Length As Integer)
+    ''' <summary>A change below a folder monitored through Agent (SPIAgentItem.SPIAgent_MonitorPath).</summary>
+    Public Event MonitorChanged(ByVal Agent As SPIAgentItem, ByVal Change As SPIAgentItem.MonitorChange)
+    ''' <summary>The folders this machine monitors, for this set (Conn Nothing) or for the sessions that asked.</summary>
+    Private ReadOnly m_Monitors As New List(Of AgentMonitor)
 
     Public Sub New(ByVal clsSPI As SPICommon, Optional ByVal AllowSessions As Boolean = False, Optional ByVal AgentId As Guid = Nothing,
                    Optional ByVal Reserved0 As Boolean = False, Optional ByVal RequestFlags As SPIAgentItem.SPIAgentRequestFlags = SPIAgentItem.SPIAgentRequestFlags.None,
@@ -412,8 +416,36 @@ Public Class SPIAgentSet
         End Try
     End Sub
 
+    Friend Sub MonitorPath(ByVal Conn As AgentConnection, ByVal RootPath As String, ByVal Folder As String, ByVal Start As Boolean)
+        SyncLock m_Monitors
+            Dim Known As AgentMonitor = m_Monitors.Find(Function(m) m.Conn Is Conn AndAlso m.RootPath = RootPath)
+            If Start = (Known IsNot Nothing) Then Exit Sub
+            If Start Then
+                m_Monitors.Add(New AgentMonitor(Me, Conn, RootPath, Folder))
+            Else
+                m_Monitors.Remove(Known)
+                Known.Dispose()
+            End If
+        End SyncLock
+    End Sub
+
+    Friend Sub OnMonitorChange(ByVal Agent As SPIAgentItem, ByVal Change As SPIAgentItem.MonitorChange)
+        RaiseEvent MonitorChanged(Agent, Change)
+    End Sub
+
+    ''' <summary>Stops monitoring for the session Conn (every folder when All is set).</summary>
+    Private Sub StopMonitors(ByVal Conn As AgentConnection, Optional ByVal All As Boolean = False)
+        SyncLock m_Monitors
+            For Each m As AgentMonitor In m_Monitors.FindAll(Function(x) All OrElse x.Conn Is Conn)
+                m_Monitors.Remove(m)
+                m.Dispose()
+            Next
+        End SyncLock
+    End Sub
+
     Friend Sub OnConnectionClosed(ByVal Conn As AgentConnection)
         CloseHandles(Conn)
+        StopMonitors(Conn)
         Dim Agent As SPIAgentItem = Conn.Item
         If Agent Is Nothing OrElse Agent.Connection IsNot Conn Then Exit Sub
         Agent.Connection = Nothing
@@ -441,5 +473,6 @@ Public Class SPIAgentSet
             a.Detach()
         Next
         CloseHandles(Nothing, True)
+        StopMonitors(Nothing, True)
     End Sub
 End Class

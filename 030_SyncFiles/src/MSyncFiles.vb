@@ -159,6 +159,7 @@ Module MSyncFiles
             Return 3
         End If
         MarkScheduleBusy(Schedule, True)
+        Dim Monitor As MonitorJob = If(m_JobKind = "M" AndAlso Not TrialRun, New MonitorJob(Schedule, Relations), Nothing)
         SendStatus(AgentMsg_RecType.SPIAgtMsgJob, New AgentMsg_JobHdr With {.ExecId = ExecId,
                    .JobType = If(m_JobKind = "S", SyncObjectTypes.SyncObjectSchedule, If(m_JobKind = "M", SyncObjectTypes.SyncObjectMonitor, SyncObjectTypes.SyncObjectRelation)),
                    .NumSteps = Relations.Count, .StartTime = Seconds2004(Started), .CurTime = Seconds2004(DateTime.UtcNow)}, m_JobName)
@@ -192,6 +193,10 @@ Module MSyncFiles
             LogJob(EventSeverity.Severity_Lev2, EventCategory.Synchronization, m_JobName & " run from the preview.")
             MarkScheduleBusy(Schedule, True)
         Loop
+        If Monitor IsNot Nothing Then
+            Monitor.Run(Files, Scanned, Errors, Bytes)
+            Monitor.Dispose()
+        End If
 
         Dim Duration As Double = (DateTime.UtcNow - Started).TotalSeconds
         MarkScheduleBusy(Schedule, False, Duration, Files, Scanned, Bytes)

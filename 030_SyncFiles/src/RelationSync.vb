@@ -382,6 +382,16 @@ Friend Class RelationSync
         Return List
     End Function
 
+    ''' <summary>The relation's root paths, each opened through its agent (for a monitor to watch them).</summary>
+    Friend Function OpenRoots() As List(Of Root)
+        Dim Paths As New DBTables.RootPathsDataTable
+        cAdoNet.FillDataTable("SELECT * FROM RootPaths WHERE RelationId = @RelationId ORDER BY RootNumber", Nothing, , , {RelationId}, {"@RelationId"}, False, Paths)
+        For Each Row As DBTables.RootPathsRow In Paths
+            m_Roots.Add(OpenRoot(Row))
+        Next
+        Return m_Roots
+    End Function
+
     ''' <summary>Lists a folder of an agent root and, where a rule takes its subfolders, those too.</summary>
     Private Sub ScanRoot(ByVal Idx As Integer, ByVal Subfolder As String)
         Dim r As Root = m_Roots(Idx)
