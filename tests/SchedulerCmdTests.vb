@@ -18,6 +18,7 @@ Public Class SchedulerFixture
 	Public ReadOnly DBName As String = SyncUtilTests.NewConfigDB("sched")
 	Public ReadOnly Folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, "sched" & Guid.NewGuid.ToString("N"))).FullName
 	Public ReadOnly Began As Date = Date.UtcNow
+	Public ReadOnly MonitorOpens As Date
 	Private ReadOnly Sink As Process
 
 	Public Sub New()
@@ -41,6 +42,15 @@ Public Class SchedulerFixture
 			Fill(Access, "Schedules", "ScheduleId", s(0), "ScheduleName", s(1), "ScheduleType", 0, "Status", s(2), "DesktopFolderId", 0, "SchedInterval", 1, "SchedServer", "",
 			     "NextExecution", s(3), "RunTime", 0.0, "ExecId", 0, "Flags", If(s(1) = "LateBeyond", CInt(SyncCommonLib.SyncCommon.SchedulesFlags.AlertOnMissed), 0),
 			     "AlertUserId", If(s(1) = "LateBeyond", "Ops", ""))
+		Next
+		' Monitors, both long due: MonOpen's window (every day, to the end of the next) is open, MonClosed's opens in two hours.
+		Dim Opens As Double = Math.Floor(Now.AddHours(2).TimeOfDay.TotalSeconds)
+		MonitorOpens = Now.AddHours(2).Date.AddSeconds(Opens)
+		For Each m As Object() In New Object()() {New Object() {10, "MonOpen", 0.0, 172799.0}, New Object() {11, "MonClosed", Opens, Opens + 60}}
+			Fill(Access, "Schedules", "ScheduleId", m(0), "ScheduleName", m(1), "ScheduleType", 1, "Status", "W", "DesktopFolderId", 0, "SchedInterval", 1, "SchedServer", "",
+			     "NextExecution", Now.AddHours(-2), "ExecId", 0, "Flags", 0, "AlertUserId", "")
+			Fill(Access, "MonitorIntervals", "ScheduleId", m(0), "IntervalId", 1, "Weekdays", "1111111", "StartTime", m(2), "EndTime", m(3), "PriorityId", 0,
+			     "FilterFileSize", 0D, "Flags", 0)
 		Next
 		' Everyone may run Asked and CmdStart, and only read Refused.
 		Dim Security As New SyncObjSecurityLib.SyncObjSecurity(cSPI, Nothing)
@@ -234,6 +244,15 @@ Public Class SchedulerCmdTests
 		Assert.True(CDate(Late("NextExecution")) > Date.Now)
 		Dim Mail As String = Path.Combine(fx.Folder, "mail")
 		Assert.Contains("ops@example.com", File.ReadAllText(Directory.GetFiles(Mail).Single))
+	End Sub
+
+	' A monitor runs while a window of its MonitorIntervals is open, however long due; outside its windows it is not
+	' started but waits for the next to open.
+	<Fact>
+	Public Sub Monitor_StartsInsideItsWindowAndWaitsOutsideIt()
+		Assert.NotNull(StartedRow(10))
+		Assert.Null(StartedRow(11, 1))
+		Assert.Equal(fx.MonitorOpens, CDate(fx.Schedule(11)("NextExecution")))
 	End Sub
 
 	<Fact>

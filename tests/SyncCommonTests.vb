@@ -19,7 +19,7 @@ Public Class SyncCommonTests
 		Dim AdoNet As New SPIAdoNet(cSPI)
 		AdoNet.SaveConnectionInfo("", "127.0.0.1," & If(Environment.GetEnvironmentVariable("SPI_SQL_PORT"), "14333"), "synccommon" & Guid.NewGuid.ToString("N"))
 		Dim Schema As New DBTables
-		For Each Table As DataTable In {Schema.RelationRoots, Schema.Schedules, Schema.AgentLogons, Schema.SPI_Control}
+		For Each Table As DataTable In {Schema.RelationRoots, Schema.Schedules, Schema.AgentLogons, Schema.SPI_Control, Schema.MonitorIntervals}
 			AdoNet.ExecuteCmd(DBTables.CreateTableDDL(Table, False))
 		Next
 		Return AdoNet
@@ -91,6 +91,32 @@ Public Class SyncCommonTests
 		AdoNet.ExecuteCmd("SELECT BusyScheduleId FROM RelationRoots WHERE RelationId = 1", , , , , RelationBusy, True)
 		Assert.Equal("W", CStr(Status))
 		Assert.Equal(0, CInt(RelationBusy))
+		AdoNet.Dispose()
+	End Sub
+
+	' A monitor's window runs past midnight when its EndTime is beyond 86400: the window of yesterday's weekday is
+	' still open today, closes at its end, and the monitor's next run is that window's opening next week.
+	<Fact>
+	Public Sub MonitorWindow_RunsPastMidnightIntoTheNextDay()
+		Dim AdoNet As SPIAdoNet = NewDB()
+		Dim Yesterday As Date = Date.Today.AddDays(-1)
+		Dim Days As String = String.Concat(Enumerable.Range(1, 7).Select(Function(d) If(d = Weekday(Yesterday), "1", "0")))
+		Dim EndTime As Double = 86400 + Math.Floor(Date.Now.TimeOfDay.TotalSeconds) + 3600
+		AdoNet.ExecuteCmd("INSERT INTO MonitorIntervals (ScheduleId, IntervalId, Weekdays, StartTime, EndTime, PriorityId, FilterFileSize, Flags) " & _
+		                  "VALUES (7, 1, @Days, 0, @EndTime, 0, 0, 0)", , , New Object() {Days, EndTime}, New String() {"@Days", "@EndTime"})
+		Dim Access As New SyncDBAccess(cSPI, AdoNet)
+		Dim Common As New SyncCommon(cSPI, False, Access)
+		Dim Monitor As DBTables.SchedulesRow = Access.Tables.Schedules.NewSchedulesRow
+		Monitor.ScheduleId = 7
+		Monitor.ScheduleName = "M"
+		Monitor.ScheduleType = 1
+		Monitor.Status = "W"
+		Monitor.NextExecution = Date.Now
+		Access.Tables.Schedules.AddSchedulesRow(Monitor)
+		Assert.Equal(Yesterday.AddSeconds(EndTime), Common.MonitorWindowEnd(Monitor, Date.Now))
+		Assert.Equal(Date.MinValue, Common.MonitorWindowEnd(Monitor, Yesterday.AddSeconds(EndTime)))
+		Assert.True(Common.Reschedule(Nothing, Nothing, Nothing, Monitor))
+		Assert.Equal(Yesterday.AddDays(7), Monitor.NextExecution)
 		AdoNet.Dispose()
 	End Sub
 
