@@ -270,8 +270,12 @@ Public Class EvriNorTests
 				Threading.Thread.Sleep(500)
 			Loop
 			Dim Desk As Form = Desktop(DB)
-			Using New Answers
+			Using Answer As New Answers
 				Assert.True(CBool(Invoke(Desk, "AnySchedulerIsActive")))
+				' Once the scheduler's database file names this database, a second check tells of no change.
+				Dim Told As Integer = Answer.Boxes
+				Assert.True(CBool(Invoke(Desk, "AnySchedulerIsActive")))
+				Assert.Equal(Told, Answer.Boxes)
 			End Using
 			Dim Row As DataRow = Query(DB, "SELECT * FROM AgentLogons WHERE AgentPgmID = 3").Single()
 			Assert.NotEqual("", CStr(Row("AgentGUID")))

@@ -45,9 +45,9 @@ Public Class SPIAdoNet
             Dim InfoFile As String = DBInfoFolder & DBInfoFileName
             If IO.File.Exists(InfoFile) Then
                 Dim Info As XElement = XElement.Load(InfoFile)
-                JetPath = CStr(Info.Element("JetPath"))
-                SQLServerName = CStr(Info.Element("SQLServerName"))
-                SQLDBName = CStr(Info.Element("SQLDBName"))
+                JetPath = CStr(Info.Descendants("JetPath").FirstOrDefault)
+                SQLServerName = CStr(Info.Descendants("SQLServerName").FirstOrDefault)
+                SQLDBName = CStr(Info.Descendants("SQLDBName").FirstOrDefault)
             End If
         End If
         m_JetPath = If(JetPath, "")
@@ -61,9 +61,13 @@ Public Class SPIAdoNet
         If Len(Folder) = 0 Then Folder = DBInfoFolder
         If Len(FileName) = 0 Then FileName = DBInfoFileName
         IO.Directory.CreateDirectory(Folder)
-        Dim Info As New XElement("DBInfo", New XElement("JetPath", m_JetPath), _
-                                 New XElement("SQLServerName", m_SQLServerName), New XElement("SQLDBName", m_SQLDBName))
-        Info.Save(Folder & FileName)
+        ' One row of a table SPIAdoNet, as the desktop reads the scheduler's file (a DataTable's ReadXml).
+        Dim Info As New DataTable("SPIAdoNet")
+        For Each Name As String In {"JetPath", "SQLServerName", "SQLDBName"}
+            Info.Columns.Add(Name, GetType(String))
+        Next
+        Info.Rows.Add(m_JetPath, m_SQLServerName, m_SQLDBName)
+        Info.WriteXml(Folder & FileName)
     End Sub
 
     Public ReadOnly Property DBInfoFolder As String
