@@ -97,7 +97,7 @@ Partial Public Class SyncAsyncMsgs
     <Flags()> Public Enum AgentRecPrefixFlags As Integer
         None = 0
         AgentRecFlagRecLockInfoNewJob = 1
-        AgentRecFlagRecQueuedEventsClear = 2
+        AgentRecFlagRecQueuedEventsClear = 1
     End Enum
 
     <Flags()> Public Enum AgentMsgRecordPrefix_Flags As Integer

@@ -306,6 +306,8 @@ Module MSyncFiles
         End Try
     End Sub
 
+    Private m_LastQueueCount As Integer = -1, m_LastQueuedPath As String = ""
+
     ''' <summary>Progress of the running relation (every 2 seconds while it copies, which also tells the window the job is alive).</summary>
     Friend Sub SendProgress(ByVal Active As Integer, ByVal Queued As Integer, ByVal Status1 As String, ByVal Status2 As String,
                             ByVal PctComplete As Integer, ByVal Started As DateTime, ByVal Bytes As Long)
@@ -313,19 +315,21 @@ Module MSyncFiles
         SendStatus(AgentMsg_RecType.SPIAgtMsgTaskName, New AgentMsg_TaskHdr With {.NumActiveTasks = Active, .NumItemsQueued = Queued}, Status1, Status2)
         SendStatus(AgentMsg_RecType.SPIAgtMsgProgress, New AgentMsg_Progress With {.PctComplete = PctComplete,
                    .Duration = CInt((DateTime.UtcNow - Started).TotalSeconds), .BytesCopied = Bytes, .BytesTransmitted = Bytes})
-        ' The files being copied now (a new list each time), for the rows of the status window.
+        ' The files being copied now (a new list each time), for the rows of the status window, and the
+        ' queued events when the queue has changed.
         Dim FileStatus As Dictionary(Of String, SyncAsyncMsgs.StatusRec) = Nothing
+        Dim QueuedEvents As List(Of SyncAsyncMsgs.StatusRec) = Nothing
         Try
             QMgr.GetActiveFileCopyStatus(FileStatus)
             If FileStatus IsNot Nothing Then cSyncAsyncMsgs.ASyncRecordsSend(m_StatusAgent, FileStatus.Values)
+            QMgr.GetQueuedEventStatus(QueuedEvents, AgentSet, m_LastQueueCount, m_LastQueuedPath)
+            If QueuedEvents IsNot Nothing Then cSyncAsyncMsgs.ASyncRecordsSend(m_StatusAgent, QueuedEvents)
         Catch ex As Exception
             cSPI.cSPILog.InsertMsg("File status not sent: " & ex.Message, True, True)
         Finally
-            If FileStatus IsNot Nothing Then
-                For Each r As SyncAsyncMsgs.StatusRec In FileStatus.Values
-                    If r.ptrRecord <> IntPtr.Zero Then cSPI.SPI_MemoryFree(r.ptrRecord)
-                Next
-            End If
+            For Each r As SyncAsyncMsgs.StatusRec In If(FileStatus?.Values, Enumerable.Empty(Of SyncAsyncMsgs.StatusRec)).Concat(If(QueuedEvents, Enumerable.Empty(Of SyncAsyncMsgs.StatusRec)))
+                If r.ptrRecord <> IntPtr.Zero Then cSPI.SPI_MemoryFree(r.ptrRecord)
+            Next
         End Try
     End Sub
 
