@@ -329,6 +329,26 @@ Public Class EvriNorScheduleMonitorTests
 	End Sub
 
 	<Fact>
+	Public Sub GroupFolders_ThreeInARowEachAppearAndTakeTheirNames()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evgr", DB, Rel)
+		Dim Names() As String = {"Team A", "Team B", "Team C"}
+		Using Reply As New Replies
+			Pick(Desk, "") ' the only folder, last in the tree
+			For Each Name As String In Names
+				Reply.On("Form", Sub(f)
+					                 Replies.Flatten(f).OfType(Of TextBox).First.Text = Name
+					                 Replies.Flatten(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
+				                 End Sub)
+				Run(Desk, "BuildGroupFolder")
+				Assert.NotNull(Harness("FindNode", Member(Desk, "TreeView").Nodes, Name))
+			Next
+		End Using
+		Assert.Equal(Names, Rows(DB, "SELECT FolderName FROM DesktopFolders WHERE FolderName LIKE 'Team%' ORDER BY DesktopFolderId").Select(Function(r) CStr(r(0))))
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
 	Public Sub ArchiveRules_NewIntervalsRenameDelete()
 		Dim DB As String = "", Rel As Integer
 		Dim Desk As Form = NewDesktop("/tmp/evar", DB, Rel)

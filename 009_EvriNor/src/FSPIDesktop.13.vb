@@ -366,7 +366,7 @@ Partial Friend Class FSPIDesktop
 
                 RefreshTree(True, True, False)
 
-                If ObjChanges.Flags And SyncPropFlags.spDeletedFile Then
+                If ObjChanges.Flags And (SyncPropFlags.spNewFile Or SyncPropFlags.spDeletedFile) Then
                     SelectTreeNodeByTag(ThisTreeViewTag)
                 End If
 

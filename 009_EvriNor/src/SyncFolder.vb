@@ -54,7 +54,6 @@ Friend Class SyncFolder
 
             If RunWizard Then
                 ' A new folder needs only its name; it is written at once and the desktop page stays as it was.
-                AsWizard = False
                 Return If(NewFolder(), 0, 1010)
             End If
 
