@@ -349,6 +349,26 @@ Public Class EvriNorScheduleMonitorTests
 	End Sub
 
 	<Fact>
+	Public Sub FolderPage_CancelWithAnEmptyNameRestoresTheName()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evgc", DB, Rel)
+		Dim Saved As String = CStr(Rows(DB, "SELECT FolderName FROM DesktopFolders").Single()(0))
+		Dim Name As Control = CType(Member(Desk, "txtObjectName"), Control)
+		Dim Cancel As Control = CType(Member(Desk, "cmdCancel"), Control)
+		Using New Replies
+			Pick(Desk, "")
+			Desk.ActiveControl = Name
+			Name.Text = ""
+			' A click on Cancel first takes the focus from the name box, then runs the button.
+			Desk.ActiveControl = Cancel
+			Assert.Same(Cancel, Desk.ActiveControl)
+			Click(Desk, "cmdCancel_Click")
+		End Using
+		Assert.Equal(Saved, Name.Text)
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
 	Public Sub ArchiveRules_NewIntervalsRenameDelete()
 		Dim DB As String = "", Rel As Integer
 		Dim Desk As Form = NewDesktop("/tmp/evar", DB, Rel)

@@ -108,6 +108,7 @@ Partial Class FSPIDesktop
         'cmdCancel
         '
         Me.cmdCancel.Anchor = CType(System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
+        Me.cmdCancel.CausesValidation = False
         Me.cmdCancel.Enabled = False
         Me.cmdCancel.Location = New System.Drawing.Point(399, 460)
         Me.cmdCancel.Name = "cmdCancel"
