@@ -285,4 +285,25 @@ Public Class EvriNorTests
 		Assert.False(File.Exists(ListFile))
 		Desk.Dispose()
 	End Sub
+
+	<Fact>
+	Public Sub SchedulerCheck_LogsOffEveryStoppedScheduler()
+		Dim DB As String = ""
+		NewDB("/tmp/evlogoff", DB)
+		Dim Desk As Form = Desktop(DB)
+		' A scheduler logged off before and the one started since on the same computer, whose service doesn't run.
+		Dim Scheduler As Integer = CInt(SPICommon.AgentPgmIDs.Scheduler)
+		Dim Access As New SyncDBAccess(SPIMsgManager.cSPI, Open(DB))
+		AddRow(Access, "AgentLogons", "AgentPgmID", Scheduler, "Computer", "elsewhere", "Logon", Date.UtcNow.AddHours(-1), "Logoff", Date.UtcNow)
+		AddRow(Access, "AgentLogons", "AgentPgmID", Scheduler, "Computer", "elsewhere", "AgentGUID", Guid.NewGuid.ToString("B"), "Logon", Date.UtcNow)
+		Access.AdoNet.Dispose()
+		' Each change the desktop sends first reads the programs registered there.
+		CType(Globals.GetProperty("cSyncAsyncMsgs", AnyMember).GetValue(Nothing), SyncAsyncMsgsLib.SyncAsyncMsgs).FindActiveAgentsInDB()
+		Using Answer As New Answers
+			Assert.False(CBool(Invoke(Desk, "AnySchedulerIsActive")))
+			Assert.Equal(0, Answer.Boxes)
+		End Using
+		Assert.Equal(2, Query(DB, "SELECT * FROM AgentLogons WHERE AgentGUID = ''").Length)
+		Desk.Dispose()
+	End Sub
 End Class

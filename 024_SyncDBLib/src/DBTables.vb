@@ -3607,7 +3607,7 @@ Public Class DBTables
             Col("Logon", GetType(Date))
             Col("Logoff", GetType(Date))
             Col("Flags", GetType(Integer))
-            SetKey("AgentGUID", "AgentPgmID", "Computer")
+            SetKey("AgentGUID", "AgentPgmID", "Computer", "Logon")
         End Sub
 
         Public ReadOnly Property AgentGUIDColumn As DataColumn

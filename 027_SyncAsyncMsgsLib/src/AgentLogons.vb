@@ -37,13 +37,13 @@ Partial Public Class SyncAsyncMsgs
                 Row.AgentPgmID = CInt(cSPI.AgentAppCode)
                 Row.Computer = m_AgentSet.LocalAgent.AgentName
                 Row.Flags = 0
-                Table.AddAgentLogonsRow(Row)
             End If
             Row.AgentIPAddr = m_AgentSet.ListenAddress
             Row.AgentPort = m_AgentSet.LocalAgent.AgentConnect.AgentPort
             Row.ExecId = ExecId
             Row.Logon = DateTime.UtcNow
             Row("Logoff") = DBNull.Value
+            If Row.RowState = DataRowState.Detached Then Table.AddAgentLogonsRow(Row)
             DBAccess.DataAdapterUpdate(Table)
         End SyncLock
     End Sub
@@ -68,7 +68,7 @@ Partial Public Class SyncAsyncMsgs
         Dim Table As DBTables.AgentLogonsDataTable = DBAccess.Tables.AgentLogons
         Dim Rows As New List(Of DataRow)
         SyncLock Table
-            DBAccess.DataAdapterInit(Table, False)
+            DBAccess.DataAdapterInit(Table, True)
             Table.Clear()
             DBAccess.DataAdapterFill(Table)
             For Each r As DBTables.AgentLogonsRow In Table.Rows
