@@ -15,22 +15,26 @@ Public Class SyncUtilTests
 	Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SPI_SQL_PORT"), "14333")
 
 	' Answers the dialogs while a job runs: Button (cmdContinue or cmdCancel) on the database dialogs, or
-	' "Close" as by the title bar; the first button of a message box; the path box of the type dialog gets
-	' a path it accepts.
+	' "Close" as by the title bar; a message box by No where it asks, else by its first button; the path box
+	' of the open/create dialog gets the next of Paths (the type dialog keeps the path it proposes). After
+	' ten answers a dialog that has Cancel is cancelled.
 	Private Class Answers
 		Private WithEvents Tmr As New Timer With {.Interval = 200}
 		Private ReadOnly Button As String
+		Private ReadOnly Paths As Queue(Of String)
 		Public Shown As New List(Of String)
-		Public Sub New(Optional ByVal Button As String = "cmdContinue")
+		Public Sub New(Optional ByVal Button As String = "cmdContinue", Optional ByVal Paths() As String = Nothing)
 			Me.Button = Button
+			Me.Paths = New Queue(Of String)(If(Paths, {}))
 			Tmr.Start()
 		End Sub
 		Private Sub Tick(ByVal s As Object, ByVal e As EventArgs) Handles Tmr.Tick
 			For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse
 				If Not f.Visible OrElse f.GetType.Name = "FSPISyncWelcome" Then Continue For
-				Dim b As Control() = f.Controls.Find(Button, True)
-				If f.GetType.Name = "FSPIDatabaseType" Then f.Controls.Find("txtDBPath", True)(0).Text = "C:\SQLData\" & f.Controls.Find("txtSQLDBName", True)(0).Text & ".mdf"
-				If b.Length = 0 Then b = f.Controls.OfType(Of Button).ToArray
+				Dim b As Control() = f.Controls.Find(If(Shown.Count < 10, Button, "cmdCancel"), True)
+				If b.Length = 0 Then b = f.Controls.Find(Button, True)
+				If f.GetType.Name = "FSPIDatabaseOpen2" AndAlso Paths.Count > 0 Then f.Controls.Find("txtDBPath", True)(0).Text = Paths.Dequeue
+				If b.Length = 0 Then b = f.Controls.OfType(Of Button).OrderBy(Function(x) x.Text <> "No").ToArray
 				If b.Length = 0 Then Continue For
 				Shown.Add(f.GetType.Name)
 				If Button = "Close" Then f.BeginInvoke(New MethodInvoker(AddressOf f.Close)) : Exit Sub
@@ -43,11 +47,13 @@ Public Class SyncUtilTests
 		End Sub
 	End Class
 
-	Private Shared Function Validate(ByVal Name As String, Optional ByVal Button As String = "cmdContinue") As Integer
-		Dim Answer As New Answers(Button)
+	Private Shared Function Validate(ByVal Name As String, Optional ByVal Button As String = "cmdContinue", Optional ByVal Answer As Answers = Nothing,
+									 Optional ByVal JetPath As String = "", Optional ByVal Options As Integer = 0,
+									 Optional ByVal Prompt As SPISyncUtil.PromptOptions = SPISyncUtil.PromptOptions.PromptNever) As Integer
+		If Answer Is Nothing Then Answer = New Answers(Button)
 		Dim Util As New SPISyncUtil(cSPI)
 		Try
-			Return Util.ValidateDB("", "", Server, Name, 0, SPISyncUtil.PromptOptions.PromptNever)
+			Return Util.ValidateDB("", JetPath, Server, Name, Options, Prompt)
 		Finally
 			Util.Dispose()
 			Answer.Stop()
@@ -150,6 +156,22 @@ Public Class SyncUtilTests
 		' The Queue table the conversion changes is gone.
 		Execute(Name, "DROP TABLE Queue", "UPDATE SPI_Control SET IntegerValue = 60 WHERE ItemName = 'DBVersion'")
 		Assert.Equal(1010, Validate(Name))
+	End Sub
+
+	' The open/create dialog takes a rooted path of this machine where it takes C:\...; a relative path
+	' gets its message (a message box) and the dialog stays. Opening an existing SQL Server database
+	' (Options bit 4) doesn't check the greyed path box, whatever it holds. The last message box is the lock
+	' folder dialog's question (No keeps the folder).
+	<Fact>
+	Public Sub ValidateDB_DialogTakesPathsOfThisMachine()
+		Dim Name As String = "supath" & Guid.NewGuid.ToString("N")
+		Dim Answer As New Answers(, {"Sync.mdf", IO.Path.Combine(IO.Path.GetTempPath, Name & ".mdf")})
+		Assert.Equal(0, Validate(Name, , Answer, "", 0, SPISyncUtil.PromptOptions.PromptAlways))
+		Assert.Equal({"FSPIDatabaseOpen2", "MessageBoxForm", "FSPIDatabaseOpen2", "FSPIGetLockPath", "MessageBoxForm"}, Answer.Shown)
+		Assert.Contains("RelationRoots", Tables(Name))
+		Answer = New Answers
+		Assert.Equal(0, Validate(Name, , Answer, "Sync.mdb", 4, SPISyncUtil.PromptOptions.PromptAlways))
+		Assert.Equal({"FSPIDatabaseOpen2", "FSPIGetLockPath", "MessageBoxForm"}, Answer.Shown)
 	End Sub
 
 	Private Shared Function Copy(ByVal Answer As Answers, ByRef DB As String) As Boolean

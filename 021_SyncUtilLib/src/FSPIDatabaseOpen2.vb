@@ -64,17 +64,19 @@ Friend Class FSPIDatabaseOpen2
 			txtDBPath.Text = Trim(txtDBPath.Text)
 			txtDBPath.Text = SPIMsgManager.cSPI.SPI_UNCPath(txtDBPath.Text)
 
-			If Len(txtDBPath.Text) = 0 Then
+			If Not CreatingNewDB AndAlso optsOpenType.CheckedIndex = 1 Then
+				' An existing SQL Server database is opened by server and name: the greyed path box isn't used.
+			ElseIf Len(txtDBPath.Text) = 0 Then
 				SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(4021))
 				txtDBPath.Focus()
 				' Exit Try skips Me.Close, so the dialog stays open for the user to fix the path.
 				' The Finally block still runs.
 				Exit Try
 			Else
-				' A path has to be either UNC (\\server\...) or start with a drive letter (C:...).
-				' A bare name such as Sync.mdb is rejected.
+				' A path has to be either UNC (\\server\...), start with a drive letter (C:...) or be rooted
+				' on this machine (/...). A bare name such as Sync.mdb is rejected.
 				If Not txtDBPath.Text.StartsWith("\\") Then
-					If Mid(txtDBPath.Text, 2, 1) <> ":" Then
+					If Mid(txtDBPath.Text, 2, 1) <> ":" AndAlso Not System.IO.Path.IsPathRooted(txtDBPath.Text) Then
 						SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(4021))
 						txtDBPath.Focus()
 						Exit Try

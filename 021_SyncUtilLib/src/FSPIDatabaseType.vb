@@ -82,7 +82,7 @@ Friend Class FSPIDatabaseType
             If VB.Len(txtDBPath.Text) = 0 Then
                 cSPI.SPIMsgBox(SPI_Msg(4021), VB.MsgBoxStyle.OkOnly, "", VB.MsgBoxResult.Cancel)
                 txtDBPath.Focus()
-            ElseIf Not txtDBPath.Text.StartsWith("\\") AndAlso VB.Mid(txtDBPath.Text, 2, 1) <> ":" Then
+            ElseIf Not txtDBPath.Text.StartsWith("\\") AndAlso VB.Mid(txtDBPath.Text, 2, 1) <> ":" AndAlso Not System.IO.Path.IsPathRooted(txtDBPath.Text) Then
                 cSPI.SPIMsgBox(SPI_Msg(4021), VB.MsgBoxStyle.OkOnly, "", VB.MsgBoxResult.Cancel)
                 txtDBPath.Focus()
             ElseIf optsDBType.CheckedIndex = 0 Then
