@@ -55,6 +55,7 @@ Public Class SyncSchedMgrTests
 		SetGlobal("cSyncDBAccess", Access)
 		SetGlobal("cSyncCommon", New SyncCommonLib.SyncCommon(Common(), True, Access))
 		SetGlobal("fDesktop", NewForm("FSPISchedMgr"))
+		SyncCommonLib.fDesktop = ModuleType.GetField("fDesktop", AnyMember).GetValue(Nothing)
 		Return Name
 	End Function
 
@@ -190,7 +191,7 @@ Public Class SyncSchedMgrTests
 		                     End Sub
 		Tmr.Start()
 		Dim Args() As Object = {"", "old", False, "", True}
-		Using Logon As Form = NewForm("FSPIGenericLogon")
+		Using Logon As New SyncCommonLib.FSPIGenericLogon
 			Run(Logon, "ShowForm", Args)
 			Tmr.Dispose()
 			Assert.False(CBool(Member(Logon, "Cancel")))

@@ -99,6 +99,7 @@ Partial Friend Class FSPIDesktop
 
             cInit = New AppInitialize
             fDesktop = Me
+            SyncCommonLib.fDesktop = Me
             PropertyMgr = New SyncProperties(False)
 
 

@@ -16,6 +16,7 @@ Friend Class FSPISchedMgr
     Private Sub FSPISchedMgr_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         cSPI = New SPICommon("EvriNor", SPICommon.ProductIds.EvriNor, SPI_ProductVersion(), SPI_AssemblyVersion(), True, SPICommon.AgentPgmIDs.cNone)
         fDesktop = Me
+        SyncCommonLib.fDesktop = Me
         If Not New C_AppInitialize().AppInit() Then
             Me.Close()
             Exit Sub

@@ -39,6 +39,7 @@ Partial Public Class SyncCommon
         m_EventsToDatabase = EventsToDatabase
         m_SyncDBAccess = DBAccess
         If DBAccess IsNot Nothing Then MSyncCommon.cSyncDBAccess = DBAccess
+        If DBAccess IsNot Nothing Then MSyncCommon.cSyncCommon = Me
     End Sub
 
     Public ReadOnly Property cSyncDBAccess As SyncDBAccess

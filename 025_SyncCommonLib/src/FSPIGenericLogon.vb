@@ -1,4 +1,4 @@
-Friend Class FSPIGenericLogon
+Public Class FSPIGenericLogon
 
     Const ModuleName As String = "FSPIGenericLogon"
 
