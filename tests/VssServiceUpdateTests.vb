@@ -53,6 +53,24 @@ Public Class VssServiceUpdateTests
 		End Try
 	End Sub
 
+	' A volume of this machine, written as the service takes it (ending in "\"): the snapshot handed back
+	' reaches the volume's files, though the service upper-cases the volume's name.
+	<Fact>
+	Public Sub VssService_SnapshotReachesTheVolumesFiles()
+		Dim Volume As String = Path.Combine(Path.GetTempPath(), "Vol" & Guid.NewGuid().ToString("N"))
+		Directory.CreateDirectory(Path.Combine(Volume, "Data"))
+		File.WriteAllText(Path.Combine(Volume, "Data", "a.txt"), "on the volume")
+		Dim Vss As SPIVssSvc.SPIVss = NewVss()
+		Try
+			Dim Snapshot As String = Vss.GetLatestSnapshotPath(Volume & "\")
+			Assert.NotEqual(Volume & "\", Snapshot)
+			Assert.Equal("on the volume", File.ReadAllText(Snapshot & "Data\a.txt"))
+		Finally
+			Vss.Dispose()
+			Directory.Delete(Volume, True)
+		End Try
+	End Sub
+
 	<Fact>
 	Public Sub VssService_InvalidVolumePath_ReturnsThePathGiven()
 		Dim Vss As SPIVssSvc.SPIVss = NewVss()
