@@ -111,14 +111,14 @@ Public Class VssServiceUpdateTests
 		File.SetLastWriteTimeUtc(Path.Combine(Upd, "same.dll"), New Date(2020, 1, 2, 3, 4, 5, DateTimeKind.Utc))
 		File.SetLastWriteTimeUtc(Path.Combine(Dst, "same.dll"), New Date(2020, 1, 2, 3, 4, 5, DateTimeKind.Utc))
 		Try
-			' The agent service runs here and is stopped for the copy and started again; the other services that
-			' /N"spiagent6" names are not registered here and are skipped.
-			Using Agent As New RegisteredService(Bin, "SPIAgent6", "SPIAgentService.exe")
+			' The agent service runs here, beside the programs, and is stopped for the copy and started again; the
+			' other services that /N"spiagent6" names are not registered here and are skipped.
+			Using Agent As New RegisteredService(SchedulerFixture.Bin, "SPIAgent6", "SPIAgentService.exe")
 				Dim Port As Integer = SchedulerFixture.FreePort()
 				Agent.Run(Port)
 				Dim Pid As Integer = Agent.Pid()
 				Assert.NotEqual(0, Pid)
-				Dim Start As New ProcessStartInfo("mono", String.Format("""{0}"" /U""{1}"" /D""{2}"" /N""spiagent6""", Path.Combine(Bin, "SPIServiceUpdate.exe"), Upd, Dst)) With {.UseShellExecute = False}
+				Dim Start As New ProcessStartInfo("mono", String.Format("""{0}"" /U""{1}"" /D""{2}"" /N""spiagent6""", Path.Combine(SchedulerFixture.Bin, "SPIServiceUpdate.exe"), Upd, Dst)) With {.UseShellExecute = False}
 				Start.EnvironmentVariables("SPI_AGENT_PORT") = CStr(Port)
 				Assert.True(Process.Start(Start).WaitForExit(60000))
 				Assert.True(RegisteredService.Ended(Pid))
