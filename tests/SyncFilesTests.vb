@@ -74,12 +74,12 @@ Public Class SyncFilesTests
 		File.SetLastWriteTimeUtc(Name, If(Written = Nothing, Old, Written))
 	End Sub
 
-	' The job: the relation, or (Monitor) the monitor "mon".
-	Private Monitor As Boolean
+	' The job: the relation, or (Monitor) the monitor "mon", or (Sched) the schedule "sched".
+	Private Monitor As Boolean, Sched As Boolean
 
 	Private Function StartSyncFiles(ByVal ParamArray More() As String) As Process
 		Return Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" /Q /C""{1}"" {5} /I""{2}"" /D""{3}"" {4}",
-																		Exe, Environment.MachineName, Server, DBName, String.Join(" ", More), If(Monitor, "/M""mon""", "/R""" & RelName & """"))) With {.UseShellExecute = False})
+																		Exe, Environment.MachineName, Server, DBName, String.Join(" ", More), If(Monitor, "/M""mon""", If(Sched, "/S""sched""", "/R""" & RelName & """")))) With {.UseShellExecute = False})
 	End Function
 
 	' Runs SyncFiles as the scheduler starts it and returns its exit code.
@@ -485,6 +485,41 @@ Public Class SyncFilesTests
 		Assert.Equal(2, Job.ExitCode)
 		Assert.Equal("W", CStr(Value("SELECT Status FROM Schedules")))
 		Assert.Equal(Date.Today.AddDays(1), CDate(Value("SELECT NextExecution FROM Schedules")))
+	End Sub
+
+	' The job's file-size filter (bytes; positive skips larger files, negative smaller ones) leaves a file outside it
+	' alone and uncounted: a schedule's (Schedules.FilterFileSize), or that of a monitor's open window (MonitorIntervals)
+	' for files added during it.
+	<Theory>
+	<InlineData(1024, "small.txt", False)>
+	<InlineData(-1024, "big.txt", False)>
+	<InlineData(1024, "small.txt", True)>
+	Public Sub FileSizeFilter_SkipsFilesOutsideIt(ByVal Filter As Integer, ByVal Kept As String, ByVal Window As Boolean)
+		Monitor = Window : Sched = Not Window
+		NewRelation(SyncCommon.RuleMethods.Synchronize_Clone)
+		Dim AdoNet As SPIAdoNet = Open()
+		Insert(AdoNet, "Schedules", "ScheduleId", 1, "ScheduleName", If(Window, "mon", "sched"), "ScheduleType", If(Window, 1, 0), "Status", "W", "DesktopFolderId", 0,
+			   "SchedInterval", 0, "NextExecution", Date.Now, "ExecId", 0, "Flags", 0, "FilterFileSize", CDec(If(Window, 0, Filter)))
+		Insert(AdoNet, "JobDefinitions", "ScheduleId", 1, "JobStep", 1, "RelationId", 1)
+		Insert(AdoNet, "MonitorIntervals", "ScheduleId", 1, "IntervalId", 1, "Weekdays", "1111111", "StartTime", 0.0, "EndTime", 172799.0, "PriorityId", 0,
+			   "FilterFileSize", CDec(Filter), "Flags", 0)
+		AdoNet.Dispose()
+		Dim Job As Process = If(Window, StartSyncFiles(), Nothing)
+		Try
+			If Window Then Assert.True(Until(Function() CStr(Value("SELECT Status FROM Schedules")) = "M"))
+			WriteFile(Path.Combine(Src, "small.txt"), "small!")
+			WriteFile(Path.Combine(Src, "big.txt"), New String("x"c, 5000))
+			If Window Then
+				Assert.True(Until(Function() Listing(Dst).Length > 0))
+				Threading.Thread.Sleep(4000)
+			Else
+				Assert.Equal(0, RunSyncFiles())
+			End If
+		Finally
+			If Job IsNot Nothing Then Job.Kill()
+		End Try
+		Assert.Equal({Kept}, Listing(Dst))
+		Assert.Equal(1, CInt(Value("SELECT SUM(FilesAdded) FROM JobStatistics")))
 	End Sub
 
 	' Compare (a preview override) replaces a target only where its contents differ from the source's, as the

@@ -505,9 +505,10 @@ Partial Public Class SyncCommon
     ''' <summary>
     ''' The windows of a monitor (its MonitorIntervals) from the day before At to a week after, as start and
     ''' end: on each day its Weekdays (one digit a day, Sunday first) check, from StartTime to EndTime,
-    ''' seconds after midnight (an EndTime past 86400 ends on the next day).
+    ''' seconds after midnight (an EndTime past 86400 ends on the next day). Filters, when given, gets the
+    ''' FilterFileSize of each window's interval, in the same order.
     ''' </summary>
-    Private Function MonitorWindows(ByVal Monitor As DBTables.SchedulesRow, ByVal At As Date) As List(Of KeyValuePair(Of Date, Date))
+    Private Function MonitorWindows(ByVal Monitor As DBTables.SchedulesRow, ByVal At As Date, Optional ByVal Filters As List(Of Decimal) = Nothing) As List(Of KeyValuePair(Of Date, Date))
         Dim Intervals As New DBTables.MonitorIntervalsDataTable
         cAdoNet.FillDataTable("SELECT * FROM MonitorIntervals WHERE ScheduleId = @ScheduleId", Nothing, , , {Monitor.ScheduleId}, {"@ScheduleId"}, False, Intervals)
         Dim Windows As New List(Of KeyValuePair(Of Date, Date))
@@ -516,6 +517,7 @@ Partial Public Class SyncCommon
             For Each Interval As DBTables.MonitorIntervalsRow In Intervals
                 If DayIsChecked(Field(Interval, "Weekdays", ""), Weekday(Day)) Then
                     Windows.Add(New KeyValuePair(Of Date, Date)(Day.AddSeconds(Interval.StartTime), Day.AddSeconds(Interval.EndTime)))
+                    If Filters IsNot Nothing Then Filters.Add(Field(Interval, "FilterFileSize", 0D))
                 End If
             Next
         Next
@@ -535,6 +537,13 @@ Partial Public Class SyncCommon
             If Open <= WindowEnd Then Return WindowEnd
             WindowEnd = Open
         Loop
+    End Function
+
+    ''' <summary>The file-size filter (FilterFileSize) of the monitor's window open at At that sets one; 0 when none does.</summary>
+    Public Function MonitorWindowFilter(ByVal Monitor As DBTables.SchedulesRow, ByVal At As Date) As Decimal
+        Dim Filters As New List(Of Decimal)
+        Dim Windows As List(Of KeyValuePair(Of Date, Date)) = MonitorWindows(Monitor, At, Filters)
+        Return Enumerable.Range(0, Windows.Count).Where(Function(i) Windows(i).Key <= At AndAlso Windows(i).Value > At AndAlso Filters(i) <> 0).Select(Function(i) Filters(i)).FirstOrDefault
     End Function
 
     ''' <summary>The first run of a schedule after After (within five years), or Date.MinValue.</summary>

@@ -83,6 +83,8 @@ Friend Class RelationSync
     ''' <summary>Requests under way at most: what a stop finds done but not yet taken back stays few.</summary>
     Private Const QueueWindow As Integer = 100
     Private m_Started As DateTime
+    ''' <summary>The job's file-size filter in bytes (0: none; positive: larger files are skipped; negative: smaller ones).</summary>
+    Private m_SizeFilter As Decimal
 
     Public FilesDone As Integer, FilesScanned As Integer, NumErrors As Integer, BytesCopied As Long
     Private m_Added As Integer, m_Replaced As Integer, m_Removed As Integer, m_FoldersAdded As Integer, m_FoldersRemoved As Integer, m_FoldersScanned As Integer
@@ -176,6 +178,10 @@ Friend Class RelationSync
             SetDateRange(r)
             m_Rules.Add(r)
         Next
+        ' The schedule's (or monitor's) filter; a monitor's open window overrides it with its own, where set.
+        Dim Job As DBTables.SchedulesRow = Tables.Schedules.FirstOrDefault(Function(s) s.ScheduleId = ScheduleId)
+        If Job IsNot Nothing Then m_SizeFilter = If(Job.ScheduleType <> 0, cSyncCommon.MonitorWindowFilter(Job, Date.Now), 0D)
+        If Job IsNot Nothing AndAlso m_SizeFilter = 0 Then m_SizeFilter = Col(Job, "FilterFileSize", 0D)
         LoadHistory()
         Return True
     End Function
@@ -424,7 +430,7 @@ Friend Class RelationSync
 #End Region
 
 #Region "Rules and methods"
-    ''' <summary>The first rule (by number) whose folders, masks, size, dates and attributes take the item.</summary>
+    ''' <summary>The first rule (by number) whose folders, masks, size, dates and attributes take the item; none for a file outside the job's size filter.</summary>
     Private Function FindRule(ByVal it As Item) As Rule
         For Each r As Rule In m_Rules
             If it.IsFolder Then
@@ -434,6 +440,7 @@ Friend Class RelationSync
             If Not r.Masks.MaskIncludesSubfolder(("\" & it.Subfolder).ToLower) OrElse Not r.Masks.TestFileMasks(it.Name) Then Continue For
             Dim s As FileState = If(r.Source >= 0 AndAlso it.State(r.Source) IsNot Nothing, it.State(r.Source), it.State.FirstOrDefault(Function(x) x IsNot Nothing))
             If s IsNot Nothing Then
+                If (m_SizeFilter > 0 AndAlso s.Size > m_SizeFilter) OrElse (m_SizeFilter < 0 AndAlso s.Size < -m_SizeFilter) Then Return Nothing
                 Dim Limit As Decimal = Col(r.Row, "FilterFileSize", 0D)
                 If Limit > 0 AndAlso s.Size > Limit Then Continue For
                 Dim Written As Date = DateTime.FromFileTimeUtc(s.Time)
