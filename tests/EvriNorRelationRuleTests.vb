@@ -385,6 +385,36 @@ Public Class EvriNorRelationRuleTests
 	End Sub
 
 	<Fact>
+	Public Sub RuleNewCancelAndDelete_KeepTheTreeOnTheRule()
+		Dim DB As String = ""
+		Dim Desk As Form = NewDesktop("/tmp/evrt", DB, Rule2)
+		Dim Tree As UltraTree = CType(Member(Desk, "TreeView"), UltraTree)
+		Using New Replies
+			Pick(Desk, Node(Desk))
+			Run(Desk, "BuildRule", Node(Desk), 32767) ' File > New > Rule
+			Dim Wiz As Object = Page(Desk, True)
+			Dim Methods As ListBox = CType(Member(Wiz, "listRuleMethod"), ListBox)
+			Methods.SelectedIndex = Methods.FindStringExact(Member(Globals, "cSyncCommon").MethodName(CType(2, SyncCommonLib.SyncCommon.RuleMethods), False))
+			ClickOn(Wiz, "listRuleMethod")
+			Run(Wiz, "StdPropClass_WizardNext")
+			CType(Member(Wiz, "lvwDestinationPaths"), ListView).Items(0).Checked = True
+			For i As Integer = 1 To 3
+				Run(Wiz, "StdPropClass_WizardNext")
+			Next
+			' The new rule, the third, is selected under its expanded relation; Cancel stays on it.
+			Assert.True(Node(Desk).Expanded)
+			Assert.Same(Node(Desk, 2), Tree.ActiveNode)
+			Click(Desk, "cmdCancel_Click")
+			Assert.Same(Node(Desk, 2), Tree.ActiveNode)
+			' A deleted rule gives way to the next one.
+			Pick(Desk, Node(Desk, 0))
+			Run(Desk, "mnuEditDelete")
+			Assert.Same(Node(Desk, 0), Tree.ActiveNode)
+		End Using
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
 	Public Sub FolderBrowser_PicksARootPathAndRuleSubfolders()
 		Dim DB As String = ""
 		Dim Root As String = Path.Combine(Path.GetTempPath, "evrb" & Guid.NewGuid.ToString("N"))

@@ -134,7 +134,7 @@ Partial Friend Class FSPIDesktop
             For Each RuleRow As SyncDBLib.DBTables.RelationRulesRow In cSyncDBAccess.Tables.RelationRules.Select("RelationId=" & ParentTag.RelationId, "RuleNumber")
                 Dim Tag As New TreeViewTag
                 Tag.PropPageType = PropertyPageTypes.Rule
-                Tag.SysPropPageType = ParentTag.PropPageType
+                Tag.SysPropPageType = ParentTag.SysPropPageType
                 Tag.DesktopFolderId = ParentTag.DesktopFolderId
                 Tag.ScheduleId = ParentTag.ScheduleId
                 Tag.RelationId = ParentTag.RelationId

@@ -200,7 +200,7 @@ Partial Friend Class SyncRule
         ReNumberRules(-1)
         If (Options And SyncPropOpt_Trans) = 0 Then
             fDesktop.SaveDBTables()
-            NotifyPropertyChange(PropertyPageTypes.Rule, SyncPropFlags.spDeletedFile, RelationName, FolderId, ScheduleId, RelationId, m_RuleNum, PropertyPageTypes.Relation)
+            NotifyPropertyChange(PropertyPageTypes.Rule, SyncPropFlags.spDeletedFile, RelationName, FolderId, ScheduleId, RelationId, m_RuleNum, If(IsRestoreRel, PropertyPageTypes.Restores, PropertyPageTypes.Relations))
         End If
         If FreeTempObjs Then
             RuleRow = Nothing
@@ -247,7 +247,7 @@ Partial Friend Class SyncRule
             Next
             fDesktop.SaveDBTables()
         End With
-        NotifyPropertyChange(PropertyPageTypes.Rule, SyncPropFlags.spNewFile, RelationName, FolderId, ScheduleId, RelationId, m_RuleNum, PropertyPageTypes.Relation)
+        NotifyPropertyChange(PropertyPageTypes.Rule, SyncPropFlags.spNewFile, RelationName, FolderId, ScheduleId, RelationId, m_RuleNum, If(IsRestoreRel, PropertyPageTypes.Restores, PropertyPageTypes.Relations))
         Return True
     End Function
 
@@ -269,7 +269,7 @@ Partial Friend Class SyncRule
             RuleRow.LastAlterUser = cSPI.SPI_GetLogonId
             fDesktop.SaveDBTables()
             If Not m_AsWizard Then PropParentClass.FormChanged = False
-            NotifyPropertyChange(PropertyPageTypes.Rule, Flags, fDesktop.CreateRuleName(RuleRow, ArchivePathExists), FolderId, ScheduleId, RelationId, m_RuleNum, PropertyPageTypes.Relation)
+            NotifyPropertyChange(PropertyPageTypes.Rule, Flags, fDesktop.CreateRuleName(RuleRow, ArchivePathExists), FolderId, ScheduleId, RelationId, m_RuleNum, If(IsRestoreRel, PropertyPageTypes.Restores, PropertyPageTypes.Relations))
             Return True
         Catch ex As Exception
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
