@@ -297,6 +297,15 @@ Public Class EvriNorRelationRuleTests
 		Desk.Dispose()
 	End Sub
 
+	' The rule wizard's first pages: method Synchronize_Clone, to the first target.
+	Private Sub CloneToFirstTarget(ByVal Wiz As Object)
+		Dim Methods As ListBox = CType(Member(Wiz, "listRuleMethod"), ListBox)
+		Methods.SelectedIndex = Methods.FindStringExact(Member(Globals, "cSyncCommon").MethodName(CType(2, SyncCommonLib.SyncCommon.RuleMethods), False))
+		ClickOn(Wiz, "listRuleMethod")
+		Run(Wiz, "StdPropClass_WizardNext")
+		CType(Member(Wiz, "lvwDestinationPaths"), ListView).Items(0).Checked = True
+	End Sub
+
 	<Fact>
 	Public Sub RuleWizard_InsertsBeforeTheFirstRule()
 		Dim DB As String = ""
@@ -305,11 +314,7 @@ Public Class EvriNorRelationRuleTests
 			Pick(Desk, Node(Desk, 0))
 			Run(Desk, "InsertRule", Node(Desk, 0), 0)
 			Dim Wiz As Object = Page(Desk, True)
-			Dim Methods As ListBox = CType(Member(Wiz, "listRuleMethod"), ListBox)
-			Methods.SelectedIndex = Methods.FindStringExact(Member(Globals, "cSyncCommon").MethodName(CType(2, SyncCommonLib.SyncCommon.RuleMethods), False))
-			ClickOn(Wiz, "listRuleMethod")
-			Run(Wiz, "StdPropClass_WizardNext")
-			CType(Member(Wiz, "lvwDestinationPaths"), ListView).Items(0).Checked = True
+			CloneToFirstTarget(Wiz)
 			Run(Wiz, "StdPropClass_WizardNext")
 			Run(Wiz, "StdPropClass_WizardNext")
 			Member(Wiz, "mtxtFileMasks").Text = "*.txt"
@@ -393,11 +398,7 @@ Public Class EvriNorRelationRuleTests
 			Pick(Desk, Node(Desk))
 			Run(Desk, "BuildRule", Node(Desk), 32767) ' File > New > Rule
 			Dim Wiz As Object = Page(Desk, True)
-			Dim Methods As ListBox = CType(Member(Wiz, "listRuleMethod"), ListBox)
-			Methods.SelectedIndex = Methods.FindStringExact(Member(Globals, "cSyncCommon").MethodName(CType(2, SyncCommonLib.SyncCommon.RuleMethods), False))
-			ClickOn(Wiz, "listRuleMethod")
-			Run(Wiz, "StdPropClass_WizardNext")
-			CType(Member(Wiz, "lvwDestinationPaths"), ListView).Items(0).Checked = True
+			CloneToFirstTarget(Wiz)
 			For i As Integer = 1 To 3
 				Run(Wiz, "StdPropClass_WizardNext")
 			Next
