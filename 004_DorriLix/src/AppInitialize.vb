@@ -112,7 +112,7 @@ Friend Class AppInitialize
                     ' The key is always the first two characters, upper-cased, and the rest is the
                     ' value. For example, "/tw" gives key "/T" with value "W", and "/JC:\a.mdb"
                     ' gives key "/J" with the value parsed from "C:\a.mdb".
-                    argKey = UCase(arg.Substring(0, 2))   ' Get the paramater key
+                    argKey = UCase(Left(arg, 2))   ' Get the paramater key
                     If Len(arg) > 2 Then
                         argVal = Trim(cSPI.SPI_ParseDelimitedString(Mid(arg, 3)))
                     Else
