@@ -264,14 +264,14 @@ Module SPIMsgManager
                 For Each strItem As String In Inserts
                     strTemp = Replace(strEnglishTemplte, "{" & iInsertNum & "}", strItem)
                     If strTemp = strEnglishTemplte Then
-                        strInserts = strInserts & " " & strTemp
+                        strInserts = strInserts & " " & strItem
                     Else
                         strEnglishTemplte = strTemp
                     End If
                     If Len(strTranslatedTemplate) > 0 Then
                         strTemp = Replace(strTranslatedTemplate, "{" & iInsertNum & "}", strItem)
                         If strTemp = strTranslatedTemplate Then
-                            strInserts = strInserts & " " & strTemp
+                            strInserts = strInserts & " " & strItem
                         Else
                             strTranslatedTemplate = strTemp
                         End If
@@ -347,6 +347,7 @@ Module SPIMsgManager
         Dim mwverification As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\StrongName\Verification", False)
         ' verify that referenced assemblies are not exempt from verification
         If Not mwverification Is Nothing Then
+            Try
             Dim strKey As String
             Dim al As ArrayList
             If mwverification.SubKeyCount = 0 Then
@@ -369,6 +370,9 @@ Module SPIMsgManager
                     Throw New ApplicationException("Skip verification is not allowed on dependent assemblies. ")
                 End If
             Next
+            Finally
+                mwverification.Close()
+            End Try
         End If
     End Sub
 
