@@ -77,11 +77,12 @@ Public Class SPIVss
                     End If
                 End If
             Next
-            m_LockSnapshotList.ReleaseMutex()
             If Not snap Is Nothing Then
                 ReturnPath = snap.SnapshotPath
                 snap.ExpireDate = Date.UtcNow.AddMinutes(10)
+                m_LockSnapshotList.ReleaseMutex()
             Else
+                m_LockSnapshotList.ReleaseMutex()
                 ' Called after the lock is released, since ForceNewSnapshot takes it again.
                 ReturnPath = ForceNewSnapshot(VolumeName)
             End If
