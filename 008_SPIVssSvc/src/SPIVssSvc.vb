@@ -93,7 +93,7 @@ Public Class SPIVssSvc
             ' A failed start stops the service rather than leaving it running without a host.
             Me.Stop()
         Finally
-            cSPI.SPI_RoutinePop(iStackCnt)
+            If IsSPICommonInitialized Then cSPI.SPI_RoutinePop(iStackCnt)
         End Try
     End Sub
 
