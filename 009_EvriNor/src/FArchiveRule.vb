@@ -433,7 +433,8 @@ Routine_Exit:
             Else
                 SelRuleId = Me.comboRuleName.SelectedItem.DataValue
             End If
-            RefreshRuleData(SelRuleId)
+            SelInterval = 1
+            RefreshRuleData(SelRuleId, SelInterval)
 
         Catch Excep As Exception
             MSPIDesktop.AssertDebugNotify(Excep, , MsgBoxStyle.Critical)
@@ -620,13 +621,13 @@ Routine_Exit:
                     End If
                     TmpItem = Nothing
                 Next IntvlId
-                ' If no row matched SelIntvl, select the first row and return SelIntvl as 0
+                ' If no row matched SelIntvl, select the first row and return SelIntvl as 1
                 ' through ByRef. For example, a SelInterval of 5 on a rule with 3 intervals shows
-                ' row 1 selected but leaves SelInterval at 0.
+                ' row 1 selected and sets SelInterval to 1.
                 If RuleSet.Item(SelId).NumIntervals > 0 Then
                     If .SelectedItems.Count = 0 Then
                         .Items(0).Selected = True
-                        SelIntvl = 0
+                        SelIntvl = 1
                     End If
                 End If
             End With
