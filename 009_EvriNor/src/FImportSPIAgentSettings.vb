@@ -630,9 +630,9 @@ Skip:
 
           'Set the agent availability flag
           If (SPAgentInfo.SV_Flags And eSV_FlagConstants.eSV_OK) <> 0 Then
-            .Flags = .Flags And Not ServersFlags.UseSvrAgentAvailable
-          Else
             .Flags = .Flags Or ServersFlags.UseSvrAgentAvailable
+          Else
+            .Flags = .Flags And Not ServersFlags.UseSvrAgentAvailable
           End If
 
           If thisServerItem IsNot Nothing Then thisServerItem.SaveAgentVersion(thisAgent)
