@@ -58,12 +58,12 @@ Partial Friend Class FSPIDesktop
                     Me.Top = (ScreenSize.Height - Me.Height) \ 2
                 End If
             End If
-            If Me.Left + Me.Width > ScreenSize.Width OrElse Me.Left < 0 Then
+            If Me.Left + Me.Width > ScreenSize.Right OrElse Me.Left < ScreenSize.Left Then
                 If Me.Width > ScreenSize.Width Then
-                    Me.Left = 0
+                    Me.Left = ScreenSize.Left
                     Me.Width = ScreenSize.Width
                 Else
-                    Me.Left = (ScreenSize.Width - Me.Width) \ 2
+                    Me.Left = ScreenSize.Left + (ScreenSize.Width - Me.Width) \ 2
                 End If
             End If
 
@@ -175,6 +175,10 @@ Partial Friend Class FSPIDesktop
                 If objData.PropPageType = PropertyPageTypes.None_Schedule OrElse objData.PropPageType = PropertyPageTypes.Windows_Schedule Then
                     Dim ScheduleRow As SyncDBLib.DBTables.SchedulesRow
                     ScheduleRow = cSyncDBAccess.Tables.Schedules.FindByScheduleId(objData.ScheduleId)
+                    If ScheduleRow Is Nothing Then
+                        Beep()
+                        Exit Sub
+                    End If
                     Cmd = ScheduleRow.ScheduleName
                 Else
                     If objData.PropPageType = PropertyPageTypes.Relation_Schedule Then
