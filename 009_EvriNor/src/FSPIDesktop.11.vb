@@ -273,11 +273,13 @@ Partial Friend Class FSPIDesktop
             AssertDebugNotify(ex)
             'Attempt to reopen the original database
             Try
-                cAdoNet.SaveConnectionInfo(sNewJetPath, sNewSQLServerName, SQLDBName)
-                If cAdoNet.OpenDatabase() <> 0 Then
-                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(786) & SPIMsgManager.cSPI.SPIErr_Description & vbNewLine & vbNewLine & SPIMsgManager.SPI_Msg(3184), MsgBoxStyle.Critical, , MsgBoxResult.Cancel)
-                    'We are in dire straits, we have to exit
-                    Me.Close()
+                If Len(sNewJetPath) > 0 OrElse Len(SQLDBName) > 0 Then
+                    cAdoNet.SaveConnectionInfo(sNewJetPath, sNewSQLServerName, SQLDBName)
+                    If cAdoNet.OpenDatabase() <> 0 Then
+                        SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(786) & SPIMsgManager.cSPI.SPIErr_Description & vbNewLine & vbNewLine & SPIMsgManager.SPI_Msg(3184), MsgBoxStyle.Critical, , MsgBoxResult.Cancel)
+                        'We are in dire straits, we have to exit
+                        Me.Close()
+                    End If
                 End If
             Catch ex2 As Exception
                 SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(786) & SPIMsgManager.SPI_Msg(3184) & SPIException.SPI_ExceptionMessage(ex2), MsgBoxStyle.Critical, , MsgBoxResult.Cancel)
@@ -608,6 +610,13 @@ GetOut:
                                         "Your new database will be used by the EvriNor Scheduler Service on this machine. " + _
                                         "You need to stop and restart the EvriNor Scheduler Service so it can recognize the new database location. ", MsgBoxStyle.OkOnly)
 
+            Else
+                'reopen the previous database
+                cAdoNet.SaveConnectionInfo(OldJetPath, OldSQLServerName, OldSQLDBName)
+                If cAdoNet.OpenDatabase() <> 0 Then
+                    Me.Close()
+                    GoTo ResetBusy            'can not open previous database
+                End If
             End If
 
         Catch ex As Exception
