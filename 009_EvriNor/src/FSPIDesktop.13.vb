@@ -215,7 +215,6 @@ Partial Friend Class FSPIDesktop
             End If
 
             MsgSent = cSyncAsyncMsgs.ASyncMsgSend(AgentMsg_RecType.amRecTrace, ptrRec, AgentGuid, Nothing, 0, "", 0, 0, "", RecLen)
-            MsgSent = True
         Catch ex As Exception
             AssertDebugNotify(ex, SPI_Msg(3843), MsgBoxStyle.Information)
         Finally
@@ -402,6 +401,7 @@ Partial Friend Class FSPIDesktop
 
                         RunNowSelect = New FPreviewRestore
                         PromptRes = RunNowSelect.PreviewRestore()
+                        RunNowSelect.Dispose()
                         If PromptRes = 1 Then
                             'Yes
                             'Run now with Simulate
@@ -428,7 +428,6 @@ Partial Friend Class FSPIDesktop
                             Exit Try
 
                         Else
-                            RunNowSelect.Dispose()
                             RunNowSelect = Nothing
                         End If
                     Else
