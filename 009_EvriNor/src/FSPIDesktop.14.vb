@@ -122,6 +122,7 @@ Partial Friend Class FSPIDesktop
                 Case "ImportSPIAgentSettings"
                     Dim FImportSPIAgentSettingsForm = New FImportSPIAgentSettings()
                     FImportSPIAgentSettingsForm.ShowDialog(Me)
+                    FImportSPIAgentSettingsForm.Dispose()
                 Case "ImportRelations"
                     ' The template import only starts when the property panel reports a successful
                     ' close (0). Otherwise focus goes back to the first selected node and nothing
@@ -131,6 +132,7 @@ Partial Friend Class FSPIDesktop
                         MSPIDesktop.fDesktop.TreeView.ActiveNode = MSPIDesktop.fDesktop.TreeView.TopNode
                         Dim FTemplateJobsForm = New FTemplateJobs()
                         FTemplateJobsForm.ShowDialog(Me)
+                        FTemplateJobsForm.Dispose()
                         ' Refresh once since we're back tree
                         RefreshTree(True, True, True)
                     Else
