@@ -520,6 +520,8 @@ Partial Friend Class FSPIDesktop
                 Next
             End If
 
+            cAdoNet.CloseDB(False)
+
             ' The collected row errors go with the exception, so the user sees which rows broke a
             ' constraint and not only the exception text.
             AssertDebugNotify(ex, sMsg.ToString, MsgBoxStyle.Critical)
