@@ -77,6 +77,9 @@ Partial Friend Class FSPIDesktop
         Catch ex As System.Data.DBConcurrencyException
             cSPI.cSPILog.InsertMsg(ex.ToString, True, True)
             cAdoNet.CommitTransaction(False)
+            If bExit Then
+                cAdoNet.CloseDB(False)
+            End If
             cSPI.SPIMsgBox(SPI_Msg(2845) & SPI_Msg(2846), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
             'Replace existing data with databse data
             PropertyMgr.FormChanged = False
@@ -121,6 +124,9 @@ Partial Friend Class FSPIDesktop
 
             'Commit the transaction
             cAdoNet.CommitTransaction(False)
+            If bExit Then
+                cAdoNet.CloseDB(False)
+            End If
 
             ' The message holds the collected row errors, or is empty when no table had row
             ' errors; the original exception is kept as the inner exception.
