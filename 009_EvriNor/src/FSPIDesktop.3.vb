@@ -428,6 +428,7 @@ Partial Friend Class FSPIDesktop
             For Each SchedRow In cSyncDBAccess.Tables.Schedules.Rows
                 With SchedRow                       'Yep, find first overdue job, because that
                     If Len(.SchedServer) > 0 Then  ' is the selected server
+                        CopiedSchedToScheduler = False
                         For Each SchedLogRow In SchedulerRows
                             If SchedLogRow.Computer.ToLower = .SchedServer.ToLower Then
                                 CopiedSchedToScheduler = True
@@ -483,7 +484,7 @@ Partial Friend Class FSPIDesktop
             If FoundSchedIdToSelect Then
                 ' Continues when the overdue job's computer differs from this one, or when a local
                 ' scheduler service was found.
-                If ComputerName.ToLower <> SPIMsgManager.cSPI.SPI_GetComputerName OrElse FoundLocalScheduler Then
+                If ComputerName.ToLower <> SPIMsgManager.cSPI.SPI_GetComputerName.ToLower OrElse FoundLocalScheduler Then
                     'locate whether a scheduler was copied to a remote computer
                     StartScheduler = True
                     For Each AgentRow In SchedulerRows
@@ -494,7 +495,7 @@ Partial Friend Class FSPIDesktop
                             'the first overdue job
                             If Len(ComputerName) > 0 Then
                                 'computer was populated by the scheduled task that was overdue
-                                If ComputerName.CompareTo(AgentRow.Computer) <> 0 Then Continue For
+                                If ComputerName.ToLower <> AgentRow.Computer.ToLower Then Continue For
                                 'scheduler was copied to the correct computer, so exit
                                 StartScheduler = False
                                 Exit For
