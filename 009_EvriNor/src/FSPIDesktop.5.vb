@@ -121,6 +121,7 @@ Partial Friend Class FSPIDesktop
                 .Multiselect = False
                 .Title = SPIMsgManager.SPI_Msg(3135)
                 If .ShowDialog(Me) <> Windows.Forms.DialogResult.OK Then
+                    .Dispose()
                     Exit Sub
                 End If
                 lStorage = .FileName
@@ -374,7 +375,7 @@ Partial Friend Class FSPIDesktop
                     lTempPath = ""
                     ' Local paths are registered under the agent's access name. UNC and FTP paths
                     ' carry their own server name.
-                    If Not lSPIPathParts.IsUNC AndAlso Not lSPIPathParts.IsFTP Then
+                    If Not lSPIPathParts.IsUNC AndAlso Not lSPIPathParts.IsFTP AndAlso lSPIAgentItem IsNot Nothing Then
                         lTempPath = lSPIAgentItem.AgentAccessName
                     End If
 
@@ -680,7 +681,7 @@ Partial Friend Class FSPIDesktop
             lSkipEvents = PropClass.SkipEvents
             PropClass.Refresh()
             ' The SkipEvents value saved above is restored after the tree refresh.
-            PropClass.SkipEvents = False
+            PropClass.SkipEvents = True
             RefreshTree(False, True, False)
             ''Turn events back on
             PropClass.SkipEvents = lSkipEvents
