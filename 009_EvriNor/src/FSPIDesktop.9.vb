@@ -60,6 +60,7 @@ Partial Friend Class FSPIDesktop
         Dim PathSubRow As RelationRulePathsRow
         Dim RuleRow() As RelationRulePathsRow
         Dim SubRow As RelationRulePathsRow
+        Dim ConstraintsOff As Boolean
 
         Dim cr As Integer
 
@@ -78,6 +79,7 @@ Partial Friend Class FSPIDesktop
                 ' on revalidates the whole DataSet and throws if the refill left inconsistent
                 ' rows, so the tree is then not updated.
                 cSyncDBAccess.Tables.EnforceConstraints = False
+                ConstraintsOff = True
 
                 ' Ids are tested as nonzero integers in this order: folder, then schedule,
                 ' then relation. Only the first nonzero one is refreshed.
@@ -178,6 +180,7 @@ Partial Friend Class FSPIDesktop
                     cSyncDBAccess.Tables.RelationRulePaths.AcceptChanges()
                     cAdoNet.FillDataTable("Select * from RelationRulePaths Where RelationId=" & ObjChanges.RelationId & "and RuleNumber=" & ObjChanges.RuleNumber, CType(Nothing, System.Data.DataTable), , , , , , cSyncDBAccess.Tables.RelationRulePaths)
                 End If
+                ConstraintsOff = False
                 cSyncDBAccess.Tables.EnforceConstraints = True
             End If
 
@@ -215,6 +218,13 @@ Partial Friend Class FSPIDesktop
 
         Catch ex As Exception
             AssertDebugNotify(ex)
+            If ConstraintsOff Then
+                Try
+                    cSyncDBAccess.Tables.EnforceConstraints = True
+                Catch ex2 As Exception
+                    AssertDebugNotify(ex2)
+                End Try
+            End If
 
         Finally
             'End Update
@@ -340,6 +350,7 @@ Partial Friend Class FSPIDesktop
         Dim cr As Integer = cSPI.SPI_RoutinePush("FSPIDesktop.DeleteSyncObject")
         Dim Info As TreeViewTag
         Dim StatusBarHandle As Integer
+        Dim SetBusy As Boolean
 
         Try
             If Node Is Nothing Then Exit Sub
@@ -351,6 +362,7 @@ Partial Friend Class FSPIDesktop
             End If
 
             RefreshTreeBusy = True
+            SetBusy = True
 
             StatusBarHandle = cForms.SPI_UpdateStatusBar(SPIStatusBarEnum.sbShowText, "Deleting...", -1, Cursors.WaitCursor)
 
@@ -372,7 +384,7 @@ Partial Friend Class FSPIDesktop
                 cForms.SPI_UpdateStatusBar(SPIStatusBarEnum.sbHideText, "", StatusBarHandle)
             End If
 
-            RefreshTreeBusy = False
+            If SetBusy Then RefreshTreeBusy = False
 
             cSPI.SPI_RoutinePop(cr)
         End Try
