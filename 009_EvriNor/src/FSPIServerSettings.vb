@@ -157,12 +157,12 @@ Friend Class FSPIServerSettings
 			myRowsAgent.Dispose()
             myRowsAgent = Nothing
 
+			' The id is kept because m_ServerItem is cleared before ServerSet.Remove is called.
+			iServerId = m_ServerItem.ServerId
 			Me.comboMachineName.Items.RemoveAt(Me.comboMachineName.SelectedIndex)
 			Me.comboMachineName.SelectedIndex = -1
 			Me.comboMachineName.Focus()
 			m_NeedSave = False
-			' The id is kept because m_ServerItem is cleared before ServerSet.Remove is called.
-			iServerId = m_ServerItem.ServerId
 			m_ServerItem = Nothing
 			ClearServerInfo()
 			UpdateButtonState()
@@ -395,7 +395,7 @@ TestAgentDone:
             ' block, which sets m_SkipEvents to False, clears lblDLL_Version and calls
             ' MonitorFormChange.
             If m_SkipEvents Then Exit Sub
-            ' Held True for the whole handler so that the SelectedIndex changes and control writes
+            ' Held True for the handler, except while saving, so that the SelectedIndex changes and control writes
             ' made here are not taken as user edits.
             m_SkipEvents = True 'Avoid program events from SelectChangeds
             'First, see if there is a prior server entry that changed. In this
@@ -406,12 +406,19 @@ TestAgentDone:
                 ' left, not the new one.
                 result = cSPI.SPIMsgBox(String.Format(SPI_Msg(3151), Me.comboMachineName.Items.Item(m_CurServerIdx).DisplayText), MsgBoxStyle.YesNo, "", MsgBoxResult.Cancel)
                 If result = MsgBoxResult.Yes Then
+                    ' The save refills the list and selects the saved machine, so the row chosen
+                    ' is found again by its value afterwards.
+                    Dim Chosen As Infragistics.Win.ValueListItem = Me.comboMachineName.SelectedItem
+                    m_SkipEvents = False
                     If Not SaveServerInfo() Then
                         'If fail message, then cancel selection
+                        m_SkipEvents = True
                         Me.comboMachineName.SelectedIndex = m_CurServerIdx
                         m_SkipEvents = False
                         Exit Sub
                     End If
+                    m_SkipEvents = True
+                    If Chosen IsNot Nothing Then Me.comboMachineName.SelectedItem = Me.comboMachineName.Items.ValueList.FindByDataValue(Chosen.DataValue)
                 Else
                     'If user does not want to save, just cancel that change
                     If m_NewEntry Then
