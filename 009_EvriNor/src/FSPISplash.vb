@@ -50,6 +50,11 @@ Friend Class FSPISplash
   End Sub
 
   Private Sub FSPISplash_Closed(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Closed
+    If Me.BackgroundImage IsNot Nothing Then
+      Dim img As System.Drawing.Image = Me.BackgroundImage
+      Me.BackgroundImage = Nothing
+      img.Dispose()
+    End If
     If Me.FadeTimer IsNot Nothing Then
       Me.FadeTimer.Stop()
       Me.FadeTimer.Dispose()
