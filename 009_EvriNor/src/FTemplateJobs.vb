@@ -342,6 +342,8 @@ Public Class FTemplateJobs
                 ' server that is not flagged as an agent drops the row.
                 With WantedRootPaths(NumRootPathsWanted)
                     .Agent = Nothing
+                    .CreateRoot = False
+                    .ArchivePath = False
                     If AgentNameIdx >= 0 AndAlso Len(OurLine(CInt(AgentNameIdx))) > 0 Then
                         .Agent = AgentSet.FindAgentByServerName(OurLine(CInt(AgentNameIdx)))
                         If .Agent Is Nothing Then
@@ -380,7 +382,7 @@ Public Class FTemplateJobs
                     If AgentPasswordIdx >= 0 Then .AgentPassword = OurLine(CInt(AgentPasswordIdx))
 
                     ' Accepted values are y/yes/t/true and n/no/f/false, in any case. Anything
-                    ' else is reported, the field keeps its previous value, and the row is still
+                    ' else is reported, the field stays False, and the row is still
                     ' used.
                     If ArchivePathIdx >= 0 AndAlso Len(OurLine(CInt(ArchivePathIdx))) > 0 Then
                         Select Case OurLine(CInt(ArchivePathIdx)).ToLower
@@ -931,7 +933,7 @@ FuncExit:
             MSPIDesktop.fDesktop.SaveDBTables()
 
             'Clone rules now
-            cAdoNet.FillDataTable("Select * from RelationRules Where RelationId=" & TemplateRelId & _
+            cAdoNet.FillDataTable("Select * from RelationRules Where RelationId=" & CStr(IIf(TemplateMode, TemplateRelId, RelId)) & _
                                             " Order by RuleNumber", Nothing, CommandType.Text, 600, _
                                             Nothing, Nothing, False, RelTable, 0, Nothing, Nothing, False)
             ' A template with no rules counts as a failure, and CreateRelation reports it.
