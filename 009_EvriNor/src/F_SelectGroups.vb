@@ -270,7 +270,8 @@ Friend Class F_SelectGroups
                 SecListSelCount = 0
                 cmdOK.Enabled = False
                 AcceptButton = Me.cmdFindNow
-
+            Else
+                SecListSelCount = SecListSelCount - 1
             End If
             ' The status bar shows the count after this change takes effect.
             StatusBar.Panels("ItemsSelected").Text = CStr(SecListSelCount) & SPI_Msg(3119)  '" item(s) selected."
@@ -631,7 +632,7 @@ Friend Class F_SelectGroups
 
                             Dim sr As SearchResult
                             Dim de As DirectoryEntry
-                            Dim srCol As SearchResultCollection = ent1.FindAll()
+                            Using srCol As SearchResultCollection = ent1.FindAll()
 
                             For Each sr In srCol
                                 de = sr.GetDirectoryEntry
@@ -652,10 +653,12 @@ Friend Class F_SelectGroups
                                 End If
 
                                 SecurityList.Items.Add(lvItem)
+                                de.Dispose()
                                 If Value Mod 10 = 0 Then
                                     System.Windows.Forms.Application.DoEvents()
                                 End If
                             Next
+                            End Using
 
                             AddWellKnownGroups()
                         Else
