@@ -144,8 +144,11 @@ Friend Module MSPIDesktop
             ' from the last load.
             cSyncDBAccess.Tables.AgentLogons.Clear()
             cAdoNet.OpenDatabase()
-            cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.AgentLogons)
-            cAdoNet.CloseDB()
+            Try
+                cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.AgentLogons)
+            Finally
+                cAdoNet.CloseDB()
+            End Try
 
             ' Select returns an empty array when no scheduler is registered, so UBound below gives
             ' -1 and the count logs as 0.
@@ -204,8 +207,11 @@ Friend Module MSPIDesktop
 			' HasChanges checks the whole dataset, but only AgentLogons is written.
 			If cSyncDBAccess.Tables.HasChanges Then
                 cAdoNet.OpenDatabase()
-                cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.AgentLogons)
-                cAdoNet.CloseDB()
+                Try
+                    cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.AgentLogons)
+                Finally
+                    cAdoNet.CloseDB()
+                End Try
             End If
 		Catch EDBConcur As System.Data.DBConcurrencyException
 			cSPI.cSPILog.InsertMsg(EDBConcur.ToString)
