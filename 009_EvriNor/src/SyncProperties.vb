@@ -261,8 +261,10 @@ Friend Class SyncProperties
     ''' </summary>
     Private Function ActionDelete(ByRef PropertyType As PropertyPageTypes, ByVal FolderId As Integer, ByVal ScheduleId As Integer, ByRef RelationId As Integer, ByRef RuleNumber As Integer, ByRef RunWizard As Boolean, ByRef Options As Integer) As Integer
         Dim ExitCode As Integer
+        Dim CreatedHere As Boolean
 
         If PropClass Is Nothing Then
+            CreatedHere = True
             Select Case PropertyType
                 Case PropertyPageTypes.PropPage_Schedule
                     PropClass = New SyncSchedule
@@ -272,6 +274,7 @@ Friend Class SyncProperties
                     PropClass = New SyncRule
                 Case PropertyPageTypes.PropPage_Advanced, PropertyPageTypes.PropPage_Advanced_AgentUpdt, PropertyPageTypes.PropPage_Advanced_ServerInfo, PropertyPageTypes.PropPage_Locations
                     ' Directly handled. These can only be deleted when the parent folder is deleted.
+                    Return 0
                 Case PropertyPageTypes.PropPage_Monitor
                     PropClass = New SyncMonitor
                 Case PropertyPageTypes.PropPage_Transfers
@@ -289,9 +292,15 @@ Friend Class SyncProperties
         With PropClass
             ExitCode = PropClass.PerformAction(PropertyActions.PropAction_Delete, Options, Me, RunWizard, 0, "")
             ' The handler is disposed only after a successful delete; on failure it stays usable.
-            ' PropClass keeps referring to it in both cases.
+            ' A handler built here for the delete is dropped afterwards; an open page's handler
+            ' stays in PropClass.
             If ExitCode = 0 Then .Dispose(False)
         End With
+
+        If CreatedHere Then
+            If ExitCode <> 0 Then PropClass.Dispose(False)
+            PropClass = Nothing
+        End If
 
         ActionDelete = ExitCode
     End Function
@@ -1559,8 +1568,9 @@ Friend Class SyncProperties
             RoutineHandle = cSPI.SPI_RoutinePush(ModuleName & ".SecurityDisplay", -2)
 
             ' A new security form is created on every call and kept in m_frmSecurity until
-            ' SecurityClose closes it, either directly or through Dispose or the next
-            ' DisplayProperties.
+            ' SecurityClose closes it, either directly or through Dispose, the next
+            ' DisplayProperties or the next SecurityDisplay.
+            SecurityClose()
             m_frmSecurity = New FSecurity
             m_frmSecurity.SecurityDisplay(PropClass)
 
