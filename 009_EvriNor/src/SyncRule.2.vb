@@ -279,8 +279,8 @@ Partial Friend Class SyncRule
                 MethodDescription = SPI_Msg(3034) & SPI_Msg(3041)
             Case 10
                 MethodDescription = SPI_Msg(2115)
-                CompareType.Visible = False
-                lblCompareType.Visible = False
+                CompareType.Visible = True
+                lblCompareType.Visible = True
             Case 11
                 MethodDescription = SPI_Msg(3042)
             Case 12
