@@ -189,16 +189,18 @@ Partial Friend Class SyncRule
                 'create the browser and display folders
                 Cur = System.Windows.Forms.Cursor.Current
                 ' The wizard is disabled and a wait cursor shown while folders are read, and both
-                ' are restored afterwards. The Catch below does not restore them if browsing
-                ' throws.
+                ' are restored afterwards, also when browsing throws.
                 System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
                 MSPIDesktop.frmWizard.Enabled = False
-                clsBrowse.Browse_Create(s, daAgent, treeSubDir)
-                ' This must run after Browse_Create, because it ticks nodes in the tree that call
-                ' has just built, using the saved subfolder text and the DoSubs flag.
-                clsBrowse.CheckSubfoldersFromText(treeSubDir, .SubDir, chkDoSubs.Checked)
-                System.Windows.Forms.Cursor.Current = Cur
-                MSPIDesktop.frmWizard.Enabled = True
+                Try
+                    clsBrowse.Browse_Create(s, daAgent, treeSubDir)
+                    ' This must run after Browse_Create, because it ticks nodes in the tree that call
+                    ' has just built, using the saved subfolder text and the DoSubs flag.
+                    clsBrowse.CheckSubfoldersFromText(treeSubDir, .SubDir, chkDoSubs.Checked)
+                Finally
+                    System.Windows.Forms.Cursor.Current = Cur
+                    MSPIDesktop.frmWizard.Enabled = True
+                End Try
             End With
 
             If m_AsWizard Then
