@@ -408,7 +408,9 @@ Partial Friend Class SyncRule
             Return 0
 
         Catch ex As Exception
+            pSkipEvents = False
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
+            StdPropClass_PerformAction = 1010
         Finally
             cSPI.SPI_RoutinePop(RoutinePopIX)
         End Try
