@@ -81,6 +81,7 @@ Friend Class AppInitialize
 			' An exception leaves AppInit False and is reported as critical.
 			SPI_AssertErrAttach(ex)
             cSPI.SPI_DebugNotify(, MsgBoxStyle.Critical, False)
+			If Not cAdoNet Is Nothing Then cAdoNet.CloseDB()
 			
 		Finally
 			If Not (reg Is Nothing) Then
