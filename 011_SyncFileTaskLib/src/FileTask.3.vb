@@ -151,6 +151,10 @@ Partial Public Class FileTask
                 ' object.
                 If (m_ftpClients(m_CurActionPath.IdxPath) Is Nothing) OrElse
                    (m_ftpClients(m_CurActionPath.IdxPath).State = FtpState.Disconnected) Then
+                    If m_ftpClients(m_CurActionPath.IdxPath) IsNot Nothing Then
+                        UnregisterFtpEvents(m_ftpClients(m_CurActionPath.IdxPath))
+                        m_ftpClients(m_CurActionPath.IdxPath).Dispose()
+                    End If
                     m_ftpClients(m_CurActionPath.IdxPath) = New Ftp()
 
                 Else
@@ -258,6 +262,10 @@ Partial Public Class FileTask
 
                 If (m_sFtpClients(m_CurActionPath.IdxPath) Is Nothing) OrElse
                    (m_sFtpClients(m_CurActionPath.IdxPath).State = SftpState.Disconnected) Then
+                    If m_sFtpClients(m_CurActionPath.IdxPath) IsNot Nothing Then
+                        UnregistersFtpEvents(m_sFtpClients(m_CurActionPath.IdxPath))
+                        m_sFtpClients(m_CurActionPath.IdxPath).Dispose()
+                    End If
                     m_sFtpClients(m_CurActionPath.IdxPath) = New Sftp()
 
                 Else
@@ -451,9 +459,20 @@ Partial Public Class FileTask
             'Everything has worked
             CreateFolderViaFtp = True
 
+        Catch ex As SftpException
+            'It's probable that the Folder Already Exists; an SFTP version 3 server reports it only as "Failure"
+            If ex.Message.ToLower().Contains("already exists") OrElse
+               ex.Message.ToLower().Contains("file exists") OrElse
+               m_sFtpClients(m_CurActionPath.IdxPath).DirectoryExists(fldr) Then
+                CreateFolderViaFtp = True
+            Else
+                CreatePathEvent(m_CurActionPath, EventSeverity.Fatal, EventCategory.InitializingDirectory,
+                                "", ex)
+            End If
+
         Catch ex As FtpException
             'It's probable that the Folder Already Exists
-            If ex.Response.Code = 521 OrElse
+            If (ex.Response IsNot Nothing AndAlso ex.Response.Code = 521) OrElse
                ex.Message.ToLower().Contains("already exists") OrElse
                ex.Message.ToLower().Contains("file exists") Then
 
