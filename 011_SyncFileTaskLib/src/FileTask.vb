@@ -228,6 +228,7 @@ Partial Public Class FileTask
                         End If
                         strExisting = FullPath(m_CurActionPath, False)
                         strNew = .RootPath & .NewFileName
+                        bNewFileExists = False
                         ' Compared without regard to case, so "A.TXT" against "a.txt" counts as
                         ' the same name and the existence check is skipped.
                         If String.Compare(strExisting, strNew, True) = 0 Then
@@ -496,6 +497,7 @@ Partial Public Class FileTask
                             ' destination has no descriptor pointer and is NT, the source must be
                             ' NT too, or the path fails with SeriousError. When both are NT, the
                             ' copy ignores the destination server type.
+                            SrcFlags = Nothing
                             If .SecurityDescriptor = IntPtr.Zero AndAlso
                                     (.SuperOpenParams.NetType And &HFFFF0000) = SPICommonLib.SPICommon.NetworkTypes.Windows_NT Then
                                 ' Be sure that both the SOURCE and DESTINATION are NT if we want ACLs.
@@ -586,6 +588,7 @@ Partial Public Class FileTask
                 ' This is the FTP part
                 If Not ConnectToFtpSite(False) Then
                     CreatePathEvent(m_CurActionPath, SPICommonLib.SPICommon.EventSeverity.SeriousError, SPICommonLib.SPICommon.EventCategory.DirectoryCategory, SPIMsgManager.SPI_Msg(389), Nothing)
+                    Return False
                 End If
 
                 If FetchOutputBuffer Then
