@@ -144,7 +144,7 @@ Public Class FileTaskRequest : Implements IDisposable
          .Append("IsFolder=")
          .Append(IsFolder.ToString)
          .Append(", NodeItemId=")
-         .Append(NodeItemId.ToString)
+         .Append(NodeItemId)
          .Append(", AgentCompressLevel=")
          .Append(AgentCompressLevel.ToString)
          .Append(", HasFtpActionPath=")
@@ -378,7 +378,7 @@ Public Class FileTaskRequest : Implements IDisposable
                .SuperOpenParams = ActionPaths(j).SuperOpenParams
                .USN = ActionPaths(j).USN
                .USNDate = ActionPaths(j).USNDate
-               .VolumeKey = ActionPaths(j).VolumeKey
+               If ActionPaths(j).VolumeKey IsNot Nothing Then .VolumeKey = ActionPaths(j).VolumeKey
 
                ' Set only when an FTP path is going to be processed (Busy). FTP paths left at
                ' NoAction or with kept results do not set it.
