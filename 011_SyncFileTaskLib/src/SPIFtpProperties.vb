@@ -222,7 +222,7 @@ Public Class SPIFtpProperties
         Dim sb As New System.Text.StringBuilder(1024)
         With sb
             .Append(sIndent + "SPIFtp ")
-            .Append("HostName")
+            .Append("HostName=")
             .Append(HostName)
             .Append(", PortNumber=")
             .Append(PortNumber.ToString)
