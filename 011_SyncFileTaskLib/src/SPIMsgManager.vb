@@ -147,17 +147,18 @@ Friend Module SPIMsgManager
             Dim NewString As String
             Dim Index As Integer = 0
             Dim AppendInserts As String = ""
+            Dim EnglishAppendInserts As String = ""
             For Each Word As String In Inserts
                 NewString = Replace(SPI_Msg, "{" & Index & "}", Word, , 1, CompareMethod.Binary)
                 If NewString = SPI_Msg Then    'Didn't replace any words so add it to the end of the text
-                    AppendInserts &= " " & NewString
+                    AppendInserts &= " " & Word
                 Else
                     SPI_Msg = NewString
                 End If
                 If Len(EnglishMsg) > 0 Then
                     NewString = Replace(EnglishMsg, "{" & Index & "}", Word, , 1, CompareMethod.Binary)
                     If NewString = EnglishMsg Then    'Didn't replace any words so add it to the end of the text
-                        AppendInserts &= " " & NewString
+                        EnglishAppendInserts &= " " & Word
                     Else
                         EnglishMsg = NewString
                     End If
@@ -165,7 +166,7 @@ Friend Module SPIMsgManager
                 Index += 1
             Next
             SPI_Msg &= AppendInserts
-            If Len(EnglishMsg) > 0 Then EnglishMsg &= AppendInserts
+            If Len(EnglishMsg) > 0 Then EnglishMsg &= EnglishAppendInserts
         Catch ex As MissingManifestResourceException
             SPI_AssertErrAttach(ex)
             SPI_MsgEnabled = False
@@ -198,7 +199,7 @@ Friend Module SPIMsgManager
         Return True
     End Function
     Private Sub TrapSkipVerifications()
-        Dim Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine. _
+        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine. _
         OpenSubKey("SOFTWARE\Microsoft\StrongName\Verification", False)
 
         ' If the above subkey doesn't exist, Key will be Nothing.
@@ -226,6 +227,7 @@ Friend Module SPIMsgManager
                 Throw New ApplicationException("Skip verification is not allowed on dependent assemblies. ")
             End If
         Next
+        End Using
 
     End Sub
 
