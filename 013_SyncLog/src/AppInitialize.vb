@@ -139,6 +139,9 @@ Friend Class AppInitialize
         Catch ex As Exception
             SPI_AssertErrAttach(ex, "", "")
             cSPI.SPI_DebugNotify("", MsgBoxStyle.Critical, False)
+            If Not AppInit AndAlso cAdoNet IsNot Nothing Then
+                cAdoNet.CloseDB(False)
+            End If
 
         Finally
             If Not (key Is Nothing) Then
