@@ -138,9 +138,13 @@ Inherits System.Windows.Forms.Form
 
     If StringFont Is Nothing Then
       ' If no font is supplied, use control's
-      TextSize = CreateGraphics.MeasureString(StringText, Me.Font)
+      Using G As System.Drawing.Graphics = CreateGraphics()
+        TextSize = G.MeasureString(StringText, Me.Font)
+      End Using
     Else
-      TextSize = CreateGraphics.MeasureString(StringText, StringFont)
+      Using G As System.Drawing.Graphics = CreateGraphics()
+        TextSize = G.MeasureString(StringText, StringFont)
+      End Using
     End If
 
   End Function
@@ -262,7 +266,9 @@ Inherits System.Windows.Forms.Form
         ' drawn at x = 4.
         NewTop = 9 + ((CInt(MaxTextHeight) + 4) * (EventListNum - SkipTextRow))
         NewGenPoint = New System.Drawing.PointF(NewLeft, NewTop)
-        e.Graphics.DrawString(EventMsg(EventListNum), Me.Font, New System.Drawing.SolidBrush(Me.ForeColor), NewGenPoint)
+        Using TextBrush As New System.Drawing.SolidBrush(Me.ForeColor)
+          e.Graphics.DrawString(EventMsg(EventListNum), Me.Font, TextBrush, NewGenPoint)
+        End Using
       Else
         ' Don't draw text for the icon above.
         SkipTextRow = SkipTextRow + 1
