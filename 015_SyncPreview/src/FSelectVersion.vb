@@ -136,7 +136,9 @@ Friend Class FSelectVersion
 						Item.SubItems.Item(ListColumns.colEventDate).Text = System.DateTime.FromFileTime(VersionsListRec.CreateDate).ToString("g")
 					End If
 					Item.SubItems.Item(ListColumns.colModDate).Text = System.DateTime.FromFileTime(VersionsListRec.ModDate).ToString("g")
+					Item.SubItems.Item(ListColumns.colModDate).Tag = VersionsListRec.ModDate
 					Item.SubItems.Item(ListColumns.colCreateDate).Text = System.DateTime.FromFileTime(VersionsListRec.CreateDate).ToString("g")
+					Item.SubItems.Item(ListColumns.colCreateDate).Tag = VersionsListRec.CreateDate
 					Item.SubItems.Item(ListColumns.colSize).Text = SPIMsgManager.cSPI.SPI_FormatByteCount(CType(VersionsListRec.FileSize, Decimal), False, False, True)
 					Item.SubItems.Item(ListColumns.colAttributes).Text = SPIMsgManager.cSPI.SPI_FormatFileAttr(VersionsListRec.Attributes)
 					
@@ -205,12 +207,12 @@ Friend Class FSelectVersion
 			listVersions.Focus()
 		Else
 			Item = listVersions.SelectedItems(0)
-			' Dates are parsed back from the displayed "g" text, which keeps only hours and
-			' minutes. The FILETIME tick count (100 ns units) is divided by 1000, so one second
+			' Dates come from the stored FILETIME values kept in the date cells' tags.
+			' The FILETIME tick count (100 ns units) is divided by 1000, so one second
 			' (10,000,000 ticks) becomes 10,000.
-			CPreview.NewAlterDate = CDec(CDate(Item.SubItems(ListColumns.colModDate).Text).ToFileTime()) / 1000
+			CPreview.NewAlterDate = CDec(Item.SubItems(ListColumns.colModDate).Tag) / 1000
 			CPreview.NewAttr = FileAttrFromString(Item.SubItems(ListColumns.colAttributes).Text)
-			CPreview.NewCreateDate = CDec(CDate(Item.SubItems(ListColumns.colCreateDate).Text).ToFileTime()) / 1000
+			CPreview.NewCreateDate = CDec(Item.SubItems(ListColumns.colCreateDate).Tag) / 1000
 			SPIMsgManager.cSPI.SPI_StringToByteCount(Item.SubItems(ListColumns.colSize).Text, CPreview.NewFileSize)
 			CPreview.NewVersion = CInt(Item.Text)
 			
@@ -235,11 +237,13 @@ Friend Class FSelectVersion
 	''' columns are sized to fit their sample strings.
 	''' </summary>
 	Private Function TextWidth(ByRef StringText As String, Optional ByRef StringFont As System.Drawing.Font = Nothing) As Integer
-		If StringFont Is Nothing Then
-			TextWidth = CInt(Me.CreateGraphics.MeasureString(StringText, Me.Font).Width)
-		Else
-			TextWidth = CInt(Me.CreateGraphics.MeasureString(StringText, StringFont).Width)
-		End If
+		Using Gfx As System.Drawing.Graphics = Me.CreateGraphics
+			If StringFont Is Nothing Then
+				TextWidth = CInt(Gfx.MeasureString(StringText, Me.Font).Width)
+			Else
+				TextWidth = CInt(Gfx.MeasureString(StringText, StringFont).Width)
+			End If
+		End Using
 	End Function
 	
 	''' <summary>
