@@ -47,6 +47,7 @@ Partial Friend Class FSyncPreview
 		Dim SelectedRows As Infragistics.Win.UltraWinGrid.SelectedRowsCollection = Nothing
 		Dim SelectedNodes As Infragistics.Win.UltraWinTree.SelectedNodesCollection = Nothing
 		Dim RoutineNumber As Integer
+		Dim UpdateBegun As Boolean
 
 		Try
 			RoutineNumber = cSPI.SPI_RoutinePush("FSyncPreview.OverrideFiles", -2)
@@ -86,10 +87,10 @@ Partial Friend Class FSyncPreview
 			Do While ForceSet
 				If AskForPaths Then
 					'Obtain new path from user
-					If FileGrid.Selected.Rows.Count = 1 Then
+					If Not (SelectedRows Is Nothing) AndAlso SelectedRows.Count = 1 Then
 						SourceNumPath = 0
 						SourceRelationId = FileGrid.Selected.Rows(0).Cells(FileGrid_Actions_Column_RelationId).Value
-					ElseIf FileGrid.Selected.Rows.Count > 1 Then
+					ElseIf Not (SelectedRows Is Nothing) AndAlso SelectedRows.Count > 1 Then
 						SourceNumPath = 0
 						SourceRelationId = FileGrid.Selected.Rows(0).Cells(FileGrid_Actions_Column_RelationId).Value
 					Else
@@ -138,6 +139,7 @@ Partial Friend Class FSyncPreview
 
 				' Establish row enumeration
 				FileGrid.BeginUpdate()
+				UpdateBegun = True
 
 				'   Confirmed
 				If Not (SelectedRows Is Nothing) Then
@@ -299,6 +301,7 @@ NodeHasAlreadyBeenFilled:
 ReturnedFromOverrideFilesWith_AllDone:
 			' Pairs with BeginUpdate and is also reached by the GoTo jumps above.
 			FileGrid.EndUpdate()
+			UpdateBegun = False
 
 			'   Update counts in status panels
 			If TabControl.ActiveTab.Index = 0 Then
@@ -314,6 +317,7 @@ ReturnedFromOverrideFilesWith_AllDone:
 			SetOverrideMenuItemsState(True)
 		Catch ex As Exception
 			' Report unexpected errors
+			If UpdateBegun Then FileGrid.EndUpdate()
 			cSyncCommon.DebugNotify(ex, "", MsgBoxStyle.Critical)
 		End Try
 		' Outside the Try, so the routine is popped after a caught exception too.
