@@ -118,7 +118,7 @@ Partial Friend Class FSyncPreview
                 ' DefaultButton2 makes No the default, so pressing Enter does not start the
                 ' synchronization.
                 If cSPI.SPIMsgBox(Msg, MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2 Or MsgBoxStyle.Critical, SPI_Msg(1751), MsgBoxResult.Cancel) <> MsgBoxResult.Yes Then
-                    Exit Sub
+                    Exit Try
                 End If
             End If
 
@@ -492,6 +492,9 @@ Partial Friend Class FSyncPreview
             Dim istatusPanel As Infragistics.Win.UltraWinStatusBar.UltraStatusPanelsCollection
             istatusPanel = FileListStatus.Panels
 
+            For Each OldPanel As UltraStatusPanel In istatusPanel
+                If TypeOf OldPanel.Appearance.Image Is System.Drawing.Image Then CType(OldPanel.Appearance.Image, System.Drawing.Image).Dispose()
+            Next
             istatusPanel.Clear()
             NewPanel = New UltraStatusPanel
             NewPanel.SizingMode = PanelSizingMode.Spring
@@ -737,24 +740,24 @@ Partial Friend Class FSyncPreview
             ' make sure window is viewable by moving and resizing, if necessary
             ScreenWorkArea = Screen.FromHandle(Handle).WorkingArea
             ' If the window is as tall as the working area or taller, it is pinned to the top at
-            ' full height; otherwise it is centred. For example, with area height 1040, Height 800
-            ' and Top 400, the bottom at 1200 exceeds 1040, so Top becomes (1040 - 800) \ 2 = 120.
-            If (Top + Height) > ScreenWorkArea.Height _
-                OrElse Top < 0 Then
+            ' full height; otherwise it is centred. For example, with area top 0 and height 1040,
+            ' Height 800 and Top 400, the bottom at 1200 exceeds 1040, so Top becomes (1040 - 800) \ 2 = 120.
+            If (Top + Height) > ScreenWorkArea.Bottom _
+                OrElse Top < ScreenWorkArea.Top Then
                 If Height >= ScreenWorkArea.Height Then
-                    Top = 0
+                    Top = ScreenWorkArea.Top
                     Height = ScreenWorkArea.Height
                 Else
-                    Top = (ScreenWorkArea.Height - Height) \ 2
+                    Top = ScreenWorkArea.Top + (ScreenWorkArea.Height - Height) \ 2
                 End If
             End If
-            If (Left + Width) > ScreenWorkArea.Width _
-                OrElse Left < 0 Then
+            If (Left + Width) > ScreenWorkArea.Right _
+                OrElse Left < ScreenWorkArea.Left Then
                 If Width > ScreenWorkArea.Width Then
-                    Left = 0
+                    Left = ScreenWorkArea.Left
                     Width = ScreenWorkArea.Width
                 Else
-                    Left = (ScreenWorkArea.Width - Width) \ 2
+                    Left = ScreenWorkArea.Left + (ScreenWorkArea.Width - Width) \ 2
                 End If
             End If
 
