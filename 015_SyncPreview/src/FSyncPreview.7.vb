@@ -240,6 +240,10 @@ Partial Friend Class FSyncPreview
                     Exit Try
                 Else
                     For Each Y As UltraTreeNode In X.Nodes
+                        If CType(Y.Tag, CTreeViewTag).RelationId = RelationId And CType(Y.Tag, CTreeViewTag).NodeId = ParentNodeId Then
+                            ReturnNode = Y
+                            Exit Try
+                        End If
                         ChildNode = FindParentTreeNode(ParentNodeId, RelationId, Y)
                         If ChildNode IsNot Nothing Then
                             ReturnNode = ChildNode
