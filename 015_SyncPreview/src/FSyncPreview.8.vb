@@ -127,6 +127,7 @@ Partial Friend Class FSyncPreview
         FileHistoryRow = cSyncDBAccess.Tables.FileHistory.FindByRelationIdFileIdRootNumber(LastRelationId, FileActionRow.FileId, CShort(LastRootNumber))
         If FileHistoryRow Is Nothing Then
             OverrideBeep = True
+            cSPI.SPI_RoutinePop(hPop)
             Throw New Exception(SPI_Msg(3590))
         End If
 
@@ -155,12 +156,12 @@ Partial Friend Class FSyncPreview
             CalcFileIdCount = CInt(dt.Rows(0)("FileIdCount"))
 
             ' Count the changed subfolder FileHistory items for the same RelationId, RootId, and Action
-            FileActionsView = New DataView(cSyncDBAccess.Tables.FileActions)
-            ' Only rows in Modified state are counted. When this equals the stored child count,
-            ' every child has been changed, and the parent takes the new action.
+            FileActionsView = New DataView(cSyncDBAccess.Tables.FileHistory)
+            ' Only rows in Modified state with the new action are counted. When this equals the
+            ' stored child count, every child has been changed to it, and the parent takes the new action.
             FileActionsView.RowStateFilter = DataViewRowState.ModifiedCurrent
             With FileActionsView
-                .RowFilter = "RelationId = '" & CStr(LastRelationId) & "' AND NodeId = '" & CStr(LastNodeId) & "'"
+                .RowFilter = "RelationId = '" & CStr(LastRelationId) & "' AND NodeId = '" & CStr(LastNodeId) & "' AND RootNumber = '" & CStr(LastRootNumber) & "' AND FileAction = '" & CStr(CInt(ModifiedActionForParent)) & "'"
             End With
 
             ' If the count = the number of child nodes with ModifiedActionForParent, then set parent to ModifiedActionForParent
