@@ -144,6 +144,8 @@ Partial Friend Class FSyncPreview
                             ElseIf Not My.Computer.Keyboard.CtrlKeyDown Then
                                 FileGrid.Selected.Rows.Clear()
                                 Row.Selected = True
+                                ContextMenuFromGrid = True
+                                ContextMenuFromTree = False
                                 menuAbout.SetContextMenuUltra(Me, "Override")
                             Else
                                 menuAbout.SetContextMenuUltra(Me, "Nothing")
