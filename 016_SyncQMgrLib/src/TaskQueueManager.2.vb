@@ -311,9 +311,15 @@ Partial Public Class TaskQueueManager
                         ' If new time to process
                         If Date.Compare(.WhenToProcess, ExistingQueueItem.WhenToProcess) <> 0 AndAlso (ExistingQueueItem.MonReason And (SPIAgentSetLib.SPIAgentItem.USN_ReasonCodes.ConRename Or SPIAgentSetLib.SPIAgentItem.USN_ReasonCodes.EnRename)) = 0 Then
                             ' Can't update queued items once key values are being used
-                            m_JrnlWorkQueue.Remove(JrnlItemKey(ExistingQueueItem))
-                            ExistingQueueItem.WhenToProcess = .WhenToProcess
-                            m_JrnlWorkQueue.Add(JrnlItemKey(ExistingQueueItem), ExistingQueueItem)
+                            If m_ExpediteJrnlQueue.ContainsKey(JrnlItemKey(ExistingQueueItem)) Then
+                                m_ExpediteJrnlQueue.Remove(JrnlItemKey(ExistingQueueItem))
+                                ExistingQueueItem.WhenToProcess = .WhenToProcess
+                                m_ExpediteJrnlQueue.Add(JrnlItemKey(ExistingQueueItem), ExistingQueueItem)
+                            Else
+                                m_JrnlWorkQueue.Remove(JrnlItemKey(ExistingQueueItem))
+                                ExistingQueueItem.WhenToProcess = .WhenToProcess
+                                m_JrnlWorkQueue.Add(JrnlItemKey(ExistingQueueItem), ExistingQueueItem)
+                            End If
                             If SPIMsgManager.cSPI.cSPILog.LogIsActive Then
                                 SPIMsgManager.cSPI.cSPILog.InsertMsg(String.Format("Existing entry updated, JrnlItemNumber={0}, WhenToProcess.ToLocalTime={1}", ExistingQueueItem.JrnlItemNumber, ExistingQueueItem.WhenToProcess.ToLocalTime()), True, True)
                             End If
