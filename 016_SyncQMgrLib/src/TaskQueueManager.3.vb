@@ -59,6 +59,7 @@ Partial Public Class TaskQueueManager
         Dim IndexKey As String
         Dim RenameOldRequest As FileTaskRequest
         Dim FoundLock As Boolean
+        Dim ReleaseFailed As Boolean
         Dim JrnlItemNumStr As String
 
         Try
@@ -110,6 +111,7 @@ Partial Public Class TaskQueueManager
                         'See if we should be delaying process
                         RenameOldRequest = Nothing
                         FoundLock = False
+                        ReleaseFailed = False
                         For Each LastRequest In IndexFileTaskRequests
                             'If a close event exists and we are not trying to create the trigger, 
                             If LastRequest.Flags And JrnlFlags.JrnlCloseState_Pending AndAlso _
@@ -141,11 +143,12 @@ Partial Public Class TaskQueueManager
                             End If
                             ' A True release removed the item from the expedite queue, so the loop
                             ' restarts on the new head. On False the item stays at the head and
-                            ' falls through to the rename checks.
+                            ' falls through without another release attempt.
                             If ReleaseJrnlWorkItem(RemList.Value) Then Continue Do
+                            ReleaseFailed = True
                         End If
 
-                        If (.Flags And JrnlFlags.JrnlCloseState_Pending) AndAlso Not RenameOldRequest Is Nothing Then
+                        If (.Flags And JrnlFlags.JrnlCloseState_Pending) AndAlso Not RenameOldRequest Is Nothing AndAlso Not ReleaseFailed Then
                             ' The two creation times must fall within five seconds in either
                             ' order. For example, 10:00:01 and 10:00:04 differ by 3 seconds and
                             ' trigger a release, while a 6 second gap does not.
@@ -156,6 +159,7 @@ Partial Public Class TaskQueueManager
                                      .JrnlItemNumber, .FullPath(.TriggerPathIdx, False)), True, True)
                                 End If
                                 If ReleaseJrnlWorkItem(RemList.Value) Then Continue Do
+                                ReleaseFailed = True
                             End If
                         End If
 
@@ -173,7 +177,7 @@ Partial Public Class TaskQueueManager
                         End If
 
                         'Items found triggered by lock release that occur within five seconds of each other
-                        If (.Flags And JrnlFlags.JrnlCloseState_Pending) AndAlso Not RenameOldRequest Is Nothing Then
+                        If (.Flags And JrnlFlags.JrnlCloseState_Pending) AndAlso Not RenameOldRequest Is Nothing AndAlso Not ReleaseFailed Then
                             If Math.Abs((.WhenCreated - RenameOldRequest.WhenCreated).TotalSeconds) < 5 Then
                                 If cSPI.cSPILog.LogIsActive Then
                                     cSPI.cSPILog.InsertMsg( _
