@@ -207,9 +207,9 @@ Partial Public Class TaskQueueManager
 				' Each pass makes one agent call, so there are at most as many calls as queried
 				' sessions. The loop ends early when the agent returns nothing or the result is
 				' not flagged incomplete.
-				For Each _SessionKVP As KeyValuePair(Of Guid, FileTask) In _SessionRequests
+				For Each _SessionKVP As KeyValuePair(Of Guid, FileTask) In New List(Of KeyValuePair(Of Guid, FileTask))(_SessionRequests)
 
-					Dim _FileTask As FileTask = _SessionKVP.Value
+					Dim _FileTask As FileTask = _SessionRequests(_SessionKVP.Key)
 					' A value of Nothing marks a session whose file sets were already taken.
 					If _FileTask Is Nothing Then
 						Continue For
