@@ -36,9 +36,13 @@ Module MSyncSchedMgr
 
             ' Cleared first so the table holds only the rows returned by this fill.
             cSyncDBAccess.Tables.AgentLogons.Clear()
+            SchedulerRows = New DBTables.AgentLogonsRow() {}
             cAdoNet.OpenDatabase()
-            cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.AgentLogons)
-            cAdoNet.CloseDB()
+            Try
+                cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.AgentLogons)
+            Finally
+                cAdoNet.CloseDB()
+            End Try
             ' CurrentRows leaves out rows marked deleted. The array holds references into
             ' AgentLogons, so the next load clears the table under it and the array must be taken
             ' again.
@@ -89,8 +93,11 @@ Module MSyncSchedMgr
             ' nothing is pending, no connection is opened.
             If cSyncDBAccess.Tables.HasChanges() Then
                 cAdoNet.OpenDatabase()
-                cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.AgentLogons)
-                cAdoNet.CloseDB()
+                Try
+                    cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.AgentLogons)
+                Finally
+                    cAdoNet.CloseDB()
+                End Try
             End If
         Catch dbConErr As DBConcurrencyException
             ' Only the row named by the exception is reverted. Changes to other rows stay pending
