@@ -148,6 +148,9 @@ Friend Class SPIBrowse
                 oMalloc.Free(RtnPath)
 
             End If
+            If Not bi.pidlRoot.Equals(IntPtr.Zero) Then
+                GetSHMalloc().Free(bi.pidlRoot)
+            End If
             cSPI.SPI_MemoryFree(NamePtr)
 
         Catch e As Exception
