@@ -19,7 +19,7 @@ Public Class NumericConverter
         Dim strValue As String = value.ToString()
 
         ' Text that does not parse as an integer is returned unchanged.
-        If Integer.TryParse(strValue, intReturnValue) Then Return intReturnValue
+        If Integer.TryParse(strValue, NumberStyles.Integer Or NumberStyles.AllowThousands, culture, intReturnValue) Then Return intReturnValue
 
         Return value
 
