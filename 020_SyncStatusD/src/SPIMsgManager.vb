@@ -272,6 +272,7 @@ Friend Module SPIMsgManager
         Reg = Microsoft.Win32.Registry.LocalMachine. _
             OpenSubKey("SOFTWARE\Microsoft\StrongName\Verification", False)
         If Reg IsNot Nothing Then
+            Try
             If Reg.SubKeyCount = 0 Then Exit Sub
             SkipVerificationList = New ArrayList
             For Each Key As String In Reg.GetSubKeyNames()
@@ -281,6 +282,9 @@ Friend Module SPIMsgManager
             For Each Name As AssemblyName In AssemblyReferences
                 If SkipVerificationList.Contains(Name.Name) Then Throw New ApplicationException("Skip verification is not allowed on dependent assemblies. ")
             Next
+            Finally
+                Reg.Close()
+            End Try
 
         End If
 
