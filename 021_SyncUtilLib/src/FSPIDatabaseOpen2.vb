@@ -204,6 +204,7 @@ Friend Class FSPIDatabaseOpen2
                                 sqlConn = Nothing
                             Catch ex As Exception
                                 SPIMsgManager.SPI_AssertErrAttach(ex)
+                                sqlConn.Dispose()
                                 ' The rethrow is caught by the outer handler, which reports the
                                 ' error. Me.Close is skipped, so the dialog stays open.
                                 Throw ex
