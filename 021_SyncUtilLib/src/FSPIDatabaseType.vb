@@ -45,6 +45,7 @@ Friend Class FSPIDatabaseType
                     Catch ex As Exception
                         cSPI.SPIMsgBox(SPI_Msg(882) & vbNewLine & SPI_Msg(883, VB.Err.Number.ToString) & vbNewLine & VB.Err.Description, VB.MsgBoxStyle.Critical, Reflection.Assembly.GetExecutingAssembly.GetName.Name, VB.MsgBoxResult.Cancel)
                         Me.Visible = True
+                        theFileDialog.Dispose()
                         Return
                     End Try
                 End If
