@@ -549,8 +549,8 @@ RoutineExit:
                     FieldList = FieldList & "UNIQUE "
                 End If
 
-                ' Every index that is not a primary key is emitted as NONCLUSTERED.
-                FieldList = FieldList & "NONCLUSTERED "
+                ' Every index that is not a primary key follows the index's Clustered flag.
+                FieldList = FieldList & If(DBIndex.Clustered, "CLUSTERED ", "NONCLUSTERED ")
 
                 FieldList = FieldList & "INDEX [" & DBIndex.Name
                 FieldList = FieldList & "] ON [" & DBTable.Name & "] ("
@@ -795,7 +795,9 @@ RoutineExit:
 
             Dim nRc As Integer = cSPI.SPI_RoutinePush(ModuleName & ".Dispose", -2)
             If Not DBCatalog Is Nothing Then
+                Dim DBConnection As ADODB.Connection = CType(DBCatalog.ActiveConnection, ADODB.Connection)
                 DBCatalog.ActiveConnection = Nothing
+                If Not DBConnection Is Nothing Then DBConnection.Close()
                 DBCatalog = Nothing
             End If
 
