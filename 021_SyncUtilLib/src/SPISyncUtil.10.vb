@@ -664,6 +664,10 @@ Partial Public Class SPISyncUtil
         Catch eX As Exception
             Throw
         Finally
+            If dr IsNot Nothing Then
+                dr.Close()
+                dr = Nothing
+            End If
             cSPI.SPI_RoutinePop(MyScope)
         End Try
     End Sub
