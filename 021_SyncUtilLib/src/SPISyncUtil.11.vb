@@ -105,9 +105,13 @@ Partial Public Class SPISyncUtil
             cSyncDBAccess.Tables.Security.Clear()
         Catch oExcept As Exception
             MSPISyncUtil.AssertDebugNotify(oExcept)
+            cSyncDBAccess.DataAdapterFree(cSyncDBAccess.Tables.DesktopFolders)
+            cSyncDBAccess.DataAdapterFree(cSyncDBAccess.Tables.Security)
+            Throw
+        Finally
+            ' This sits in Finally so the routine is popped after an error as well.
+            SPIMsgManager.cSPI.SPI_RoutinePop(lMsgNum)
         End Try
-        ' This sits outside the Try so the routine is popped after a caught error as well.
-        SPIMsgManager.cSPI.SPI_RoutinePop(lMsgNum)
     End Sub
 
     Private Function MaxTextValue(ByVal SourceText As String, ByVal IdText As String, Optional ByVal AsIndex As Boolean = False) As String
@@ -252,6 +256,7 @@ Partial Public Class SPISyncUtil
                     Exit Function
                 Catch e As Exception
                     lErr = Err.Number
+                    If TypeOf e Is SqlClient.SqlException Then lErr = CType(e, SqlClient.SqlException).Number
                     cSPI.SPI_ErrAttach(0, "Err.Number=" & lErr, , , , , , , e)
                     ' Provider errors can carry this code only in the message text and not in
                     ' Err.Number.
@@ -268,6 +273,8 @@ Partial Public Class SPISyncUtil
                         Randomize()
                         cSPI.SPI_Sleep(Rnd() * 1000)
 
+                    Else
+                        Exit While
                     End If
                 End Try
             End While
