@@ -59,10 +59,10 @@ Partial Public Class SPISyncUtil
                     ' The Finally block disposes TmpAdoNet on every path.
                     Try
                         If (TmpAdoNet.IsJet) Then
-                            TmpAdoNet.SaveConnectionInfo("", NewSQLServer, NewSQLDatabase)
+                            TmpAdoNet.SaveConnectionInfo(NewDataSource, "", "")
                             TmpAdoNet.OpenDatabase("", False, True)
-                            CheckTables = TmpAdoNet.OleDBConnection.GetSchema("Tables")
-                            ' Any row returned, of any table type, counts as not empty.
+                            CheckTables = TmpAdoNet.OleDBConnection.GetSchema("Tables", New String() {Nothing, Nothing, Nothing, "TABLE"})
+                            ' Any user table returned counts as not empty.
                             If (CheckTables.Rows.Count > 0) Then
                                 strMessage = "Unable to use the target database because it is not empty. "
                             Else
@@ -131,10 +131,10 @@ Partial Public Class SPISyncUtil
         WelcomeForm.SetMessage("")
         ' Lets the cleared welcome message repaint before the caller starts the long copy.
         System.Windows.Forms.Application.DoEvents()
-        cSPI.SPI_RoutinePop(handle)
 ' Each GoTo lands here with bOK still False, so every early exit reports that the upgrade was
 ' declined.
 ExitOpenNewDB:
+        cSPI.SPI_RoutinePop(handle)
         Return bOK
     End Function
 
