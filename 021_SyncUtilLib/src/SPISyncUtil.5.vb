@@ -49,6 +49,7 @@ Partial Public Class SPISyncUtil
 
         Success = True
         newLogFileName = ""
+        SyncConnection = Nothing
         Try
             ' Each push is paired with the pop in Finally, including on error paths.
             lStackPos = SPIMsgManager.cSPI.SPI_RoutinePush("SPISyncUtil.CopyDatabasePrepare", -2)
@@ -171,6 +172,7 @@ Partial Public Class SPISyncUtil
                     ' Takes the connection string from the catalog's active connection, so later
                     ' opens use the same string that created the file.
                     cAdoNet.DBConnString = CType(catDB.ActiveConnection, ADODB.Connection).ConnectionString
+                    CType(catDB.ActiveConnection, ADODB.Connection).Close()
                     cAdoNet.OpenDatabase("", False)
 
                 Else 'new is sql server
@@ -204,7 +206,11 @@ Partial Public Class SPISyncUtil
                             Else
                                 NewDataSource = DBFilePath
                                 lPos = InStrRev(NewDataSource, ".", -1, CompareMethod.Text)
-                                newLogFileName = Left(NewDataSource, lPos - 1) & "_log.ldf"
+                                If lPos > 0 Then
+                                    newLogFileName = Left(NewDataSource, lPos - 1) & "_log.ldf"
+                                Else
+                                    newLogFileName = NewDataSource & "_log.ldf"
+                                End If
                             End If
                         Else
                             If Len(DBName) = 0 Then
@@ -620,6 +626,10 @@ Partial Public Class SPISyncUtil
             SPIMsgManager.SPI_AssertErrAttach(ex)
             Throw
         Finally
+            If SyncConnection IsNot Nothing Then
+                SyncConnection.Dispose()
+                SyncConnection = Nothing
+            End If
             cSPI.SPI_RoutinePop(lStackPos)
         End Try
     End Sub
