@@ -599,9 +599,9 @@ Partial Class SPISyncUtil
                     NewRow.Flags = _
                             .GetInt32(Ord_Flags) _
                             Or 8192
-                    ' A source of exactly 32 has no ServerId column. A fresh id is taken from the
+                    ' A source of 32 or below has no ServerId column. A fresh id is taken from the
                     ' ServerId counter of the new database, and the other columns get defaults.
-                    If UpgradeFrom = 32 Then
+                    If UpgradeFrom <= 32 Then
                         'Add in added fields needed
                         'Add in new server Id
                         NewServerId = cAdoNet.ControlNumIncrement("ServerId", 1)
