@@ -124,22 +124,20 @@ Partial Public Class SPISyncUtil
                 If UpgradeFrom > 32 Then
                     cntStatsResetInterval = .GetOrdinal("StatsResetInterval")
                     cntLoggingLevel = .GetOrdinal("LoggingLevel")
+                End If
 
-                    If UpgradeFrom >= 50 Then
-                        cntNextSchedExec = .GetOrdinal("NextSchedExec")
-                        cntLastAlterDate = .GetOrdinal("LastAlterDate")
-                        cntEventLogLevel = .GetOrdinal("EventLogLevel")
-                        cntLogPath = .GetOrdinal("LogPath")
-                        cntDesktopFolderId = .GetOrdinal("DesktopFolderId")
-                        cntNextSecurityId = .GetOrdinal("NextSecurityId")
-                        cntSchedInterval = .GetOrdinal("SchedInterval")
+                If UpgradeFrom >= 50 Then
+                    cntNextSchedExec = .GetOrdinal("NextSchedExec")
+                    cntLastAlterDate = .GetOrdinal("LastAlterDate")
+                    cntEventLogLevel = .GetOrdinal("EventLogLevel")
+                    cntLogPath = .GetOrdinal("LogPath")
+                    cntDesktopFolderId = .GetOrdinal("DesktopFolderId")
+                    cntNextSecurityId = .GetOrdinal("NextSecurityId")
+                    cntSchedInterval = .GetOrdinal("SchedInterval")
 
-                    Else
-                        cntLastAlter = .GetOrdinal("LastAlter")
-                        cntInterval = .GetOrdinal("Interval")
-                    End If
-
-
+                Else
+                    cntLastAlter = .GetOrdinal("LastAlter")
+                    cntInterval = .GetOrdinal("Interval")
                 End If
 
 
