@@ -441,8 +441,13 @@ Partial Public Class SPISyncUtil : Implements IDisposable
 
         Catch ex As Exception
             Throw
+        Finally
+            If reader IsNot Nothing Then
+                reader.Close()
+                reader = Nothing
+            End If
+            cSPI.SPI_RoutinePop(j)
         End Try
-        cSPI.SPI_RoutinePop(j)
     End Sub
     ''' <summary>
     ''' Copies SmtpProfiles. All rows are written in one update at the end.
