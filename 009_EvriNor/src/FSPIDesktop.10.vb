@@ -46,16 +46,16 @@ Partial Friend Class FSPIDesktop
             Me.Width = CInt(Key.GetValue("WinWidth", Me.Width))
             'Make sure the form is on the screen
             Dim ScreenSize As Rectangle = Screen.FromHandle(Me.Handle).WorkingArea
-            ' This checks against the working area's size. For example, with Height 1040, Height
-            ' 600 and Top 700, the bottom edge reaches 1300, so Top becomes (1040-600)\2 = 220.
-            If Me.Top + Me.Height > ScreenSize.Height OrElse Me.Top < 0 Then
+            ' This checks against the working area's bounds. For example, with a working area from 0
+            ' to 1040, Height 600 and Top 700, the bottom edge reaches 1300, so Top becomes (1040-600)\2 = 220.
+            If Me.Top + Me.Height > ScreenSize.Bottom OrElse Me.Top < ScreenSize.Top Then
                 ' A window at least as tall as the working area is pinned to the top and shrunk to
                 ' fit.
                 If Me.Height >= ScreenSize.Height Then
-                    Me.Top = 0
+                    Me.Top = ScreenSize.Top
                     Me.Height = ScreenSize.Height
                 Else
-                    Me.Top = (ScreenSize.Height - Me.Height) \ 2
+                    Me.Top = ScreenSize.Top + (ScreenSize.Height - Me.Height) \ 2
                 End If
             End If
             If Me.Left + Me.Width > ScreenSize.Right OrElse Me.Left < ScreenSize.Left Then
