@@ -332,4 +332,51 @@ Public Class EvriNorTests
 		Assert.Equal(2, Query(DB, "SELECT * FROM AgentLogons WHERE AgentGUID = ''").Length)
 		Desk.Dispose()
 	End Sub
+
+	' A schedule deleted since the tree was loaded: Run beeps and tells of no error, as for a relation.
+	<Fact>
+	Public Sub Run_OfADeletedScheduleShowsNoError()
+		Dim DB As String = ""
+		NewDB("/tmp/evrungone", DB)
+		Dim Desk As Form = Desktop(DB)
+		Dim Nightly As UltraTreeNode = FindNode(Tree(Desk).Nodes, "Nightly")
+		Dim Schedules As DataTable = CType(Globals.GetField("cSyncDBAccess", AnyMember).GetValue(Nothing), SyncDBAccess).Tables.Schedules
+		Schedules.Select("ScheduleName = 'Nightly'")(0).Delete()
+		Schedules.AcceptChanges()
+		Using Answer As New Answers
+			Invoke(Desk, "RunJobNow", Nightly, False, 0, 0, Missing.Value, "", False, False)
+			Assert.Equal(0, Answer.Boxes)
+		End Using
+		Desk.Dispose()
+	End Sub
+
+	' A delete asked for while another job holds the tree is refused and leaves that job's hold.
+	<Fact>
+	Public Sub Delete_WhileBusy_KeepsTheOtherJobsHold()
+		Dim DB As String = ""
+		NewDB("/tmp/evbusy", DB)
+		Dim Desk As Form = Desktop(DB)
+		Dim Docs As UltraTreeNode = FindNode(Tree(Desk).Nodes, "Docs")
+		Dim Busy As FieldInfo = Desk.GetType.GetField("RefreshTreeBusy", AnyMember)
+		Busy.SetValue(Desk, True)
+		Invoke(Desk, "DeleteSyncObject", Docs)
+		Assert.True(CBool(Busy.GetValue(Desk)))
+		Assert.Single(Query(DB, "SELECT * FROM RelationRoots"))
+		Desk.Dispose()
+	End Sub
+
+	' On loading the tree, a schedule naming a scheduler that is gone loses it, also after one naming a
+	' scheduler that is there.
+	<Fact>
+	Public Sub TreeLoad_ClearsEachScheduleOfARemovedScheduler()
+		Dim DB As String = ""
+		NewDB("/tmp/evgone", DB)
+		Dim Access As New SyncDBAccess(SPIMsgManager.cSPI, Open(DB))
+		AddRow(Access, "AgentLogons", "AgentPgmID", CInt(SPICommon.AgentPgmIDs.Scheduler), "Computer", "elsewhere", "AgentGUID", Guid.NewGuid.ToString("B"), "Logon", Date.UtcNow)
+		Access.AdoNet.ExecuteCmd("UPDATE Schedules SET SchedServer = 'Elsewhere' WHERE ScheduleName = 'Nightly'")
+		Access.AdoNet.ExecuteCmd("UPDATE Schedules SET SchedServer = 'gone' WHERE ScheduleName = 'Watch'")
+		Access.AdoNet.Dispose()
+		Desktop(DB).Dispose()
+		Assert.Equal("", CStr(Query(DB, "SELECT SchedServer FROM Schedules WHERE ScheduleName = 'Watch'")(0)(0)))
+	End Sub
 End Class
