@@ -415,6 +415,40 @@ Public Class EvriNorScheduleMonitorTests
 	End Sub
 
 	<Fact>
+	Public Sub ArchiveRules_RemoveIntervalOnOpeningTakesTheRowShownSelected()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evai", DB, Rel)
+		Dim Dlg As Form = CType(Activator.CreateInstance(Asm.GetType("EvriNor.FArchiveRule"), True), Form)
+		Using Reply As New Replies
+			Dlg.Show()
+			Reply.On("FArchiveRuleName", Sub(f)
+				                             Member(f, "txtRuleName").Text = "Keep"
+				                             Click(f, "cmdSave_Click")
+			                             End Sub)
+			Reply.On("FArchiveRuleInterval", Sub(f)
+				                                 Member(f, "nudCount").Value = 2
+				                                 Member(f, "nudMaxVersions").Value = 3
+				                                 Click(f, "cmdOK_Click")
+			                                 End Sub)
+			Click(Dlg, "cmdNewRule_Click")
+			Reply.On("FArchiveRuleInterval", Sub(f)
+				                                 Member(f, "chkNeverEnds").Checked = True
+				                                 Click(f, "cmdOK_Click")
+			                                 End Sub)
+			Click(Dlg, "cmdNewInterval_Click")
+			Dlg.Close()
+			' Opened again, the dialog shows the first interval selected; Remove Interval removes that one.
+			Dlg = CType(Activator.CreateInstance(Asm.GetType("EvriNor.FArchiveRule"), True), Form)
+			Dlg.Show()
+			Assert.True(CType(Member(Dlg, "lvwIntervals"), ListView).Items(0).Selected)
+			Click(Dlg, "cmdRemoveInterval_Click")
+			Dlg.Close()
+		End Using
+		Assert.Equal({"5983891200:2"}, Rows(DB, "SELECT IntervalEnd, MaxVersions FROM ArchiveRules").Select(Function(r) CLng(r(0)) & ":" & r(1)))
+		Desk.Dispose()
+	End Sub
+
+	<Fact>
 	Public Sub Security_InheritanceOffCopiesTheFolderEntriesAndOnDropsThem()
 		Dim DB As String = "", Rel As Integer
 		Dim Desk As Form = NewDesktop("/tmp/evsi", DB, Rel)
