@@ -246,6 +246,40 @@ Public Class SyncPreviewTests
 		EndJob()
 	End Sub
 
+	' The override menu of a grid row opened after one of the tree acts on that row alone, not on the node's files.
+	<Fact>
+	Public Sub Override_FromTheGridAfterTheTreeActsOnTheRow()
+		OpenPreview()
+		ShowRoot()
+		Form.GetType.GetField("ContextMenuFromTree", AnyMember).SetValue(Form, True)
+		Dim Grid As Infragistics.Win.UltraWinGrid.UltraGrid = CType(Member("FileGrid"), Infragistics.Win.UltraWinGrid.UltraGrid)
+		Dim View As DataGridView = Grid
+		Dim Row As Integer = Enumerable.Range(0, Grid.Rows.Count).First(Function(i) CStr(Grid.Rows(i).Cells("FileName").Value) = "a.txt")
+		Dim Cell As Drawing.Rectangle = View.GetCellDisplayRectangle(View.Columns("FileName").Index, Row, False)
+		GetType(Control).GetMethod("OnMouseDown", AnyMember).Invoke(Grid, {New MouseEventArgs(MouseButtons.Right, 1, Cell.X + Cell.Width \ 2, Cell.Y + Cell.Height \ 2, 0)})
+		Override(2, False)
+		Assert.Equal("2/5 2/8", Actions("a.txt"))
+		Assert.Equal("5/0 9/0", Actions("c.txt"))
+		Run("FSyncPreview_FormClosed", Form, Nothing)
+		EndJob()
+	End Sub
+
+	' Run declined (the relations overlap, the question answered No): nothing starts and the routine stack is as before.
+	<Fact>
+	Public Sub RunFromPreview_DeclinedLeavesTheRoutineStack()
+		OpenPreview()
+		Dim Access As SyncDBAccess = CType(ModuleType.GetField("cSyncDBAccess", AnyMember).GetValue(Nothing), SyncDBAccess)
+		Dim Root As DataRow = Access.Tables.RootPaths.NewRow
+		Root("RelationId") = 2 : Root("RootNumber") = 1S : Root("RootPath") = Src & "\sub" : Root("ServerId") = 0 : Root("AgentId") = 0 : Root("Flags") = 0
+		Access.Tables.RootPaths.Rows.Add(Root)
+		Dim Entries As Integer = SPIMsgManager.cSPI.SPI_StackEntries
+		Run("RunSynchronization")
+		Assert.Equal(Entries, SPIMsgManager.cSPI.SPI_StackEntries)
+		Assert.False(CBool(Member("SyncFired")))
+		Run("FSyncPreview_FormClosed", Form, Nothing)
+		Assert.Equal(2, EndJob())
+	End Sub
+
 	' Run from the preview: SyncFiles carries out the actions with the user's overrides: a.txt moved to the
 	' target (the paths asked for, as the dialog offers them), c.txt skipped.
 	<Fact>
@@ -277,6 +311,7 @@ Public Class SyncPreviewTests
 	<Fact>
 	Public Sub ArchiveVersion_ThePickedVersionIsCopied()
 		File.WriteAllText(Path.Combine(Src, "c.txt~0001F.~~A"), "gamma 1")
+		File.SetLastWriteTime(Path.Combine(Src, "c.txt~0001F.~~A"), New Date(2021, 3, 4, 5, 6, 7))
 		Dim AdoNet As SPIAdoNet = OpenDB()
 		AdoNet.ExecuteCmd("UPDATE RootPaths SET Flags = 512 WHERE RootNumber = 1")
 		AdoNet.Dispose()
@@ -302,6 +337,9 @@ Public Class SyncPreviewTests
 		Override(8, True)
 		Answer.Stop()
 		Assert.Equal("10/5 9/0", Actions("c.txt"))
+		' The source's history row (as the list shows it) takes the version's own date, to the second.
+		Dim Access As SyncDBAccess = CType(ModuleType.GetField("cSyncDBAccess", AnyMember).GetValue(Nothing), SyncDBAccess)
+		Assert.Equal(CDec(New Date(2021, 3, 4, 5, 6, 7).ToFileTime) / 1000, Access.Tables.FileHistory.Select("FileName = 'c.txt' AND RootNumber = 1")(0)("AlterDate"))
 		Run("RunSynchronization")
 		Assert.Equal(0, EndJob())
 		Assert.Equal("gamma 1", File.ReadAllText(Path.Combine(Dst, "c.txt")))
