@@ -151,6 +151,24 @@ Public Class SyncSchedMgrTests
 		Assert.Empty(ReadBack(Name))
 	End Sub
 
+	' A save and a reload that fail (the table is gone) close the connection, and the failed reload
+	' keeps none of the rows it cleared.
+	<Fact>
+	Public Sub FailedSaveAndReload_CloseTheConnection_AndListNoClearedRows()
+		Dim Name As String = Start()
+		Run(ModuleType, "SchedulersLoadRows")
+		CType(ModuleType.GetField("SchedulerRows").GetValue(Nothing), DBTables.AgentLogonsRow()).Single().AgentIPAddr = "10.0.0.3"
+		Dim Other As SyncDBAccess = Open(Name)
+		Other.AdoNet.ExecuteCmd("DROP TABLE AgentLogons")
+		Other.AdoNet.Dispose()
+		Dim Conn As Data.SqlClient.SqlConnection = CType(ModuleType.GetField("cAdoNet", AnyMember).GetValue(Nothing), SPIAdoNet).SQLDBConnection
+		Run(ModuleType, "SchedulersSaveUpdates")
+		Assert.Equal(ConnectionState.Closed, Conn.State)
+		Run(ModuleType, "SchedulersLoadRows")
+		Assert.Equal(ConnectionState.Closed, Conn.State)
+		Assert.Empty(CType(ModuleType.GetField("SchedulerRows").GetValue(Nothing), DBTables.AgentLogonsRow()))
+	End Sub
+
 	' The scheduler service registered here: Start brings it up (it logs on to its database), Status shows
 	' it running, Stop ends its process and Status shows it stopped.
 	<Fact>
