@@ -357,6 +357,7 @@ Partial Public Class SPISyncUtil
                             cAdoNet.SaveConnectionInfo(NewDataSource)
                             catDB = New ADOX.Catalog
                             catDB.Create(cAdoNet.DBConnString)
+                            CType(catDB.ActiveConnection, ADODB.Connection).Close()
                             cAdoNet.OpenDatabase("", False)
                         End If
                     End If
