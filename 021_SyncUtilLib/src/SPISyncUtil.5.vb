@@ -334,7 +334,7 @@ Partial Public Class SPISyncUtil
                                 ' When not copying into an existing file, a Jet file that already
                                 ' has tables is deleted and recreated. An empty one is kept open
                                 ' and reused, with Success set to False.
-                                If cAdoNet.OleDBConnection.GetSchema("Tables").Rows.Count > 0 Then
+                                If cAdoNet.OleDBConnection.GetSchema("Tables", New String() {Nothing, Nothing, Nothing, "TABLE"}).Rows.Count > 0 Then
                                     cAdoNet.CloseDB()
                                     Kill(NewDataSource)
                                 Else
