@@ -218,4 +218,17 @@ Public Class SyncUtilTests
 		Assert.Contains(Name, T.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
 		Assert.DoesNotContain(Name & "_copy", T.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
 	End Sub
+
+	' A drop that fails for good (no such database) gives up at once; only a database in use is retried, for up to five minutes.
+	<Fact>
+	Public Sub DropSQLDatabase_GivesUpOnAMissingDatabase()
+		Dim Util As New SPISyncUtil(cSPI), Watch As Stopwatch = Stopwatch.StartNew
+		Try
+			Dim Drop As Reflection.MethodInfo = GetType(SPISyncUtil).GetMethod("DropSQLDatabase", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+			Assert.False(CBool(Drop.Invoke(Util, {"sumissing" & Guid.NewGuid.ToString("N"), Server})))
+		Finally
+			Util.Dispose()
+		End Try
+		Assert.InRange(Watch.Elapsed.TotalSeconds, 0, 60)
+	End Sub
 End Class
