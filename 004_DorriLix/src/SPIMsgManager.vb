@@ -261,6 +261,7 @@ Module SPIMsgManager
                 Dim strTemp As String
                 Dim iInsertNum As Integer = 0
                 Dim strInserts As String = ""
+                Dim strTranslatedInserts As String = ""
                 For Each strItem As String In Inserts
                     strTemp = Replace(strEnglishTemplte, "{" & iInsertNum & "}", strItem)
                     If strTemp = strEnglishTemplte Then
@@ -271,7 +272,7 @@ Module SPIMsgManager
                     If Len(strTranslatedTemplate) > 0 Then
                         strTemp = Replace(strTranslatedTemplate, "{" & iInsertNum & "}", strItem)
                         If strTemp = strTranslatedTemplate Then
-                            strInserts = strInserts & " " & strItem
+                            strTranslatedInserts = strTranslatedInserts & " " & strItem
                         Else
                             strTranslatedTemplate = strTemp
                         End If
@@ -281,7 +282,7 @@ Module SPIMsgManager
                 strEnglishTemplte = strEnglishTemplte & strInserts
 
                 If Len(strTranslatedTemplate) > 0 Then
-                    strTranslatedTemplate = strTranslatedTemplate & strInserts
+                    strTranslatedTemplate = strTranslatedTemplate & strTranslatedInserts
                 End If
 
             Catch mfe As System.Resources.MissingManifestResourceException
