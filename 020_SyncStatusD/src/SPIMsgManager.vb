@@ -196,11 +196,12 @@ Friend Module SPIMsgManager
             Dim TempMsg As String
             Dim InsertCount As Integer
             Dim InsertsInfo As String = ""
+            Dim EngInsertsInfo As String = ""
             For Each InsertStr As String In Inserts
                 TempMsg = Replace(SPI_Msg, "{" & InsertCount & "}", InsertStr)
                 'Possibly the # of inserts was less than the # of placeholders
                 If TempMsg = SPI_Msg Then
-                    InsertsInfo = InsertsInfo & " " & TempMsg
+                    InsertsInfo = InsertsInfo & " " & InsertStr
                 Else 'insert succeeded
                     SPI_Msg = TempMsg
                 End If
@@ -208,7 +209,7 @@ Friend Module SPIMsgManager
                     TempMsg = Replace(m_SPI_MsgEng, "{" & InsertCount & "}", InsertStr)
                     'Possibly the # of inserts was less than the # of placeholders
                     If TempMsg = m_SPI_MsgEng Then
-                        InsertsInfo = InsertsInfo & " " & TempMsg
+                        EngInsertsInfo = EngInsertsInfo & " " & InsertStr
                     Else 'insert succeeded
                         m_SPI_MsgEng = TempMsg
                     End If
@@ -216,7 +217,7 @@ Friend Module SPIMsgManager
                 InsertCount = InsertCount + 1
             Next
             SPI_Msg = SPI_Msg & InsertsInfo
-            If Len(m_SPI_MsgEng) > 0 Then m_SPI_MsgEng = m_SPI_MsgEng & InsertsInfo
+            If Len(m_SPI_MsgEng) > 0 Then m_SPI_MsgEng = m_SPI_MsgEng & EngInsertsInfo
 
         Catch ex As MissingManifestResourceException
             SPI_AssertErrAttach(ex) 'avoids loop just in case
