@@ -256,7 +256,7 @@ Public Module SPIMsgManager
     ''' </summary>
     Private Sub TrapSkipVerifications()
         Dim SkipList As ArrayList
-        Dim RegKey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\StrongName\Verification", False)
+        Using RegKey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\StrongName\Verification", False)
 
         If RegKey IsNot Nothing Then
             If RegKey.SubKeyCount = 0 Then
@@ -274,6 +274,7 @@ Public Module SPIMsgManager
                 End If
             Next
         End If
+        End Using
     End Sub
 
     Public Function SPI_ProductVersion() As String
