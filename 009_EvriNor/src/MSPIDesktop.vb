@@ -143,6 +143,7 @@ Friend Module MSPIDesktop
             ' Cleared first so the fill replaces the rows instead of merging into the ones left
             ' from the last load.
             cSyncDBAccess.Tables.AgentLogons.Clear()
+            SchedulerRows = New AgentLogonsRow() {}
             cAdoNet.OpenDatabase()
             Try
                 cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.AgentLogons)
