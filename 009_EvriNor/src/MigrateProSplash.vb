@@ -49,6 +49,11 @@ Public Class MigrateProSplash
 	''' FadeTimer is not in the components container, so Dispose does not release it.
 	''' </summary>
 	Private Sub FSPISplash_Closed(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Closed
+		If Me.BackgroundImage IsNot Nothing Then
+			Dim img As System.Drawing.Image = Me.BackgroundImage
+			Me.BackgroundImage = Nothing
+			img.Dispose()
+		End If
 		If Not FadeTimer Is Nothing Then
 			FadeTimer.Stop()
 			FadeTimer.Dispose()
