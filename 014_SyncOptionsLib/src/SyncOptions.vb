@@ -461,6 +461,7 @@ Partial Public Class SyncOptions
         Catch ex As Exception
             AssertDebugNotify(Nothing, "", vbCritical)
         Finally
+            If BrowseInfo.pidlRoot <> 0 Then Runtime.InteropServices.Marshal.FreeCoTaskMem(New IntPtr(BrowseInfo.pidlRoot))
             ' Each RoutinePush is paired with this Pop even when an exception occurs.
             cSPI.SPI_RoutinePop(RoutinePopVar)
         End Try
