@@ -189,6 +189,7 @@ Friend Module SPIMsgManager
             Dim sNew As String
             Dim iIndex As Integer = 0
             Dim sExtra As String = ""
+            Dim sEnglishExtra As String = ""
             For Each sInsert As String In Inserts
                 sNew = Replace(sMsg, "{" & CStr(iIndex) & "}", sInsert)
                 If sNew = sMsg Then
@@ -199,7 +200,7 @@ Friend Module SPIMsgManager
                 If Len(sEnglish) > 0 Then
                     sNew = Replace(sEnglish, "{" & CStr(iIndex) & "}", sInsert)
                     If sNew = sEnglish Then
-                        sExtra = sExtra & " " & sInsert
+                        sEnglishExtra = sEnglishExtra & " " & sInsert
                     Else
                         sEnglish = sNew
                     End If
@@ -208,7 +209,7 @@ Friend Module SPIMsgManager
             Next
             sMsg &= sExtra
             If Len(sEnglish) > 0 Then
-                sEnglish &= sExtra
+                sEnglish &= sEnglishExtra
             End If
         Catch ex As MissingManifestResourceException
             SPI_AssertErrAttach(ex, "", "")
@@ -255,7 +256,7 @@ Friend Module SPIMsgManager
     ''' </summary>
     Private Sub TrapSkipVerifications()
         Dim SkipList As ArrayList
-        Dim RegKey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\StrongName\Verification", False)
+        Using RegKey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\StrongName\Verification", False)
 
         If RegKey IsNot Nothing Then
             If RegKey.SubKeyCount = 0 Then
@@ -273,6 +274,7 @@ Friend Module SPIMsgManager
                 End If
             Next
         End If
+        End Using
     End Sub
 
     Friend Function SPI_ProductVersion() As String
