@@ -278,8 +278,8 @@ Partial Public Class SPISyncUtil : Implements IDisposable : 'DEFECT 6072, 7435
           If OrigAdoNet.IsJet Then
             OrigAdoNet.SaveConnectionInfo(NewDataSource, NewSQLServer, NewSQLDatabase)
             OrigAdoNet.OpenDatabase(, , True)
-            Dim TestIfEmpty As DataTable = OrigAdoNet.OleDBConnection.GetSchema("Tables")
-            ' The target is accepted only if its schema lists no tables at all.
+            Dim TestIfEmpty As DataTable = OrigAdoNet.OleDBConnection.GetSchema("Tables", New String() {Nothing, Nothing, Nothing, "TABLE"})
+            ' The target is accepted only if its schema lists no user tables.
             If TestIfEmpty.Rows.Count > 0 Then
               StayMsg = "Unable to use the target database because it is not empty. "
             Else
