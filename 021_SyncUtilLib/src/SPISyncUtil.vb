@@ -281,6 +281,7 @@ Partial Public Class SPISyncUtil
                         newCat.Create(cAdoNet.DBConnString)
                         ' Release the catalog's connection before the database is opened through
                         ' cAdoNet.
+                        CType(newCat.ActiveConnection, ADODB.Connection).Close()
                         newCat.ActiveConnection = Nothing
                         newCat = Nothing
                         cAdoNet.ConnectionPooling = False
@@ -401,6 +402,7 @@ Partial Public Class SPISyncUtil
                             newCat.ActiveConnection = Nothing
                             newCat = Nothing
                         End If
+                        tTable.Close()
                         Tbl = Nothing
                         If Not TableFound Then
                             If cAdoNet.IsJet Then
