@@ -487,6 +487,31 @@ Public Class SyncFilesTests
 		Assert.Equal(Date.Today.AddDays(1), CDate(Value("SELECT NextExecution FROM Schedules")))
 	End Sub
 
+	' A monitor queues an agent's reports of a locked file once: a second locked close of a file whose first close
+	' moved it to the expedite queue is rescheduled in that queue, not added to the work queue as well.
+	<Fact>
+	Public Sub Monitor_SecondLockedClose_KeepsTheItemInOneQueue()
+		If Not SPIMsgManager.IsSPICommonInitialized Then SPIMsgManager.cSPI = cSPI
+		Dim Queues As New SyncQMgrLib.TaskQueueManager(cSPI, New SPIAgentSetLib.SPIAgentSet(cSPI, True))
+		Dim Request = Function(Close As Boolean, Seconds As Integer)
+						  Dim R As New SyncFileTaskLib.FileTaskRequest(cSPI, 1)
+						  R.ActionPaths(0) = New SyncFileTaskLib.FileTaskRequest.ActionPath
+						  R.TriggerPathIdx = 0 : R.SourcePathIdx = 0 : R.NodeItemId = "n1" : R.PrimaryFileName = "a.txt"
+						  R.Flags = SyncFileTaskLib.FileTaskRequest.RequestFlags.LockedReportedByAgent
+						  If Close Then R.MonReason = SPIAgentSetLib.SPIAgentItem.USN_ReasonCodes.File_Close
+						  R.WhenToProcess = Date.UtcNow.AddSeconds(Seconds)
+						  Return R
+					  End Function
+		Dim Locked As SyncFileTaskLib.FileTaskRequest = Request(False, 30)
+		Queues.QueueJrnlWork(Locked)
+		Queues.QueueJrnlWork(Request(True, 10))
+		Queues.QueueJrnlWork(Request(True, 20))
+		Dim Held = Function(Field As String) CType(GetType(SyncQMgrLib.TaskQueueManager).GetField(Field, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Queues),
+												   SortedList(Of String, SyncFileTaskLib.FileTaskRequest)).Values.Where(Function(v) v Is Locked).Count
+		Assert.Equal(1, Held("m_ExpediteJrnlQueue"))
+		Assert.Equal(0, Held("m_JrnlWorkQueue"))
+	End Sub
+
 	' The job's file-size filter (bytes; positive skips larger files, negative smaller ones) leaves a file outside it
 	' alone and uncounted: a schedule's (Schedules.FilterFileSize), or that of a monitor's open window (MonitorIntervals)
 	' for files added during it.
