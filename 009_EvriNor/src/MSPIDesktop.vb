@@ -143,9 +143,13 @@ Friend Module MSPIDesktop
             ' Cleared first so the fill replaces the rows instead of merging into the ones left
             ' from the last load.
             cSyncDBAccess.Tables.AgentLogons.Clear()
+            SchedulerRows = New AgentLogonsRow() {}
             cAdoNet.OpenDatabase()
-            cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.AgentLogons)
-            cAdoNet.CloseDB()
+            Try
+                cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.AgentLogons)
+            Finally
+                cAdoNet.CloseDB()
+            End Try
 
             ' Select returns an empty array when no scheduler is registered, so UBound below gives
             ' -1 and the count logs as 0.
@@ -204,8 +208,11 @@ Friend Module MSPIDesktop
 			' HasChanges checks the whole dataset, but only AgentLogons is written.
 			If cSyncDBAccess.Tables.HasChanges Then
                 cAdoNet.OpenDatabase()
-                cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.AgentLogons)
-                cAdoNet.CloseDB()
+                Try
+                    cSyncDBAccess.DataAdapterUpdate(cSyncDBAccess.Tables.AgentLogons)
+                Finally
+                    cAdoNet.CloseDB()
+                End Try
             End If
 		Catch EDBConcur As System.Data.DBConcurrencyException
 			cSPI.cSPILog.InsertMsg(EDBConcur.ToString)

@@ -196,11 +196,12 @@ Friend Module SPIMsgManager
             Dim TempMsg As String
             Dim InsertCount As Integer
             Dim InsertsInfo As String = ""
+            Dim EngInsertsInfo As String = ""
             For Each InsertStr As String In Inserts
                 TempMsg = Replace(SPI_Msg, "{" & InsertCount & "}", InsertStr)
                 'Possibly the # of inserts was less than the # of placeholders
                 If TempMsg = SPI_Msg Then
-                    InsertsInfo = InsertsInfo & " " & TempMsg
+                    InsertsInfo = InsertsInfo & " " & InsertStr
                 Else 'insert succeeded
                     SPI_Msg = TempMsg
                 End If
@@ -208,7 +209,7 @@ Friend Module SPIMsgManager
                     TempMsg = Replace(m_SPI_MsgEng, "{" & InsertCount & "}", InsertStr)
                     'Possibly the # of inserts was less than the # of placeholders
                     If TempMsg = m_SPI_MsgEng Then
-                        InsertsInfo = InsertsInfo & " " & TempMsg
+                        EngInsertsInfo = EngInsertsInfo & " " & InsertStr
                     Else 'insert succeeded
                         m_SPI_MsgEng = TempMsg
                     End If
@@ -216,7 +217,7 @@ Friend Module SPIMsgManager
                 InsertCount = InsertCount + 1
             Next
             SPI_Msg = SPI_Msg & InsertsInfo
-            If Len(m_SPI_MsgEng) > 0 Then m_SPI_MsgEng = m_SPI_MsgEng & InsertsInfo
+            If Len(m_SPI_MsgEng) > 0 Then m_SPI_MsgEng = m_SPI_MsgEng & EngInsertsInfo
 
         Catch ex As MissingManifestResourceException
             SPI_AssertErrAttach(ex) 'avoids loop just in case
@@ -272,6 +273,7 @@ Friend Module SPIMsgManager
         Reg = Microsoft.Win32.Registry.LocalMachine. _
             OpenSubKey("SOFTWARE\Microsoft\StrongName\Verification", False)
         If Reg IsNot Nothing Then
+            Try
             If Reg.SubKeyCount = 0 Then Exit Sub
             SkipVerificationList = New ArrayList
             For Each Key As String In Reg.GetSubKeyNames()
@@ -281,6 +283,9 @@ Friend Module SPIMsgManager
             For Each Name As AssemblyName In AssemblyReferences
                 If SkipVerificationList.Contains(Name.Name) Then Throw New ApplicationException("Skip verification is not allowed on dependent assemblies. ")
             Next
+            Finally
+                Reg.Close()
+            End Try
 
         End If
 
