@@ -229,10 +229,10 @@ Friend Class FMonitorInterval
         Try
             If CInt(Me.nudFilterFileSize.Value) = 0 Then
                 Me.WorkInterval.FilterFileSize = 0
-                'Incident #16235, reset file size combo box to no filtering when value = 0 is entered
+                'Reset file size combo box to no filtering when value = 0 is entered
                 Me.comboFilterFileSize.Value = 0
             Else
-                'Incident #21679, reset file size combo to <, if it isn't currently set 
+                'Reset file size combo to <, if it isn't currently set 
                 If Me.comboFilterFileSize.SelectedItem Is Nothing OrElse CInt(Me.comboFilterFileSize.SelectedItem.DataValue) = 0 Then Me.comboFilterFileSize.Value = 1
 
                 lFactor = CInt(Me.comboFilterFileSize.SelectedItem.DataValue)

@@ -327,7 +327,7 @@ Friend Class FSPIBrowseFolder
                     Exit Sub
                 End If
                 ' Don't allow FTP paths with and agent connected to a path.
-                If CInt(comboAgents.SelectedItem.DataValue) > 0 Then        '30065
+                If CInt(comboAgents.SelectedItem.DataValue) > 0 Then
                     cSPI.SPIMsgBox(SPI_Msg(1036), MsgBoxStyle.Information, "", MsgBoxResult.Cancel)
                     Exit Sub
                 End If
@@ -869,10 +869,10 @@ Friend Class FSPIBrowseFolder
                 'cursor position in text box path if path was changed
                 '******************************************************************************
                 txtPath.Text = cSPI.SPI_NoBackslashAtEnd(txtPath.Text, "")
-                If ConvertUNC Then          '30483 convert local path to UNC
+                If ConvertUNC Then          'convert local path to UNC
                     ' DataValue 0 is the local agent. Any other value is looked up in the server
                     ' set, and an agent is attached if none is found for it.
-                    AgentId = CInt(comboAgents.SelectedItem.DataValue)          '30834
+                    AgentId = CInt(comboAgents.SelectedItem.DataValue)
                     Path = txtPath.Text
                     If AgentId = 0 Then
                         srvItem = MSPIDesktop.ServerSet.LocalServer
@@ -1831,7 +1831,7 @@ FOUND_PATH:
 
         Try
             Rtn = cSPI.SPI_RoutinePush("FSPIBrowseFolder.TreeView_Click", -2)
-            If TreeView.SelectedNodes.Count > 0 Then    ' #18470, throws an error
+            If TreeView.SelectedNodes.Count > 0 Then    ' avoids an error
                 NodeCtr = TreeView.SelectedNodes(0)     ' if the user clicks on a blank area
             Else
                 GoTo ExitCase
