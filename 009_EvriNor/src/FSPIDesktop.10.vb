@@ -114,8 +114,8 @@ Partial Friend Class FSPIDesktop
             End If
             ' A VB True converts to -1, so this stores -1 or 0. CBool reads either value back
             ' correctly.
-            Key.SetValue("ShowTooltips", CType(CBool(CType(ToolBarMgr.Tools("ShowTooltips"), StateButtonTool).Checked), Integer))
-            Key.SetValue("TreeWidth", CInt(TreeView.Width))
+            Key.SetValue("ShowTooltips", CType(CType(ToolBarMgr.Tools("ShowTooltips"), StateButtonTool).Checked, Integer))
+            Key.SetValue("TreeWidth", TreeView.Width)
             Key.SetValue("WinStateNum", CType(Me.WindowState, Integer))
 
         Catch ex As Exception

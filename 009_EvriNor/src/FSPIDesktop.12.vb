@@ -347,11 +347,11 @@ Partial Friend Class FSPIDesktop
                         Exit Try
                     End If
                     MsgText = SPI_Msg(3189) & SPI_Msg(3190)
-                    rsp = CType(cSPI.SPIMsgBox(MsgText, MsgBoxStyle.YesNo Or MsgBoxStyle.Question), MsgBoxResult)
+                    rsp = cSPI.SPIMsgBox(MsgText, MsgBoxStyle.YesNo Or MsgBoxStyle.Question)
 
                 Case LoadSchedPrompt.OverdueJob
                     MsgText = SPI_Msg(798) & SPI_Msg(799)
-                    rsp = CType(cSPI.SPIMsgBox(MsgText, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, SPI_Msg(800)), MsgBoxResult)
+                    rsp = cSPI.SPIMsgBox(MsgText, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, SPI_Msg(800))
 
             End Select
 

@@ -217,7 +217,7 @@ Partial Friend Class FSPIDesktop
                     ' product, "DesktopTree", version, operation, Jet path, SQL database, SQL
                     ' server, then the node key. Successive parse calls read successive fields, so
                     ' the reads below must keep that order.
-                    Key = CStr(SPIMsgManager.cSPI.SPI_StringFromObj(e.Data.GetData(DataFormats.UnicodeText)))
+                    Key = SPIMsgManager.cSPI.SPI_StringFromObj(e.Data.GetData(DataFormats.UnicodeText))
                     ProductName = SPIMsgManager.cSPI.SPI_ParseDelimitedString(Key, ",")
                     ' A drop is accepted from this product, from ArchiveSync when an archive
                     ' license is held, or from MigratePro when this is the MigratePro desktop.
@@ -320,7 +320,7 @@ Partial Friend Class FSPIDesktop
 
                 'Verify that this is a string format and part of this product
                 If e.Data.GetDataPresent(DataFormats.UnicodeText) Then
-                    Key = CStr(SPIMsgManager.cSPI.SPI_StringFromObj(e.Data.GetData(DataFormats.UnicodeText)))
+                    Key = SPIMsgManager.cSPI.SPI_StringFromObj(e.Data.GetData(DataFormats.UnicodeText))
                     ProductName = SPIMsgManager.cSPI.SPI_ParseDelimitedString(Key, ",")
                     If ProductName <> SPIMsgManager.cSPI.ProductName AndAlso (Not MSPIDesktop.cSyncLicense.ArchiveLicense OrElse ProductName <> "ArchiveSync") AndAlso (SPIMsgManager.cSPI.SPI_ProductId <> SPICommonLib.SPICommon.ProductIds.P_DeskMigratePro OrElse ProductName <> "MigratePro") Then GoTo NormalExit
                     type1Key = SPIMsgManager.cSPI.SPI_ParseDelimitedString(Key, ",")

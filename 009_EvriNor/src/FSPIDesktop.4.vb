@@ -88,9 +88,9 @@ Partial Friend Class FSPIDesktop
                 cSPI.ProductName = "MigratePro"
                 cSPI.SPI_ProductId = SPICommon.ProductIds.MigratePro
                 ' The log file prefix begins with the process and thread id.
-                cSPI.cSPILog.LogFileNamePrefix = CStr(cSPI.ProcessAndThreadId()) & " MigratePro"
+                cSPI.cSPILog.LogFileNamePrefix = cSPI.ProcessAndThreadId() & " MigratePro"
             Else
-                cSPI.cSPILog.LogFileNamePrefix = CStr(cSPI.ProcessAndThreadId()) & " EvriNor"
+                cSPI.cSPILog.LogFileNamePrefix = cSPI.ProcessAndThreadId() & " EvriNor"
             End If
             cSPI.cSPILog.LogStart()
             Dim cInit As AppInitialize

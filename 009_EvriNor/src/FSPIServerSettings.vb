@@ -722,7 +722,7 @@ TestAgentDone:
             chkTraceDriver.Enabled = chkTraceControl.Enabled
             chkWrapTrace.Enabled = chkTraceControl.Enabled
             lblOnlyIfTechSupport.Enabled = chkTraceControl.Enabled
-            cmdApplyUpdates.Enabled = CBool(Me.chkAgent.Checked)
+            cmdApplyUpdates.Enabled = Me.chkAgent.Checked
         Catch excpError As System.Exception
             '--> Standard error trap - DO NOT DELETE
             MSPIDesktop.AssertDebugNotify(excpError)
@@ -1116,7 +1116,7 @@ TestAgentDone:
                 End If
 
                 lblServOrWorkLic.Text = sLic
-                If CBool(.ServerVoid) Then
+                If .ServerVoid Then
                     lblAlias.Text = (SPIMsgManager.SPI_Msg(2254))
                 Else
                     lblAlias.Text = (SPIMsgManager.SPI_Msg(3158))

@@ -344,23 +344,23 @@ Public Class FTemplateJobs
                     .Agent = Nothing
                     .CreateRoot = False
                     .ArchivePath = False
-                    If AgentNameIdx >= 0 AndAlso Len(OurLine(CInt(AgentNameIdx))) > 0 Then
-                        .Agent = AgentSet.FindAgentByServerName(OurLine(CInt(AgentNameIdx)))
+                    If AgentNameIdx >= 0 AndAlso Len(OurLine(AgentNameIdx)) > 0 Then
+                        .Agent = AgentSet.FindAgentByServerName(OurLine(AgentNameIdx))
                         If .Agent Is Nothing Then
-                            Dim s As SPIServerItem = ServerSet.FindServer(OurLine(CInt(AgentNameIdx)), "", "")
+                            Dim s As SPIServerItem = ServerSet.FindServer(OurLine(AgentNameIdx), "", "")
                             If s IsNot Nothing Then
                                 If s.Flags And eServerFlags.IsAgent Then
-                                    .Agent = AgentSet.AttachAgent(OurLine(CInt(AgentNameIdx)), s.AgentAccessName, s.PortNumber, s.ServerId, _
+                                    .Agent = AgentSet.AttachAgent(OurLine(AgentNameIdx), s.AgentAccessName, s.PortNumber, s.ServerId, _
                                                 Guid.Empty, New Guid, True, "", "", -1, Nothing)
                                 Else
-                                    msg.Append(String.Format(SPI_Msg(4268), ols, OurLine(CInt(AgentNameIdx))) + _
+                                    msg.Append(String.Format(SPI_Msg(4268), ols, OurLine(AgentNameIdx)) + _
                                         SPI_Msg(4238) + vbCrLf)
                                     ' The slot is given back so the next row reuses it.
                                     NumRootPathsWanted -= 1
                                     GoTo Re_cycle
                                 End If
                             Else
-                                msg.Append(String.Format(SPI_Msg(4269), ols, OurLine(CInt(AgentNameIdx))) + _
+                                msg.Append(String.Format(SPI_Msg(4269), ols, OurLine(AgentNameIdx)) + _
                                    SPI_Msg(4238) + vbCrLf)
                                 NumRootPathsWanted -= 1
                                 GoTo Re_cycle
@@ -378,46 +378,46 @@ Public Class FTemplateJobs
                         End If
                     End If
 
-                    If AgentLoginNameIdx >= 0 Then .AgentLoginName = OurLine(CInt(AgentLoginNameIdx))
-                    If AgentPasswordIdx >= 0 Then .AgentPassword = OurLine(CInt(AgentPasswordIdx))
+                    If AgentLoginNameIdx >= 0 Then .AgentLoginName = OurLine(AgentLoginNameIdx)
+                    If AgentPasswordIdx >= 0 Then .AgentPassword = OurLine(AgentPasswordIdx)
 
                     ' Accepted values are y/yes/t/true and n/no/f/false, in any case. Anything
                     ' else is reported, the field stays False, and the row is still
                     ' used.
-                    If ArchivePathIdx >= 0 AndAlso Len(OurLine(CInt(ArchivePathIdx))) > 0 Then
-                        Select Case OurLine(CInt(ArchivePathIdx)).ToLower
+                    If ArchivePathIdx >= 0 AndAlso Len(OurLine(ArchivePathIdx)) > 0 Then
+                        Select Case OurLine(ArchivePathIdx).ToLower
                             Case "y", "yes", "t", "true"
                                 .ArchivePath = True
                             Case "n", "no", "f", "false"
                                 .ArchivePath = False
                             Case Else
-                                msg.Append(String.Format(SPI_Msg(4242), ols, SPI_Msg(4270), OurLine(CInt(ArchivePathIdx))) + _
+                                msg.Append(String.Format(SPI_Msg(4242), ols, SPI_Msg(4270), OurLine(ArchivePathIdx)) + _
                                     SPI_Msg(4244) + vbCrLf)
                         End Select
                     End If
 
-                    If CreateRootIdx >= 0 AndAlso Len(OurLine(CInt(CreateRootIdx))) > 0 Then
-                        Select Case OurLine(CInt(CreateRootIdx)).ToLower
+                    If CreateRootIdx >= 0 AndAlso Len(OurLine(CreateRootIdx)) > 0 Then
+                        Select Case OurLine(CreateRootIdx).ToLower
                             Case "y", "yes", "t", "true"
                                 .CreateRoot = True
                             Case "n", "no", "f", "false"
                                 .CreateRoot = False
                             Case Else
-                                msg.Append(String.Format(SPI_Msg(4242), ols, SPI_Msg(4271), OurLine(CInt(CreateRootIdx))) + _
+                                msg.Append(String.Format(SPI_Msg(4242), ols, SPI_Msg(4271), OurLine(CreateRootIdx)) + _
                                     SPI_Msg(4244) + vbCrLf)
                         End Select
                     End If
 
-                    If FTPProfileIdx >= 0 Then .FTPProfile = OurLine(CInt(FTPProfileIdx))
-                    If PathLoginIdx >= 0 Then .PathLoginName = OurLine(CInt(PathLoginIdx))
-                    If PathPwdIdx >= 0 Then .PathPassword = OurLine(CInt(PathPwdIdx))
-                    .RootPath = OurLine(CInt(RootPathIdx))
+                    If FTPProfileIdx >= 0 Then .FTPProfile = OurLine(FTPProfileIdx)
+                    If PathLoginIdx >= 0 Then .PathLoginName = OurLine(PathLoginIdx)
+                    If PathPwdIdx >= 0 Then .PathPassword = OurLine(PathPwdIdx)
+                    .RootPath = OurLine(RootPathIdx)
 
                     ' Only the first row marked as source in a group becomes the source root.
                     ' IdxSourceRoot is its 0-based index within the group, or -1 when no row is
                     ' marked.
-                    If SourceRootIdx >= 0 AndAlso Len(OurLine(CInt(SourceRootIdx))) > 0 Then
-                        Select Case OurLine(CInt(SourceRootIdx)).ToLower
+                    If SourceRootIdx >= 0 AndAlso Len(OurLine(SourceRootIdx)) > 0 Then
+                        Select Case OurLine(SourceRootIdx).ToLower
                             Case "y", "yes", "t", "true"
                                 If IdxSourceRoot >= 0 Then
                                     msg.Append(String.Format(SPI_Msg(4272), ols, .RootPath) + _
@@ -427,7 +427,7 @@ Public Class FTemplateJobs
                                 End If
                             Case "n", "no", "f", "false"
                             Case Else
-                                msg.Append(String.Format(SPI_Msg(4242), ols, SPI_Msg(4271), OurLine(CInt(SourceRootIdx))) + _
+                                msg.Append(String.Format(SPI_Msg(4242), ols, SPI_Msg(4271), OurLine(SourceRootIdx)) + _
                                     SPI_Msg(4244) + vbCrLf)
                         End Select
                     End If
@@ -740,7 +740,7 @@ FuncExit:
                                    MsgBoxStyle.Exclamation, SPI_Msg(4282), MsgBoxResult.Cancel)
                     Return False
                 End If
-                RelId = CType(cAdoNet.ControlNumIncrement("RelationId", 1, False, 0, 0), Integer)
+                RelId = cAdoNet.ControlNumIncrement("RelationId", 1, False, 0, 0)
                 pRow = MSPIDesktop.cSyncDBAccess.Tables.RelationRoots.NewRelationRootsRow()
                 With pRow
                     .RelationId = RelId

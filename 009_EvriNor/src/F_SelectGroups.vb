@@ -259,7 +259,7 @@ Friend Class F_SelectGroups
         ' ItemCheck fires before the check state changes, so CheckedItems.Count still holds the
         ' old count. A new check is counted by adding one, and unchecking the last checked item
         ' drops the count to zero.
-        Dim SecListSelCount As Integer = CInt(SecurityList.CheckedItems.Count)
+        Dim SecListSelCount As Integer = SecurityList.CheckedItems.Count
 
         Try
             If e.NewValue = CheckState.Checked Then
