@@ -57,7 +57,7 @@ Partial Friend Class FSPIDesktop
     Private Sub LoadRelationNode(ByVal Row As SyncDBLib.DBTables.RelationRootsRow, ByVal Parent As UltraTreeNode, ByRef NodeNext As UltraTreeNode, ByVal JobStep As Integer)
         Dim ParentTag As TreeViewTag = CType(Parent.Tag, TreeViewTag)
         Dim Tag As New TreeViewTag
-        Tag.PropPageType = If((Row.Flags And 256) = 0, PropertyPageTypes.Relation, PropertyPageTypes.Restore)
+        Tag.PropPageType = If((Row.Flags And SyncCommonLib.SyncCommon.RelationRootFlags.BackupJob) = 0, PropertyPageTypes.Relation, PropertyPageTypes.Restore)
         If ParentTag.PropPageType = PropertyPageTypes.Schedule Then
             Tag.SysPropPageType = PropertyPageTypes.Step
             Tag.StepNumber = JobStep

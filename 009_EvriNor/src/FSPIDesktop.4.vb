@@ -328,7 +328,7 @@ Partial Friend Class FSPIDesktop
                     ' 130 gives create root 1, preserve dates 1, and 0 for the rest.
                     iCreateRoot = Math.Abs(CInt((CInt(.Item("Flags")) And 2) <> 0))
                     iPreserveCreateDates = Math.Abs(CInt((CInt(.Item("Flags")) And 128) <> 0))
-                    iArchivePath = Math.Abs(CInt((CInt(.Item("Flags")) And 512) <> 0))
+                    iArchivePath = Math.Abs(CInt((CInt(.Item("Flags")) And SyncOptionsLib.SyncOptions.RootFlags.ArchivePath) <> 0))
                     iConvertToUNC = Math.Abs(CInt((CInt(.Item("Flags")) And 1) <> 0))
                     iAllowSecurityCopy = Math.Abs(CInt((CInt(.Item("Flags")) And 16) <> 0))
                     iEnableMonitor = Math.Abs(CInt(.Item("EnableMonitoring")))

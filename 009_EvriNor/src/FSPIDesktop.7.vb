@@ -355,7 +355,7 @@ CheckButtonControl:
                     GoTo Nothing_Selected
                 End If
                 NodeInfo = TreeView.ActiveNode.Tag
-                If (CInt(NodeInfo.Permissions) And 2) = 0 Then
+                If (CInt(NodeInfo.Permissions) And Permissions.modifyPermission) = 0 Then
                     cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3979), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                     GoTo Nothing_Selected
                 End If
@@ -391,7 +391,7 @@ Nothing_Selected:
                     GoTo Nothing_Selected
                 End If
                 NodeInfo = TreeView.ActiveNode.Tag
-                If (CInt(NodeInfo.Permissions) And 2) = 0 Then
+                If (CInt(NodeInfo.Permissions) And Permissions.modifyPermission) = 0 Then
                     cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3979), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                     GoTo Nothing_Selected
                 End If
@@ -427,7 +427,7 @@ Nothing_Selected:
                     GoTo Nothing_Selected
                 End If
                 NodeInfo = TreeView.ActiveNode.Tag
-                If (CInt(NodeInfo.Permissions) And 2) = 0 Then
+                If (CInt(NodeInfo.Permissions) And Permissions.modifyPermission) = 0 Then
                     cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3979), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                     GoTo Nothing_Selected
                 End If
@@ -467,7 +467,7 @@ Nothing_Selected:
                     GoTo Nothing_Selected
                 End If
                 NodeInfo = TreeView.ActiveNode.Tag
-                If (CInt(NodeInfo.Permissions) And 2) = 0 Then
+                If (CInt(NodeInfo.Permissions) And Permissions.modifyPermission) = 0 Then
                     cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3979), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                     GoTo Nothing_Selected
                 End If
@@ -520,7 +520,7 @@ Nothing_Selected:
             If NodeInfo.RelationId < 1 Then GoTo Nothing_Selected
             If CreateWizard() = True Then
 
-                If (CInt(NodeInfo.Permissions) And 2) = 0 Then
+                If (CInt(NodeInfo.Permissions) And Permissions.modifyPermission) = 0 Then
                     cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3979), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                     GoTo Nothing_Selected
                 End If

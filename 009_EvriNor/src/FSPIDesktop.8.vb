@@ -70,7 +70,7 @@ Partial Friend Class FSPIDesktop
 						' Bit 256 of Flags splits one RelationRoots table between the two pages.
 						' The Relations page takes rows with the bit clear, and the Restores page
 						' takes rows with it set.
-						If (ObjProps.PropPageType = PropertyPageTypes.Relations And (DRow.Flags And 256) = 0) Or (ObjProps.PropPageType = PropertyPageTypes.Restores And (DRow.Flags And 256) <> 0) Then
+						If (ObjProps.PropPageType = PropertyPageTypes.Relations And (DRow.Flags And RelationRootFlags.BackupJob) = 0) Or (ObjProps.PropPageType = PropertyPageTypes.Restores And (DRow.Flags And RelationRootFlags.BackupJob) <> 0) Then
 							Count = Count + 1
 							LoadRelationNode(DRow, Node, NodeNext, 0)
 						End If

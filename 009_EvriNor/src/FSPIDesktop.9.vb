@@ -203,7 +203,7 @@ Partial Friend Class FSPIDesktop
                     End If
 
                     Select Case Info.PropPageType
-                        Case PropertyPageTypes.Schedules, CType(7, PropertyPageTypes)
+                        Case PropertyPageTypes.Schedules, PropertyPageTypes.Monitors
                             UpdateScheduleNodes(ThisNode, ObjChanges, NewObjName)
 
                         Case PropertyPageTypes.ptAgentRelation, PropertyPageTypes.ptPropsRelation 'Get all of the agents (to process with the property pages).
