@@ -58,16 +58,16 @@ Partial Friend Class FSPIDesktop
                     Node.Nodes(0).Remove()
                 Loop
 
-                ' Schedule and Reorg share the schedule loader. Types not listed here stay empty
+                ' Schedules and Monitors share the schedule loader. Types not listed here stay empty
                 ' after the clear.
                 Select Case NodeInfo.PropPageType
-                    Case eProp.Schedule
+                    Case eProp.Schedules
                         LoadScheduleNodes(Node)
-                    Case eProp.Reorg
+                    Case eProp.Monitors
                         LoadScheduleNodes(Node)
-                    Case eProp.OneWay, eProp.TwoWay, eProp.FolderPair, eProp.BC
+                    Case eProp.Relations, eProp.Restores, eProp.Schedule, eProp.Monitor
                         LoadRelationNodes(Node)
-                    Case eProp.Relation, eProp.BckLookIn
+                    Case eProp.Relation, eProp.Restore
                         LoadRuleNodes(Node)
                 End Select
 
@@ -362,7 +362,7 @@ CheckButtonControl:
 
                 'wizard object
                 frmWizard.UserCancel = False 'must reset flag for single object
-                x = WizPropertyMgr.PerformAction(SyncProperties.PropertyActions.PropAction_Display, eProp.FolderPair, NodeInfo.DesktopFolderId, 0, 0, 0, True, 0, "", 0) 'Wizard object
+                x = WizPropertyMgr.PerformAction(SyncProperties.PropertyActions.PropAction_Display, eProp.Schedule, NodeInfo.DesktopFolderId, 0, 0, 0, True, 0, "", 0) 'Wizard object
 
 Nothing_Selected:
 
@@ -398,7 +398,7 @@ Nothing_Selected:
 
                 'wizard object
                 frmWizard.UserCancel = False 'must reset flag for single object
-                x = WizPropertyMgr.PerformAction(SyncProperties.PropertyActions.PropAction_Display, eProp.BC, NodeInfo.DesktopFolderId, 0, 0, 0, True, 0, "", 0) 'Wizard object
+                x = WizPropertyMgr.PerformAction(SyncProperties.PropertyActions.PropAction_Display, eProp.Monitor, NodeInfo.DesktopFolderId, 0, 0, 0, True, 0, "", 0) 'Wizard object
 
 Nothing_Selected:
 
@@ -474,7 +474,7 @@ Nothing_Selected:
 
                 'wizard object
                 frmWizard.UserCancel = False 'must reset flag for single object
-                x = WizPropertyMgr.PerformAction(SyncProperties.PropertyActions.PropAction_Display, eProp.BckLookIn, NodeInfo.DesktopFolderId, 0, 0, 0, True, 0, "", 0) 'Wizard object
+                x = WizPropertyMgr.PerformAction(SyncProperties.PropertyActions.PropAction_Display, eProp.Restore, NodeInfo.DesktopFolderId, 0, 0, 0, True, 0, "", 0) 'Wizard object
                 ' True only when the wizard returns 0. Any early exit or exception leaves the
                 ' default False.
                 BuildRestore = (x = 0)

@@ -50,15 +50,15 @@ Friend Module MDesktopDefs
     ''' <summary>The tree's object kinds by the names the wizards and the node reload use.</summary>
     Friend Enum eProp
         FolderGroup = PropertyPageTypes.DesktopFolder
-        OneWay = PropertyPageTypes.Relations
-        TwoWay = PropertyPageTypes.Restores
-        Schedule = PropertyPageTypes.Schedules
-        Reorg = PropertyPageTypes.Monitors
+        Relations = PropertyPageTypes.Relations
+        Restores = PropertyPageTypes.Restores
+        Schedules = PropertyPageTypes.Schedules
+        Monitors = PropertyPageTypes.Monitors
         Relation = PropertyPageTypes.Relation
-        BckLookIn = PropertyPageTypes.Restore
+        Restore = PropertyPageTypes.Restore
         Rule = PropertyPageTypes.Rule
-        FolderPair = PropertyPageTypes.Schedule
-        BC = PropertyPageTypes.Monitor
+        Schedule = PropertyPageTypes.Schedule
+        Monitor = PropertyPageTypes.Monitor
     End Enum
 
     ''' <summary>Answers of FPreviewRestore, the values PropertyUpdated acts on.</summary>
