@@ -58,16 +58,16 @@ Partial Friend Class FSPIDesktop
                     Node.Nodes(0).Remove()
                 Loop
 
-                ' Schedule and Reorg share the schedule loader. Types not listed here stay empty
+                ' Schedules and Monitors share the schedule loader. Types not listed here stay empty
                 ' after the clear.
                 Select Case NodeInfo.PropPageType
-                    Case eProp.Schedule
+                    Case eProp.Schedules
                         LoadScheduleNodes(Node)
-                    Case eProp.Reorg
+                    Case eProp.Monitors
                         LoadScheduleNodes(Node)
-                    Case eProp.OneWay, eProp.TwoWay, eProp.FolderPair, eProp.BC
+                    Case eProp.Relations, eProp.Restores, eProp.Schedule, eProp.Monitor
                         LoadRelationNodes(Node)
-                    Case eProp.Relation, eProp.BckLookIn
+                    Case eProp.Relation, eProp.Restore
                         LoadRuleNodes(Node)
                 End Select
 
@@ -355,14 +355,14 @@ CheckButtonControl:
                     GoTo Nothing_Selected
                 End If
                 NodeInfo = TreeView.ActiveNode.Tag
-                If (CInt(NodeInfo.Permissions) And 2) = 0 Then
+                If (CInt(NodeInfo.Permissions) And Permissions.modifyPermission) = 0 Then
                     cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3979), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                     GoTo Nothing_Selected
                 End If
 
                 'wizard object
                 frmWizard.UserCancel = False 'must reset flag for single object
-                x = WizPropertyMgr.PerformAction(SyncProperties.PropertyActions.PropAction_Display, eProp.FolderPair, NodeInfo.DesktopFolderId, 0, 0, 0, True, 0, "", 0) 'Wizard object
+                x = WizPropertyMgr.PerformAction(SyncProperties.PropertyActions.PropAction_Display, eProp.Schedule, NodeInfo.DesktopFolderId, 0, 0, 0, True, 0, "", 0) 'Wizard object
 
 Nothing_Selected:
 
@@ -391,14 +391,14 @@ Nothing_Selected:
                     GoTo Nothing_Selected
                 End If
                 NodeInfo = TreeView.ActiveNode.Tag
-                If (CInt(NodeInfo.Permissions) And 2) = 0 Then
+                If (CInt(NodeInfo.Permissions) And Permissions.modifyPermission) = 0 Then
                     cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3979), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                     GoTo Nothing_Selected
                 End If
 
                 'wizard object
                 frmWizard.UserCancel = False 'must reset flag for single object
-                x = WizPropertyMgr.PerformAction(SyncProperties.PropertyActions.PropAction_Display, eProp.BC, NodeInfo.DesktopFolderId, 0, 0, 0, True, 0, "", 0) 'Wizard object
+                x = WizPropertyMgr.PerformAction(SyncProperties.PropertyActions.PropAction_Display, eProp.Monitor, NodeInfo.DesktopFolderId, 0, 0, 0, True, 0, "", 0) 'Wizard object
 
 Nothing_Selected:
 
@@ -427,7 +427,7 @@ Nothing_Selected:
                     GoTo Nothing_Selected
                 End If
                 NodeInfo = TreeView.ActiveNode.Tag
-                If (CInt(NodeInfo.Permissions) And 2) = 0 Then
+                If (CInt(NodeInfo.Permissions) And Permissions.modifyPermission) = 0 Then
                     cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3979), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                     GoTo Nothing_Selected
                 End If
@@ -467,14 +467,14 @@ Nothing_Selected:
                     GoTo Nothing_Selected
                 End If
                 NodeInfo = TreeView.ActiveNode.Tag
-                If (CInt(NodeInfo.Permissions) And 2) = 0 Then
+                If (CInt(NodeInfo.Permissions) And Permissions.modifyPermission) = 0 Then
                     cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3979), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                     GoTo Nothing_Selected
                 End If
 
                 'wizard object
                 frmWizard.UserCancel = False 'must reset flag for single object
-                x = WizPropertyMgr.PerformAction(SyncProperties.PropertyActions.PropAction_Display, eProp.BckLookIn, NodeInfo.DesktopFolderId, 0, 0, 0, True, 0, "", 0) 'Wizard object
+                x = WizPropertyMgr.PerformAction(SyncProperties.PropertyActions.PropAction_Display, eProp.Restore, NodeInfo.DesktopFolderId, 0, 0, 0, True, 0, "", 0) 'Wizard object
                 ' True only when the wizard returns 0. Any early exit or exception leaves the
                 ' default False.
                 BuildRestore = (x = 0)
@@ -520,7 +520,7 @@ Nothing_Selected:
             If NodeInfo.RelationId < 1 Then GoTo Nothing_Selected
             If CreateWizard() = True Then
 
-                If (CInt(NodeInfo.Permissions) And 2) = 0 Then
+                If (CInt(NodeInfo.Permissions) And Permissions.modifyPermission) = 0 Then
                     cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3979), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                     GoTo Nothing_Selected
                 End If
