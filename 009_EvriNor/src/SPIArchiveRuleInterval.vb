@@ -113,7 +113,7 @@ Friend Class SPIArchiveRuleInterval
 
     Public Property Flags() As SyncCommonLib.SyncCommon.ArchiveRuleFlags
         Get
-            Flags = CType(m_Flags, SyncCommonLib.SyncCommon.ArchiveRuleFlags)
+            Flags = m_Flags
         End Get
 
         Set(ByVal Value As SyncCommonLib.SyncCommon.ArchiveRuleFlags)
@@ -131,15 +131,15 @@ Friend Class SPIArchiveRuleInterval
             ' returns 1 and DisplayEndingAge returns -1.
             If m_IntervalEnd < New DateTime(659104992000000000).Subtract(New DateTime(1900, 1, 1)).TotalSeconds Then
                 If m_Flags And SyncCommonLib.SyncCommon.ArchiveRuleFlags.Days Then
-                    Units = CType(SyncCommonLib.SyncCommon.ArchiveRuleFlags.Days, SyncCommonLib.SyncCommon.ArchiveRuleFlags)
+                    Units = SyncCommonLib.SyncCommon.ArchiveRuleFlags.Days
                 ElseIf m_Flags And SyncCommonLib.SyncCommon.ArchiveRuleFlags.Weeks Then
-                    Units = CType(SyncCommonLib.SyncCommon.ArchiveRuleFlags.Weeks, SyncCommonLib.SyncCommon.ArchiveRuleFlags)
+                    Units = SyncCommonLib.SyncCommon.ArchiveRuleFlags.Weeks
                 ElseIf m_Flags And SyncCommonLib.SyncCommon.ArchiveRuleFlags.Months Then
-                    Units = CType(SyncCommonLib.SyncCommon.ArchiveRuleFlags.Months, SyncCommonLib.SyncCommon.ArchiveRuleFlags)
+                    Units = SyncCommonLib.SyncCommon.ArchiveRuleFlags.Months
                 ElseIf m_Flags And SyncCommonLib.SyncCommon.ArchiveRuleFlags.Years Then
-                    Units = CType(SyncCommonLib.SyncCommon.ArchiveRuleFlags.Years, SyncCommonLib.SyncCommon.ArchiveRuleFlags)
+                    Units = SyncCommonLib.SyncCommon.ArchiveRuleFlags.Years
                 Else
-                    Units = CType(SyncCommonLib.SyncCommon.ArchiveRuleFlags.Days, SyncCommonLib.SyncCommon.ArchiveRuleFlags)
+                    Units = SyncCommonLib.SyncCommon.ArchiveRuleFlags.Days
                 End If
             Else
                 Units = CType(0, SyncCommonLib.SyncCommon.ArchiveRuleFlags)
