@@ -314,7 +314,7 @@ Partial Friend Class SyncSchedule
                   .Flags = 0
                   .JobStep = existingJobstep
                   ' The change time is stored in UTC.
-                  .LastAlterDate = CDate(System.DateTime.UtcNow)
+                  .LastAlterDate = System.DateTime.UtcNow
                   .LastAlterUser = Environment.UserDomainName & "\" & Environment.UserName
                   .RelationId = relRoot.RelationId
                   .ScheduleId = m_ScheduleId
