@@ -254,7 +254,7 @@ Partial Friend Class SyncSchedule
         Try
 
             Dim cbi As ValueListItem
-            Dim frmLayoutSdhsduleOptions As New System.ComponentModel.ComponentResourceManager(GetType(FLayoutScheduleOptions))
+            Dim frmLayoutScheduleOptions As New System.ComponentModel.ComponentResourceManager(GetType(FLayoutScheduleOptions))
 
             ' Every control initialised here has a matching EndInit further down. Adding a control
             ' to one list without the other leaves its initialisation open.
@@ -273,46 +273,46 @@ Partial Friend Class SyncSchedule
             Me.lblSchedServer.Cursor = System.Windows.Forms.Cursors.Default
             Me.lblSchedServer.ForeColor = System.Drawing.SystemColors.ControlText
 
-            frmLayoutSdhsduleOptions.ApplyResources(Me.lblSchedServer, "lblSchedServer")
+            frmLayoutScheduleOptions.ApplyResources(Me.lblSchedServer, "lblSchedServer")
             Me.lblSchedServer.Name = "lblSchedServer"
 
             Me.lblPriority.BackColor = System.Drawing.Color.Transparent
             Me.lblPriority.Cursor = System.Windows.Forms.Cursors.Default
             Me.lblPriority.ForeColor = System.Drawing.SystemColors.ControlText
 
-            frmLayoutSdhsduleOptions.ApplyResources(Me.lblPriority, "lblPriority")
+            frmLayoutScheduleOptions.ApplyResources(Me.lblPriority, "lblPriority")
             Me.lblPriority.Name = "lblPriority"
 
             Me.lblFilterFileSize.BackColor = System.Drawing.Color.Transparent
             Me.lblFilterFileSize.Cursor = System.Windows.Forms.Cursors.Default
             Me.lblFilterFileSize.ForeColor = System.Drawing.SystemColors.ControlText
 
-            frmLayoutSdhsduleOptions.ApplyResources(Me.lblFilterFileSize, "lblFilterFileSize")
+            frmLayoutScheduleOptions.ApplyResources(Me.lblFilterFileSize, "lblFilterFileSize")
             Me.lblFilterFileSize.Name = "lblFilterFileSize"
 
-            frmLayoutSdhsduleOptions.ApplyResources(Me.chkAnyServer, "chkAnyServer")
+            frmLayoutScheduleOptions.ApplyResources(Me.chkAnyServer, "chkAnyServer")
             Me.chkAnyServer.BackColor = System.Drawing.Color.Transparent
             Me.chkAnyServer.BackColorInternal = System.Drawing.Color.Transparent
             Me.chkAnyServer.Name = "chkAnyServer"
             Me.chkAnyServer.UseMnemonics = True
 
-            frmLayoutSdhsduleOptions.ApplyResources(Me.comboFilterFileSize, "comboFilterFileSize")
+            frmLayoutScheduleOptions.ApplyResources(Me.comboFilterFileSize, "comboFilterFileSize")
             Me.comboFilterFileSize.DropDownListWidth = -1
             Me.comboFilterFileSize.DropDownStyle = Infragistics.Win.DropDownStyle.DropDownList
             Me.comboFilterFileSize.Name = "comboFilterFileSize"
 
-            frmLayoutSdhsduleOptions.ApplyResources(Me.comboPriority, "comboPriority")
+            frmLayoutScheduleOptions.ApplyResources(Me.comboPriority, "comboPriority")
             Me.comboPriority.DropDownListWidth = -1
             Me.comboPriority.DropDownStyle = Infragistics.Win.DropDownStyle.DropDownList
             Me.comboPriority.Name = "comboPriority"
             Me.comboPriority.SortStyle = Infragistics.Win.ValueListSortStyle.Ascending
 
-            frmLayoutSdhsduleOptions.ApplyResources(Me.comboSchedServer, "comboSchedServer")
+            frmLayoutScheduleOptions.ApplyResources(Me.comboSchedServer, "comboSchedServer")
             Me.comboSchedServer.DropDownListWidth = -1
             Me.comboSchedServer.DropDownStyle = Infragistics.Win.DropDownStyle.DropDownList
             Me.comboSchedServer.Name = "comboSchedServer"
 
-            frmLayoutSdhsduleOptions.ApplyResources(Me.nudFilterFileSize, "nudFilterFileSize")
+            frmLayoutScheduleOptions.ApplyResources(Me.nudFilterFileSize, "nudFilterFileSize")
             ' The mask holds only a non-negative KB count. The skip direction comes from
             ' comboFilterFileSize, not from this value.
             Me.nudFilterFileSize.MaskInput = "{LOC}nn,nnn,nnnKB"
@@ -323,31 +323,31 @@ Partial Friend Class SyncSchedule
             Me.nudFilterFileSize.PromptChar = Global.Microsoft.VisualBasic.ChrW(32)
             Me.nudFilterFileSize.SpinButtonDisplayStyle = Infragistics.Win.ButtonDisplayStyle.OnMouseEnter
 
-            frmLayoutSdhsduleOptions.ApplyResources(Me.dtpTerminate, "dtpTerminate")
+            frmLayoutScheduleOptions.ApplyResources(Me.dtpTerminate, "dtpTerminate")
             Me.dtpTerminate.MaskInput = "{date}"
             Me.dtpTerminate.Name = "dtpTerminate"
             Me.dtpTerminate.SpinWrap = True
 
-            frmLayoutSdhsduleOptions.ApplyResources(Me.chkTerminate, "chkTerminate")
+            frmLayoutScheduleOptions.ApplyResources(Me.chkTerminate, "chkTerminate")
             Me.chkTerminate.BackColor = System.Drawing.Color.Transparent
             Me.chkTerminate.BackColorInternal = System.Drawing.Color.Transparent
             Me.chkTerminate.Name = "chkTerminate"
             Me.chkTerminate.UseMnemonics = True
 
-            frmLayoutSdhsduleOptions.ApplyResources(Me.chkTermTime, "chkTermTime")
+            frmLayoutScheduleOptions.ApplyResources(Me.chkTermTime, "chkTermTime")
             Me.chkTermTime.BackColor = System.Drawing.Color.Transparent
             Me.chkTermTime.BackColorInternal = System.Drawing.Color.Transparent
             Me.chkTermTime.Name = "chkTermTime"
             Me.chkTermTime.UseMnemonics = True
 
-            frmLayoutSdhsduleOptions.ApplyResources(Me.dtpTermTime, "dtpTermTime")
+            frmLayoutScheduleOptions.ApplyResources(Me.dtpTermTime, "dtpTermTime")
             Me.dtpTermTime.DropDownButtonDisplayStyle = Infragistics.Win.ButtonDisplayStyle.Never
             Me.dtpTermTime.MaskInput = "{time}"
             Me.dtpTermTime.Name = "dtpTermTime"
             Me.dtpTermTime.SpinButtonDisplayStyle = Infragistics.Win.ButtonDisplayStyle.OnMouseEnter
             Me.dtpTermTime.SpinWrap = True
 
-            frmLayoutSdhsduleOptions.ApplyResources(Me.chkCancelFileCopy, "chkCancelFileCopy")
+            frmLayoutScheduleOptions.ApplyResources(Me.chkCancelFileCopy, "chkCancelFileCopy")
             Me.chkCancelFileCopy.BackColor = System.Drawing.Color.Transparent
             Me.chkCancelFileCopy.BackColorInternal = System.Drawing.Color.Transparent
             Me.chkCancelFileCopy.Name = "chkCancelFileCopy"
@@ -364,7 +364,7 @@ Partial Friend Class SyncSchedule
             CType(Me.dtpTermTime, System.ComponentModel.ISupportInitialize).EndInit()
             CType(Me.chkCancelFileCopy, System.ComponentModel.ISupportInitialize).EndInit()
 
-            PropParentClass.ActivateToolTips(frmLayoutSdhsduleOptions)
+            PropParentClass.ActivateToolTips(frmLayoutScheduleOptions)
             If Me.m_AsWizard Then
                 MSPIDesktop.HelpWizTopicId = "38"
             Else
