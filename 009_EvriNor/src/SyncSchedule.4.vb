@@ -527,7 +527,7 @@ Partial Friend Class SyncSchedule
     Dim iSum As Integer
     Try
       Dim idx As Integer
-      Dim OneOnx As Boolean
+      Dim ValidationFailed As Boolean
 
       For idx = 1 To 32
         ' Days is indexed 1 to 32 against list items 0 to 31; summing the CheckState values means
@@ -541,7 +541,7 @@ Partial Friend Class SyncSchedule
           If Not Quiet Then
             cSPI.SPIMsgBox(SPI_Msg(1549) & SPI_Msg(1547), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
           End If
-          OneOnx = True
+          ValidationFailed = True
         End If
 
         ' Weeks are updated from the days even when no day is on; the failure still returns False
@@ -549,7 +549,7 @@ Partial Friend Class SyncSchedule
         ModifyWeeksFromDays()
       End If
 
-      If OneOnx Then Exit Function
+      If ValidationFailed Then Exit Function
 
       Return True  'Validation succeeded
     Catch ex As Exception
