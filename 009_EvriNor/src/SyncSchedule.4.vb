@@ -137,7 +137,7 @@ Partial Friend Class SyncSchedule
     End Try
   End Function
   Private Function ValidatePropGroupOptions(ByVal hWnd As IntPtr, ByRef Quiet As Boolean) As Boolean
-    Dim ServerIndex As Integer
+    Dim SizeSign As Integer
     Try
       With SchedulesRow
         If (hWnd = IntPtr.Zero) OrElse (hWnd = chkTerminate.Handle) OrElse (hWnd = chkTermTime.Handle) _
@@ -190,11 +190,11 @@ Partial Friend Class SyncSchedule
           nudFilterFileSize.Enabled = (comboFilterFileSize.SelectedIndex > 0)
         End If
         If (hWnd = IntPtr.Zero) OrElse (hWnd = nudFilterFileSize.Handle) Then
-          ServerIndex = CInt(comboFilterFileSize.SelectedItem.DataValue)
-          If ServerIndex <> 0 Then
+          SizeSign = CInt(comboFilterFileSize.SelectedItem.DataValue)
+          If SizeSign <> 0 Then
             ' On a whole-page check this overwrites the value computed above; 5 in the spin box
             ' with a multiplier of 1024 stores 5 × 1024 × 1024 = 5,242,880.
-            .FilterFileSize = CDec(nudFilterFileSize.Value) * 1024 * ServerIndex
+            .FilterFileSize = CDec(nudFilterFileSize.Value) * 1024 * SizeSign
           End If
         End If
 
