@@ -222,15 +222,12 @@ Partial Friend Class SyncSchedule
             Me.lblOnceMany.Visible = True
             Me.optsRun.Visible = True
 
-            Dim sr As SyncDBLib.DBTables.SchedulesRow
-            sr = Me.SchedulesRow
             ' Any non-zero interval, including a negative one, shows as the repeating choice.
-            If sr.SchedInterval = 0 Then
+            If Me.SchedulesRow.SchedInterval = 0 Then
                 Me.optsRun.CheckedIndex = 0
             Else
                 Me.optsRun.CheckedIndex = 1
             End If
-            sr = Nothing
 
             ' In the wizard this page always allows Next and never Finish, since the run type
             ' alone does not complete a schedule.
