@@ -139,7 +139,7 @@ Partial Friend Class SyncRelation
                 ToolTip = fDesktop.ToolTip
                 fDesktop.Initialize(Me)
                 fDesktop.txtObjectName.Text = RelationRow.RelationName
-                fDesktop.txtObjectName.Enabled = (CInt(Me.EffectiveRights) And 2) <> 0
+                fDesktop.txtObjectName.Enabled = (CInt(Me.EffectiveRights) And FPSecurity.Update) <> 0
                 fDesktop.lblObjType.Text = If(IsRestoreRel, "Restore", "Relation")
                 fDesktop.imagePropertyType.Image = fDesktop.Images24x24.Images(If(IsRestoreRel, MSPIDesktop.ImageIndexes.Restore, MSPIDesktop.ImageIndexes.Relation))
                 ShowDesktopTabs(PropGroupGeneral, PropGroupGeneral, PropGroupOptions, PropGroupOptions, PropGroupPerformance, PropGroupPerformance, _
@@ -270,7 +270,7 @@ Partial Friend Class SyncRelation
 
     ''' <summary>Controls stay disabled for a user without the right to change settings (a wizard's new relation is the user's own).</summary>
     Private Sub EnableForRights(ByVal ParamArray Controls() As Control)
-        If m_AsWizard OrElse (CInt(EffectiveRights) And 2) <> 0 Then Exit Sub
+        If m_AsWizard OrElse (CInt(EffectiveRights) And FPSecurity.Update) <> 0 Then Exit Sub
         For Each Ctl As Control In Controls
             Ctl.Enabled = False
         Next

@@ -273,7 +273,7 @@ Partial Class SyncRelation
             chkDeltaLan.Enabled = CommonRules
 
             'Disable property controls if SettingsRights is read
-            If (CInt(EffectiveRights) And 2) = 0 Then
+            If (CInt(EffectiveRights) And FPSecurity.Update) = 0 Then
 
                 'User should be restricted from making any changes to settings
                 Me.chkEncryption.Enabled = False
@@ -376,7 +376,7 @@ Partial Class SyncRelation
                 End If
             End With
 
-            If (CInt(EffectiveRights) And 2) = 0 Then
+            If (CInt(EffectiveRights) And FPSecurity.Update) = 0 Then
 
                 'User should be restricted from making any changes to settings
                 Me.optsPreview.Enabled = False
@@ -514,7 +514,7 @@ Partial Class SyncRelation
 
             ' This runs after the BusyScheduleId check and only ever disables. It never re-enables
             ' controls locked by a busy schedule.
-            If (CInt(EffectiveRights) And 2) = 0 Then
+            If (CInt(EffectiveRights) And FPSecurity.Update) = 0 Then
 
                 'User should be restricted from making any changes to settings
                 Me.listRules.Enabled = False

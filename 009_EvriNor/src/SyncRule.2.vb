@@ -610,7 +610,7 @@ BottomOfForLoop:
 
             ' Without bit 2 in EffectiveRights, both lists are still filled but are disabled, so
             ' checks cannot be changed.
-            If (EffectiveRights And 2) = 0 Then
+            If (EffectiveRights And RoleRights.ModifySyncs) = 0 Then
                 lvwSourcePaths.Enabled = False
                 lvwDestinationPaths.Enabled = False
             End If

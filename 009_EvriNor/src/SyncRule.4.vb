@@ -300,7 +300,7 @@ Partial Friend Class SyncRule
             ' Bit value 2 of EffectiveRights is tested here. This block runs after
             ' EnablePropGroupDates so the read-only lock wins over the enabling done there. Labels
             ' are left as they are.
-            If (Me.EffectiveRights And 2) = 0 Then
+            If (Me.EffectiveRights And RoleRights.ModifySyncs) = 0 Then
                 'read only permission
                 Me.optsDates.Enabled = False
                 Me.dtpRangeFrom.Enabled = False

@@ -574,7 +574,7 @@ Partial Friend Class SyncRule
             ' boxes, while 6 And 2 = 2 leaves them as they are. Boxes are only ever disabled here,
             ' never re-enabled. Labels and the group box are not touched, so the stored values
             ' stay visible but cannot be edited.
-            If ((EffectiveRights And 2) = 0) Then
+            If ((EffectiveRights And RoleRights.ModifySyncs) = 0) Then
                 chkIncludeNormal.Enabled = False
                 chkExcludeNormal.Enabled = False
                 chkIncludeReadOnly.Enabled = False

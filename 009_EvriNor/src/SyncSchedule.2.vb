@@ -217,7 +217,7 @@ Partial Friend Class SyncSchedule
             ' This runs after every Enabled assignment in the method, so without bit 2 in
             ' EffectiveRights the page ends up read-only whatever the schedule holds. Moving it
             ' earlier would let the lines above re-enable the controls.
-            If ((EffectiveRights And 2) = 0) Then
+            If ((EffectiveRights And FPSecurity.Update) = 0) Then
                 optsFrequency.Enabled = False
                 chkRunByWeekday.Enabled = False
                 chkRunByWeek.Enabled = False
@@ -580,7 +580,7 @@ Partial Friend Class SyncSchedule
 
             ' This must stay after the combos are filled. Disabling frameTrace disables the trace
             ' controls in it; the statistics box lies outside the frame.
-            If ((EffectiveRights And 2) = 0) Then
+            If ((EffectiveRights And FPSecurity.Update) = 0) Then
                 comboReportingLevel.Enabled = False
                 comboWinLogLevel.Enabled = False
                 frameTrace.Enabled = False

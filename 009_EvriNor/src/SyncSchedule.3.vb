@@ -190,7 +190,7 @@ Partial Friend Class SyncSchedule
 			End If
 			
 			'Hide some elements based on user's effective rights
-			If (CInt(EffectiveRights) And 2) = 0 Then
+			If (CInt(EffectiveRights) And FPSecurity.Update) = 0 Then
 				chklistWeekdays.Enabled = False
 				chklistWeek.Enabled = False
 			End If
@@ -268,7 +268,7 @@ Partial Friend Class SyncSchedule
 			End If
 			
 			'Hide some elements based on user's effective rights
-			If (CInt(EffectiveRights) And 2) = 0 Then
+			If (CInt(EffectiveRights) And FPSecurity.Update) = 0 Then
 				' The rights check comes last so it overrides the visible, enabled defaults set
 				' above. The two buttons are disabled along with the list.
 				chklistSchedDaysOfMth.Enabled = False
@@ -347,7 +347,7 @@ Partial Friend Class SyncSchedule
 			End If
 			
 			'Hide some elements based on user's effective rights
-			If (CInt(EffectiveRights) And 2) = 0 Then
+			If (CInt(EffectiveRights) And FPSecurity.Update) = 0 Then
 				' Without bit value 2 in EffectiveRights, the list and both buttons are disabled
 				' together.
 				chklistSchedMonths.Enabled = False

@@ -762,7 +762,7 @@ Partial Friend Class SyncSchedule
                     End If
                 Case PropGroupOptions
                     ' The size and the end date and time can be edited while their choices are on.
-                    If (CInt(EffectiveRights) And 2) <> 0 Then
+                    If (CInt(EffectiveRights) And FPSecurity.Update) <> 0 Then
                         nudFilterFileSize.Enabled = (comboFilterFileSize.SelectedIndex > 0)
                         dtpTerminate.Enabled = chkTerminate.Checked
                         dtpTermTime.Enabled = chkTermTime.Checked
@@ -770,7 +770,7 @@ Partial Friend Class SyncSchedule
                     End If
                 Case PropGroupFrequency
                     ' The four bases are offered while "on selected days" (item 1) is chosen.
-                    If hWnd = optsFrequency.Handle AndAlso (CInt(EffectiveRights) And 2) <> 0 Then
+                    If hWnd = optsFrequency.Handle AndAlso (CInt(EffectiveRights) And FPSecurity.Update) <> 0 Then
                         For Each Basis As UltraCheckEditor In New UltraCheckEditor() {chkRunByWeekday, chkRunByWeek, chkRunByDay, chkRunByMonth}
                             Basis.Enabled = (optsFrequency.CheckedIndex = 1)
                         Next
