@@ -45,16 +45,16 @@ Friend Class SyncFolder
                 Case SyncProperties.PropertyActions.PropAction_Close, SyncProperties.PropertyActions.PropAction_ForceClose
                     Return 0
                 Case SyncProperties.PropertyActions.PropAction_SaveChanges
-                    Return If(StdPropClass_SaveChanges(), 0, 1010)
+                    Return If(StdPropClass_SaveChanges(), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
                 Case SyncProperties.PropertyActions.PropAction_Delete
-                    Return If(DeleteFolder(), 0, 1010)
+                    Return If(DeleteFolder(), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
                 Case SyncProperties.PropertyActions.PropAction_CopyProp
-                    Return 1010
+                    Return MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel
             End Select
 
             If RunWizard Then
                 ' A new folder needs only its name; it is written at once and the desktop page stays as it was.
-                Return If(NewFolder(), 0, 1010)
+                Return If(NewFolder(), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
             End If
 
             fDesktop.Initialize(Me)
@@ -81,7 +81,7 @@ Friend Class SyncFolder
             Return 0
         Catch ex As Exception
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
-            Return 1010
+            Return MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel
         Finally
             cSPI.SPI_RoutinePop(RoutineIdx)
         End Try

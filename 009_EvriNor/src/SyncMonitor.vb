@@ -91,7 +91,7 @@ Friend Class SyncMonitor
                     If AsWizard AndAlso frmWizard IsNot Nothing Then frmWizard.Close()
                     Return 0
                 Case SyncProperties.PropertyActions.PropAction_SaveChanges
-                    Return If(StdPropClass_SaveChanges(), 0, 1010)
+                    Return If(StdPropClass_SaveChanges(), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
                 Case SyncProperties.PropertyActions.PropAction_Delete, SyncProperties.PropertyActions.PropAction_CopyProp
                     ' A monitor is deleted and copied like a schedule: the row with its job steps and intervals.
                     Dim Schedule As New SyncSchedule
@@ -130,7 +130,7 @@ Friend Class SyncMonitor
             Return 0
         Catch ex As Exception
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
-            Return 1010
+            Return MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel
         Finally
             SkipEvents = False
             cSPI.SPI_RoutinePop(RoutineIdx)

@@ -116,10 +116,10 @@ Friend Class SyncProperties
                         cSyncDBAccess.Tables.RejectChanges()
                     Else
                         If ConfirmClose() = False Then
-                            ' 1010 is returned whenever ConfirmClose does not allow the close:
+                            ' cSPI_MsgDisp_DialogCancel is returned whenever ConfirmClose does not allow the close:
                             ' Cancel, a failed save or an exception. PropClass and the work area
                             ' are left untouched.
-                            ExitCode = 1010
+                            ExitCode = MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel
                             Exit Try
                         End If
                     End If

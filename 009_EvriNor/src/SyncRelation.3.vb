@@ -114,12 +114,12 @@ Partial Friend Class SyncRelation
                     If m_AsWizard AndAlso frmWizard IsNot Nothing Then frmWizard.Close()
                     Return 0
                 Case SyncProperties.PropertyActions.PropAction_SaveChanges
-                    Return If(StdPropClass_SaveChanges(), 0, 1010)
+                    Return If(StdPropClass_SaveChanges(), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
                 Case SyncProperties.PropertyActions.PropAction_Delete
                     pSkipEvents = True ' the page shown holds the rows going; the tree refresh must not check them
-                    Return If(DeleteRelation(), 0, 1010)
+                    Return If(DeleteRelation(), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
                 Case SyncProperties.PropertyActions.PropAction_CopyProp
-                    Return If(CopyRelation(CopyParams), 0, 1010)
+                    Return If(CopyRelation(CopyParams), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
             End Select
 
             m_AsWizard = RunWizard
@@ -153,7 +153,7 @@ Partial Friend Class SyncRelation
             Return 0
         Catch ex As Exception
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
-            Return 1010
+            Return MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel
         Finally
             pSkipEvents = False
             cSPI.SPI_RoutinePop(RoutineIdx)

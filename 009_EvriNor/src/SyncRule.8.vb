@@ -195,7 +195,7 @@ Partial Friend Class SyncRule
         ReadRelationInfo()
         ReadProperties()
         If Confirm AndAlso cSyncCommon.optConfirmDelete Then
-            If cSPI.SPIMsgBox("Delete rule " & m_RuleNum & " of the relation """ & RelationName & """? ", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Return 1010
+            If cSPI.SPIMsgBox("Delete rule " & m_RuleNum & " of the relation """ & RelationName & """? ", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Return MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel
         End If
         ReNumberRules(-1)
         If (Options And SyncPropOpt_Trans) = 0 Then

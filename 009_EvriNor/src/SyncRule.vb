@@ -210,8 +210,8 @@ Partial Friend Class SyncRule
                     CopyingRule = True
 
                     If Not CopyRuleNode(CopyParams) Then
-                        ' A failed copy returns 1010; a successful one returns the default 0.
-                        StdPropClass_PerformAction = 1010
+                        ' A failed copy returns cSPI_MsgDisp_DialogCancel; a successful one returns the default 0.
+                        StdPropClass_PerformAction = MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel
                     End If
 
                     If Not m_AsWizard Then
@@ -225,7 +225,7 @@ Partial Friend Class SyncRule
                     If StdPropClass_SaveChanges() Then
                         Return 0
                     Else
-                        Return 1010
+                        Return MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel
                     End If
 
                 Case SyncProperties.PropertyActions.PropAction_Display
@@ -410,7 +410,7 @@ Partial Friend Class SyncRule
         Catch ex As Exception
             pSkipEvents = False
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
-            StdPropClass_PerformAction = 1010
+            StdPropClass_PerformAction = MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel
         Finally
             cSPI.SPI_RoutinePop(RoutinePopIX)
         End Try

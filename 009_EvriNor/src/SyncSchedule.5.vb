@@ -368,11 +368,11 @@ Partial Friend Class SyncSchedule
                     If m_AsWizard AndAlso frmWizard IsNot Nothing Then frmWizard.Close()
                     Return 0
                 Case SyncProperties.PropertyActions.PropAction_SaveChanges
-                    Return If(StdPropClass_SaveChanges(), 0, 1010)
+                    Return If(StdPropClass_SaveChanges(), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
                 Case SyncProperties.PropertyActions.PropAction_Delete
-                    Return If(DeleteSchedule(), 0, 1010)
+                    Return If(DeleteSchedule(), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
                 Case SyncProperties.PropertyActions.PropAction_CopyProp
-                    Return If(CopySchedule(CopyParams), 0, 1010)
+                    Return If(CopySchedule(CopyParams), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
             End Select
 
             m_AsWizard = RunWizard
@@ -411,7 +411,7 @@ Partial Friend Class SyncSchedule
             Return 0
         Catch ex As Exception
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
-            Return 1010
+            Return MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel
         Finally
             pSkipEvents = False
             cSPI.SPI_RoutinePop(RoutineIdx)
