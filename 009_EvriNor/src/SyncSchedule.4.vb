@@ -154,20 +154,20 @@ Partial Friend Class SyncSchedule
           If chkTermTime.Checked Then
             ' The end time is added after the date is set, so Terminate holds date plus time.
             .Terminate = .Terminate.AddTicks(dtpTermTime.DateTime.TimeOfDay.Ticks)
-            ' &H20 marks an end time; &H10000 (cancel file copy) is kept only while &H20 is set.
-            .Flags = .Flags Or &H20
+            ' TermTimeValid marks an end time; CancelOnTermTime is kept only while TermTimeValid is set.
+            .Flags = .Flags Or DBTables.SchedulesDataTable.FlagBits.TermTimeValid
             If chkCancelFileCopy.Checked Then
-              .Flags = .Flags Or &H10000
+              .Flags = .Flags Or DBTables.SchedulesDataTable.FlagBits.CancelOnTermTime
             Else
-              ' &HFFFEFFFF clears only bit &H10000 and leaves every other flag as it was.
-              .Flags = .Flags And &HFFFEFFFF
+              ' This clears only CancelOnTermTime and leaves every other flag as it was.
+              .Flags = .Flags And Not DBTables.SchedulesDataTable.FlagBits.CancelOnTermTime
             End If
           Else
-            ' Clearing the end time also clears the cancel-copy bit, so &H10000 never stays set
-            ' without &H20.
-            .Flags = .Flags And &HFFFFFFDF
+            ' Clearing the end time also clears the cancel-copy bit, so CancelOnTermTime never stays set
+            ' without TermTimeValid.
+            .Flags = .Flags And Not DBTables.SchedulesDataTable.FlagBits.TermTimeValid
 
-            .Flags = .Flags And &HFFFEFFFF
+            .Flags = .Flags And Not DBTables.SchedulesDataTable.FlagBits.CancelOnTermTime
           End If
 
         End If
@@ -220,10 +220,10 @@ Partial Friend Class SyncSchedule
       With SchedulesRow
         If (hWnd = IntPtr.Zero) Or (hWnd = chkAnyServer.Handle) Then
           If chkAnyServer.CheckState = CheckState.Checked Then
-            ' &H40 is set while Any Server is checked and cleared otherwise.
-            .Flags = (.Flags Or &H40)
+            ' AnyAgent is set while Any Server is checked and cleared otherwise.
+            .Flags = (.Flags Or DBTables.SchedulesDataTable.FlagBits.AnyAgent)
           Else
-            .Flags = (.Flags And &HFFFFFFBF)
+            .Flags = (.Flags And Not DBTables.SchedulesDataTable.FlagBits.AnyAgent)
           End If
         End If
 
