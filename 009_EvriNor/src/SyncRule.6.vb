@@ -432,19 +432,19 @@ Partial Class SyncRule
                 Dim UltraItem As ValueListItem = .Items.Add(0, SPI_Msg(MsgIDs.Text_NewArchiveRuleName))
                 .SelectedItem = UltraItem
                 Dim ArchiveRuleId As Integer = -1
-                Dim ArchiveRooots() As ArchiveRulesRow = CType(MSPIDesktop.cSyncDBAccess.Tables.ArchiveRules.Select("", "ArchiveRuleName"), ArchiveRulesRow())
-                Dim ArchiveRootRow As ArchiveRulesRow
-                For Each ArchiveRootRow In ArchiveRooots
+                Dim ArchiveRuleRows() As ArchiveRulesRow = CType(MSPIDesktop.cSyncDBAccess.Tables.ArchiveRules.Select("", "ArchiveRuleName"), ArchiveRulesRow())
+                Dim ArchiveRuleRow As ArchiveRulesRow
+                For Each ArchiveRuleRow In ArchiveRuleRows
                     ' Rows arrive sorted by name, and a row is skipped only when its id equals the
                     ' row just before it. Rows of one rule therefore collapse into one entry only
                     ' if the name sort puts them next to each other. The -1 start value makes sure
                     ' the first row is always added.
-                    If ArchiveRootRow.ArchiveRuleId <> ArchiveRuleId Then
-                        UltraItem = .Items.Add(ArchiveRootRow.ArchiveRuleId, ArchiveRootRow.ArchiveRuleName)
-                        If RuleRow.ArchiveRuleId = ArchiveRootRow.ArchiveRuleId Then
+                    If ArchiveRuleRow.ArchiveRuleId <> ArchiveRuleId Then
+                        UltraItem = .Items.Add(ArchiveRuleRow.ArchiveRuleId, ArchiveRuleRow.ArchiveRuleName)
+                        If RuleRow.ArchiveRuleId = ArchiveRuleRow.ArchiveRuleId Then
                             .SelectedItem = UltraItem
                         End If
-                        ArchiveRuleId = ArchiveRootRow.ArchiveRuleId
+                        ArchiveRuleId = ArchiveRuleRow.ArchiveRuleId
                     End If
                 Next
                 ' The tooltip is taken once from the selection made above.
