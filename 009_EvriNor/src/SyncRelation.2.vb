@@ -366,20 +366,20 @@ Partial Friend Class SyncRelation
     ''' </summary>
     Private Function OverlappingRoots() As String
         Dim Agent1, Agent2 As SPIAgentItem
-        Dim PathIdx1, PathIdx2, ProcessCmd As Integer
+        Dim PathIdx1, PathIdx2, RuleIdx As Integer
         Dim Path1, Path2, QueryString As String
         Dim RootList As String = ""
         Dim RootPathDataTable As DataTable
         Dim RootRow As DBTables.RootPathsRow
         Dim CheckRelationId As Integer
-        Dim Source As Integer
+        Dim RoutineIdx As Integer
         Dim CheckArchives As Boolean
         Dim PartsPath1 As SPIPathParts = Nothing
         Dim PartsPath2 As SPIPathParts = Nothing
         Dim Result As String = ""
 
         Try
-            Source = cSPI.SPI_RoutinePush("SyncRelation.OverlappingRoots")
+            RoutineIdx = cSPI.SPI_RoutinePush("SyncRelation.OverlappingRoots")
             Agent1 = Nothing
             Agent2 = Nothing
 
@@ -445,8 +445,8 @@ CheckRules:
             ' With no rules at all, it still runs.
             If Not RulesRows Is Nothing AndAlso RulesRows.Length > 0 Then
                 CheckArchives = False
-                For ProcessCmd = 0 To RulesRows.Length - 1
-                    With RulesRows(ProcessCmd)
+                For RuleIdx = 0 To RulesRows.Length - 1
+                    With RulesRows(RuleIdx)
                         If .SaveHistory Then
                             CheckArchives = True
                             Exit For
@@ -525,7 +525,7 @@ CheckRules:
         Catch Excpt As Exception
             AssertDebugNotify(Excpt)
         Finally
-            cSPI.SPI_RoutinePop(Source)
+            cSPI.SPI_RoutinePop(RoutineIdx)
         End Try
 
         Return Result
