@@ -133,14 +133,14 @@ Partial Friend Class SyncRelation
     ''' object name is empty, when an exception is caught, or when the group matches no case below.
     ''' </summary>
     Private Function StdPropClass_ValidProperties(ByVal hWnd As IntPtr, Optional ByVal Quiet As Boolean = False) As Boolean Implements _StdPropClass.ValidProperties
-        Dim SaveSource As Integer
+        Dim RoutineIdx As Integer
 
         ' ValidProperties sets pSkipEvents while it runs, so a nested call returns False at once
         ' instead of validating twice.
         If pSkipEvents Then Exit Function
 
         Try
-            SaveSource = cSPI.SPI_RoutinePush("SyncRelation.ValidProperties")
+            RoutineIdx = cSPI.SPI_RoutinePush("SyncRelation.ValidProperties")
             pSkipEvents = True
 
             ' The desktop name box is checked on a full validation (hWnd zero) or when that box is
@@ -189,7 +189,7 @@ Partial Friend Class SyncRelation
             ' This is reset in Finally so an exception cannot leave MonitorFormChange and
             ' ValidProperties permanently suppressed.
             pSkipEvents = False
-            cSPI.SPI_RoutinePop(SaveSource)
+            cSPI.SPI_RoutinePop(RoutineIdx)
         End Try
     End Function
     ''' <summary>
