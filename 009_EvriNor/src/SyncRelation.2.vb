@@ -133,14 +133,14 @@ Partial Friend Class SyncRelation
     ''' object name is empty, when an exception is caught, or when the group matches no case below.
     ''' </summary>
     Private Function StdPropClass_ValidProperties(ByVal hWnd As IntPtr, Optional ByVal Quiet As Boolean = False) As Boolean Implements _StdPropClass.ValidProperties
-        Dim SaveSource As Integer
+        Dim RoutineIdx As Integer
 
         ' ValidProperties sets pSkipEvents while it runs, so a nested call returns False at once
         ' instead of validating twice.
         If pSkipEvents Then Exit Function
 
         Try
-            SaveSource = cSPI.SPI_RoutinePush("SyncRelation.ValidProperties")
+            RoutineIdx = cSPI.SPI_RoutinePush("SyncRelation.ValidProperties")
             pSkipEvents = True
 
             ' The desktop name box is checked on a full validation (hWnd zero) or when that box is
@@ -189,7 +189,7 @@ Partial Friend Class SyncRelation
             ' This is reset in Finally so an exception cannot leave MonitorFormChange and
             ' ValidProperties permanently suppressed.
             pSkipEvents = False
-            cSPI.SPI_RoutinePop(SaveSource)
+            cSPI.SPI_RoutinePop(RoutineIdx)
         End Try
     End Function
     ''' <summary>
@@ -366,20 +366,20 @@ Partial Friend Class SyncRelation
     ''' </summary>
     Private Function OverlappingRoots() As String
         Dim Agent1, Agent2 As SPIAgentItem
-        Dim PathIdx1, PathIdx2, ProcessCmd As Integer
+        Dim PathIdx1, PathIdx2, RuleIdx As Integer
         Dim Path1, Path2, QueryString As String
         Dim RootList As String = ""
         Dim RootPathDataTable As DataTable
         Dim RootRow As DBTables.RootPathsRow
         Dim CheckRelationId As Integer
-        Dim Source As Integer
+        Dim RoutineIdx As Integer
         Dim CheckArchives As Boolean
         Dim PartsPath1 As SPIPathParts = Nothing
         Dim PartsPath2 As SPIPathParts = Nothing
         Dim Result As String = ""
 
         Try
-            Source = cSPI.SPI_RoutinePush("SyncRelation.OverlappingRoots")
+            RoutineIdx = cSPI.SPI_RoutinePush("SyncRelation.OverlappingRoots")
             Agent1 = Nothing
             Agent2 = Nothing
 
@@ -445,8 +445,8 @@ CheckRules:
             ' With no rules at all, it still runs.
             If Not RulesRows Is Nothing AndAlso RulesRows.Length > 0 Then
                 CheckArchives = False
-                For ProcessCmd = 0 To RulesRows.Length - 1
-                    With RulesRows(ProcessCmd)
+                For RuleIdx = 0 To RulesRows.Length - 1
+                    With RulesRows(RuleIdx)
                         If .SaveHistory Then
                             CheckArchives = True
                             Exit For
@@ -525,7 +525,7 @@ CheckRules:
         Catch Excpt As Exception
             AssertDebugNotify(Excpt)
         Finally
-            cSPI.SPI_RoutinePop(Source)
+            cSPI.SPI_RoutinePop(RoutineIdx)
         End Try
 
         Return Result

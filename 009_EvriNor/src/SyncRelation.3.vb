@@ -114,12 +114,12 @@ Partial Friend Class SyncRelation
                     If m_AsWizard AndAlso frmWizard IsNot Nothing Then frmWizard.Close()
                     Return 0
                 Case SyncProperties.PropertyActions.PropAction_SaveChanges
-                    Return If(StdPropClass_SaveChanges(), 0, 1010)
+                    Return If(StdPropClass_SaveChanges(), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
                 Case SyncProperties.PropertyActions.PropAction_Delete
                     pSkipEvents = True ' the page shown holds the rows going; the tree refresh must not check them
-                    Return If(DeleteRelation(), 0, 1010)
+                    Return If(DeleteRelation(), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
                 Case SyncProperties.PropertyActions.PropAction_CopyProp
-                    Return If(CopyRelation(CopyParams), 0, 1010)
+                    Return If(CopyRelation(CopyParams), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
             End Select
 
             m_AsWizard = RunWizard
@@ -139,7 +139,7 @@ Partial Friend Class SyncRelation
                 ToolTip = fDesktop.ToolTip
                 fDesktop.Initialize(Me)
                 fDesktop.txtObjectName.Text = RelationRow.RelationName
-                fDesktop.txtObjectName.Enabled = (CInt(Me.EffectiveRights) And 2) <> 0
+                fDesktop.txtObjectName.Enabled = (CInt(Me.EffectiveRights) And FPSecurity.Update) <> 0
                 fDesktop.lblObjType.Text = If(IsRestoreRel, "Restore", "Relation")
                 fDesktop.imagePropertyType.Image = fDesktop.Images24x24.Images(If(IsRestoreRel, MSPIDesktop.ImageIndexes.Restore, MSPIDesktop.ImageIndexes.Relation))
                 ShowDesktopTabs(PropGroupGeneral, PropGroupGeneral, PropGroupOptions, PropGroupOptions, PropGroupPerformance, PropGroupPerformance, _
@@ -153,7 +153,7 @@ Partial Friend Class SyncRelation
             Return 0
         Catch ex As Exception
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
-            Return 1010
+            Return MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel
         Finally
             pSkipEvents = False
             cSPI.SPI_RoutinePop(RoutineIdx)
@@ -270,7 +270,7 @@ Partial Friend Class SyncRelation
 
     ''' <summary>Controls stay disabled for a user without the right to change settings (a wizard's new relation is the user's own).</summary>
     Private Sub EnableForRights(ByVal ParamArray Controls() As Control)
-        If m_AsWizard OrElse (CInt(EffectiveRights) And 2) <> 0 Then Exit Sub
+        If m_AsWizard OrElse (CInt(EffectiveRights) And FPSecurity.Update) <> 0 Then Exit Sub
         For Each Ctl As Control In Controls
             Ctl.Enabled = False
         Next

@@ -137,7 +137,7 @@ Partial Friend Class SyncSchedule
     End Try
   End Function
   Private Function ValidatePropGroupOptions(ByVal hWnd As IntPtr, ByRef Quiet As Boolean) As Boolean
-    Dim ServerIndex As Integer
+    Dim SizeSign As Integer
     Try
       With SchedulesRow
         If (hWnd = IntPtr.Zero) OrElse (hWnd = chkTerminate.Handle) OrElse (hWnd = chkTermTime.Handle) _
@@ -154,20 +154,20 @@ Partial Friend Class SyncSchedule
           If chkTermTime.Checked Then
             ' The end time is added after the date is set, so Terminate holds date plus time.
             .Terminate = .Terminate.AddTicks(dtpTermTime.DateTime.TimeOfDay.Ticks)
-            ' &H20 marks an end time; &H10000 (cancel file copy) is kept only while &H20 is set.
-            .Flags = .Flags Or &H20
+            ' TermTimeValid marks an end time; CancelOnTermTime is kept only while TermTimeValid is set.
+            .Flags = .Flags Or DBTables.SchedulesDataTable.FlagBits.TermTimeValid
             If chkCancelFileCopy.Checked Then
-              .Flags = .Flags Or &H10000
+              .Flags = .Flags Or DBTables.SchedulesDataTable.FlagBits.CancelOnTermTime
             Else
-              ' &HFFFEFFFF clears only bit &H10000 and leaves every other flag as it was.
-              .Flags = .Flags And &HFFFEFFFF
+              ' This clears only CancelOnTermTime and leaves every other flag as it was.
+              .Flags = .Flags And Not DBTables.SchedulesDataTable.FlagBits.CancelOnTermTime
             End If
           Else
-            ' Clearing the end time also clears the cancel-copy bit, so &H10000 never stays set
-            ' without &H20.
-            .Flags = .Flags And &HFFFFFFDF
+            ' Clearing the end time also clears the cancel-copy bit, so CancelOnTermTime never stays set
+            ' without TermTimeValid.
+            .Flags = .Flags And Not DBTables.SchedulesDataTable.FlagBits.TermTimeValid
 
-            .Flags = .Flags And &HFFFEFFFF
+            .Flags = .Flags And Not DBTables.SchedulesDataTable.FlagBits.CancelOnTermTime
           End If
 
         End If
@@ -190,11 +190,11 @@ Partial Friend Class SyncSchedule
           nudFilterFileSize.Enabled = (comboFilterFileSize.SelectedIndex > 0)
         End If
         If (hWnd = IntPtr.Zero) OrElse (hWnd = nudFilterFileSize.Handle) Then
-          ServerIndex = CInt(comboFilterFileSize.SelectedItem.DataValue)
-          If ServerIndex <> 0 Then
+          SizeSign = CInt(comboFilterFileSize.SelectedItem.DataValue)
+          If SizeSign <> 0 Then
             ' On a whole-page check this overwrites the value computed above; 5 in the spin box
             ' with a multiplier of 1024 stores 5 × 1024 × 1024 = 5,242,880.
-            .FilterFileSize = CDec(nudFilterFileSize.Value) * 1024 * ServerIndex
+            .FilterFileSize = CDec(nudFilterFileSize.Value) * 1024 * SizeSign
           End If
         End If
 
@@ -220,10 +220,10 @@ Partial Friend Class SyncSchedule
       With SchedulesRow
         If (hWnd = IntPtr.Zero) Or (hWnd = chkAnyServer.Handle) Then
           If chkAnyServer.CheckState = CheckState.Checked Then
-            ' &H40 is set while Any Server is checked and cleared otherwise.
-            .Flags = (.Flags Or &H40)
+            ' AnyAgent is set while Any Server is checked and cleared otherwise.
+            .Flags = (.Flags Or DBTables.SchedulesDataTable.FlagBits.AnyAgent)
           Else
-            .Flags = (.Flags And &HFFFFFFBF)
+            .Flags = (.Flags And Not DBTables.SchedulesDataTable.FlagBits.AnyAgent)
           End If
         End If
 
@@ -314,7 +314,7 @@ Partial Friend Class SyncSchedule
                   .Flags = 0
                   .JobStep = existingJobstep
                   ' The change time is stored in UTC.
-                  .LastAlterDate = CDate(System.DateTime.UtcNow)
+                  .LastAlterDate = System.DateTime.UtcNow
                   .LastAlterUser = Environment.UserDomainName & "\" & Environment.UserName
                   .RelationId = relRoot.RelationId
                   .ScheduleId = m_ScheduleId
@@ -527,7 +527,7 @@ Partial Friend Class SyncSchedule
     Dim iSum As Integer
     Try
       Dim idx As Integer
-      Dim OneOnx As Boolean
+      Dim ValidationFailed As Boolean
 
       For idx = 1 To 32
         ' Days is indexed 1 to 32 against list items 0 to 31; summing the CheckState values means
@@ -541,7 +541,7 @@ Partial Friend Class SyncSchedule
           If Not Quiet Then
             cSPI.SPIMsgBox(SPI_Msg(1549) & SPI_Msg(1547), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
           End If
-          OneOnx = True
+          ValidationFailed = True
         End If
 
         ' Weeks are updated from the days even when no day is on; the failure still returns False
@@ -549,7 +549,7 @@ Partial Friend Class SyncSchedule
         ModifyWeeksFromDays()
       End If
 
-      If OneOnx Then Exit Function
+      If ValidationFailed Then Exit Function
 
       Return True  'Validation succeeded
     Catch ex As Exception

@@ -368,11 +368,11 @@ Partial Friend Class SyncSchedule
                     If m_AsWizard AndAlso frmWizard IsNot Nothing Then frmWizard.Close()
                     Return 0
                 Case SyncProperties.PropertyActions.PropAction_SaveChanges
-                    Return If(StdPropClass_SaveChanges(), 0, 1010)
+                    Return If(StdPropClass_SaveChanges(), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
                 Case SyncProperties.PropertyActions.PropAction_Delete
-                    Return If(DeleteSchedule(), 0, 1010)
+                    Return If(DeleteSchedule(), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
                 Case SyncProperties.PropertyActions.PropAction_CopyProp
-                    Return If(CopySchedule(CopyParams), 0, 1010)
+                    Return If(CopySchedule(CopyParams), 0, MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel)
             End Select
 
             m_AsWizard = RunWizard
@@ -411,7 +411,7 @@ Partial Friend Class SyncSchedule
             Return 0
         Catch ex As Exception
             AssertDebugNotify(ex, "", MsgBoxStyle.Critical)
-            Return 1010
+            Return MSG_DISPOSITION.cSPI_MsgDisp_DialogCancel
         Finally
             pSkipEvents = False
             cSPI.SPI_RoutinePop(RoutineIdx)
@@ -762,7 +762,7 @@ Partial Friend Class SyncSchedule
                     End If
                 Case PropGroupOptions
                     ' The size and the end date and time can be edited while their choices are on.
-                    If (CInt(EffectiveRights) And 2) <> 0 Then
+                    If (CInt(EffectiveRights) And FPSecurity.Update) <> 0 Then
                         nudFilterFileSize.Enabled = (comboFilterFileSize.SelectedIndex > 0)
                         dtpTerminate.Enabled = chkTerminate.Checked
                         dtpTermTime.Enabled = chkTermTime.Checked
@@ -770,7 +770,7 @@ Partial Friend Class SyncSchedule
                     End If
                 Case PropGroupFrequency
                     ' The four bases are offered while "on selected days" (item 1) is chosen.
-                    If hWnd = optsFrequency.Handle AndAlso (CInt(EffectiveRights) And 2) <> 0 Then
+                    If hWnd = optsFrequency.Handle AndAlso (CInt(EffectiveRights) And FPSecurity.Update) <> 0 Then
                         For Each Basis As UltraCheckEditor In New UltraCheckEditor() {chkRunByWeekday, chkRunByWeek, chkRunByDay, chkRunByMonth}
                             Basis.Enabled = (optsFrequency.CheckedIndex = 1)
                         Next
