@@ -74,7 +74,7 @@ Friend Class FSPIGetLockPath
         End If
 
         ' A path starting with "\\" is accepted without a prompt. Only local paths are questioned.
-        If Not Microsoft.VisualBasic.Left(LockFolder, 2) = "\\" Then ' CHK0001259 Disable Running With Locks on Server
+        If Not Microsoft.VisualBasic.Left(LockFolder, 2) = "\\" Then
             If LCase(LockFolder) <> LCase(g_SharedPath) Then
                 ans = cSPI.SPIMsgBox(SPI_Msg(3685) & SPI_Msg(3283) & vbNewLine & vbNewLine & SPI_Msg(3284), MsgBoxStyle.YesNo, SPI_Msg(3285), MsgBoxResult.Cancel)
                 ' Yes returns the user to the box to edit it. Any other answer keeps the local

@@ -16,7 +16,7 @@ Imports SyncCommonLib
 Imports SyncDBLib
 Imports SyncUtilLib.FSPIReadAndMove
 
-Partial Public Class SPISyncUtil : Implements IDisposable : 'DEFECT 6072, 7435
+Partial Public Class SPISyncUtil : Implements IDisposable
 
   ''' <summary>
   ''' ParamTypes must have the same bounds as ParamNames. Both arrays are changed in place, so the
@@ -202,14 +202,14 @@ Partial Public Class SPISyncUtil : Implements IDisposable : 'DEFECT 6072, 7435
   ''' updated to point at the new database.
   ''' </summary>
   Public Function CopyDatabase(ByRef ErrorMsg As String, ByRef CurJetPath As String, ByRef CurSQLServerName As String, ByRef CurSQLDBName As String, Optional ByRef Options As SyncUtilOptions = Nothing) As Boolean
-    'TFS 14940: Implemented changes to create a whole new database to which schema and data is copies to.
+    ' Creates a whole new database and copies the schema and data to it.
     Dim NewPrefix As String
     Dim NewSQLName As String
     Dim NewSQLServerName As String
     Dim CurDefaultCursor As Cursor
     Dim FrmDBType As FSPIDatabaseType
     Dim SPIRtn As Integer
-    Dim NewdbAdoNet As SPIDBLib.SPIAdoNet 'TFS#15919: Moved AdoNet declaration out of try catch.
+    Dim NewdbAdoNet As SPIDBLib.SPIAdoNet
 
     CurDefaultCursor = Cursor.Current
     Try
