@@ -221,7 +221,7 @@ Partial Public Class SPISyncUtil : Implements IDisposable
                  & ErrorMsg
         Exit Function
       End If
-      UtilDialog = 8
+      UtilDialog = UtilDialog_CopyDB
       If WelcomeForm Is Nothing Then WelcomeForm = New FSPISyncWelcome
       WelcomeForm.Show() : Application.DoEvents()
       ' This resets the flag so that a cancel from an earlier run does not stop this one.
