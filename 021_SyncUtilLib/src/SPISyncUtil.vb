@@ -305,7 +305,7 @@ Partial Public Class SPISyncUtil
                         OrElse Prompt = PromptOptions.PromptAlways Then
                     ' Bit 16 asks first. Yes clears bit 4, so the form creates a new database. No
                     ' sets bit 4, so the form opens an existing one. Cancel returns 1001.
-                    If (OriginalOptions And 16) <> 0 Then
+                    If (OriginalOptions And SyncUtilOptions.AskDBOpenType) <> 0 Then
                         OpenAnswer = cSPI.SPIMsgBox(SPI_Msg(3233) & vbCrLf & vbCrLf & _
                                          SPI_Msg(3234), MsgBoxStyle.YesNoCancel, "", MsgBoxResult.Cancel)
                         If OpenAnswer = MsgBoxResult.Cancel Then
@@ -313,9 +313,9 @@ Partial Public Class SPISyncUtil
                             ValidateDB = 1001
                             Exit Function
                         ElseIf OpenAnswer = MsgBoxResult.Yes Then
-                            OriginalOptions = OriginalOptions And (Not 4)
+                            OriginalOptions = OriginalOptions And (Not SyncUtilOptions.OpenExistingDB)
                         Else
-                            OriginalOptions = OriginalOptions Or 4
+                            OriginalOptions = OriginalOptions Or SyncUtilOptions.OpenExistingDB
                         End If
                     End If
                     cSPI.cSPILog.InsertMsg("Getting reference to form to open/create a database.", True, True)
@@ -324,7 +324,7 @@ Partial Public Class SPISyncUtil
                     ' runs.
                     ShowGetLogPathDlg = True
                     Cursor.Current = Cursors.Default
-                    If (OriginalOptions And 4) = 0 Then
+                    If (OriginalOptions And SyncUtilOptions.OpenExistingDB) = 0 Then
                         DBOpenForm.CreateNewDB()
                     Else
                         DBOpenForm.OpenExistingDB()
@@ -362,7 +362,7 @@ Partial Public Class SPISyncUtil
                     cSPI.SPIMsgBox(String.Format(SPI_Msg(2827), cSPI.ProductName) & vbCrLf & _
                             ErrorMsg, MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                     Prompt = PromptOptions.PromptAlways
-                    OriginalOptions = OriginalOptions Or 16
+                    OriginalOptions = OriginalOptions Or SyncUtilOptions.AskDBOpenType
                 Else
                     JetPath = cAdoNet.JetPath
                     SQLServerName = cAdoNet.SQLServerName
@@ -430,7 +430,7 @@ Partial Public Class SPISyncUtil
                         Else
                             cSPI.SPIMsgBox(String.Format(SPI_Msg(3252), cSPI.ProductName) & SPI_Msg(931), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                             Prompt = PromptOptions.PromptAlways
-                            OriginalOptions = OriginalOptions Or 16
+                            OriginalOptions = OriginalOptions Or SyncUtilOptions.AskDBOpenType
                             ' A foreign database is refused, and the loop prompts for another one.
                             Continue Do
                         End If
@@ -465,7 +465,7 @@ Partial Public Class SPISyncUtil
                     End If
                     cSPI.cSPILog.InsertMsg("Database was not the proper version.", True, True)
                     Prompt = PromptOptions.PromptAlways
-                    OriginalOptions = OriginalOptions Or 16
+                    OriginalOptions = OriginalOptions Or SyncUtilOptions.AskDBOpenType
                     ' The rejected paths are cleared only when ChangeSyncOpen is set.
                     If ChangeSyncOpen Then
                         JetPath = String.Empty
@@ -483,7 +483,7 @@ Partial Public Class SPISyncUtil
                 End If
             End If
             ' Bit 32 forces the lock folder step.
-            If (OriginalOptions And 32) > 0 Then
+            If (OriginalOptions And SyncUtilOptions.AskLockFilePath) > 0 Then
                 ShowGetLogPathDlg = True
             End If
             If ShowGetLogPathDlg Then
