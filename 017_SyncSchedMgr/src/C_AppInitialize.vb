@@ -87,7 +87,7 @@ Friend Class C_AppInitialize
 				cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
 
 				RetMsg = ""
-				cSPI.SPIErr_Number = cSyncUtil.ValidateDB(RetMsg, JetDBName, SQLDBServer, SQLDBName, 4, DBMode)
+				cSPI.SPIErr_Number = cSyncUtil.ValidateDB(RetMsg, JetDBName, SQLDBServer, SQLDBName, SyncUtilLib.SPISyncUtil.SyncUtilOptions.OpenExistingDB, DBMode)
 				If cSPI.SPIErr_Number <> 0 Then
 					cSPI.SPIErr_Description = RetMsg
 					' Note: expected numbers 1001 user choose another, and -2147217842 zero records (empty database)
