@@ -217,7 +217,7 @@ Module MSyncSchedMgr
             SchedCtl.MachineName = MachineName
             SchedCtl.ServiceName = cSPI.ProductName & "Scheduler"
             SchedCtl.Refresh()
-            SchedulerStatus = CType(SchedCtl.Status, ServiceControllerStatus)
+            SchedulerStatus = SchedCtl.Status
             Select Case SchedCtl.Status
                 Case ServiceControllerStatus.ContinuePending : StatusDesc = SPI_Msg(2851)
                 Case ServiceControllerStatus.Paused : StatusDesc = SPI_Msg(2852)
