@@ -209,7 +209,7 @@ Partial Public Class SPISyncUtil : Implements IDisposable
     Dim CurDefaultCursor As Cursor
     Dim FrmDBType As FSPIDatabaseType
     Dim SPIRtn As Integer
-    Dim NewdbAdoNet As SPIDBLib.SPIAdoNet
+    Dim SourceAdoNet As SPIDBLib.SPIAdoNet
 
     CurDefaultCursor = Cursor.Current
     Try
@@ -247,8 +247,8 @@ Partial Public Class SPISyncUtil : Implements IDisposable
           "Would you like to supply your own empty database to become the database copy? " _
         , vbYesNo) = vbYes Then
         ' The user wants to specify a target database they have already created.
-        NewdbAdoNet = cAdoNet
-        ' The source connection is held in NewdbAdoNet while a fresh cAdoNet receives the result
+        SourceAdoNet = cAdoNet
+        ' The source connection is held in SourceAdoNet while a fresh cAdoNet receives the result
         ' of the open form. The source connection is restored to cAdoNet below.
         cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
         Dim frmSPIDatabaseOpen As New FSPIDatabaseOpen2
@@ -265,20 +265,20 @@ Partial Public Class SPISyncUtil : Implements IDisposable
           NewSQLServer = cAdoNet.SQLServerName
           NewSQLDatabase = cAdoNet.SQLDBName
         End If
-        Dim OrigAdoNet As SPIDBLib.SPIAdoNet = cAdoNet
-        cAdoNet = NewdbAdoNet
+        Dim TargetAdoNet As SPIDBLib.SPIAdoNet = cAdoNet
+        cAdoNet = SourceAdoNet
         ' If both values are empty, no database was chosen, and the function returns False.
         If Len(NewDataSource) = 0 AndAlso Len(NewSQLDatabase) = 0 Then
-          OrigAdoNet.Dispose() : OrigAdoNet = Nothing
+          TargetAdoNet.Dispose() : TargetAdoNet = Nothing
           cSPI.cSPILog.InsertMsg("No Connect String returned from form.")
           Exit Function
         End If
         Dim StayMsg As String = ""
         Try
-          If OrigAdoNet.IsJet Then
-            OrigAdoNet.SaveConnectionInfo(NewDataSource, NewSQLServer, NewSQLDatabase)
-            OrigAdoNet.OpenDatabase(, , True)
-            Dim TestIfEmpty As DataTable = OrigAdoNet.OleDBConnection.GetSchema("Tables", New String() {Nothing, Nothing, Nothing, "TABLE"})
+          If TargetAdoNet.IsJet Then
+            TargetAdoNet.SaveConnectionInfo(NewDataSource, NewSQLServer, NewSQLDatabase)
+            TargetAdoNet.OpenDatabase(, , True)
+            Dim TestIfEmpty As DataTable = TargetAdoNet.OleDBConnection.GetSchema("Tables", New String() {Nothing, Nothing, Nothing, "TABLE"})
             ' The target is accepted only if its schema lists no user tables.
             If TestIfEmpty.Rows.Count > 0 Then
               StayMsg = "Unable to use the target database because it is not empty. "
@@ -288,9 +288,9 @@ Partial Public Class SPISyncUtil : Implements IDisposable
           Else
             ' Options is ByRef, so the caller learns that the copy is on SQL Server.
             Options = SyncUtilOptions.CopyIsSQL
-            OrigAdoNet.SaveConnectionInfo("", NewSQLServer, NewSQLDatabase)
-            OrigAdoNet.OpenDatabase(, , True)
-            Dim TestIfEmpty As DataTable = OrigAdoNet.SQLDBConnection.GetSchema("Tables")
+            TargetAdoNet.SaveConnectionInfo("", NewSQLServer, NewSQLDatabase)
+            TargetAdoNet.OpenDatabase(, , True)
+            Dim TestIfEmpty As DataTable = TargetAdoNet.SQLDBConnection.GetSchema("Tables")
             If TestIfEmpty.Rows.Count > 0 Then
               StayMsg = "Unable to use the target database because it is not empty. "
             Else
@@ -302,7 +302,7 @@ Partial Public Class SPISyncUtil : Implements IDisposable
           StayMsg = "Unable to open your target database. " & SPIException.SPI_ExceptionMessage(ex)
         Finally
           ' The probe connection is always disposed. Only the format and location values are kept.
-          OrigAdoNet.Dispose() : OrigAdoNet = Nothing
+          TargetAdoNet.Dispose() : TargetAdoNet = Nothing
         End Try
         If Not CopyToExistingDB Then
           cSPI.SPIMsgBox(StayMsg)
