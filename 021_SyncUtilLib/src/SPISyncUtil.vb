@@ -193,7 +193,7 @@ Partial Public Class SPISyncUtil
         Dim GetLogPath As FSPIGetLockPath
         Dim OpenAnswer As MsgBoxResult
         Dim OriginalOptions As Integer
-        Dim SaveQueueFlag As Integer
+        Dim RoutineItem As Integer
         Dim SaveNoUI As Boolean
         Dim TableFound As Boolean
 
@@ -205,7 +205,7 @@ Partial Public Class SPISyncUtil
         Dim Result As Integer
 
         Try
-            SaveQueueFlag = cSPI.SPI_RoutinePush("SPISyncUtil.ValidateDB", SPICommon.SPI_DebugLevels.debug_interface)
+            RoutineItem = cSPI.SPI_RoutinePush("SPISyncUtil.ValidateDB", SPICommon.SPI_DebugLevels.debug_interface)
             SaveNoUI = cSPI.NoUserInterface
             ' PromptNever runs without any user interface. The caller's setting is restored in
             ' Finally.
@@ -380,17 +380,17 @@ Partial Public Class SPISyncUtil
                         newCat = New ADOX.Catalog
                         ' ADOX needs an ADO connection, so a separate one is opened. The SQL
                         ' Server connection uses Windows authentication.
-                        Dim tTable As ADODB.Connection = New ADODB.Connection
+                        Dim ADOConn As ADODB.Connection = New ADODB.Connection
                         If cAdoNet.IsSqlServer Then
-                            tTable.ConnectionString = "Provider=SQLOLEDB;Trusted_Connection=Yes;" & _
+                            ADOConn.ConnectionString = "Provider=SQLOLEDB;Trusted_Connection=Yes;" & _
                                         "UID=;PWD=;Server=" & cAdoNet.SQLServerName & _
                                         ";Database=" & cAdoNet.SQLDBName & ";"
                         Else
-                            tTable.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _
+                            ADOConn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _
                                         cAdoNet.JetPath & ";"
                         End If
-                        tTable.Open()
-                        newCat.ActiveConnection = tTable
+                        ADOConn.Open()
+                        newCat.ActiveConnection = ADOConn
                         TableFound = False
                         For Each Tbl In newCat.Tables
                             If Tbl.Type = "TABLE" Then
@@ -402,7 +402,7 @@ Partial Public Class SPISyncUtil
                             newCat.ActiveConnection = Nothing
                             newCat = Nothing
                         End If
-                        tTable.Close()
+                        ADOConn.Close()
                         Tbl = Nothing
                         If Not TableFound Then
                             If cAdoNet.IsJet Then
@@ -556,7 +556,7 @@ Partial Public Class SPISyncUtil
                 SPI_AssertErrAttach(ex, "", "")
                 Throw
             End Try
-            cSPI.SPI_RoutinePop(SaveQueueFlag)
+            cSPI.SPI_RoutinePop(RoutineItem)
         End Try
 
         ValidateDB = ErrNum
