@@ -81,9 +81,9 @@ Partial Public Class SPISyncUtil
     End Enum
 
     Private Sub CreateDefaultSecurity()
-        Dim lMsgNum As Integer
+        Dim RoutineItem As Integer
         Try
-            lMsgNum = cSPI.SPI_RoutinePush("SPISyncUtil.CreateDefaultSecurity")
+            RoutineItem = cSPI.SPI_RoutinePush("SPISyncUtil.CreateDefaultSecurity")
             Dim SObjSecurity = New SyncObjSecurityLib.SyncObjSecurity(cSPI, cSyncCommon)
 
             cSyncDBAccess.DataAdapterInit(cSyncDBAccess.Tables.DesktopFolders, True)
@@ -110,7 +110,7 @@ Partial Public Class SPISyncUtil
             Throw
         Finally
             ' This sits in Finally so the routine is popped after an error as well.
-            SPIMsgManager.cSPI.SPI_RoutinePop(lMsgNum)
+            SPIMsgManager.cSPI.SPI_RoutinePop(RoutineItem)
         End Try
     End Sub
 
@@ -127,7 +127,7 @@ Partial Public Class SPISyncUtil
 
     Private Sub QueueRescans()
         Dim TodayNum As Date
-        Dim lMsgNum As Integer
+        Dim RoutineItem As Integer
         Dim RelationRows() As DBTables.JobDefinitionsRow
         Dim ScheduleRow As DBTables.SchedulesRow
         Dim Item As DBTables.JobDefinitionsRow
@@ -136,7 +136,7 @@ Partial Public Class SPISyncUtil
         Dim TomorrowNum As Date
 
         Try
-            lMsgNum = cSPI.SPI_RoutinePush("SPISyncUtil.QueueRescans")
+            RoutineItem = cSPI.SPI_RoutinePush("SPISyncUtil.QueueRescans")
             TodayNum = Today
             ' Today is local midnight, so adding 25 hours gives 01:00 local tomorrow. For example,
             ' at UTC-5 that becomes 06:00 UTC the next day, and every queued rescan gets that run
@@ -203,7 +203,7 @@ Partial Public Class SPISyncUtil
         Finally
             ' This runs on success and on failure, so no adapter is left open.
             cSyncDBAccess.DataAdapterFreeAll()
-            cSPI.SPI_RoutinePop(lMsgNum)
+            cSPI.SPI_RoutinePop(RoutineItem)
         End Try
     End Sub
 
@@ -225,13 +225,13 @@ Partial Public Class SPISyncUtil
 
     Private Function DropSQLDatabase(ByVal DBNameToDrop As String, _
             ByVal SQLServerName As String) As Boolean
-        Dim lMsgNum As Integer
+        Dim RoutineItem As Integer
         Dim lErr As Integer
         Dim MasterAdoNet As New SPIDBLib.SPIAdoNet(cSPI)
         Dim DropTimeOut As Date
 
         Try
-            lMsgNum = cSPI.SPI_RoutinePush("SPISyncUtil.DropSQLDatabase")
+            RoutineItem = cSPI.SPI_RoutinePush("SPISyncUtil.DropSQLDatabase")
             ' Pooled connections can keep the target database in use and block the drop, so the
             ' pools are cleared first.
             SqlClient.SqlConnection.ClearAllPools()
@@ -284,7 +284,7 @@ Partial Public Class SPISyncUtil
         Finally
             Call MasterAdoNet.CloseDB()
             MasterAdoNet.Dispose()
-            cSPI.SPI_RoutinePop(lMsgNum)
+            cSPI.SPI_RoutinePop(RoutineItem)
         End Try
     End Function
 
@@ -346,25 +346,25 @@ Partial Public Class SPISyncUtil
     End Function
 
     Private Sub m_AgentSet_AgentConnectionLost(ByVal Agent As SPIAgentSetLib.SPIAgentItem) Handles m_AgentSet.AgentConnectionLost
-        Dim lMsgNum As Integer
+        Dim RoutineItem As Integer
         Try
-            lMsgNum = cSPI.SPI_RoutinePush("SPISyncUtil.m_AgentSet_AgentConnectionLost")
+            RoutineItem = cSPI.SPI_RoutinePush("SPISyncUtil.m_AgentSet_AgentConnectionLost")
         Catch e As Exception
             cSPI.SPI_ErrAttach(0, , , , , , , , e)
         Finally
-            cSPI.SPI_RoutinePop(lMsgNum)
+            cSPI.SPI_RoutinePop(RoutineItem)
         End Try
     End Sub
 
     Private Sub m_AgentSet_AgentSet_LogEvent(ByVal EventSeverity As SPICommonLib.SPICommon.EventSeverity, ByVal EventCategory As SPICommonLib.SPICommon.EventCategory, ByVal EventDesc As String, ByVal FileName As String, ByVal ForceEntry As Boolean, ByVal AgentName As String, ByVal SPIException As SPICommonLib.SPIException) Handles m_AgentSet.AgentSet_LogEvent
-        Dim lMsgNum As Integer
+        Dim RoutineItem As Integer
         Try
-            lMsgNum = cSPI.SPI_RoutinePush("SPISyncUtil.m_AgentSet_AgentSet_LogEvent")
+            RoutineItem = cSPI.SPI_RoutinePush("SPISyncUtil.m_AgentSet_AgentSet_LogEvent")
             cSPI.SPI_LogEvent("Unexpected error from local SPIAgent. " & EventDesc)
         Catch e As Exception
             cSPI.SPI_ErrAttach(0, , , , , , , , e)
         Finally
-            cSPI.SPI_RoutinePop(lMsgNum)
+            cSPI.SPI_RoutinePop(RoutineItem)
         End Try
     End Sub
 
