@@ -144,8 +144,7 @@ Friend Class SPIBrowse
 
                 ' The name is copied before the PIDL and buffer are freed.
                 Result = Marshal.PtrToStringUni(bi.pszDisplayName)
-                Dim oMalloc As IMalloc = GetSHMalloc()
-                oMalloc.Free(RtnPath)
+                GetSHMalloc().Free(RtnPath)
 
             End If
             If Not bi.pidlRoot.Equals(IntPtr.Zero) Then
