@@ -16,7 +16,7 @@ Imports SyncCommonLib
 Imports SyncDBLib
 Imports SyncUtilLib.FSPIReadAndMove
 
-Partial Public Class SPISyncUtil : Implements IDisposable : 'DEFECT 6072, 7435
+Partial Public Class SPISyncUtil : Implements IDisposable
 
   ''' <summary>
   ''' ParamTypes must have the same bounds as ParamNames. Both arrays are changed in place, so the
@@ -202,14 +202,14 @@ Partial Public Class SPISyncUtil : Implements IDisposable : 'DEFECT 6072, 7435
   ''' updated to point at the new database.
   ''' </summary>
   Public Function CopyDatabase(ByRef ErrorMsg As String, ByRef CurJetPath As String, ByRef CurSQLServerName As String, ByRef CurSQLDBName As String, Optional ByRef Options As SyncUtilOptions = Nothing) As Boolean
-    'TFS 14940: Implemented changes to create a whole new database to which schema and data is copies to.
+    ' Creates a whole new database and copies the schema and data to it.
     Dim NewPrefix As String
     Dim NewSQLName As String
     Dim NewSQLServerName As String
     Dim CurDefaultCursor As Cursor
     Dim FrmDBType As FSPIDatabaseType
     Dim SPIRtn As Integer
-    Dim NewdbAdoNet As SPIDBLib.SPIAdoNet 'TFS#15919: Moved AdoNet declaration out of try catch.
+    Dim SourceAdoNet As SPIDBLib.SPIAdoNet
 
     CurDefaultCursor = Cursor.Current
     Try
@@ -221,7 +221,7 @@ Partial Public Class SPISyncUtil : Implements IDisposable : 'DEFECT 6072, 7435
                  & ErrorMsg
         Exit Function
       End If
-      UtilDialog = 8
+      UtilDialog = UtilDialog_CopyDB
       If WelcomeForm Is Nothing Then WelcomeForm = New FSPISyncWelcome
       WelcomeForm.Show() : Application.DoEvents()
       ' This resets the flag so that a cancel from an earlier run does not stop this one.
@@ -247,8 +247,8 @@ Partial Public Class SPISyncUtil : Implements IDisposable : 'DEFECT 6072, 7435
           "Would you like to supply your own empty database to become the database copy? " _
         , vbYesNo) = vbYes Then
         ' The user wants to specify a target database they have already created.
-        NewdbAdoNet = cAdoNet
-        ' The source connection is held in NewdbAdoNet while a fresh cAdoNet receives the result
+        SourceAdoNet = cAdoNet
+        ' The source connection is held in SourceAdoNet while a fresh cAdoNet receives the result
         ' of the open form. The source connection is restored to cAdoNet below.
         cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
         Dim frmSPIDatabaseOpen As New FSPIDatabaseOpen2
@@ -265,20 +265,20 @@ Partial Public Class SPISyncUtil : Implements IDisposable : 'DEFECT 6072, 7435
           NewSQLServer = cAdoNet.SQLServerName
           NewSQLDatabase = cAdoNet.SQLDBName
         End If
-        Dim OrigAdoNet As SPIDBLib.SPIAdoNet = cAdoNet
-        cAdoNet = NewdbAdoNet
+        Dim TargetAdoNet As SPIDBLib.SPIAdoNet = cAdoNet
+        cAdoNet = SourceAdoNet
         ' If both values are empty, no database was chosen, and the function returns False.
         If Len(NewDataSource) = 0 AndAlso Len(NewSQLDatabase) = 0 Then
-          OrigAdoNet.Dispose() : OrigAdoNet = Nothing
+          TargetAdoNet.Dispose() : TargetAdoNet = Nothing
           cSPI.cSPILog.InsertMsg("No Connect String returned from form.")
           Exit Function
         End If
         Dim StayMsg As String = ""
         Try
-          If OrigAdoNet.IsJet Then
-            OrigAdoNet.SaveConnectionInfo(NewDataSource, NewSQLServer, NewSQLDatabase)
-            OrigAdoNet.OpenDatabase(, , True)
-            Dim TestIfEmpty As DataTable = OrigAdoNet.OleDBConnection.GetSchema("Tables", New String() {Nothing, Nothing, Nothing, "TABLE"})
+          If TargetAdoNet.IsJet Then
+            TargetAdoNet.SaveConnectionInfo(NewDataSource, NewSQLServer, NewSQLDatabase)
+            TargetAdoNet.OpenDatabase(, , True)
+            Dim TestIfEmpty As DataTable = TargetAdoNet.OleDBConnection.GetSchema("Tables", New String() {Nothing, Nothing, Nothing, "TABLE"})
             ' The target is accepted only if its schema lists no user tables.
             If TestIfEmpty.Rows.Count > 0 Then
               StayMsg = "Unable to use the target database because it is not empty. "
@@ -288,9 +288,9 @@ Partial Public Class SPISyncUtil : Implements IDisposable : 'DEFECT 6072, 7435
           Else
             ' Options is ByRef, so the caller learns that the copy is on SQL Server.
             Options = SyncUtilOptions.CopyIsSQL
-            OrigAdoNet.SaveConnectionInfo("", NewSQLServer, NewSQLDatabase)
-            OrigAdoNet.OpenDatabase(, , True)
-            Dim TestIfEmpty As DataTable = OrigAdoNet.SQLDBConnection.GetSchema("Tables")
+            TargetAdoNet.SaveConnectionInfo("", NewSQLServer, NewSQLDatabase)
+            TargetAdoNet.OpenDatabase(, , True)
+            Dim TestIfEmpty As DataTable = TargetAdoNet.SQLDBConnection.GetSchema("Tables")
             If TestIfEmpty.Rows.Count > 0 Then
               StayMsg = "Unable to use the target database because it is not empty. "
             Else
@@ -302,7 +302,7 @@ Partial Public Class SPISyncUtil : Implements IDisposable : 'DEFECT 6072, 7435
           StayMsg = "Unable to open your target database. " & SPIException.SPI_ExceptionMessage(ex)
         Finally
           ' The probe connection is always disposed. Only the format and location values are kept.
-          OrigAdoNet.Dispose() : OrigAdoNet = Nothing
+          TargetAdoNet.Dispose() : TargetAdoNet = Nothing
         End Try
         If Not CopyToExistingDB Then
           cSPI.SPIMsgBox(StayMsg)

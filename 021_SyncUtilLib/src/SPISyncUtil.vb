@@ -193,7 +193,7 @@ Partial Public Class SPISyncUtil
         Dim GetLogPath As FSPIGetLockPath
         Dim OpenAnswer As MsgBoxResult
         Dim OriginalOptions As Integer
-        Dim SaveQueueFlag As Integer
+        Dim RoutineItem As Integer
         Dim SaveNoUI As Boolean
         Dim TableFound As Boolean
 
@@ -205,7 +205,7 @@ Partial Public Class SPISyncUtil
         Dim Result As Integer
 
         Try
-            SaveQueueFlag = cSPI.SPI_RoutinePush("SPISyncUtil.ValidateDB", SPICommon.SPI_DebugLevels.debug_interface)
+            RoutineItem = cSPI.SPI_RoutinePush("SPISyncUtil.ValidateDB", SPICommon.SPI_DebugLevels.debug_interface)
             SaveNoUI = cSPI.NoUserInterface
             ' PromptNever runs without any user interface. The caller's setting is restored in
             ' Finally.
@@ -305,7 +305,7 @@ Partial Public Class SPISyncUtil
                         OrElse Prompt = PromptOptions.PromptAlways Then
                     ' Bit 16 asks first. Yes clears bit 4, so the form creates a new database. No
                     ' sets bit 4, so the form opens an existing one. Cancel returns 1001.
-                    If (OriginalOptions And 16) <> 0 Then
+                    If (OriginalOptions And SyncUtilOptions.AskDBOpenType) <> 0 Then
                         OpenAnswer = cSPI.SPIMsgBox(SPI_Msg(3233) & vbCrLf & vbCrLf & _
                                          SPI_Msg(3234), MsgBoxStyle.YesNoCancel, "", MsgBoxResult.Cancel)
                         If OpenAnswer = MsgBoxResult.Cancel Then
@@ -313,9 +313,9 @@ Partial Public Class SPISyncUtil
                             ValidateDB = 1001
                             Exit Function
                         ElseIf OpenAnswer = MsgBoxResult.Yes Then
-                            OriginalOptions = OriginalOptions And (Not 4)
+                            OriginalOptions = OriginalOptions And (Not SyncUtilOptions.OpenExistingDB)
                         Else
-                            OriginalOptions = OriginalOptions Or 4
+                            OriginalOptions = OriginalOptions Or SyncUtilOptions.OpenExistingDB
                         End If
                     End If
                     cSPI.cSPILog.InsertMsg("Getting reference to form to open/create a database.", True, True)
@@ -324,7 +324,7 @@ Partial Public Class SPISyncUtil
                     ' runs.
                     ShowGetLogPathDlg = True
                     Cursor.Current = Cursors.Default
-                    If (OriginalOptions And 4) = 0 Then
+                    If (OriginalOptions And SyncUtilOptions.OpenExistingDB) = 0 Then
                         DBOpenForm.CreateNewDB()
                     Else
                         DBOpenForm.OpenExistingDB()
@@ -362,7 +362,7 @@ Partial Public Class SPISyncUtil
                     cSPI.SPIMsgBox(String.Format(SPI_Msg(2827), cSPI.ProductName) & vbCrLf & _
                             ErrorMsg, MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                     Prompt = PromptOptions.PromptAlways
-                    OriginalOptions = OriginalOptions Or 16
+                    OriginalOptions = OriginalOptions Or SyncUtilOptions.AskDBOpenType
                 Else
                     JetPath = cAdoNet.JetPath
                     SQLServerName = cAdoNet.SQLServerName
@@ -380,17 +380,17 @@ Partial Public Class SPISyncUtil
                         newCat = New ADOX.Catalog
                         ' ADOX needs an ADO connection, so a separate one is opened. The SQL
                         ' Server connection uses Windows authentication.
-                        Dim tTable As ADODB.Connection = New ADODB.Connection
+                        Dim ADOConn As ADODB.Connection = New ADODB.Connection
                         If cAdoNet.IsSqlServer Then
-                            tTable.ConnectionString = "Provider=SQLOLEDB;Trusted_Connection=Yes;" & _
+                            ADOConn.ConnectionString = "Provider=SQLOLEDB;Trusted_Connection=Yes;" & _
                                         "UID=;PWD=;Server=" & cAdoNet.SQLServerName & _
                                         ";Database=" & cAdoNet.SQLDBName & ";"
                         Else
-                            tTable.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _
+                            ADOConn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _
                                         cAdoNet.JetPath & ";"
                         End If
-                        tTable.Open()
-                        newCat.ActiveConnection = tTable
+                        ADOConn.Open()
+                        newCat.ActiveConnection = ADOConn
                         TableFound = False
                         For Each Tbl In newCat.Tables
                             If Tbl.Type = "TABLE" Then
@@ -402,7 +402,7 @@ Partial Public Class SPISyncUtil
                             newCat.ActiveConnection = Nothing
                             newCat = Nothing
                         End If
-                        tTable.Close()
+                        ADOConn.Close()
                         Tbl = Nothing
                         If Not TableFound Then
                             If cAdoNet.IsJet Then
@@ -430,7 +430,7 @@ Partial Public Class SPISyncUtil
                         Else
                             cSPI.SPIMsgBox(String.Format(SPI_Msg(3252), cSPI.ProductName) & SPI_Msg(931), MsgBoxStyle.OkOnly, "", MsgBoxResult.Cancel)
                             Prompt = PromptOptions.PromptAlways
-                            OriginalOptions = OriginalOptions Or 16
+                            OriginalOptions = OriginalOptions Or SyncUtilOptions.AskDBOpenType
                             ' A foreign database is refused, and the loop prompts for another one.
                             Continue Do
                         End If
@@ -465,7 +465,7 @@ Partial Public Class SPISyncUtil
                     End If
                     cSPI.cSPILog.InsertMsg("Database was not the proper version.", True, True)
                     Prompt = PromptOptions.PromptAlways
-                    OriginalOptions = OriginalOptions Or 16
+                    OriginalOptions = OriginalOptions Or SyncUtilOptions.AskDBOpenType
                     ' The rejected paths are cleared only when ChangeSyncOpen is set.
                     If ChangeSyncOpen Then
                         JetPath = String.Empty
@@ -483,7 +483,7 @@ Partial Public Class SPISyncUtil
                 End If
             End If
             ' Bit 32 forces the lock folder step.
-            If (OriginalOptions And 32) > 0 Then
+            If (OriginalOptions And SyncUtilOptions.AskLockFilePath) > 0 Then
                 ShowGetLogPathDlg = True
             End If
             If ShowGetLogPathDlg Then
@@ -556,7 +556,7 @@ Partial Public Class SPISyncUtil
                 SPI_AssertErrAttach(ex, "", "")
                 Throw
             End Try
-            cSPI.SPI_RoutinePop(SaveQueueFlag)
+            cSPI.SPI_RoutinePop(RoutineItem)
         End Try
 
         ValidateDB = ErrNum
