@@ -163,7 +163,7 @@ Partial Public Class TaskQueueManager
 					_StatusRec.RecPrefix.Flags = _NextRecFlags
 					' Only the first record built in this call carries IsFirstRecord, whichever
 					' loop builds it.
-					_NextRecFlags = CType(0, AgentMsgRecordPrefix_Flags)
+					_NextRecFlags = AgentMsgRecordPrefix_Flags.None
 					_StatusRec.ptrRecord = _ptr
 
 					If cSPI.cSPILog.LogIsActive Then
@@ -398,7 +398,7 @@ Partial Public Class TaskQueueManager
 										_MsgStatus.StructLen + Marshal.SizeOf(_StatusRec.RecPrefix)
 									_StatusRec.RecPrefix.RecType = AgentMsg_RecType.SyncQMgr_Status_FileCopy
 									_StatusRec.RecPrefix.Flags = _NextRecFlags
-									_NextRecFlags = CType(0, AgentMsgRecordPrefix_Flags)
+									_NextRecFlags = AgentMsgRecordPrefix_Flags.None
 									_StatusRec.ptrRecord = _ptr2
 
 									If cSPI.cSPILog.LogIsActive Then
@@ -579,7 +579,7 @@ Partial Public Class TaskQueueManager
 					_StatusRec.RecPrefix.RecLength = _MsgQueue.StructLen + Marshal.SizeOf(_StatusRec.RecPrefix)
 					_StatusRec.RecPrefix.RecType = AgentMsg_RecType.SyncQMgr_Event_Queued
 					_StatusRec.RecPrefix.Flags = _NextRecFlags
-					_NextRecFlags = CType(0, AgentMsgRecordPrefix_Flags)
+					_NextRecFlags = AgentMsgRecordPrefix_Flags.None
 					_StatusRec.ptrRecord = _ptr
 
 					If cSPI.cSPILog.LogIsActive Then
