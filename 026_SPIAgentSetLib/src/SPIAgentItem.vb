@@ -575,7 +575,7 @@ Partial Public Class SPIAgentItem
                     WriteBlock(d, Data)
                 Catch ex As Exception
                     If Exceptions Is Nothing Then Exceptions = New SortedList(Of Integer, SPIException)
-                    Exceptions(d.Slot) = New SPIException(m_Set.cSPI, ex, AgentFileOps.ErrorNumber(ex), ex.Message, SPICommon.EventSeverity.Error, CType(0, SPICommon.EventCategory), "")
+                    Exceptions(d.Slot) = New SPIException(m_Set.cSPI, ex, AgentFileOps.ErrorNumber(ex), ex.Message, SPICommon.EventSeverity.Error, SPICommon.EventCategory.None, "")
                     Dests.Remove(d)
                 End Try
             Next
@@ -714,7 +714,7 @@ Partial Public Class SPIAgentItem
             End If
             Return Nothing
         Catch ex As Exception
-            Return New SPIException(m_Set.cSPI, ex, AgentFileOps.ErrorNumber(ex), ex.Message, SPICommon.EventSeverity.Error, CType(0, SPICommon.EventCategory), "")
+            Return New SPIException(m_Set.cSPI, ex, AgentFileOps.ErrorNumber(ex), ex.Message, SPICommon.EventSeverity.Error, SPICommon.EventCategory.None, "")
         End Try
     End Function
 #End Region

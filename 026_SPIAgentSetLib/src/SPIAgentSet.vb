@@ -334,7 +334,7 @@ Public Class SPIAgentSet
             ConnectSucceeded = True
             Return Nothing
         Catch ex As Exception
-            Return New SPIException(cSPI, ex, AgentFileOps.ErrorNumber(ex), ex.Message, SPICommon.EventSeverity.Error, CType(0, SPICommon.EventCategory), "")
+            Return New SPIException(cSPI, ex, AgentFileOps.ErrorNumber(ex), ex.Message, SPICommon.EventSeverity.Error, SPICommon.EventCategory.None, "")
         End Try
     End Function
 
@@ -454,7 +454,7 @@ Public Class SPIAgentSet
     End Sub
 
     Friend Sub RaiseLogEvent(ByVal ex As Exception, ByVal Agent As SPIAgentItem)
-        RaiseEvent AgentSet_LogEvent(SPICommon.EventSeverity.Error, CType(0, SPICommon.EventCategory), ex.Message, "", False,
+        RaiseEvent AgentSet_LogEvent(SPICommon.EventSeverity.Error, SPICommon.EventCategory.None, ex.Message, "", False,
                                      If(Agent Is Nothing, "", Agent.AgentName), Nothing)
     End Sub
 
