@@ -65,7 +65,7 @@ Friend Class AppInitialize
         Dim RPCount As Integer
 
         Try
-            RPCount = SPIMsgManager.cSPI.SPI_RoutinePush(ModuleName & ".AppInit", -2)
+            RPCount = SPIMsgManager.cSPI.SPI_RoutinePush(ModuleName & ".AppInit", STACK_ONLY)
 
             MSPIPreview.cAdoNet = New SPIDBLib.SPIAdoNet(SPIMsgManager.cSPI)
             MSPIPreview.cSyncDBAccess = New SyncDBLib.SyncDBAccess(SPIMsgManager.cSPI, MSPIPreview.cAdoNet)

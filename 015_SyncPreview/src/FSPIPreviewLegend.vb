@@ -46,7 +46,7 @@ Inherits System.Windows.Forms.Form
     Try
       ' The handle is popped in Finally, so the push and pop stay paired even when an exception is
       ' caught below.
-      RoutineHandle = cSPI.SPI_RoutinePush(ModuleName & ".FSPIPreviewLegend_Load", -2)
+      RoutineHandle = cSPI.SPI_RoutinePush(ModuleName & ".FSPIPreviewLegend_Load", STACK_ONLY)
 
       Me.Icon = frmSyncPreview.Icon
 

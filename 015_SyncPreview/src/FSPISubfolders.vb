@@ -61,7 +61,7 @@ Friend Class FSPISubfolders
         Dim RoutineHandle As Integer
 
         Try
-            RoutineHandle = cSPI.SPI_RoutinePush(ModuleName & ".GetResponse", -2)
+            RoutineHandle = cSPI.SPI_RoutinePush(ModuleName & ".GetResponse", STACK_ONLY)
 
             Me.Icon = frmSyncPreview.Icon
 

@@ -181,7 +181,7 @@ Friend Class FSelectVersion
 	Public Sub GetVersion()
 		Dim CurProc As Integer
 		
-		CurProc = SPIMsgManager.cSPI.SPI_RoutinePush("FSelectVersion.GetVersion", -2)
+		CurProc = SPIMsgManager.cSPI.SPI_RoutinePush("FSelectVersion.GetVersion", STACK_ONLY)
 		
 		listVersions.Enabled = True
 		

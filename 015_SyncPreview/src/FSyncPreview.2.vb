@@ -50,7 +50,7 @@ Partial Friend Class FSyncPreview
 		Dim UpdateBegun As Boolean
 
 		Try
-			RoutineNumber = cSPI.SPI_RoutinePush("FSyncPreview.OverrideFiles", -2)
+			RoutineNumber = cSPI.SPI_RoutinePush("FSyncPreview.OverrideFiles", STACK_ONLY)
 			'   Display and set status
 			StatusBar.Panels("Status").Text = SPI_Msg(3570)
 			System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor

@@ -36,7 +36,7 @@ Partial Friend Class FSyncPreview
 
         ' Every push needs the pop at the end; the GoTo exits below jump to LOverrideFileEnd
         ' so that they still reach it.
-        CurrentRoutine = cSPI.SPI_RoutinePush(RoutineName, -2)
+        CurrentRoutine = cSPI.SPI_RoutinePush(RoutineName, STACK_ONLY)
 
         'Get the source file, destination file, and action of the incoming file
         IsFolder = Not ((FileActionsRow.Flags And FileActionsFlag.cIsAdsZeroBit) = 0)
@@ -436,7 +436,7 @@ LOverrideFileEnd:
         Dim CurrentRoutine As Integer
 
         Try
-            CurrentRoutine = cSPI.SPI_RoutinePush(RoutineName, -2)
+            CurrentRoutine = cSPI.SPI_RoutinePush(RoutineName, STACK_ONLY)
             ' When the program is terminating, the form closes and the record is left as it
             ' is.
             If cSPI.SPI_TerminateProgram Then Close() : Exit Try
@@ -554,7 +554,7 @@ LOverrideFileEnd:
         Dim CurrentRoutine As Integer
 
         Try
-            CurrentRoutine = cSPI.SPI_RoutinePush(RoutineName, -2)
+            CurrentRoutine = cSPI.SPI_RoutinePush(RoutineName, STACK_ONLY)
 
             ' Delete never shows the dialog, because the subfolders are processed anyway.
             If SubMethod = SubFolderMethods.cSubMethodUnknown Then

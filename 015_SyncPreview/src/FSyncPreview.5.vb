@@ -22,7 +22,7 @@ Partial Friend Class FSyncPreview
         Dim nRoutineLevel As Integer
 
         Try
-            nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.RegistryValuesSet", -2)
+            nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.RegistryValuesSet", STACK_ONLY)
             ' With no tab selected nothing is saved, and the registry is not opened.
             If TabControl.SelectedTab Is Nothing Then
                 Return
@@ -90,7 +90,7 @@ Partial Friend Class FSyncPreview
 
     Private Sub SetRunNowState(ByVal State As Boolean)
         Dim nRoutineLevel As Integer
-        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.SetRunNowState", -2)
+        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.SetRunNowState", STACK_ONLY)
         Try
 
             menuAbout.Tools("RunJob").SharedProps.Enabled = State
@@ -106,7 +106,7 @@ Partial Friend Class FSyncPreview
         Dim nRoutineLevel As Integer
 
         Try
-            nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.SetOverrideMenuItemsState", -2)
+            nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.SetOverrideMenuItemsState", STACK_ONLY)
 
             ' SelectVersion follows ArchivePathPresent, not State. Versions can be requested only
             ' when an archive path exists.
@@ -146,7 +146,7 @@ Partial Friend Class FSyncPreview
         ' further.
         If cSPI.SPI_TerminateProgram = True Then Me.Close() : Exit Sub
         Try
-            nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessAsyncMessages", -2)
+            nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessAsyncMessages", STACK_ONLY)
             InProgress = True
 
             ' Exit Sub inside Try still runs Finally, so InProgress is cleared for records from
@@ -202,7 +202,7 @@ Partial Friend Class FSyncPreview
         Dim Stat1 As String
         Dim Stat2 As String
         Dim nRoutineLevel As Integer
-        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecTaskHdr", -2)
+        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecTaskHdr", STACK_ONLY)
         Dim uSyncStatus As SyncAsyncMsgs.AgentMsg_TaskHdr =
             CType(Marshal.PtrToStructure(recptr, GetType(SyncAsyncMsgs.AgentMsg_TaskHdr)), SyncAsyncMsgs.AgentMsg_TaskHdr)
         ' The two status strings follow the fixed header back to back, so Stat2 starts LenStatus1
@@ -230,7 +230,7 @@ Partial Friend Class FSyncPreview
         Dim EntryValue As String
         Dim nRoutineLevel As Integer
         Try
-            nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecJobHdr", -2)
+            nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecJobHdr", STACK_ONLY)
             Dim uJobHdr As SyncAsyncMsgs.AgentMsg_JobHdr =
                 CType(Marshal.PtrToStructure(recptr, GetType(SyncAsyncMsgs.AgentMsg_JobHdr)), SyncAsyncMsgs.AgentMsg_JobHdr)
             ExecId = uJobHdr.ExecId
@@ -252,7 +252,7 @@ Partial Friend Class FSyncPreview
         Dim StepHdr As SyncAsyncMsgs.AgentMsg_StepHdr
         Dim EntryValue As String
 
-        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecStepHdr", -2)
+        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecStepHdr", STACK_ONLY)
 
         StepHdr = CType(Marshal.PtrToStructure(recptr, GetType(SyncAsyncMsgs.AgentMsg_StepHdr)), SyncAsyncMsgs.AgentMsg_StepHdr)
         ExecId = StepHdr.ExecId
@@ -273,7 +273,7 @@ Partial Friend Class FSyncPreview
     Private Sub ProcessrecPreviewReady(ByVal RecPtr As IntPtr)
 
         Dim nRoutineLevel As Integer
-        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecPreviewReady", -2)
+        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecPreviewReady", STACK_ONLY)
         Dim PreviewReady As SyncAsyncMsgs.AgentMsg_PreviewReady = _
                 CType(Marshal.PtrToStructure(RecPtr, GetType(SyncAsyncMsgs.AgentMsg_PreviewReady)), SyncAsyncMsgs.AgentMsg_PreviewReady)
         If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(PreviewReady.ToString, True, True)
@@ -289,7 +289,7 @@ Partial Friend Class FSyncPreview
     Private Sub ProcessrecJobCounts(ByRef recptr As IntPtr)
 
         Dim nRoutineLevel As Integer
-        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecJobCounts", -2)
+        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecJobCounts", STACK_ONLY)
 
         Dim JobCountsStruc As SyncAsyncMsgs.AgentMsg_Counters = _
             CType(Marshal.PtrToStructure(recptr, GetType(SyncAsyncMsgs.AgentMsg_Counters)), _
@@ -315,7 +315,7 @@ Partial Friend Class FSyncPreview
     Private Sub ProcessrecJobInf(ByRef recptr As IntPtr)
 
         Dim nRoutineLevel As Integer
-        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecJobInf", -2)
+        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecJobInf", STACK_ONLY)
 
         Dim ProgressStruc As SyncAsyncMsgs.AgentMsg_Progress = _
             CType(Marshal.PtrToStructure(recptr, GetType(SyncAsyncMsgs.AgentMsg_Progress)), _
@@ -330,7 +330,7 @@ Partial Friend Class FSyncPreview
 
         Dim ValidRec As Boolean
         Dim nRoutineLevel As Integer
-        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecVersionsList", -2)
+        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.ProcessrecVersionsList", STACK_ONLY)
 
         If Not (frmVersion Is Nothing) Then
             ValidRec = frmVersion.SetVersions(recptr)
@@ -348,7 +348,7 @@ Partial Friend Class FSyncPreview
 
         Dim nRoutineLevel As Integer
         Try
-            nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.SendrecCancelJob", -2)
+            nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.SendrecCancelJob", STACK_ONLY)
             ' With no connected agent there is nothing to cancel.
             If SyncFilesAgent Is Nothing Then Exit Sub
             If Not cSyncAsyncMsgs.ASyncMsgSend(SyncAsyncMsgs.AgentMsg_RecType.recJobCanceled, _
@@ -395,7 +395,7 @@ Partial Friend Class FSyncPreview
         Dim BufferPtr As IntPtr
         Dim SPIFileSync As Process
         Dim nRoutineLevel As Integer
-        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.SendrecRunFromPreview", -2)
+        nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.SendrecRunFromPreview", STACK_ONLY)
 
         Try
             If SyncFilesAgent Is Nothing Then Exit Sub
@@ -516,7 +516,7 @@ Partial Friend Class FSyncPreview
 
         Dim nRoutineLevel As Integer
         Try
-            nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.SendrecRequestVersions", -2)
+            nRoutineLevel = cSPI.SPI_RoutinePush("FSyncPreview.SendrecRequestVersions", STACK_ONLY)
 
             With RequestVersionsStruc
                 .RelationId = RelationId

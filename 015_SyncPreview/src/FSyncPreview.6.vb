@@ -27,7 +27,7 @@ Partial Friend Class FSyncPreview
                                             Handles TabControl.SelectedTabChanged
     Dim intMethID As Integer
     Try
-      intMethID = cSPI.SPI_RoutinePush("FSyncPreview.TabControl_SelectedTabChanged", -2)
+      intMethID = cSPI.SPI_RoutinePush("FSyncPreview.TabControl_SelectedTabChanged", STACK_ONLY)
 
       If TabControl.SelectedTab.Index = 0 Then 'This is the "By Node" tab
         Dim strActionList As String = BuildActionList()
@@ -216,7 +216,7 @@ Partial Friend Class FSyncPreview
 
   Private Sub BuildNodeTreeRoots()
     Dim intMethId As Integer
-    intMethId = cSPI.SPI_RoutinePush("FSyncPreview.BuildNodeTreeRoots", -2)
+    intMethId = cSPI.SPI_RoutinePush("FSyncPreview.BuildNodeTreeRoots", STACK_ONLY)
     Try
       Dim nodTemp As Infragistics.Win.UltraWinTree.UltraTreeNode
       Dim drNodes() As DBTables.NodesRow
@@ -278,7 +278,7 @@ Partial Friend Class FSyncPreview
 
       Dim strQuery As String
 
-      intMethId = cSPI.SPI_RoutinePush("FSyncPreview.BuildNodeTreeSubNodes", -2)
+      intMethId = cSPI.SPI_RoutinePush("FSyncPreview.BuildNodeTreeSubNodes", STACK_ONLY)
 
       tvtParent = CType(ParentNode.Tag, CTreeViewTag)
 
@@ -324,7 +324,7 @@ Partial Friend Class FSyncPreview
     Try
       Dim strQuery As String
 
-      intMethId = cSPI.SPI_RoutinePush("FSyncPreview.FillNodes", -2)
+      intMethId = cSPI.SPI_RoutinePush("FSyncPreview.FillNodes", STACK_ONLY)
 
       strQuery = "Select Distinct "
       strQuery &= " N.* From "
@@ -352,7 +352,7 @@ Partial Friend Class FSyncPreview
     Dim strSql As New StringBuilder(512)
     Dim intMethId As Integer
 
-    intMethId = cSPI.SPI_RoutinePush("FSyncPreview.FillFileActions", -2)
+    intMethId = cSPI.SPI_RoutinePush("FSyncPreview.FillFileActions", STACK_ONLY)
 
     Try
       ' The adapter is set up once and cached on cSyncDBAccess. For OLE DB, its commands are
@@ -461,7 +461,7 @@ Partial Friend Class FSyncPreview
 
     Dim strSql As String
     Dim intMethId As Integer
-    intMethId = cSPI.SPI_RoutinePush("FSyncPreview.FillFileHistory", -2)
+    intMethId = cSPI.SPI_RoutinePush("FSyncPreview.FillFileHistory", STACK_ONLY)
 
     Try
 
@@ -542,7 +542,7 @@ Partial Friend Class FSyncPreview
     Dim emptyGuid As Guid
 
     Try
-      intMethId = cSPI.SPI_RoutinePush("FSyncPreview.BuildRootPathOptionList", -2)
+      intMethId = cSPI.SPI_RoutinePush("FSyncPreview.BuildRootPathOptionList", STACK_ONLY)
 
       ' Only root nodes (ParentNodeId = 0) add entries: one checked list item per root path of
       ' that node's relation.
@@ -613,7 +613,7 @@ Partial Friend Class FSyncPreview
                                          Handles FileGrid.BeforeRowExpanded
     Dim intMethId As Integer
     Try
-      intMethId = cSPI.SPI_RoutinePush("FSyncPreview.FileGrid_BeforeRowExpanded", -2)
+      intMethId = cSPI.SPI_RoutinePush("FSyncPreview.FileGrid_BeforeRowExpanded", STACK_ONLY)
       Dim strActionList As String = BuildActionList()
       ' AppendTable is True, so history for each expanded file is added to rows already loaded,
       ' not put in their place. The current action filter limits which history rows come back.

@@ -44,7 +44,7 @@ Partial Friend Class FSyncPreview
 
         Try
 
-            RoutineIndex = cSPI.SPI_RoutinePush(Routine, -2)
+            RoutineIndex = cSPI.SPI_RoutinePush(Routine, STACK_ONLY)
 
             ' Any band other than FileActions is treated as the file history band.
             If e.Row.Band.Key = "FileActions" Then
@@ -229,7 +229,7 @@ Partial Friend Class FSyncPreview
 
         Try
 
-            RoutineIndex = cSPI.SPI_RoutinePush(Routine, -2)
+            RoutineIndex = cSPI.SPI_RoutinePush(Routine, STACK_ONLY)
 
             Dim ChildNode As UltraTreeNode
             For Each X As UltraTreeNode In Node.Nodes
@@ -276,7 +276,7 @@ Partial Friend Class FSyncPreview
         'are actually looked at.
         Dim Routine As String = "FSyncPreview.CheckAndFillFileHistory"
         ' The push happens before the Try so that the Finally always has a matching index to pop.
-        Dim RoutineIndex As Integer = cSPI.SPI_RoutinePush(Routine, -2)
+        Dim RoutineIndex As Integer = cSPI.SPI_RoutinePush(Routine, STACK_ONLY)
         Dim FilteredFileHistory As DataView
         Dim RecIndex As Integer
         Dim IDList As New StringBuilder(10)

@@ -53,7 +53,7 @@ Partial Friend Class FSyncPreview
         Dim ReadDb As Boolean
         Dim CheckAction, OrigCheckAction As SyncCommon.SyncActions
         Dim OtherFiles As DataView
-        Dim hPop As Integer = cSPI.SPI_RoutinePush("FSyncPreview.UpdateParentHistory", -2)
+        Dim hPop As Integer = cSPI.SPI_RoutinePush("FSyncPreview.UpdateParentHistory", STACK_ONLY)
 
         ' Find the parent folder
         Try
@@ -358,7 +358,7 @@ Partial Friend Class FSyncPreview
         Dim msg As String
 
         Try
-            hPop = cSPI.SPI_RoutinePush("FSyncPreview.UltraToolbarsManager1_ToolClick", -2)
+            hPop = cSPI.SPI_RoutinePush("FSyncPreview.UltraToolbarsManager1_ToolClick", STACK_ONLY)
 
             Select Case e.Tool.Key
                 Case "RunJob"
@@ -509,7 +509,7 @@ Partial Friend Class FSyncPreview
         Dim hPop As Integer
 
         Try
-            hPop = cSPI.SPI_RoutinePush("FSyncPreview.RelationsOverlap", -2)
+            hPop = cSPI.SPI_RoutinePush("FSyncPreview.RelationsOverlap", STACK_ONLY)
 
             ' A nonzero count converts to True. The result is preset to True so that Exit Function
             ' inside the loop returns True.
@@ -550,7 +550,7 @@ Partial Friend Class FSyncPreview
         Dim hPop As Integer
 
         Try
-            hPop = cSPI.SPI_RoutinePush("FSyncPreview.FileGrid_InitializeLayout", -2)
+            hPop = cSPI.SPI_RoutinePush("FSyncPreview.FileGrid_InitializeLayout", STACK_ONLY)
 
             Dim column As UltraGridColumn
 

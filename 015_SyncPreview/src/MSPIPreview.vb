@@ -83,7 +83,7 @@ Friend Module MSPIPreview
            Dim lCallProcId As Integer
 
            Try
-               lCallProcId = SPIMsgManager.cSPI.SPI_RoutinePush("MSPIPreview.AgentSet_AgentConnectionLost", -2)
+               lCallProcId = SPIMsgManager.cSPI.SPI_RoutinePush("MSPIPreview.AgentSet_AgentConnectionLost", STACK_ONLY)
 
            Catch ex As Exception
                SPIMsgManager.cSPI.SPI_DebugNotify(ex, "", MsgBoxStyle.Critical)
