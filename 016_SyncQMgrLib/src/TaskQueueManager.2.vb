@@ -29,7 +29,7 @@ Partial Public Class TaskQueueManager
         Try
             m_LockQueues.WaitOne()
 
-            RoutineLevel = SPIMsgManager.cSPI.SPI_RoutinePush("TaskQueueManager.QueueJrnlWork", -2)
+            RoutineLevel = SPIMsgManager.cSPI.SPI_RoutinePush("TaskQueueManager.QueueJrnlWork", SPIErrType.Ignore)
 
             ' Reset first so the caller sees False on every early exit and error.
             RenameMatched = False
@@ -420,7 +420,7 @@ QueueThisRequestExit:
         Try
             m_LockQueues.WaitOne()
 
-            RoutineLevel = SPIMsgManager.cSPI.SPI_RoutinePush("TaskQueueManager.ReQueueJrnlWork", -2)
+            RoutineLevel = SPIMsgManager.cSPI.SPI_RoutinePush("TaskQueueManager.ReQueueJrnlWork", SPIErrType.Ignore)
 
             With Request
                 m_JrnlWorkQueue.Add(JrnlItemKey(Request), Request)
@@ -450,7 +450,7 @@ QueueThisRequestExit:
         Try
             m_LockQueues.WaitOne()
 
-            RoutineLevel = SPIMsgManager.cSPI.SPI_RoutinePush("TaskQueueManager.ReQueueCompeletedJrnl", -2)
+            RoutineLevel = SPIMsgManager.cSPI.SPI_RoutinePush("TaskQueueManager.ReQueueCompeletedJrnl", SPIErrType.Ignore)
 
             For Each Request In m_CompletedJrnlWork
                 ' Can't find the QID with the dictionary sorted by JrnlItem.id

@@ -67,7 +67,7 @@ Partial Public Class TaskQueueManager
              USN_ReasonCodes.USN_REASON_RENAME_NEW_NAME
 
             m_LockQueues.WaitOne()
-            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.GetJrnlWork", -2)
+            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.GetJrnlWork", SPIErrType.Ignore)
 
             ' 1/1/1900 marks "not set". The test on the m_JrnlWorkQueue head treats it as
             ' replaceable, and it is what gets logged when nothing is queued.
@@ -325,7 +325,7 @@ Partial Public Class TaskQueueManager
         Try
             m_LockQueues.WaitOne()
 
-            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.ReleaseJrnlWorkItem", -2)
+            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.ReleaseJrnlWorkItem", SPIErrType.Ignore)
             ' ActionPaths of Nothing is taken to mean already disposed. The item is reported as
             ' released so callers move on.
             If JrnlWorkItem.ActionPaths Is Nothing Then
@@ -384,7 +384,7 @@ Partial Public Class TaskQueueManager
         Dim JrnlItemNumStr As String
 
         Try
-            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.ReleaseJrnlWorkItem", -2)
+            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.ReleaseJrnlWorkItem", SPIErrType.Ignore)
 
             If JrnlWorkItem.ActionPaths Is Nothing Then
                 cSPI.cSPILog.InsertMsg("JrnlWorkItem already disposed. " & vbCrLf & JrnlWorkItem.ToString, True, True)
@@ -554,7 +554,7 @@ Partial Public Class TaskQueueManager
         Dim FoundID As Integer
         Try
             m_LockQueues.WaitOne()
-            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.JrnlWorkHasOlderUSN", -2)
+            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.JrnlWorkHasOlderUSN", SPIErrType.Ignore)
             ' A Return inside the loops still runs the Finally, so the mutex is released on every
             ' exit.
             JrnlWorkHasOlderUSN = False
@@ -683,7 +683,7 @@ Partial Public Class TaskQueueManager
         Try
             JrnlPurgeForFolder = 0
             m_LockQueues.WaitOne()
-            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.JrnlPurgeForFolder", -2)
+            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.JrnlPurgeForFolder", SPIErrType.Ignore)
 
             Dim SearchPath As String
             ' A trailing "*" means a folder-wide request. Entries of the same relation whose
@@ -740,7 +740,7 @@ Partial Public Class TaskQueueManager
         Try
             JrnlPurgeSubfolders = 0
             m_LockQueues.WaitOne()
-            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.JrnlPurgeSubfolders", -2)
+            FoundID = cSPI.SPI_RoutinePush("TaskQueueManager.JrnlPurgeSubfolders", SPIErrType.Ignore)
             ' The pattern is the relation index, "|", the upper-cased folder, then "*". NodeItemId
             ' values of this relation that start with that text are purged from m_JrnlWorkQueue
             ' only.

@@ -57,7 +57,7 @@ Partial Public Class TaskQueueManager
 
         cSPI = clsSPI
         Try
-            SPI_CallerIndex = cSPI.SPI_RoutinePush("TaskQueueManager.New", -2)
+            SPI_CallerIndex = cSPI.SPI_RoutinePush("TaskQueueManager.New", SPIErrType.Ignore)
             cSPI.ProductRegBaseKey = "Software\BravaDor\" & cSPI.ProductName
             Me.MaxThreadPoolSize = 0
             m_PrimaryAgentSet = clsAgentSet
@@ -77,7 +77,7 @@ Partial Public Class TaskQueueManager
 
         Try
             m_LockQueues.WaitOne()
-            SPI_CallerIndex = clsSPI.SPI_RoutinePush("TaskQueueManager.FileTaskRequestComplete", -2)
+            SPI_CallerIndex = clsSPI.SPI_RoutinePush("TaskQueueManager.FileTaskRequestComplete", SPIErrType.Ignore)
 
             completedRequest = Request
             ' Cleared inside the lock, so the caller's variable no longer refers to the request
@@ -136,7 +136,7 @@ Partial Public Class TaskQueueManager
         Try
             ' Pushed once. GoTo GetRequestLoop stays inside the outer Try, so the matching pop
             ' runs only on the final exit.
-            SPI_CallerIndex = clsSPI.SPI_RoutinePush("TaskQueueManager.GetNextFileTaskRequest", -2)
+            SPI_CallerIndex = clsSPI.SPI_RoutinePush("TaskQueueManager.GetNextFileTaskRequest", SPIErrType.Ignore)
             ' // Here we set a delay of 30 seconds to prevent looping on a long running lock
             GetNextTaskExit = DateTime.UtcNow.AddSeconds(30)
 GetRequestLoop:
@@ -398,7 +398,7 @@ Done:
         Dim SPI_CallerIndex As Integer
 
         Try
-            SPI_CallerIndex = cSPI.SPI_RoutinePush("TaskQueueManager.ClearEventFilter", -2)
+            SPI_CallerIndex = cSPI.SPI_RoutinePush("TaskQueueManager.ClearEventFilter", SPIErrType.Ignore)
 
             SyncLock m_SelfGenChangeEventsLock
                 m_SelfGenChangeEvents.Clear()
@@ -421,7 +421,7 @@ Done:
         Dim foundTime As DateTime
 
         Try
-            SPI_CallerIndex = cSPI.SPI_RoutinePush("TaskQueueManager.SearchEventFilter", -2)
+            SPI_CallerIndex = cSPI.SPI_RoutinePush("TaskQueueManager.SearchEventFilter", SPIErrType.Ignore)
 
             ' Called outside the SyncLock because it takes the lock itself, once per batch.
             Me.DiscardObsoleteEventFilters(EventTime)
@@ -469,7 +469,7 @@ Done:
         ' // Delete. The filters allow the underlying file system to perform in situ the
         ' // primary change actions and three possible embedded change events.
         Try
-            SPI_CallerIndex = cSPI.SPI_RoutinePush("TaskQueueManager.SetEventFilter", -2)
+            SPI_CallerIndex = cSPI.SPI_RoutinePush("TaskQueueManager.SetEventFilter", SPIErrType.Ignore)
 
             Select Case ftRequest.FileAction
                 Case ActionRequests.AddRelationChildPaths, ActionRequests.AddRelationChildSubPaths, ActionRequests.AddRelationParentFile, ActionRequests.AddRelationParentPath
@@ -610,7 +610,7 @@ Done:
         If DateTime.UtcNow < m_FilterUpdateTime Then Exit Sub
 
         Try
-            SPI_CallerIndex = cSPI.SPI_RoutinePush("TaskQueueManager.DiscardObsoleteEventFilters", -2)
+            SPI_CallerIndex = cSPI.SPI_RoutinePush("TaskQueueManager.DiscardObsoleteEventFilters", SPIErrType.Ignore)
             m_FilterUpdateTime = DateTime.UtcNow.AddSeconds(60)
             ' Entries stamped two minutes or more before this event are dropped. For example, an
             ' event at 10:05:00 discards filters stamped at or before 10:03:00.
@@ -664,7 +664,7 @@ Done:
 
         Try
             m_LockQueues.WaitOne()
-            SPI_CallerIndex = cSPI.SPI_RoutinePush("TaskQueueManager.FileInUse", -2)
+            SPI_CallerIndex = cSPI.SPI_RoutinePush("TaskQueueManager.FileInUse", SPIErrType.Ignore)
             ' Same key form as FileKey in GetCompletedFileTskReq: NodeItemId followed directly by
             ' the upper-cased file name.
             FileInUse = m_QueueIndexes.ContainsKey(NodeItemId & FileName.ToUpper)

@@ -23,7 +23,7 @@ Partial Public Class TaskQueueManager
    Private Function ChildItemInUse(Request As FileTaskRequest) As Boolean
 		Dim RtnCode As Integer
 		Try
-			RtnCode = SPIMsgManager.cSPI.SPI_RoutinePush("TaskQueueManager.ChildItemInUse", -2)
+			RtnCode = SPIMsgManager.cSPI.SPI_RoutinePush("TaskQueueManager.ChildItemInUse", SPIErrType.Ignore)
 			'If the NodeItemId is in use, check that this request is not for a child.
 			Dim NodeItemId As String = Request.NodeItemId & Request.PrimaryFileName.ToUpper & "\"
 			' The prefix ends in "\", so for NodeItemId "\A\" and file "b" it is "\A\B\". Only
@@ -90,7 +90,7 @@ Partial Public Class TaskQueueManager
 		Dim RtnCode As Integer
 		Try
 			m_LockQueues.WaitOne()
-			RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.NodeInUse", -2)
+			RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.NodeInUse", SPIErrType.Ignore)
 			' An exact match in m_QueueIndexes is enough. The queues below are matched by prefix,
 			' so anything at or below NodeItemId counts. The result stays False when nothing
 			' matches.
@@ -158,7 +158,7 @@ Partial Public Class TaskQueueManager
 	Private Sub RequeueDelayedRequests()
 		Dim RtnCode As Integer
 		Try
-			RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.RequeueDelayedRequests", -2)
+			RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.RequeueDelayedRequests", SPIErrType.Ignore)
 
 			If m_DelayedRequestQueue.Count > 0 Then
 				If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("DelayedRequestQueue.Count={0:n0}", m_DelayedRequestQueue.Count), True, True)
@@ -206,7 +206,7 @@ Partial Public Class TaskQueueManager
    Public Sub CancelJob(CancelRelationOnly As Boolean)
       Dim RtnCode As Integer
       Try
-         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.CancelJob", -2)
+         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.CancelJob", SPIErrType.Ignore)
          If CancelRelationOnly Then
             m_TerminatingRelation = True
          Else
@@ -258,7 +258,7 @@ Partial Public Class TaskQueueManager
    Public Sub AgentDropped(IdxAgent As Integer)
       Dim RtnCode As Integer
       Try
-         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.AgentDropped", -2)
+         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.AgentDropped", SPIErrType.Ignore)
          m_RequestQueued.Set()
          Do
             Dim ftTask As FileTask = Nothing
@@ -312,7 +312,7 @@ Partial Public Class TaskQueueManager
       Dim RtnCode As Integer
       Try
          m_LockQueues.WaitOne()
-         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.ClearQueues", -2)
+         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.ClearQueues", SPIErrType.Ignore)
 
          ' ClearJrnlQueue takes m_LockQueues again. A Mutex can be re-acquired by the thread that
          ' owns it, and each WaitOne there is matched by its own ReleaseMutex.
@@ -339,7 +339,7 @@ Partial Public Class TaskQueueManager
       Dim RtnCode As Integer
       Try
          m_LockQueues.WaitOne()
-         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.ClearJrnlQueue", -2)
+         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.ClearJrnlQueue", SPIErrType.Ignore)
 
          For Each ftrItem In m_JrnlWorkQueue
             ' Only items for which ReleaseJrnlWorkItem returns True have their target lock
@@ -375,7 +375,7 @@ Partial Public Class TaskQueueManager
       Dim RtnCode As Integer
       Try
          m_LockQueues.WaitOne()
-         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.ClearFutureJrnlItems", -2)
+         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.ClearFutureJrnlItems", SPIErrType.Ignore)
          ' Items due within the next 5 seconds are kept. Only m_JrnlWorkQueue is trimmed, not the
          ' expedite queue.
          Dim WhenFuture As Date = Date.UtcNow.AddSeconds(5)
@@ -412,7 +412,7 @@ Partial Public Class TaskQueueManager
       Dim RtnCode As Integer
       Try
          m_LockQueues.WaitOne()
-         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.QIDInUse QID=" & ftRequest.QID.ToString, -2)
+         RtnCode = cSPI.SPI_RoutinePush("TaskQueueManager.QIDInUse QID=" & ftRequest.QID.ToString, SPIErrType.Ignore)
 
          ' An empty QID never conflicts, even while terminating.
          If ftRequest.QID = Guid.Empty Then

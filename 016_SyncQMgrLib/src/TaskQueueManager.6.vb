@@ -27,7 +27,7 @@ Partial Public Class TaskQueueManager
 
         Try
             m_LockQueues.WaitOne()
-            iToken = cSPI.SPI_RoutinePush("TaskQueueManager.QIDInUse QID=" & QID.ToString, -2)
+            iToken = cSPI.SPI_RoutinePush("TaskQueueManager.QIDInUse QID=" & QID.ToString, SPIErrType.Ignore)
 
             ' Guid.Empty marks a change with no journal record, so it never blocks an
             ' acknowledgement.
@@ -134,7 +134,7 @@ Partial Public Class TaskQueueManager
         Dim sbQueueIndex As StringBuilder
         Try
             m_LockQueues.WaitOne()
-            iToken = cSPI.SPI_RoutinePush("TaskQueueManager.AllRequestsComplete", -2)
+            iToken = cSPI.SPI_RoutinePush("TaskQueueManager.AllRequestsComplete", SPIErrType.Ignore)
 
             If m_Terminating Then
                 ' Passing False to ClearQueues empties the pending work so shutdown is not
@@ -197,7 +197,7 @@ Partial Public Class TaskQueueManager
         Dim iToken As Integer
 
         Try
-            iToken = cSPI.SPI_RoutinePush("TaskQueueManager.FindRequest", -2)
+            iToken = cSPI.SPI_RoutinePush("TaskQueueManager.FindRequest", SPIErrType.Ignore)
 
             For Each Request As FileTaskRequest In m_RequestQueue.Values
                 If Request.NodeItemId = NodeItemId AndAlso Request.PrimaryFileName.Equals(FileName, StringComparison.InvariantCultureIgnoreCase) Then
@@ -232,7 +232,7 @@ Partial Public Class TaskQueueManager
         Dim foundRequest As FileTaskRequest
 
         Try
-            iToken = cSPI.SPI_RoutinePush("TaskQueueManager.MergeRequestActions", -2)
+            iToken = cSPI.SPI_RoutinePush("TaskQueueManager.MergeRequestActions", SPIErrType.Ignore)
             ' look for same Request in Queues or active FileTasks
             foundRequest = FindRequest(ftRequest.NodeItemId, ftRequest.PrimaryFileName)
             ' The search order is queued or delayed requests, then running FileTasks, then
