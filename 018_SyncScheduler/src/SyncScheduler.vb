@@ -899,7 +899,7 @@ Partial Public Class SyncScheduler
         intRtnRoutine = SPIMsgManager.cSPI.SPI_RoutinePush("SyncScheduler.AddAsyncHdr")
         AsyncHdr.StructVersion = &HEA61S
         AsyncHdr.StructSize = endOfBuff.ToInt64 - ptrBuff.ToInt64
-        AsyncHdr.Action = SPIAgentSetLib.SPIAgentItem.SPIAsyncInfo_Action.X02
+        AsyncHdr.Action = SPIAgentSetLib.SPIAgentItem.SPIAsyncInfo_Action.SendOnly
         CopyMemorySPIAsyncInfo(ptrBuff, AsyncHdr, Marshal.SizeOf(AsyncHdr))
         ptrBuff = ptrBuff.ToInt64 + Marshal.SizeOf(AsyncHdr)
         cSPI.SPI_RoutinePop(intRtnRoutine)
@@ -1982,7 +1982,7 @@ Get_Out:
                     .StructSize = lngBufSize
                     .OrigAgentID = cSyncAsyncMsgs.LocalAgentId
                     .Events = 0
-                    .Action = SPIAgentSetLib.SPIAgentItem.SPIAsyncInfo_Action.X02
+                    .Action = SPIAgentSetLib.SPIAgentItem.SPIAsyncInfo_Action.SendOnly
                     Marshal.StructureToPtr(AsyncHdr, ptrShouldBeAfter, False)
                     ptrShouldBeAfter = ptrShouldBeAfter.ToInt64 + Marshal.SizeOf(AsyncHdr)
                 End With
