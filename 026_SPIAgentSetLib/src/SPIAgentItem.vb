@@ -29,7 +29,6 @@ Partial Public Class SPIAgentItem
 
     Public Enum SPIAsyncInfo_Action As Integer
         None = 0
-        X02 = 2
         SendOnly = 2
     End Enum
 

@@ -136,7 +136,7 @@ Partial Public Class SyncAsyncMsgs
     Private Sub WriteBlockHeader(ByVal p As IntPtr, ByVal Total As Integer)
         Dim InfoSize As Integer = Marshal.SizeOf(GetType(SPIAgentItem.SPIAsyncInfo))
         Marshal.StructureToPtr(New SPIAgentItem.SPIAsyncInfo With {.StructVersion = &HEA61S, .StructSize = Total,
-            .Action = SPIAgentItem.SPIAsyncInfo_Action.X02, .OrigAgentID = LocalAgentId}, p, False)
+            .Action = SPIAgentItem.SPIAsyncInfo_Action.SendOnly, .OrigAgentID = LocalAgentId}, p, False)
         Marshal.StructureToPtr(New AgentMsgBlockPrefix With {.MsgApp = cSPI.AgentAppCode, .MsgVersion = 1, .MsgLength = Total - InfoSize}, New IntPtr(p.ToInt64 + InfoSize), False)
     End Sub
 
