@@ -116,11 +116,11 @@ Partial Public Class TaskQueueManager
                         ' This is because we have a current task on one of the action/paths and can't
                         ' use the current task until the task processing is completed!
 
-                        For Each FTR As FileTaskRequest.ActionPath In Request.ActionPaths
+                        For Each ap As FileTaskRequest.ActionPath In Request.ActionPaths
                             ' Only actions that succeeded are marked as delayed; failed
                             ' actions keep their result.
-                            If FTR.ActionResult = FileTaskRequest.ActionResults.ResultOK Then
-                                FTR.ActionResult = FileTaskRequest.ActionResults.DelayedDueToFolderIsBusy
+                            If ap.ActionResult = FileTaskRequest.ActionResults.ResultOK Then
+                                ap.ActionResult = FileTaskRequest.ActionResults.DelayedDueToFolderIsBusy
                             End If
                         Next
                         m_CompletedRequestQueue.Enqueue(Request)
