@@ -121,11 +121,11 @@ Partial Public Class FileTask
             ' The composite values All, None and ModernSuites are reported by name only on an
             ' exact match. Otherwise each single suite is listed and joined with "|".
             If CLng(AllowedTlsSuites) = TlsCipherSuite.All Then
-                sb.AppendFormat("{0}", CType(TlsCipherSuite.All, TlsCipherSuite).ToString)
+                sb.AppendFormat("{0}", TlsCipherSuite.All.ToString)
             ElseIf AllowedTlsSuites = TlsCipherSuite.None Then
-                sb.AppendFormat("{0}", CType(TlsCipherSuite.None, TlsCipherSuite).ToString)
+                sb.AppendFormat("{0}", TlsCipherSuite.None.ToString)
             ElseIf CLng(AllowedTlsSuites) = TlsCipherSuite.ModernSuites Then
-                sb.AppendFormat("{0}", CType(TlsCipherSuite.ModernSuites, TlsCipherSuite).ToString)
+                sb.AppendFormat("{0}", TlsCipherSuite.ModernSuites.ToString)
             Else
                 Dim cipherSuites() As TlsCipherSuite = CType(System.Enum.GetValues(GetType(TlsCipherSuite)), TlsCipherSuite())
                 For Each cipherSuite As TlsCipherSuite In cipherSuites
@@ -148,9 +148,9 @@ Partial Public Class FileTask
         Dim sb As New StringBuilder()
         Try
             If AllowedTlsProtocols = TlsVersion.None Then
-                sb.AppendFormat("{0}", CType(TlsVersion.None, TlsVersion).ToString)
+                sb.AppendFormat("{0}", TlsVersion.None.ToString)
             ElseIf Convert.ToInt32(AllowedTlsProtocols) = &HFFFF Then
-                sb.AppendFormat("{0}", CType(TlsVersion.All, TlsVersion).ToString)
+                sb.AppendFormat("{0}", TlsVersion.All.ToString)
             Else
                 ' Only TLS 1.0, 1.1 and 1.2 are listed. A mask holding only other bits yields an
                 ' empty string.
