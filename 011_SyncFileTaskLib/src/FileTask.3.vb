@@ -422,7 +422,7 @@ Partial Public Class FileTask
         Const THIS_FAE As String = "FileTask.CreateFolderViaFtp"
         Dim fse As Integer
         Dim fldr As String
-        Dim wkBool As Boolean = False
+        Dim WeConnected As Boolean = False
 
         CreateFolderViaFtp = False
 
@@ -442,7 +442,7 @@ Partial Public Class FileTask
             End If
 
             'The following command does an implied Logon
-            If Not ConnectToFtpSite(wkBool) Then
+            If Not ConnectToFtpSite(WeConnected) Then
                 CreatePathEvent(m_CurActionPath, EventSeverity.Fatal, EventCategory.FtpConnection, _
                                 SPI_Msg(389), Nothing)
                 Exit Function
@@ -494,7 +494,7 @@ Partial Public Class FileTask
 
         Finally
             'Log out if the folder is remote
-            If wkBool Then
+            If WeConnected Then
                 Call DisconnectFromFtpSite()
             End If
 
@@ -521,7 +521,7 @@ Partial Public Class FileTask
         Const THIS_FAE As String = "FileTask.FileExistsViaFtp"
         Dim FSE As Integer
         Dim fpath As String = ""
-        Dim Wkbool As Boolean = False
+        Dim WeConnected As Boolean = False
 
         FileExistsViaFtp = False
 
@@ -534,7 +534,7 @@ Partial Public Class FileTask
 
             ' A failed connect and a lookup error both return False, the same as a missing
             ' file. Only the recorded event tells them apart.
-            If Not ConnectToFtpSite(Wkbool) Then
+            If Not ConnectToFtpSite(WeConnected) Then
                 CreatePathEvent(m_CurActionPath, EventSeverity.Fatal, EventCategory.FileLookup,
                                 SPI_Msg(389), Nothing)
                 Exit Function
@@ -554,7 +554,7 @@ Partial Public Class FileTask
 
         Finally
             'Log out if the folder is remote
-            If Wkbool Then
+            If WeConnected Then
                 Call DisconnectFromFtpSite()
             End If
             cSPI.SPI_RoutinePop(FSE)
@@ -581,7 +581,7 @@ Partial Public Class FileTask
 
         Dim FSE As Integer
         Dim fold As String
-        Dim Wkbool As Boolean = False
+        Dim WeConnected As Boolean = False
 
         FolderExistsViaFtp = False
 
@@ -592,7 +592,7 @@ Partial Public Class FileTask
             fold = StripFtpRoot(FolderPath, _
                                    m_CurActionPath.FtpProperties.HostName,
                                    m_CurActionPath.FtpProperties.FtpPathIsAbsolute)
-            If Not ConnectToFtpSite(Wkbool) Then
+            If Not ConnectToFtpSite(WeConnected) Then
                 CreatePathEvent(m_CurActionPath, EventSeverity.Fatal, EventCategory.FileLookup,
                                 SPI_Msg(389), Nothing)
                 Exit Function
@@ -617,7 +617,7 @@ Partial Public Class FileTask
 
         Finally
             'Disconnect from the Ftp site if we connected
-            If Wkbool Then
+            If WeConnected Then
                 Call DisconnectFromFtpSite()
             End If
 

@@ -45,13 +45,13 @@ Partial Public Class FileTask
 
         Dim LI As Integer
         Dim ftpStream As IO.Stream = Nothing
-        Dim FileRemove As Boolean = False
+        Dim WeConnected As Boolean = False
         Dim bCRCFail As Boolean = False
         CalculateCRCViaFtp = False
         Try
             LI = SPIMsgManager.cSPI.SPI_RoutinePush("FileTask.CalculateCRCViaFtp", -2)
             Dim FtpPath As String = StripFtpRoot(FullPath(m_CurActionPath, False), m_CurActionPath.FtpProperties.HostName, m_CurActionPath.FtpProperties.FtpPathIsAbsolute)
-            If Not ConnectToFtpSite(FileRemove) Then
+            If Not ConnectToFtpSite(WeConnected) Then
                 CreatePathEvent(m_CurActionPath, SPICommonLib.SPICommon.EventSeverity.Warning, SPICommonLib.SPICommon.EventCategory.CRCFailure, SPIMsgManager.SPI_Msg(389), Nothing)
                 Exit Function
             End If
@@ -84,9 +84,9 @@ Partial Public Class FileTask
             If Not ftpStream Is Nothing Then
                 ftpStream.Close()
             End If
-            ' FileRemove is set by ConnectToFtpSite. Disconnect only when this call opened the
+            ' WeConnected is set by ConnectToFtpSite. Disconnect only when this call opened the
             ' connection.
-            If FileRemove Then
+            If WeConnected Then
                 DisconnectFromFtpSite()
             End If
 
@@ -235,7 +235,7 @@ Partial Public Class FileTask
         Dim TopFolder As String = ""
         Dim DestinationRoot As String = ""
         Dim DestinationSubPath As String
-        Dim FileRemove As Boolean = False
+        Dim WeConnected As Boolean = False
         MakeNestedDirs = False
         Try
             LI = SPIMsgManager.cSPI.SPI_RoutinePush("FileTask.MakeNestedDirs", -2)
@@ -260,7 +260,7 @@ Partial Public Class FileTask
             TopFolder = SPIMsgManager.cSPI.SPI_NoBackslashAtEnd(TopFolder, "")
 
             If m_CurActionPath.IsFTP Then
-                If Not ConnectToFtpSite(FileRemove) Then
+                If Not ConnectToFtpSite(WeConnected) Then
                     Call CreatePathEvent(m_CurActionPath, SPICommonLib.SPICommon.EventSeverity.Warning, SPICommonLib.SPICommon.EventCategory.CreateDirectory, SPIMsgManager.SPI_Msg(389), Nothing)
                     Exit Function
                 End If
@@ -344,9 +344,9 @@ Partial Public Class FileTask
         Catch ex As Exception
             SPIMsgManager.cSPI.SPI_ErrAttach(0, "", True, False, -1, , , , ex)
         Finally
-            ' FileRemove is set by ConnectToFtpSite. The connection is closed only when this call
+            ' WeConnected is set by ConnectToFtpSite. The connection is closed only when this call
             ' opened it, so a connection held by the caller stays open.
-            If FileRemove Then
+            If WeConnected Then
                 DisconnectFromFtpSite()
             End If
             FolderCreateLock.ReleaseMutex()
