@@ -43,7 +43,7 @@ Partial Friend Class FSyncPreview
                 ' The splitter is stored as a percentage of the form width so it scales with a
                 ' different window size: 300 on a width of 1200 is stored as 25.
                 RegistrySpiBaseKey.SetValue("SplitXPct", CInt((Splitter1.SplitPosition * 100) / Width))
-                RegistrySpiBaseKey.SetValue("TabSelected", CInt(TabControl.SelectedTab.Index))
+                RegistrySpiBaseKey.SetValue("TabSelected", TabControl.SelectedTab.Index)
                 RegistrySpiBaseKey.SetValue("FormWidth", Width)
                 RegistrySpiBaseKey.SetValue("FormHeight", Height)
                 RegistrySpiBaseKey.SetValue("FormTop", Top)

@@ -250,7 +250,7 @@ Partial Friend Class FSyncPreview
                     If FileActionsFoundIndex = -1 Then
                         ' No match so this is the one
                         If CheckAction = SyncCommon.SyncActions.Skip AndAlso CByte(OrigCheckAction) <= CByte(SyncCommon.SyncActions.Delete) Then
-                            CheckAction = CType(OrigCheckAction, SyncActions)
+                            CheckAction = OrigCheckAction
                         End If
 
                         ' Any child that differs makes the folder mixed, so the scan stops and the
@@ -382,7 +382,7 @@ Partial Friend Class FSyncPreview
                     End If
 
                 Case "DisplayColors"
-                    DisplayColors = CType(DirectCast(e.Tool, StateButtonTool).Checked, Boolean)
+                    DisplayColors = DirectCast(e.Tool, StateButtonTool).Checked
                     ' FireInitializeRow makes every row run its InitializeRow handling again, so
                     ' colors follow the new DisplayColors setting.
                     Me.FileGrid.Rows.Refresh(RefreshRow.FireInitializeRow, True)
