@@ -761,7 +761,7 @@ Friend Class AppInitialize
 
             For Each RootPathsRow As SyncDBLib.DBTables.RootPathsRow In MSPIPreview.cSyncDBAccess.Tables.RootPaths.Rows
                 ' Any root path with flag 512 set marks the run as archive.
-                If (RootPathsRow.Flags And 512) <> 0 Then
+                If (RootPathsRow.Flags And RootPathFlag.cIsArchive) <> 0 Then
                     MSPIPreview.RunningArchive = True
                     Exit For
                 End If

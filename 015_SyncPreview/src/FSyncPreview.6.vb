@@ -552,7 +552,7 @@ Partial Friend Class FSyncPreview
           rootPaths = relationRow.GetRootPathsRows
           For Each rootRow In rootPaths
             ' Bit 512 in a root's Flags sets ArchivePathPresent. Nothing here clears it again.
-            If CBool(rootRow.Flags And 512) _
+            If CBool(rootRow.Flags And RootPathFlag.cIsArchive) _
               = True Then
               ArchivePathPresent = True
             End If
