@@ -44,8 +44,8 @@ Partial Friend Class FSyncPreview
             Dim Cell1b As UltraWinGrid.UltraGridCell
             Dim Cell2 As UltraWinGrid.UltraGridCell
             Dim Cell2b As UltraWinGrid.UltraGridCell
-            Dim File1 As Boolean
-            Dim File2 As Boolean
+            Dim IsFolder1 As Boolean
+            Dim IsFolder2 As Boolean
 
             Cell1 = CType(x, UltraWinGrid.UltraGridCell)
             Cell2 = CType(y, UltraWinGrid.UltraGridCell)
@@ -59,15 +59,14 @@ Partial Friend Class FSyncPreview
                 Return 1
             End If
 
-            ' Despite their names, File1 and File2 hold the IsFolder value, so True means a folder
-            ' and those rows are returned as smaller.
-            File1 = CBool(Cell1b.Value)
-            File2 = CBool(Cell2b.Value)
-            If (File1 = True AndAlso File2 = True) OrElse
-                (File1 = False AndAlso File2 = False) Then
+            ' True means a folder, and those rows are returned as smaller.
+            IsFolder1 = CBool(Cell1b.Value)
+            IsFolder2 = CBool(Cell2b.Value)
+            If (IsFolder1 = True AndAlso IsFolder2 = True) OrElse
+                (IsFolder1 = False AndAlso IsFolder2 = False) Then
                 Return String.Compare(Cell1.Value.ToString, Cell2.Value.ToString)
             End If
-            If File1 Then Return -1
+            If IsFolder1 Then Return -1
             Return 1
         End Function
 
