@@ -89,7 +89,7 @@ Partial Public Class FileTask
     ''' </remarks>
     Private Function ConnectToFtpSite(Optional ByRef WeConnected As Boolean = False) As Boolean
 
-        Const THIS_FAE As String = "FileTask.ConnectToFtpSite"
+        Const cstrProcName As String = "FileTask.ConnectToFtpSite"
         Dim FSE As Integer
         Dim Props As SPIFtpProperties = Nothing             'Get pointer to the Ftp Properties for passive/active
         Dim FProxy As FtpProxy
@@ -101,7 +101,7 @@ Partial Public Class FileTask
             ' Pushed inside the Try so the Finally pops it on every exit, including Exit
             ' Function and Return. This keeps the routine stack balanced as the remarks
             ' require.
-            FSE = cSPI.SPI_RoutinePush(THIS_FAE)
+            FSE = cSPI.SPI_RoutinePush(cstrProcName)
 
             'Make sure we are pointing to the Action Path that describes the source archive
             If (m_CurActionPath Is Nothing) OrElse (String.IsNullOrEmpty(m_CurActionPath.FtpProperties.HostName)) Then
@@ -366,13 +366,13 @@ Partial Public Class FileTask
     ''' </summary>
     Private Function DisconnectFromFtpSite() As Boolean
 
-        Const THIS_FAE As String = "FileTask.DisconnectFromFtpSite"
+        Const cstrProcName As String = "FileTask.DisconnectFromFtpSite"
         Dim FSE As Integer
 
         DisconnectFromFtpSite = False
 
         Try
-            FSE = cSPI.SPI_RoutinePush(THIS_FAE)
+            FSE = cSPI.SPI_RoutinePush(cstrProcName)
 
             'First see if there is an active FTP Connection
             '------------------------------------------------
@@ -419,7 +419,7 @@ Partial Public Class FileTask
     ''' </remarks>
     Private Function CreateFolderViaFtp(FolderPath As String) As Boolean
 
-        Const THIS_FAE As String = "FileTask.CreateFolderViaFtp"
+        Const cstrProcName As String = "FileTask.CreateFolderViaFtp"
         Dim fse As Integer
         Dim fldr As String
         Dim WeConnected As Boolean = False
@@ -427,7 +427,7 @@ Partial Public Class FileTask
         CreateFolderViaFtp = False
 
         Try
-            fse = cSPI.SPI_RoutinePush(THIS_FAE)
+            fse = cSPI.SPI_RoutinePush(cstrProcName)
 
             ' An empty FolderPath falls back to the current action path's full path, built
             ' with UseSourceFileName False.
@@ -518,7 +518,7 @@ Partial Public Class FileTask
     ''' </remarks>
     Private Function FileExistsViaFtp(FilePath As String) As Boolean
 
-        Const THIS_FAE As String = "FileTask.FileExistsViaFtp"
+        Const cstrProcName As String = "FileTask.FileExistsViaFtp"
         Dim FSE As Integer
         Dim fpath As String = ""
         Dim WeConnected As Boolean = False
@@ -526,7 +526,7 @@ Partial Public Class FileTask
         FileExistsViaFtp = False
 
         Try
-            FSE = cSPI.SPI_RoutinePush(THIS_FAE)
+            FSE = cSPI.SPI_RoutinePush(cstrProcName)
 
             'see if the file is in a folder on an Ftp site
             fpath = StripFtpRoot(FilePath, m_CurActionPath.FtpProperties.HostName,
@@ -577,7 +577,7 @@ Partial Public Class FileTask
     ''' </remarks>
     Private Function FolderExistsViaFtp(FolderPath As String) As Boolean
 
-        Const THIS_FAE As String = "FileTask.FolderExistsViaFtp"
+        Const cstrProcName As String = "FileTask.FolderExistsViaFtp"
 
         Dim FSE As Integer
         Dim fold As String
@@ -586,7 +586,7 @@ Partial Public Class FileTask
         FolderExistsViaFtp = False
 
         Try
-            FSE = cSPI.SPI_RoutinePush(THIS_FAE)
+            FSE = cSPI.SPI_RoutinePush(cstrProcName)
 
             'see if the folder exists on an Ftp site
             fold = StripFtpRoot(FolderPath, _
