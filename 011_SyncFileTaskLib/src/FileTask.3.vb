@@ -89,7 +89,7 @@ Partial Public Class FileTask
     ''' </remarks>
     Private Function ConnectToFtpSite(Optional ByRef WeConnected As Boolean = False) As Boolean
 
-        Const THIS_FAE As String = "FileTask.ConnectToFtpSite"
+        Const cstrProcName As String = "FileTask.ConnectToFtpSite"
         Dim FSE As Integer
         Dim Props As SPIFtpProperties = Nothing             'Get pointer to the Ftp Properties for passive/active
         Dim FProxy As FtpProxy
@@ -101,7 +101,7 @@ Partial Public Class FileTask
             ' Pushed inside the Try so the Finally pops it on every exit, including Exit
             ' Function and Return. This keeps the routine stack balanced as the remarks
             ' require.
-            FSE = cSPI.SPI_RoutinePush(THIS_FAE)
+            FSE = cSPI.SPI_RoutinePush(cstrProcName)
 
             'Make sure we are pointing to the Action Path that describes the source archive
             If (m_CurActionPath Is Nothing) OrElse (String.IsNullOrEmpty(m_CurActionPath.FtpProperties.HostName)) Then
@@ -366,13 +366,13 @@ Partial Public Class FileTask
     ''' </summary>
     Private Function DisconnectFromFtpSite() As Boolean
 
-        Const THIS_FAE As String = "FileTask.DisconnectFromFtpSite"
+        Const cstrProcName As String = "FileTask.DisconnectFromFtpSite"
         Dim FSE As Integer
 
         DisconnectFromFtpSite = False
 
         Try
-            FSE = cSPI.SPI_RoutinePush(THIS_FAE)
+            FSE = cSPI.SPI_RoutinePush(cstrProcName)
 
             'First see if there is an active FTP Connection
             '------------------------------------------------
@@ -419,15 +419,15 @@ Partial Public Class FileTask
     ''' </remarks>
     Private Function CreateFolderViaFtp(FolderPath As String) As Boolean
 
-        Const THIS_FAE As String = "FileTask.CreateFolderViaFtp"
+        Const cstrProcName As String = "FileTask.CreateFolderViaFtp"
         Dim fse As Integer
         Dim fldr As String
-        Dim wkBool As Boolean = False
+        Dim WeConnected As Boolean = False
 
         CreateFolderViaFtp = False
 
         Try
-            fse = cSPI.SPI_RoutinePush(THIS_FAE)
+            fse = cSPI.SPI_RoutinePush(cstrProcName)
 
             ' An empty FolderPath falls back to the current action path's full path, built
             ' with UseSourceFileName False.
@@ -442,7 +442,7 @@ Partial Public Class FileTask
             End If
 
             'The following command does an implied Logon
-            If Not ConnectToFtpSite(wkBool) Then
+            If Not ConnectToFtpSite(WeConnected) Then
                 CreatePathEvent(m_CurActionPath, EventSeverity.Fatal, EventCategory.FtpConnection, _
                                 SPI_Msg(389), Nothing)
                 Exit Function
@@ -494,7 +494,7 @@ Partial Public Class FileTask
 
         Finally
             'Log out if the folder is remote
-            If wkBool Then
+            If WeConnected Then
                 Call DisconnectFromFtpSite()
             End If
 
@@ -518,15 +518,15 @@ Partial Public Class FileTask
     ''' </remarks>
     Private Function FileExistsViaFtp(FilePath As String) As Boolean
 
-        Const THIS_FAE As String = "FileTask.FileExistsViaFtp"
+        Const cstrProcName As String = "FileTask.FileExistsViaFtp"
         Dim FSE As Integer
         Dim fpath As String = ""
-        Dim Wkbool As Boolean = False
+        Dim WeConnected As Boolean = False
 
         FileExistsViaFtp = False
 
         Try
-            FSE = cSPI.SPI_RoutinePush(THIS_FAE)
+            FSE = cSPI.SPI_RoutinePush(cstrProcName)
 
             'see if the file is in a folder on an Ftp site
             fpath = StripFtpRoot(FilePath, m_CurActionPath.FtpProperties.HostName,
@@ -534,7 +534,7 @@ Partial Public Class FileTask
 
             ' A failed connect and a lookup error both return False, the same as a missing
             ' file. Only the recorded event tells them apart.
-            If Not ConnectToFtpSite(Wkbool) Then
+            If Not ConnectToFtpSite(WeConnected) Then
                 CreatePathEvent(m_CurActionPath, EventSeverity.Fatal, EventCategory.FileLookup,
                                 SPI_Msg(389), Nothing)
                 Exit Function
@@ -554,7 +554,7 @@ Partial Public Class FileTask
 
         Finally
             'Log out if the folder is remote
-            If Wkbool Then
+            If WeConnected Then
                 Call DisconnectFromFtpSite()
             End If
             cSPI.SPI_RoutinePop(FSE)
@@ -577,22 +577,22 @@ Partial Public Class FileTask
     ''' </remarks>
     Private Function FolderExistsViaFtp(FolderPath As String) As Boolean
 
-        Const THIS_FAE As String = "FileTask.FolderExistsViaFtp"
+        Const cstrProcName As String = "FileTask.FolderExistsViaFtp"
 
         Dim FSE As Integer
         Dim fold As String
-        Dim Wkbool As Boolean = False
+        Dim WeConnected As Boolean = False
 
         FolderExistsViaFtp = False
 
         Try
-            FSE = cSPI.SPI_RoutinePush(THIS_FAE)
+            FSE = cSPI.SPI_RoutinePush(cstrProcName)
 
             'see if the folder exists on an Ftp site
             fold = StripFtpRoot(FolderPath, _
                                    m_CurActionPath.FtpProperties.HostName,
                                    m_CurActionPath.FtpProperties.FtpPathIsAbsolute)
-            If Not ConnectToFtpSite(Wkbool) Then
+            If Not ConnectToFtpSite(WeConnected) Then
                 CreatePathEvent(m_CurActionPath, EventSeverity.Fatal, EventCategory.FileLookup,
                                 SPI_Msg(389), Nothing)
                 Exit Function
@@ -617,7 +617,7 @@ Partial Public Class FileTask
 
         Finally
             'Disconnect from the Ftp site if we connected
-            If Wkbool Then
+            If WeConnected Then
                 Call DisconnectFromFtpSite()
             End If
 
