@@ -723,7 +723,7 @@ Partial Public Class DetailDisplay
         Dim iRtn As Integer
 
         Try
-            Dim HeightVal As Integer, WidthVal As Integer, Rookie As Integer
+            Dim HeightVal As Integer, WidthVal As Integer, StateVal As Integer
 
             iRtn = cSPI.SPI_RoutinePush("DetailDisplay.RegistryValuesGet", cSPI.SPI_NOFLAGS)
 
@@ -751,8 +751,8 @@ Partial Public Class DetailDisplay
                     Me.Width = WidthVal
                 End If
 
-                Rookie = CInt(RegKeyRoot.GetValue("WinStateNum", 0))
-                If Rookie = CInt(2) Then Me.WindowState = WindowState.Maximized
+                StateVal = CInt(RegKeyRoot.GetValue("WinStateNum", 0))
+                If StateVal = CInt(2) Then Me.WindowState = WindowState.Maximized
 
             Catch ex As Exception
                 SPIMsgManager.SPI_AssertErrAttach(ex, "", "")
