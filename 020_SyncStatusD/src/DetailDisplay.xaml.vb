@@ -752,7 +752,7 @@ Partial Public Class DetailDisplay
                 End If
 
                 StateVal = CInt(RegKeyRoot.GetValue("WinStateNum", 0))
-                If StateVal = CInt(2) Then Me.WindowState = WindowState.Maximized
+                If StateVal = CInt(WindowState.Maximized) Then Me.WindowState = WindowState.Maximized
 
             Catch ex As Exception
                 SPIMsgManager.SPI_AssertErrAttach(ex, "", "")
