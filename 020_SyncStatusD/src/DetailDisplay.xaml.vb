@@ -563,13 +563,13 @@ Partial Public Class DetailDisplay
                     End If
                 End If
                 ' Only rebuild the scan count tool tip when the number of scans changes.
-                Static PrevCopies As Integer = -1
+                Static PrevScanCount As Integer = -1
 
                 Dim ScanCount As Integer = MSyncStatusD.JobCounts.NumFolderScans + MSyncStatusD.JobCounts.NumSubfolderScans + MSyncStatusD.JobCounts.NumFullScans
                 Me.lblNumScans.Text = ScanCount.ToString("#,##0")
 
-                If ScanCount <> PrevCopies Then
-                    PrevCopies = ScanCount
+                If ScanCount <> PrevScanCount Then
+                    PrevScanCount = ScanCount
 
                     ' Set up a tool tip with a helpful explanations.
                     Dim gridTip As New System.Windows.Controls.ToolTip
