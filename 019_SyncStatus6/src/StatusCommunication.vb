@@ -313,8 +313,7 @@ Class StatusCommunication
                 ' The parameter string begins with a space, which separates it from the
                 ' program path. AppPath is joined directly to the file name, so it must
                 ' already end with a path separator.
-                Dim JetDBName As String = (AppPath & "SyncStatusD.exe")
-                cSyncCommon.AsyncShell(JetDBName & StatusDParams.ToString)
+                cSyncCommon.AsyncShell(AppPath & "SyncStatusD.exe" & StatusDParams.ToString)
 
 
             End With

@@ -287,10 +287,9 @@ Friend Class StatusCommunication
                 End If
 
 
-                Dim SyncFilesPgmName As String = SPIMsgManager.AppPath & "SyncStatusD.exe"
                 ' The switch string begins with a space, which separates it from the executable
                 ' path.
-                cSyncCommon.AsyncShell(SyncFilesPgmName & .ToString)
+                cSyncCommon.AsyncShell(SPIMsgManager.AppPath & "SyncStatusD.exe" & .ToString)
 
             End With
 
