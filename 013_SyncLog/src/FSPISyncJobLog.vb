@@ -482,7 +482,7 @@ Friend Class FSPISyncJobLog
                 cSPI.ProductName = "MigratePro"
                 cSPI.SPI_ProductId = SPICommon.ProductIds.cMigratePro
             End If
-            cSPI.cSPILog.LogFileNamePrefix = CStr(cSPI.ProcessAndThreadId) & " SyncLog"
+            cSPI.cSPILog.LogFileNamePrefix = cSPI.ProcessAndThreadId & " SyncLog"
 
             MainLogForm = Me
 
