@@ -475,7 +475,7 @@ Friend Class FSPISyncJobLog
         Dim Reg As Microsoft.Win32.RegistryKey
 
         Try
-            cSPI = New SPICommon("EvriNor", CType(18, SPICommon.ProductIds), SPI_ProductVersion(), SPI_AssemblyVersion(), True, 0)
+            cSPI = New SPICommon("EvriNor", SPICommon.ProductIds.EvriNor, SPI_ProductVersion(), SPI_AssemblyVersion(), True, 0)
 
             'If MigratePro is installed, load it instead of EvriNor.
             If (File.Exists(AppPath() & "MigratePro.exe") = True) Then
