@@ -268,16 +268,16 @@ Friend Class FSPISyncJobLog
                 ' to 5,6, alters to 4,8, deletes to 3,7 and replaces to 2.
                 If (LevelOfDetailsFilter <= EventSeverity.edsInfo) Then
                     If (chkAdds.Checked) Then
-                        mask.Append(CStr(5) & "," & CStr(6) & ",")
+                        mask.Append(CStr(EventCategory.ecAddFile) & "," & CStr(EventCategory.ecArchiveFile) & ",")
                     End If
                     If (chkAlters.Checked) Then
-                        mask.Append(CStr(4) & "," & CStr(8) & ",")
+                        mask.Append(CStr(EventCategory.ecAlterFile) & "," & CStr(EventCategory.ecAlterArchFile) & ",")
                     End If
                     If (chkDeletes.Checked) Then
-                        mask.Append(CStr(3) & "," & CStr(7) & ",")
+                        mask.Append(CStr(EventCategory.ecRemoveFile) & "," & CStr(EventCategory.ecUnarchiveFile) & ",")
                     End If
                     If (chkReplaces.Checked) Then
-                        mask.Append(CStr(2) & ",")
+                        mask.Append(CStr(EventCategory.ecReplaceFile) & ",")
                     End If
                     ' This drops the trailing comma. With adds and replaces checked, "5,6,2,"
                     ' becomes "5,6,2". If no box is checked, the mask is an empty string.

@@ -54,13 +54,13 @@ Friend Class SPIJobLogDataRetriever
     ''' Evaluates to "5,6,4,8,3,7,2"; used as the category list when FileEventsFilter is empty.
     ''' </summary>
     Private AllFileCatagoriesFilter As String = _
-                5 & _
-                "," & 6 & _
-                "," & 4 & _
-                "," & 8 & _
-                "," & 3 & _
-                "," & 7 & _
-                "," & 2
+                CStr(SPICommon.EventCategory.ecAddFile) & _
+                "," & CStr(SPICommon.EventCategory.ecArchiveFile) & _
+                "," & CStr(SPICommon.EventCategory.ecAlterFile) & _
+                "," & CStr(SPICommon.EventCategory.ecAlterArchFile) & _
+                "," & CStr(SPICommon.EventCategory.ecRemoveFile) & _
+                "," & CStr(SPICommon.EventCategory.ecUnarchiveFile) & _
+                "," & CStr(SPICommon.EventCategory.ecReplaceFile)
 
     ''' <summary>
     ''' Constructor for SPIJobLogDataRetriever Class
