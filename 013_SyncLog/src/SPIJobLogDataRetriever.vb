@@ -340,7 +340,7 @@ Friend Class SPIJobLogDataRetriever
         If m_LevelOfDetailFilter <> Nothing Then
             ' Above 10 the level is a plain minimum severity. At 10 or below, events of severity
             ' 10 are filtered by category instead.
-            If 10 < m_LevelOfDetailFilter Then
+            If SPICommon.EventSeverity.Information < m_LevelOfDetailFilter Then
                 whereList.AppendFormat("{0} EventSeverity >= {1}", _
                   IIf(Expression:=whereAlreadyAdded, Truepart:=" AND ", FalsePart:=""), _
                   CInt(m_LevelOfDetailFilter))
@@ -350,7 +350,7 @@ Friend Class SPIJobLogDataRetriever
                 ''EventOperation Categoy Filter
 
 
-                If m_LevelOfDetailFilter = 6 Then
+                If m_LevelOfDetailFilter = SPICommon.EventSeverity.Severity_Dbg Then
 
                     ' With ExecId 12, level 6 and no FileEventsFilter this adds " AND
                     ' ((EventSeverity <> 10) OR ((EventSeverity = 10) AND (EventCategory NOT IN
