@@ -66,10 +66,10 @@ Partial Friend Class FSPIDeleteLog
                 cAdoNet.ExecuteCmd(cSyncCommon.GetSQL(SyncCommon.EvriNorSQL.DeleteLogBeforeDateExclude, False, New Object() {#1/1/2099#, DetailLevel}), , , , , , False)
                 ' Execution records are deleted only when the detail level is 20 or higher, and
                 ' only after the log rows. Lower levels leave them in place.
-                If DetailLevel >= 20 Then cAdoNet.ExecuteCmd(cSyncCommon.GetSQL(SyncCommon.EvriNorSQL.DeleteExecBeforeDate, False, New Object() {#1/1/2099#}), , , , , , False)
+                If DetailLevel >= EventSeverity.Severity_Lev2 Then cAdoNet.ExecuteCmd(cSyncCommon.GetSQL(SyncCommon.EvriNorSQL.DeleteExecBeforeDate, False, New Object() {#1/1/2099#}), , , , , , False)
             Else
                 cAdoNet.ExecuteCmd(cSyncCommon.GetSQL(SyncCommon.EvriNorSQL.DeleteLogBeforeDate, False, New Object() {#1/1/2099#, DetailLevel}), , , , , , False)
-                If DetailLevel >= 20 Then cAdoNet.ExecuteCmd(cSyncCommon.GetSQL(SyncCommon.EvriNorSQL.DeleteExecBeforeDate, False, New Object() {#1/1/2099#}), , , , , , False)
+                If DetailLevel >= EventSeverity.Severity_Lev2 Then cAdoNet.ExecuteCmd(cSyncCommon.GetSQL(SyncCommon.EvriNorSQL.DeleteExecBeforeDate, False, New Object() {#1/1/2099#}), , , , , , False)
             End If
             strDelete = SPI_Msg(247)
         Else
@@ -86,10 +86,10 @@ Partial Friend Class FSPIDeleteLog
                 ' days, and 0 days gives the current time. Date.UtcNow is read again in each call,
                 ' so the two cutoffs can differ slightly.
                 cAdoNet.ExecuteCmd(cSyncCommon.GetSQL(SyncCommon.EvriNorSQL.DeleteLogBeforeDateExclude, False, New Object() {Date.UtcNow.AddDays(-CDbl(nudOlderDays.Value)), DetailLevel}), , , , , , False)
-                If DetailLevel >= 20 Then cAdoNet.ExecuteCmd(cSyncCommon.GetSQL(SyncCommon.EvriNorSQL.DeleteExecBeforeDate, False, New Object() {Date.UtcNow.AddDays(-CDbl(nudOlderDays.Value))}), , , , , , False)
+                If DetailLevel >= EventSeverity.Severity_Lev2 Then cAdoNet.ExecuteCmd(cSyncCommon.GetSQL(SyncCommon.EvriNorSQL.DeleteExecBeforeDate, False, New Object() {Date.UtcNow.AddDays(-CDbl(nudOlderDays.Value))}), , , , , , False)
             Else
                 cAdoNet.ExecuteCmd(cSyncCommon.GetSQL(SyncCommon.EvriNorSQL.DeleteLogBeforeDate, False, New Object() {Date.UtcNow.AddDays(-CDbl(nudOlderDays.Value)), DetailLevel}), , , , , , False)
-                If DetailLevel >= 20 Then cAdoNet.ExecuteCmd(cSyncCommon.GetSQL(SyncCommon.EvriNorSQL.DeleteExecBeforeDate, False, New Object() {Date.UtcNow.AddDays(-CDbl(nudOlderDays.Value))}), , , , , , False)
+                If DetailLevel >= EventSeverity.Severity_Lev2 Then cAdoNet.ExecuteCmd(cSyncCommon.GetSQL(SyncCommon.EvriNorSQL.DeleteExecBeforeDate, False, New Object() {Date.UtcNow.AddDays(-CDbl(nudOlderDays.Value))}), , , , , , False)
             End If
             strDelete = SPI_Msg(116, nudOlderDays.Text)
         End If
