@@ -411,7 +411,7 @@ Partial Public Class SyncOptions
 
             ' Type 1 is the one ShowHideFTPSControls treats as FTPS; it gets port 21, while every
             ' other type gets port 22.
-            If CInt(comboFTPConnectionType.Value) = 1 Then
+            If CInt(comboFTPConnectionType.Value) = SyncFileTaskLib.SPIFtpProperties.ConnectionType.FTP Then
                 'the port is preset to Active FTP on loading
                 gbFTPSettings.Text = SPIMsgManager.SPI_Msg(4208)
                 nudFTPPort.Value = 21
@@ -519,7 +519,7 @@ Partial Public Class SyncOptions
 
         ' Every FTPS-only control, the passive checkbox included, is hidden for any connection
         ' type other than 1.
-        FTPS = (CInt(comboFTPConnectionType.Value) = 1)
+        FTPS = (CInt(comboFTPConnectionType.Value) = SyncFileTaskLib.SPIFtpProperties.ConnectionType.FTP)
         lblSecurity.Visible = FTPS
         comboSecurity.Visible = FTPS
         lblAllowedSuites.Visible = FTPS

@@ -345,7 +345,7 @@ Partial Public Class SyncOptions
     Private Sub BuildFTPProxyTypes(ByVal ConnectionType As Object)
         comboProxyType.Items.Clear()
         For Each Proxy As Rebex.Net.FtpProxyType In [Enum].GetValues(GetType(Rebex.Net.FtpProxyType))
-            If CInt(ConnectionType) <> 1 AndAlso Proxy = Rebex.Net.FtpProxyType.Socks4a Then Continue For
+            If CInt(ConnectionType) <> SyncFileTaskLib.SPIFtpProperties.ConnectionType.FTP AndAlso Proxy = Rebex.Net.FtpProxyType.Socks4a Then Continue For
             comboProxyType.Items.Add(CInt(Proxy), Proxy.ToString)
         Next
     End Sub
