@@ -448,7 +448,7 @@ Partial Public Class SyncOptions
     Private Sub FTPProxyTypeChanged()
         Try
             Select Case CInt(comboProxyType.Value)
-                Case 1, 2, 3
+                Case Rebex.Net.FtpProxyType.Socks4, Rebex.Net.FtpProxyType.Socks4a, Rebex.Net.FtpProxyType.Socks5
                     ' Types 1 to 3 default to port 1080; any other type copies the FTP port, e.g.
                     ' 22 when the FTP port is 22.
                     nudProxyPort.Value = 1080
