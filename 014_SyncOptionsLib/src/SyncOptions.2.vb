@@ -149,7 +149,7 @@ Partial Public Class SyncOptions
                        ElseIf optReschedule.CheckedIndex = 2 Then
                            NewRunMissedJobs = 2
                        End If
-                       If NewRunMissedJobs = 2 Then
+                       If NewRunMissedJobs = JobMissedOptions.EnumRunIfWithin Then
                            If hWnd = IntPtr.Zero OrElse hWnd = dtpMissedRange.Handle Then
                                NewRunMissedJobsMax = CInt(dtpMissedRange.DateTime.TimeOfDay.TotalMinutes)
                            End If

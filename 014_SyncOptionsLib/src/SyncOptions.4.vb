@@ -146,7 +146,7 @@ Partial Public Class SyncOptions
                 Case PropGroups.PropGroupScheduler
                     optReschedule.CheckedIndex = NewRunMissedJobs
                     dtpMissedRange.DateTime = Date.Today.AddMinutes(NewRunMissedJobsMax)
-                    dtpMissedRange.Enabled = (NewRunMissedJobs = 2)
+                    dtpMissedRange.Enabled = (NewRunMissedJobs = JobMissedOptions.EnumRunIfWithin)
                     dtpDefaultSchedTime.DateTime = Date.Today.AddSeconds(NewDefaultTime)
                     nudMaxJobs.Value = NewMaxJobs
                 Case PropGroups.PropGroupPriority
