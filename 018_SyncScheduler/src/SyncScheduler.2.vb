@@ -91,10 +91,10 @@ Partial Public Class SyncScheduler
                         With dbrSchedule
                             If .Status = "R" OrElse (.Status = "W" AndAlso .NextExecution <= Now) Then
                                 If IsJustStarted(dbrSchedule) OrElse m_AllowedSchedules <= 0 Then Continue For
-                                If .Status = "W" AndAlso .ScheduleType <> 0 AndAlso cSyncCommon.MonitorWindowEnd(dbrSchedule, Now) = Date.MinValue Then
+                                If .Status = "W" AndAlso .ScheduleType <> SyncCommonLib.SyncCommon.SyncObjType.SyncSched AndAlso cSyncCommon.MonitorWindowEnd(dbrSchedule, Now) = Date.MinValue Then
                                     'A monitor runs inside its windows only; outside them it waits for the next to open.
                                     MonitorWindowClosed(dbrSchedule)
-                                ElseIf .Status = "W" AndAlso .ScheduleType = 0 AndAlso Now.Subtract(.NextExecution).TotalMinutes > 1 Then
+                                ElseIf .Status = "W" AndAlso .ScheduleType = SyncCommonLib.SyncCommon.SyncObjType.SyncSched AndAlso Now.Subtract(.NextExecution).TotalMinutes > 1 Then
                                     ProcessMissedJobs(m_optMissedJob, m_optMissedJobMax, .NextExecution, dbrSchedule)
                                 Else
                                     RunJob(dbrSchedule)
@@ -145,7 +145,7 @@ Partial Public Class SyncScheduler
 
         With ScheduleItem
             Change.DBGuid = m_OurDBGUID
-            Change.PropertyType = If(.ScheduleType = 0, PropertyPageTypes.Schedule, PropertyPageTypes.Monitor)
+            Change.PropertyType = If(.ScheduleType = SyncCommonLib.SyncCommon.SyncObjType.SyncSched, PropertyPageTypes.Schedule, PropertyPageTypes.Monitor)
             Change.Flags = SyncPropFlags.spFlagsChanged
             Change.FolderId = .DesktopFolderId
             Change.ScheduleId = .ScheduleId

@@ -391,7 +391,7 @@ Partial Public Class SyncScheduler
                         'Count only those which are not disabled and are currently in process.
                         If dctSchedulers.ContainsKey(.SchedulerUsed.ToLower) Then
                             dctSchedulers(.SchedulerUsed.ToLower).NumActiveJobs += 1
-                            If .ScheduleType = 0 Then
+                            If .ScheduleType = SyncCommonLib.SyncCommon.SyncObjType.SyncSched Then
                                 dctSchedulers(.SchedulerUsed.ToLower).NumActiveSchedules += 1
                             End If
                         End If
@@ -404,7 +404,7 @@ Partial Public Class SyncScheduler
                                 'Count it against our allowable schedule starts.
                                 If dctSchedulers.ContainsKey(cSPI.SPI_GetComputerName.ToLower()) Then
                                     dctSchedulers(cSPI.SPI_GetComputerName.ToLower()).NumActiveJobs += 1
-                                    If .ScheduleType = 0 Then
+                                    If .ScheduleType = SyncCommonLib.SyncCommon.SyncObjType.SyncSched Then
                                         dctSchedulers(cSPI.SPI_GetComputerName.ToLower()).NumActiveSchedules += 1
                                     End If
                                 End If
@@ -557,7 +557,7 @@ Partial Public Class SyncScheduler
                 strCmdArgs = New Text.StringBuilder
                 strCmdArgs.Append("/Q") 'Run quietly. We are producing our own event logs and do not need to conflict on writing to the Application log.
                 strCmdArgs.Append(" /C""" & Replace(SPIMsgManager.cSPI.SPI_GetComputerName, """", """""") & """")
-                If .ScheduleType = 0 Then
+                If .ScheduleType = SyncCommonLib.SyncCommon.SyncObjType.SyncSched Then
                     strCmdArgs.Append(" /S""")
                 Else
                     strCmdArgs.Append(" /M""")
