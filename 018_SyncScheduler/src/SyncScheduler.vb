@@ -641,7 +641,7 @@ Partial Public Class SyncScheduler
                 cSyncCommon.LogEvent(EventSeverity, EventCategory, EventDesc)
             End If
 
-            If Len(ScheduleItem.AlertUserId) > 0 AndAlso (ScheduleItem.Flags And 16) <> 0 Then
+            If Len(ScheduleItem.AlertUserId) > 0 AndAlso (ScheduleItem.Flags And SyncCommonLib.SyncCommon.SchedulesFlags.AlertOnMissed) <> 0 Then
                 Try
                     Status = ScheduleItem.ScheduleName
                     cSyncDBAccess.DataAdapterInit(cSyncDBAccess.Tables.AlertData)
