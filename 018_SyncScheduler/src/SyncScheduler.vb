@@ -627,7 +627,7 @@ Partial Public Class SyncScheduler
         Dim EventSeverity As SPICommonLib.SPICommon.EventSeverity
         Dim EventCategory As SPICommonLib.SPICommon.EventCategory
         Dim EventDesc As String = ""
-        Dim Status As String
+        Dim ScheduleName As String
 
         rtnValue = SPIMsgManager.cSPI.SPI_RoutinePush("SyncScheduler.ScheduleWasMissed")
         Try
@@ -643,11 +643,11 @@ Partial Public Class SyncScheduler
 
             If Len(ScheduleItem.AlertUserId) > 0 AndAlso (ScheduleItem.Flags And SyncCommonLib.SyncCommon.SchedulesFlags.AlertOnMissed) <> 0 Then
                 Try
-                    Status = ScheduleItem.ScheduleName
+                    ScheduleName = ScheduleItem.ScheduleName
                     cSyncDBAccess.DataAdapterInit(cSyncDBAccess.Tables.AlertData)
                     cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.AlertData)
 
-                    If Me.SendEmailAlertByAlertName(ScheduleItem.AlertUserId, String.Format(SPIMsgManager.SPI_Msg(3484), cSPI.ProductName, cSPI.SPI_GetComputerName(), Status), String.Format(SPIMsgManager.SPI_Msg(3610), Status, WhenMissedUTC.ToString, ScheduleItem.NextExecution.ToString), "") Then
+                    If Me.SendEmailAlertByAlertName(ScheduleItem.AlertUserId, String.Format(SPIMsgManager.SPI_Msg(3484), cSPI.ProductName, cSPI.SPI_GetComputerName(), ScheduleName), String.Format(SPIMsgManager.SPI_Msg(3610), ScheduleName, WhenMissedUTC.ToString, ScheduleItem.NextExecution.ToString), "") Then
                         cSPI.cSPILog.InsertMsg("Email Alert sent")
                     Else
                         cSPI.cSPILog.InsertMsg("Email Alert failed")
