@@ -965,7 +965,7 @@ Partial Public Class SyncScheduler
         Dim strFileName As String = ""
         Dim blnJobStarted As Boolean = False
         Dim szErr As String = ""
-        Dim lngScheduleType As Integer
+        Dim lngSchedLoc As Integer
         Dim lngRelLoc As Integer
         Dim dbrSchedule As DBTables.SchedulesRow = Nothing
         Dim rowRelation As DBTables.RelationRootsRow
@@ -1000,15 +1000,15 @@ Partial Public Class SyncScheduler
                     If cSyncAsyncMsgs.MonitoredAgents(lngPos2) IsNot Nothing AndAlso cSyncAsyncMsgs.MonitoredAgents(lngPos2).Agent Is Agent Then
 
                         'See which sched, mon or relation was specified.
-                        lngScheduleType = InStr(strCmdOperands, "/S", CompareMethod.Text)
+                        lngSchedLoc = InStr(strCmdOperands, "/S", CompareMethod.Text)
                         lngPos = InStr(strCmdOperands, "/M", CompareMethod.Text)
                         lngRelLoc = InStr(strCmdOperands, "/R", CompareMethod.Text)
-                        Call cSPI.cSPILog.InsertMsg("schedlog = " & lngScheduleType & "; monloc = " & lngPos & "; relloc = " & lngRelLoc)
+                        Call cSPI.cSPILog.InsertMsg("schedlog = " & lngSchedLoc & "; monloc = " & lngPos & "; relloc = " & lngRelLoc)
                         Dim lastPart As String
-                        If lngScheduleType > 0 Or lngPos > 0 Then
+                        If lngSchedLoc > 0 Or lngPos > 0 Then
                             'Sched and mon commands need their command names to look up in the database.
-                            If lngScheduleType > 0 Then
-                                lastPart = Mid(strCmdOperands, lngScheduleType + 2)
+                            If lngSchedLoc > 0 Then
+                                lastPart = Mid(strCmdOperands, lngSchedLoc + 2)
                                 If Len(lastPart) = 0 Then
                                     SPIMsgManager.cSPI.cSPILog.InsertMsg("Could not find a sched name to run in the string: " & strCmdOperands, True, True)
                                     blnOkayToRun = False
