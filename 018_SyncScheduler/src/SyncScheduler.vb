@@ -1223,7 +1223,7 @@ Partial Public Class SyncScheduler
         Dim strRemainder As String
         Dim intRtnRoutine As Integer
         Dim szInitParam As New System.Text.StringBuilder(512)
-        Dim lngLoop As Integer
+        Dim lngSchedTrace As Integer
         Dim strDatabasePath As String = ""
         Dim strSqlServerName As String = ""
         Dim strCmdLineOrig As String
@@ -1432,10 +1432,10 @@ Partial Public Class SyncScheduler
             'If no incoming trace file specified on command line, then check in database.
             If Len(strLogFolder) = 0 Then SPIMsgManager.cSPI.cSPILog.LogFolder = cAdoNet.ControlValueGet("TraceFolder")
             If Not paramTrace AndAlso Not paramTraceWrap Then
-                lngLoop = cAdoNet.ControlValueGet("SchedTrace")
-                If lngLoop = 1 Then
+                lngSchedTrace = cAdoNet.ControlValueGet("SchedTrace")
+                If lngSchedTrace = 1 Then
                     SPIMsgManager.cSPI.cSPILog.LogStart(True, True, 0)
-                ElseIf lngLoop = 2 Then
+                ElseIf lngSchedTrace = 2 Then
                     SPIMsgManager.cSPI.cSPILog.LogStart(True, True, 1000)
                 Else
                     SPIMsgManager.cSPI.cSPILog.LogStop()
