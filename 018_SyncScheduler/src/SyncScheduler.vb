@@ -1608,7 +1608,7 @@ Get_Out:
         'If so, put a SyncLock on SendLock and exit if locked, synclock otherwise in this and the other routine.
         If IsBusy Then Exit Sub
         Try
-            intRtnRoutine = SPIMsgManager.cSPI.SPI_RoutinePush("SyncScheduler.cSyncAsyncMsgs_AsyncEventRecord", 0)
+            intRtnRoutine = SPIMsgManager.cSPI.SPI_RoutinePush("SyncScheduler.cSyncAsyncMsgs_AsyncEventRecord", SPICommonLib.SPICommon.SPI_NOFLAGS)
 
             IsBusy = True
             'Incoming tasks message handler

@@ -436,7 +436,7 @@ Partial Public Class EnterpriseStatus
       If Not m_Initialized Then Exit Sub
 
       Try
-         SPINdx = cSPI.SPI_RoutinePush(ModuleName & "." & RoutineName, 0)
+         SPINdx = cSPI.SPI_RoutinePush(ModuleName & "." & RoutineName, SPICommon.SPI_NOFLAGS)
 
          e.CanExecute = False
          If Me.gridStatus.SelectedItem Is Nothing OrElse _
@@ -549,7 +549,7 @@ Partial Public Class EnterpriseStatus
       If Not m_Initialized Then Exit Sub
 
       Try
-         SPINdx = cSPI.SPI_RoutinePush(ModuleName & "." & RoutineName, 0)
+         SPINdx = cSPI.SPI_RoutinePush(ModuleName & "." & RoutineName, SPICommon.SPI_NOFLAGS)
 
          e.CanExecute = False
          If Me.gridStatus.SelectedItem Is Nothing OrElse _
@@ -666,7 +666,7 @@ Partial Public Class EnterpriseStatus
       If Not m_Initialized Then Exit Sub
 
       Try
-         SPINdx = cSPI.SPI_RoutinePush(ModuleName & "." & RoutineName, 0)
+         SPINdx = cSPI.SPI_RoutinePush(ModuleName & "." & RoutineName, SPICommon.SPI_NOFLAGS)
 
          e.CanExecute = False
          If Me.gridStatus.SelectedItem Is Nothing OrElse _
@@ -746,7 +746,7 @@ Partial Public Class EnterpriseStatus
       If Not m_Initialized Then Exit Sub
 
       Try
-         SPINdx = cSPI.SPI_RoutinePush(ModuleName & "." & RoutineName, 0)
+         SPINdx = cSPI.SPI_RoutinePush(ModuleName & "." & RoutineName, SPICommon.SPI_NOFLAGS)
 
          e.CanExecute = False
          If Me.gridStatus.SelectedItem Is Nothing OrElse _
