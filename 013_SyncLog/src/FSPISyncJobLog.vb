@@ -268,16 +268,16 @@ Friend Class FSPISyncJobLog
                 ' to 5,6, alters to 4,8, deletes to 3,7 and replaces to 2.
                 If (LevelOfDetailsFilter <= EventSeverity.edsInfo) Then
                     If (chkAdds.Checked) Then
-                        mask.Append(CStr(5) & "," & CStr(6) & ",")
+                        mask.Append(CStr(EventCategory.ecAddFile) & "," & CStr(EventCategory.ecArchiveFile) & ",")
                     End If
                     If (chkAlters.Checked) Then
-                        mask.Append(CStr(4) & "," & CStr(8) & ",")
+                        mask.Append(CStr(EventCategory.ecAlterFile) & "," & CStr(EventCategory.ecAlterArchFile) & ",")
                     End If
                     If (chkDeletes.Checked) Then
-                        mask.Append(CStr(3) & "," & CStr(7) & ",")
+                        mask.Append(CStr(EventCategory.ecRemoveFile) & "," & CStr(EventCategory.ecUnarchiveFile) & ",")
                     End If
                     If (chkReplaces.Checked) Then
-                        mask.Append(CStr(2) & ",")
+                        mask.Append(CStr(EventCategory.ecReplaceFile) & ",")
                     End If
                     ' This drops the trailing comma. With adds and replaces checked, "5,6,2,"
                     ' becomes "5,6,2". If no box is checked, the mask is an empty string.
@@ -475,14 +475,14 @@ Friend Class FSPISyncJobLog
         Dim Reg As Microsoft.Win32.RegistryKey
 
         Try
-            cSPI = New SPICommon("EvriNor", CType(18, SPICommon.ProductIds), SPI_ProductVersion(), SPI_AssemblyVersion(), True, 0)
+            cSPI = New SPICommon("EvriNor", SPICommon.ProductIds.EvriNor, SPI_ProductVersion(), SPI_AssemblyVersion(), True, 0)
 
             'If MigratePro is installed, load it instead of EvriNor.
             If (File.Exists(AppPath() & "MigratePro.exe") = True) Then
                 cSPI.ProductName = "MigratePro"
                 cSPI.SPI_ProductId = SPICommon.ProductIds.cMigratePro
             End If
-            cSPI.cSPILog.LogFileNamePrefix = CStr(cSPI.ProcessAndThreadId) & " SyncLog"
+            cSPI.cSPILog.LogFileNamePrefix = cSPI.ProcessAndThreadId & " SyncLog"
 
             MainLogForm = Me
 

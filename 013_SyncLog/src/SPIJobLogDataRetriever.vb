@@ -54,13 +54,13 @@ Friend Class SPIJobLogDataRetriever
     ''' Evaluates to "5,6,4,8,3,7,2"; used as the category list when FileEventsFilter is empty.
     ''' </summary>
     Private AllFileCatagoriesFilter As String = _
-                5 & _
-                "," & 6 & _
-                "," & 4 & _
-                "," & 8 & _
-                "," & 3 & _
-                "," & 7 & _
-                "," & 2
+                CStr(SPICommon.EventCategory.ecAddFile) & _
+                "," & CStr(SPICommon.EventCategory.ecArchiveFile) & _
+                "," & CStr(SPICommon.EventCategory.ecAlterFile) & _
+                "," & CStr(SPICommon.EventCategory.ecAlterArchFile) & _
+                "," & CStr(SPICommon.EventCategory.ecRemoveFile) & _
+                "," & CStr(SPICommon.EventCategory.ecUnarchiveFile) & _
+                "," & CStr(SPICommon.EventCategory.ecReplaceFile)
 
     ''' <summary>
     ''' Constructor for SPIJobLogDataRetriever Class
@@ -340,7 +340,7 @@ Friend Class SPIJobLogDataRetriever
         If m_LevelOfDetailFilter <> Nothing Then
             ' Above 10 the level is a plain minimum severity. At 10 or below, events of severity
             ' 10 are filtered by category instead.
-            If 10 < m_LevelOfDetailFilter Then
+            If SPICommon.EventSeverity.Information < m_LevelOfDetailFilter Then
                 whereList.AppendFormat("{0} EventSeverity >= {1}", _
                   IIf(Expression:=whereAlreadyAdded, Truepart:=" AND ", FalsePart:=""), _
                   CInt(m_LevelOfDetailFilter))
@@ -350,7 +350,7 @@ Friend Class SPIJobLogDataRetriever
                 ''EventOperation Categoy Filter
 
 
-                If m_LevelOfDetailFilter = 6 Then
+                If m_LevelOfDetailFilter = SPICommon.EventSeverity.Severity_Dbg Then
 
                     ' With ExecId 12, level 6 and no FileEventsFilter this adds " AND
                     ' ((EventSeverity <> 10) OR ((EventSeverity = 10) AND (EventCategory NOT IN

@@ -391,7 +391,7 @@ Partial Public Class SyncScheduler
                         'Count only those which are not disabled and are currently in process.
                         If dctSchedulers.ContainsKey(.SchedulerUsed.ToLower) Then
                             dctSchedulers(.SchedulerUsed.ToLower).NumActiveJobs += 1
-                            If .ScheduleType = 0 Then
+                            If .ScheduleType = SyncCommonLib.SyncCommon.SyncObjType.SyncSched Then
                                 dctSchedulers(.SchedulerUsed.ToLower).NumActiveSchedules += 1
                             End If
                         End If
@@ -404,7 +404,7 @@ Partial Public Class SyncScheduler
                                 'Count it against our allowable schedule starts.
                                 If dctSchedulers.ContainsKey(cSPI.SPI_GetComputerName.ToLower()) Then
                                     dctSchedulers(cSPI.SPI_GetComputerName.ToLower()).NumActiveJobs += 1
-                                    If .ScheduleType = 0 Then
+                                    If .ScheduleType = SyncCommonLib.SyncCommon.SyncObjType.SyncSched Then
                                         dctSchedulers(cSPI.SPI_GetComputerName.ToLower()).NumActiveSchedules += 1
                                     End If
                                 End If
@@ -557,7 +557,7 @@ Partial Public Class SyncScheduler
                 strCmdArgs = New Text.StringBuilder
                 strCmdArgs.Append("/Q") 'Run quietly. We are producing our own event logs and do not need to conflict on writing to the Application log.
                 strCmdArgs.Append(" /C""" & Replace(SPIMsgManager.cSPI.SPI_GetComputerName, """", """""") & """")
-                If .ScheduleType = 0 Then
+                If .ScheduleType = SyncCommonLib.SyncCommon.SyncObjType.SyncSched Then
                     strCmdArgs.Append(" /S""")
                 Else
                     strCmdArgs.Append(" /M""")
@@ -627,7 +627,7 @@ Partial Public Class SyncScheduler
         Dim EventSeverity As SPICommonLib.SPICommon.EventSeverity
         Dim EventCategory As SPICommonLib.SPICommon.EventCategory
         Dim EventDesc As String = ""
-        Dim Status As String
+        Dim ScheduleName As String
 
         rtnValue = SPIMsgManager.cSPI.SPI_RoutinePush("SyncScheduler.ScheduleWasMissed")
         Try
@@ -641,13 +641,13 @@ Partial Public Class SyncScheduler
                 cSyncCommon.LogEvent(EventSeverity, EventCategory, EventDesc)
             End If
 
-            If Len(ScheduleItem.AlertUserId) > 0 AndAlso (ScheduleItem.Flags And 16) <> 0 Then
+            If Len(ScheduleItem.AlertUserId) > 0 AndAlso (ScheduleItem.Flags And SyncCommonLib.SyncCommon.SchedulesFlags.AlertOnMissed) <> 0 Then
                 Try
-                    Status = ScheduleItem.ScheduleName
+                    ScheduleName = ScheduleItem.ScheduleName
                     cSyncDBAccess.DataAdapterInit(cSyncDBAccess.Tables.AlertData)
                     cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.AlertData)
 
-                    If Me.SendEmailAlertByAlertName(ScheduleItem.AlertUserId, String.Format(SPIMsgManager.SPI_Msg(3484), cSPI.ProductName, cSPI.SPI_GetComputerName(), Status), String.Format(SPIMsgManager.SPI_Msg(3610), Status, WhenMissedUTC.ToString, ScheduleItem.NextExecution.ToString), "") Then
+                    If Me.SendEmailAlertByAlertName(ScheduleItem.AlertUserId, String.Format(SPIMsgManager.SPI_Msg(3484), cSPI.ProductName, cSPI.SPI_GetComputerName(), ScheduleName), String.Format(SPIMsgManager.SPI_Msg(3610), ScheduleName, WhenMissedUTC.ToString, ScheduleItem.NextExecution.ToString), "") Then
                         cSPI.cSPILog.InsertMsg("Email Alert sent")
                     Else
                         cSPI.cSPILog.InsertMsg("Email Alert failed")
@@ -965,7 +965,7 @@ Partial Public Class SyncScheduler
         Dim strFileName As String = ""
         Dim blnJobStarted As Boolean = False
         Dim szErr As String = ""
-        Dim lngScheduleType As Integer
+        Dim lngSchedLoc As Integer
         Dim lngRelLoc As Integer
         Dim dbrSchedule As DBTables.SchedulesRow = Nothing
         Dim rowRelation As DBTables.RelationRootsRow
@@ -1000,15 +1000,15 @@ Partial Public Class SyncScheduler
                     If cSyncAsyncMsgs.MonitoredAgents(lngPos2) IsNot Nothing AndAlso cSyncAsyncMsgs.MonitoredAgents(lngPos2).Agent Is Agent Then
 
                         'See which sched, mon or relation was specified.
-                        lngScheduleType = InStr(strCmdOperands, "/S", CompareMethod.Text)
+                        lngSchedLoc = InStr(strCmdOperands, "/S", CompareMethod.Text)
                         lngPos = InStr(strCmdOperands, "/M", CompareMethod.Text)
                         lngRelLoc = InStr(strCmdOperands, "/R", CompareMethod.Text)
-                        Call cSPI.cSPILog.InsertMsg("schedlog = " & lngScheduleType & "; monloc = " & lngPos & "; relloc = " & lngRelLoc)
+                        Call cSPI.cSPILog.InsertMsg("schedlog = " & lngSchedLoc & "; monloc = " & lngPos & "; relloc = " & lngRelLoc)
                         Dim lastPart As String
-                        If lngScheduleType > 0 Or lngPos > 0 Then
+                        If lngSchedLoc > 0 Or lngPos > 0 Then
                             'Sched and mon commands need their command names to look up in the database.
-                            If lngScheduleType > 0 Then
-                                lastPart = Mid(strCmdOperands, lngScheduleType + 2)
+                            If lngSchedLoc > 0 Then
+                                lastPart = Mid(strCmdOperands, lngSchedLoc + 2)
                                 If Len(lastPart) = 0 Then
                                     SPIMsgManager.cSPI.cSPILog.InsertMsg("Could not find a sched name to run in the string: " & strCmdOperands, True, True)
                                     blnOkayToRun = False
@@ -1223,7 +1223,7 @@ Partial Public Class SyncScheduler
         Dim strRemainder As String
         Dim intRtnRoutine As Integer
         Dim szInitParam As New System.Text.StringBuilder(512)
-        Dim lngLoop As Integer
+        Dim lngSchedTrace As Integer
         Dim strDatabasePath As String = ""
         Dim strSqlServerName As String = ""
         Dim strCmdLineOrig As String
@@ -1432,10 +1432,10 @@ Partial Public Class SyncScheduler
             'If no incoming trace file specified on command line, then check in database.
             If Len(strLogFolder) = 0 Then SPIMsgManager.cSPI.cSPILog.LogFolder = cAdoNet.ControlValueGet("TraceFolder")
             If Not paramTrace AndAlso Not paramTraceWrap Then
-                lngLoop = cAdoNet.ControlValueGet("SchedTrace")
-                If lngLoop = 1 Then
+                lngSchedTrace = cAdoNet.ControlValueGet("SchedTrace")
+                If lngSchedTrace = 1 Then
                     SPIMsgManager.cSPI.cSPILog.LogStart(True, True, 0)
-                ElseIf lngLoop = 2 Then
+                ElseIf lngSchedTrace = 2 Then
                     SPIMsgManager.cSPI.cSPILog.LogStart(True, True, 1000)
                 Else
                     SPIMsgManager.cSPI.cSPILog.LogStop()
@@ -1608,7 +1608,7 @@ Get_Out:
         'If so, put a SyncLock on SendLock and exit if locked, synclock otherwise in this and the other routine.
         If IsBusy Then Exit Sub
         Try
-            intRtnRoutine = SPIMsgManager.cSPI.SPI_RoutinePush("SyncScheduler.cSyncAsyncMsgs_AsyncEventRecord", 0)
+            intRtnRoutine = SPIMsgManager.cSPI.SPI_RoutinePush("SyncScheduler.cSyncAsyncMsgs_AsyncEventRecord", SPICommonLib.SPICommon.SPI_NOFLAGS)
 
             IsBusy = True
             'Incoming tasks message handler

@@ -563,13 +563,13 @@ Partial Public Class DetailDisplay
                     End If
                 End If
                 ' Only rebuild the scan count tool tip when the number of scans changes.
-                Static PrevCopies As Integer = -1
+                Static PrevScanCount As Integer = -1
 
                 Dim ScanCount As Integer = MSyncStatusD.JobCounts.NumFolderScans + MSyncStatusD.JobCounts.NumSubfolderScans + MSyncStatusD.JobCounts.NumFullScans
                 Me.lblNumScans.Text = ScanCount.ToString("#,##0")
 
-                If ScanCount <> PrevCopies Then
-                    PrevCopies = ScanCount
+                If ScanCount <> PrevScanCount Then
+                    PrevScanCount = ScanCount
 
                     ' Set up a tool tip with a helpful explanations.
                     Dim gridTip As New System.Windows.Controls.ToolTip
@@ -723,7 +723,7 @@ Partial Public Class DetailDisplay
         Dim iRtn As Integer
 
         Try
-            Dim HeightVal As Integer, WidthVal As Integer, Rookie As Integer
+            Dim HeightVal As Integer, WidthVal As Integer, StateVal As Integer
 
             iRtn = cSPI.SPI_RoutinePush("DetailDisplay.RegistryValuesGet", cSPI.SPI_NOFLAGS)
 
@@ -751,8 +751,8 @@ Partial Public Class DetailDisplay
                     Me.Width = WidthVal
                 End If
 
-                Rookie = CInt(RegKeyRoot.GetValue("WinStateNum", 0))
-                If Rookie = CInt(2) Then Me.WindowState = WindowState.Maximized
+                StateVal = CInt(RegKeyRoot.GetValue("WinStateNum", 0))
+                If StateVal = CInt(WindowState.Maximized) Then Me.WindowState = WindowState.Maximized
 
             Catch ex As Exception
                 SPIMsgManager.SPI_AssertErrAttach(ex, "", "")
