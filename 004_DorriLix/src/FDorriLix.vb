@@ -41,7 +41,7 @@ Friend Class FDorriLix
             ' HWND_BROADCAST (&HFFFF) sends to all top-level windows. SendNotifyMessage does not
             ' wait for windows on other threads to process the message, so closing is not held up
             ' by them.
-            SendNotifyMessageAsNum(HwndBroadcast, CInt(msgid), 0, 0)
+            SendNotifyMessageAsNum(HwndBroadcast, msgid, 0, 0)
 
 
             cSPI.cSPILog.InsertMsg("About to free data adapters.", True, True)
