@@ -50,7 +50,7 @@ Friend Class F_AddProfile
         ' If the update fails, the alerts are left untouched and still reference the old name.
         If Not M_DorriLix.UpdateProfileRow(ProfileRow, txtProfileName.Text, txtReplyAddress.Text, txtSenderAddress.Text, _
          txtSenderName.Text, txtSMTPServer.Text, CInt(nudSMTPPort.Value), txtUserName.Text, txtPassword.Text) Then
-            MessageBox.Show(SPIMsgManager.SPI_Msg(3326), SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show(SPIMsgManager.SPI_Msg(eSPIMsg.UPDATE_ERR), SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_UPDATE), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             GoTo bye
         End If
 
@@ -88,25 +88,25 @@ bye:    SPIMsgManager.cSPI.SPI_RoutinePop(ErrCode)
         Dim ErrCode As Integer = SPIMsgManager.cSPI.SPI_RoutinePush(SubName)
 
         If (txtProfileName.Text.Length = 0) Then
-            MessageBox.Show(SPIMsgManager.SPI_Msg(2541), SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
+            MessageBox.Show(SPIMsgManager.SPI_Msg(2541), SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_UPDATE), MessageBoxButtons.OK)
             txtProfileName.Focus()
             GoTo bye
         End If
 
         If (txtSMTPServer.Text.Length = 0) Then
-            MessageBox.Show(SPIMsgManager.SPI_Msg(2542), SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
+            MessageBox.Show(SPIMsgManager.SPI_Msg(2542), SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_UPDATE), MessageBoxButtons.OK)
             txtSMTPServer.Focus()
             GoTo bye
         End If
 
         If (txtSenderName.Text.Length = 0) Then
-            MessageBox.Show(SPIMsgManager.SPI_Msg(2544), SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
+            MessageBox.Show(SPIMsgManager.SPI_Msg(2544), SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_UPDATE), MessageBoxButtons.OK)
             txtSenderName.Focus()
             GoTo bye
         End If
 
         If (txtSenderAddress.Text.Length = 0) Then
-            MessageBox.Show(SPIMsgManager.SPI_Msg(2545), SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
+            MessageBox.Show(SPIMsgManager.SPI_Msg(2545), SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_UPDATE), MessageBoxButtons.OK)
             txtSenderAddress.Focus()
             GoTo bye
         End If
@@ -118,27 +118,27 @@ bye:    SPIMsgManager.cSPI.SPI_RoutinePop(ErrCode)
         ' User name and password must be given together. Leaving both empty means no login.
         If txtUserName.Text.Length > 0 AndAlso txtPassword.Text.Length = 0 Then
             MessageBox.Show(SPIMsgManager.SPI_Msg(3779), _
-            SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
+            SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_UPDATE), MessageBoxButtons.OK)
             txtPassword.Focus()
             GoTo bye
         End If
         If txtPassword.Text.Length > 0 Then
             If txtUserName.Text.Length = 0 Then
-                MessageBox.Show(SPIMsgManager.SPI_Msg(3780), SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
+                MessageBox.Show(SPIMsgManager.SPI_Msg(3780), SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_UPDATE), MessageBoxButtons.OK)
                 txtUserName.Focus()
                 GoTo bye
             End If
             ' A confirmation is required only when a password is entered.
             If txtConfirmPswd.Text.Length = 0 Then
                 MessageBox.Show(SPIMsgManager.SPI_Msg(3781), _
-                SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
+                SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_UPDATE), MessageBoxButtons.OK)
                 txtConfirmPswd.Focus()
                 GoTo bye
             End If
             ' On a mismatch both password fields are cleared so the user retypes both.
             If txtPassword.Text <> txtConfirmPswd.Text Then
                 MessageBox.Show(SPIMsgManager.SPI_Msg(3782), _
-                SPIMsgManager.SPI_Msg(2556), MessageBoxButtons.OK)
+                SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_UPDATE), MessageBoxButtons.OK)
                 txtPassword.Text = ""
                 txtConfirmPswd.Text = ""
                 txtPassword.Focus()
@@ -163,16 +163,16 @@ bye:    SPIMsgManager.cSPI.SPI_RoutinePop(ErrCode)
             Select Case M_DorriLix.m_UserFunction
 
                 Case 1
-                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3327), , , MsgBoxResult.Cancel)
+                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_COPY), , , MsgBoxResult.Cancel)
 
                 Case 2
-                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3777), , , MsgBoxResult.Cancel)
+                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_RETRY), , , MsgBoxResult.Cancel)
 
                 Case 3
-                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3331), , , MsgBoxResult.Cancel)
+                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_USER), , , MsgBoxResult.Cancel)
 
                 Case 4
-                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3328), , , MsgBoxResult.Cancel)
+                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_DELETE), , , MsgBoxResult.Cancel)
 
                 Case 5
                     ' An existing profile with the typed name is overwritten rather than
@@ -191,7 +191,7 @@ bye:    SPIMsgManager.cSPI.SPI_RoutinePop(ErrCode)
                     UpdateCurrentRow(M_DorriLix.cSyncDBAccess.Tables.SmtpProfiles(M_DorriLix.m_rowSMTPProfiles))
 
                 Case Else
-                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(3248) & CStr(M_DorriLix.m_UserFunction), , , MsgBoxResult.Cancel)
+                    SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(eSPIMsg.BAD_FUNCTION_CODE) & CStr(M_DorriLix.m_UserFunction), , , MsgBoxResult.Cancel)
 
             End Select
             Me.Close()

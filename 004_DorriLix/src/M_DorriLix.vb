@@ -50,8 +50,7 @@ Module M_DorriLix
     End Enum
 
     ''' <summary>
-    ''' Message numbers of the alert user dialog; where F_AddProfile shows the same message it
-    ''' passes the number given here.
+    ''' Message numbers of the alert user dialog, which F_AddProfile shows too.
     ''' </summary>
     Friend Enum eSPIMsg
         NM_EMPTY
