@@ -158,8 +158,8 @@ bye:    SPIMsgManager.cSPI.SPI_RoutinePop(ErrCode)
         If EditUserInput() Then
             Dim NewRow As DBTables.SmtpProfilesRow
 
-            ' m_UserFunction selects the action. Only 5 and 6 save anything; the other values show
-            ' a message, and the form still closes afterwards.
+            ' m_UserFunction selects the action. Only AddProfile and EditProfile save anything; the
+            ' other values show a message, and the form still closes afterwards.
             Select Case M_DorriLix.m_UserFunction
 
                 Case 1
@@ -174,7 +174,7 @@ bye:    SPIMsgManager.cSPI.SPI_RoutinePop(ErrCode)
                 Case 4
                     SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(eSPIMsg.ALERT_DELETE), , , MsgBoxResult.Cancel)
 
-                Case 5
+                Case FromFunc.frmAlert_AddProfile
                     ' An existing profile with the typed name is overwritten rather than
                     ' duplicated; otherwise a new row is added.
                     NewRow = M_DorriLix.cSyncDBAccess.Tables.SmtpProfiles.FindByProfileId(txtProfileName.Text)
@@ -185,7 +185,7 @@ bye:    SPIMsgManager.cSPI.SPI_RoutinePop(ErrCode)
                         AddNewRow()
                     End If
 
-                Case 6
+                Case FromFunc.frmAlert_EditProfile
                     ' The row at m_rowSMTPProfiles is edited, so that index must point at the
                     ' profile being changed.
                     UpdateCurrentRow(M_DorriLix.cSyncDBAccess.Tables.SmtpProfiles(M_DorriLix.m_rowSMTPProfiles))

@@ -24,8 +24,8 @@ Module M_DorriLix
     Friend m_UserFunction As Integer
     ''' <summary>
     ''' The one enum of the dialog mode: FDorriLix sets it as FromFunc.frmAlert_*, F_AddUser tests
-    ''' it as eFunction.* and F_AddProfile as the numbers 5 and 6. FromFunc and eFunction are
-    ''' project imports naming this enum.
+    ''' it as eFunction.* and F_AddProfile as FromFunc.frmAlert_AddProfile and _EditProfile.
+    ''' FromFunc and eFunction are project imports naming this enum.
     ''' </summary>
     Public Enum UserFunctionCodes
         NoOp = 1
