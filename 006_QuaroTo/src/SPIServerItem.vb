@@ -181,7 +181,7 @@ Partial Public Class SPIServerItem
 
     Public ReadOnly Property ServerType() As SV_Constant
         Get
-            Return CType(m_SvrInfo.SV_Type, SV_Constant)
+            Return m_SvrInfo.SV_Type
         End Get
     End Property
 
