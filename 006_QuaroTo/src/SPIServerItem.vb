@@ -257,7 +257,7 @@ Partial Public Class SPIServerItem
                 Err.Clear()
                 ' trace privileges
                 cSPI.cSPILog.InsertMsg("Setting privileges. Attempted=" & PrivilegesNeeded & ", Set=" & Me.PrivilegesEnabled & ", ErrorCode=" & ErrorCode & ", Agent=" & Agent.AgentName & ", Server=" & ServerName, True, True)
-                If (PrivilegesEnabled And &H400000) <> (PrivilegesNeeded And &H400000) Then
+                If (PrivilegesEnabled And TokenPrivileges.SE_MANAGE_VOLUME) <> (PrivilegesNeeded And TokenPrivileges.SE_MANAGE_VOLUME) Then
                     cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
                                          SPI_Msg(1995) & ServerName & _
@@ -265,7 +265,7 @@ Partial Public Class SPIServerItem
                                          String.Format(SPI_Msg(1998), SPI_Msg(1999), UserName), "", False, "", True, Nothing)
                 End If
 
-                If (PrivilegesEnabled And &H8) <> (PrivilegesNeeded And &H8) Then
+                If (PrivilegesEnabled And TokenPrivileges.SE_RESTORE) <> (PrivilegesNeeded And TokenPrivileges.SE_RESTORE) Then
                     cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
                                          SPI_Msg(1995) & ServerName & _
@@ -273,7 +273,7 @@ Partial Public Class SPIServerItem
                                          String.Format(SPI_Msg(1998), SPI_Msg(2618), UserName), "", False, "", True, Nothing)
                 End If
 
-                If (PrivilegesEnabled And &H10000) <> (PrivilegesNeeded And &H10000) Then
+                If (PrivilegesEnabled And TokenPrivileges.SE_TAKE_OWNERSHIP) <> (PrivilegesNeeded And TokenPrivileges.SE_TAKE_OWNERSHIP) Then
                     cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
                                          SPI_Msg(2002) & ServerName & _
@@ -281,7 +281,7 @@ Partial Public Class SPIServerItem
                                          String.Format(SPI_Msg(2003), SPI_Msg(2621), UserName), "", False, "", True, Nothing)
                 End If
 
-                If (PrivilegesEnabled And &H200000) <> (PrivilegesNeeded And &H200000) Then
+                If (PrivilegesEnabled And TokenPrivileges.SE_CHANGE_NOTIFY) <> (PrivilegesNeeded And TokenPrivileges.SE_CHANGE_NOTIFY) Then
                     cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
                                          SPI_Msg(2004) & ServerName & _
@@ -289,7 +289,7 @@ Partial Public Class SPIServerItem
                                          String.Format(SPI_Msg(2005), SPI_Msg(2622), UserName), "", False, "", True, Nothing)
                 End If
 
-                If (PrivilegesEnabled And &H4) <> (PrivilegesNeeded And &H4) Then
+                If (PrivilegesEnabled And TokenPrivileges.SE_BACKUP) <> (PrivilegesNeeded And TokenPrivileges.SE_BACKUP) Then
                     cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
                                          SPI_Msg(2006) & ServerName & _
@@ -297,7 +297,7 @@ Partial Public Class SPIServerItem
                                          String.Format(SPI_Msg(2007), SPI_Msg(2619), UserName), "", False, "", True, Nothing)
                 End If
 
-                If (PrivilegesEnabled And &H8000) <> (PrivilegesNeeded And &H8000) Then
+                If (PrivilegesEnabled And TokenPrivileges.SE_SECURITY) <> (PrivilegesNeeded And TokenPrivileges.SE_SECURITY) Then
                     cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
                                          SPI_Msg(2008) & ServerName & _
