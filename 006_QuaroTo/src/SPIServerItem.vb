@@ -1194,8 +1194,8 @@ Partial Public Class SPIServerItem
                                 0S, 0, 0, "", 0, #1/1/1900#, "", "", "", "", _
                                 0, 0S, 0S, 0S, 0S, 0S)
                 With m_ServersRow
-                    ' A new row starts with only QuietAgent (&H2000) set.
-                    .Flags = &H2000
+                    ' A new row starts with only QuietAgent set.
+                    .Flags = ServersFlags.QuietAgent
 
                     ' clear path completely at new servers record
                     m_PathAgentReg1 = ""

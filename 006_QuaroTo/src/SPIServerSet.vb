@@ -146,7 +146,7 @@ Public Class SPIServerSet
                         If Len(.ServerName) = 0 Then
                             .ServerName = .AgentAccessName
                         End If
-                        AddServer(.ServerName, .AgentAccessName, .SID, dr, Nothing, (.Flags And &H40) <> 0, _
+                        AddServer(.ServerName, .AgentAccessName, .SID, dr, Nothing, (.Flags And SPIServerItem.ServersFlags.FTP) <> 0, _
                                   .ServerId, False)
                     End With
                 Next
