@@ -580,8 +580,7 @@ Partial Public Class SPIServerItem
     Public ReadOnly Property IsWinNT() As Boolean
         Get
             ' Any non-zero result of the mask converts to True.
-            Dim boolVal As Boolean = m_SvrInfo.SV_Type And SPI_Type_Flags.SV_TYPE_NT
-            IsWinNT = boolVal
+            IsWinNT = m_SvrInfo.SV_Type And SPI_Type_Flags.SV_TYPE_NT
             Exit Property
         End Get
     End Property
@@ -640,16 +639,14 @@ Partial Public Class SPIServerItem
 
     Public ReadOnly Property IsServer() As Boolean
         Get
-            Dim boolVal As Boolean = m_SvrInfo.SV_Flags And SPI_Server_Info_Flags.SI_SERVER
-            IsServer = boolVal
+            IsServer = m_SvrInfo.SV_Flags And SPI_Server_Info_Flags.SI_SERVER
             Exit Property
         End Get
     End Property
 
     Public ReadOnly Property IsNetwareNet() As Boolean
         Get
-            Dim bln As Boolean = ((m_SvrInfo.NetType And NetworkTypes.NT_Mask) = NetworkTypes.NT_Netware)
-            IsNetwareNet = bln
+            IsNetwareNet = ((m_SvrInfo.NetType And NetworkTypes.NT_Mask) = NetworkTypes.NT_Netware)
             Exit Property
         End Get
     End Property
@@ -668,8 +665,7 @@ Partial Public Class SPIServerItem
 
     Public ReadOnly Property IsBanyanNet() As Boolean
         Get
-            Dim bln As Boolean = ((m_SvrInfo.NetType And NetworkTypes.NT_Mask) = NetworkTypes.NT_Banyan)
-            IsBanyanNet = bln
+            IsBanyanNet = ((m_SvrInfo.NetType And NetworkTypes.NT_Mask) = NetworkTypes.NT_Banyan)
             Exit Property
         End Get
     End Property
