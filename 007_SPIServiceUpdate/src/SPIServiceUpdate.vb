@@ -38,7 +38,7 @@ Module SPIServiceUpdate
         Dim DestFile As String
         Dim DirSrc As DirectoryInfo
         Dim DirDst As DirectoryInfo
-        Dim CreateTime As DateTime
+        Dim RetryUntil As DateTime
         Dim bEndCopy As Boolean
 
         cSPI = New SPICommon("EvriNor", 0, SPI_ProductVersion(), SPI_AssemblyVersion(), Not NoUserInterface, 0)   ' must call before using this object
@@ -65,7 +65,7 @@ Module SPIServiceUpdate
 
         ' COPY FILES TO DESTINATION FOLDER
         '
-        CreateTime = DateTime.UtcNow.AddSeconds(30)
+        RetryUntil = DateTime.UtcNow.AddSeconds(30)
         For Each SourceFile As FileInfo In aFilesSrc
             ' This relies on paramUpdatePath having no trailing backslash, so the remainder starts
             ' with "\". Example: update "C:\Upd", source "C:\Upd\bin\a.dll" and destination
@@ -99,7 +99,7 @@ Module SPIServiceUpdate
                     ' file, not reset per file. Before it passes, any copy error waits one second
                     ' and retries the same file. After it passes, the first error is rethrown to
                     ' the outer handler, which starts the services again.
-                    If DateTime.UtcNow < CreateTime Then 
+                    If DateTime.UtcNow < RetryUntil Then 
                         bEndCopy = True
                         Thread.Sleep(1000)
                     Else
@@ -138,7 +138,7 @@ Module SPIServiceUpdate
       ' -----------------------------------------------------------------------
       '
       Dim bLogTrace As Boolean
-      Dim bLogPrefixSet As Boolean
+      Dim bLogTraceWrap As Boolean
       Dim sParam As String
       Dim sCommand As String
       Dim sVal As String
@@ -199,7 +199,7 @@ Module SPIServiceUpdate
                     End If
                   Case "/T"
                      If UCase(sCmd) = "W" Then
-                        bLogPrefixSet = True
+                        bLogTraceWrap = True
                         cSPI.cSPILog.LogStart(True, True, 1000)
                      ElseIf Len(sCmd) = 0 Then
                         bLogTrace = True
@@ -252,7 +252,7 @@ Module SPIServiceUpdate
          cSPI.cSPILog.LogFolder = sLogFolder
          ' Logging for /T is started after LogFolder is assigned, so /P takes effect whatever its
          ' position on the command line.
-         If bLogPrefixSet Then
+         If bLogTraceWrap Then
             cSPI.cSPILog.LogStart(True, True, 1000)
          ElseIf bLogTrace Then
             cSPI.cSPILog.LogStart(True, True, 0)
