@@ -119,7 +119,7 @@ Public Class SPIVssSvc
             iStackCnt = cSPI.SPI_RoutinePush("SPIVssSvc.ProcessCommandLine", TraceLevel.Verbose)
 
             Dim DumpLogImmediate As Boolean
-            Dim LogStarted As Boolean
+            Dim TraceWrap As Boolean
             ' Each token is a two-character switch plus an argument up to the next space, so a /P
             ' folder cannot contain spaces. The loop ends only once the parse call has consumed
             ' CmdOperands.
@@ -140,7 +140,7 @@ Public Class SPIVssSvc
                         ' "/TW" and a bare "/T" both restart logging; any other /T argument is an
                         ' error.
                         If UCase(CmdArgs) = "W" Then
-                            LogStarted = True
+                            TraceWrap = True
                         ElseIf Len(CmdArgs) = 0 Then
                             DumpLogImmediate = True
                         Else
@@ -164,7 +164,7 @@ Public Class SPIVssSvc
 
             ' Set before the log restart below so the restarted log uses this folder.
             cSPI.cSPILog.LogFolder = LogFolder
-            If LogStarted Then
+            If TraceWrap Then
                 cSPI.cSPILog.LogStart(True, True, 1000)
             ElseIf DumpLogImmediate Then
                 cSPI.cSPILog.LogStart(True, True, 0)
