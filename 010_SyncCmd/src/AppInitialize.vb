@@ -29,13 +29,13 @@ Friend Class AppInitialize
 		'Object to access registry entries
 		Dim reg As Microsoft.Win32.RegistryKey = Nothing
 		
-		Dim stoper As Integer
+		Dim RoutineId As Integer
 		Dim ProductGUID As System.Guid
 		
 		AppInit = False
 		
 		Try
-			stoper = cSPI.SPI_RoutinePush("AppInitialize.AppInit")
+			RoutineId = cSPI.SPI_RoutinePush("AppInitialize.AppInit")
 			
 			' cAdoNet must exist before ProcessCommandLine, which saves the connection details and
 			' opens the database through it.
@@ -75,7 +75,7 @@ Friend Class AppInitialize
 				'UPGRADE_NOTE: Object reg may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
 				reg = Nothing
 			End If
-			cSPI.SPI_RoutinePop((stoper))
+			cSPI.SPI_RoutinePop((RoutineId))
 			
 		Catch ex As Exception
 			' An exception leaves AppInit False and is reported as critical.
@@ -115,7 +115,7 @@ Friend Class AppInitialize
         Dim parmInstanceName As String = ""
         Dim CmdKeyword As String
 
-        Dim stoper As Integer
+        Dim RoutineId As Integer
 		
 		ProcessCommandLine = False
 		
@@ -127,7 +127,7 @@ Friend Class AppInitialize
 		LogsDir = ""
 		
 		Try
-			stoper = cSPI.SPI_RoutinePush((ModuleName & "." & "ProcessCommandLine"))
+			RoutineId = cSPI.SPI_RoutinePush((ModuleName & "." & "ProcessCommandLine"))
 			
 			RestOfCmd = Command()
 			
@@ -597,7 +597,7 @@ Friend Class AppInitialize
 		Finally
 			' The pop is in Finally, so the routine stack stays balanced even when an exception is
 			' caught.
-			cSPI.SPI_RoutinePop((stoper))
+			cSPI.SPI_RoutinePop((RoutineId))
 		End Try
 		
 	End Function

@@ -185,7 +185,7 @@ Module MSyncCmd
     ''' requests sent, not confirmed stops.
     ''' </summary>
     Private Sub StopAllJobs()
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim JobCount As Integer
         Dim TimeLineAgent As SPIAgentSetLib.SPIAgentItem
         Dim TimeLineGuid As System.Guid
@@ -193,7 +193,7 @@ Module MSyncCmd
         Dim AgentLogonRow As SyncDBLib.DBTables.AgentLogonsRow
         Dim ConnectFailure As Exception
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.StopAllJobs", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.StopAllJobs", -2)
             If cAdoNet Is Nothing Then '''' Create a new SPI_AdoNet object
                 cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
                 cAdoNet.SaveConnectionInfo() '''' Save Current Connection Information
@@ -232,14 +232,14 @@ Module MSyncCmd
             ' cAdoNet is released so that a later routine opens a fresh connection.
             If Not cAdoNet Is Nothing Then cAdoNet.CloseDB() : cAdoNet = Nothing
             cSPI.cSPILog.InsertMsg(String.Format("{0} jobs stopped. ", JobCount), True, True)
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
     ''' <summary>
     ''' Launches every schedule of type SyncMon through a scheduler agent, one at a time.
     ''' </summary>
     Private Sub StartAllMonitors()
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim JobCount As Integer
         Dim LookupTimeout As DateTime
         Dim TimeLineAgent As SPIAgentSetLib.SPIAgentItem
@@ -254,7 +254,7 @@ Module MSyncCmd
         Dim SchedulerRequired As Boolean
         Dim WorkDateTime As Date
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.StartAllMonitors", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.StartAllMonitors", -2)
             If parmWaitSeconds > 0 Then cSPI.SPI_Sleep(parmWaitSeconds * 1000)  '''' Wait if /W was specified
             If cAdoNet Is Nothing Then '''' Create a new SPI_AdoNet object
                 cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
@@ -351,7 +351,7 @@ Module MSyncCmd
         Finally
             If Not cAdoNet Is Nothing Then cAdoNet.CloseDB() : cAdoNet = Nothing
             cSPI.cSPILog.InsertMsg(String.Format("{0} jobs started. ", JobCount), True, True)
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
@@ -367,14 +367,14 @@ Module MSyncCmd
         Dim DesignatedAgent As SPIAgentItem = Nothing
         Dim LookupTimeout As DateTime
         Dim AgentLogonRow As AgentLogonsRow
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim SchedServerFound As Boolean
         Dim AgentGuid As Guid
         Dim TimeLineGuid As Guid
         Dim ConnectFailure As Exception
         Dim TimeoutMsg As String
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.DesignatedScheduler", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.DesignatedScheduler", -2)
             If cAdoNet Is Nothing Then '''' Create a new SPI_AdoNet object
                 cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
                 cAdoNet.SaveConnectionInfo() '''' Save Current Connection Information
@@ -462,7 +462,7 @@ Module MSyncCmd
             cSPI.SPI_DebugNotify("", MsgBoxStyle.Critical)
         Finally
             cAdoNet.CloseDB()
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
         Return DesignatedAgent
     End Function
@@ -476,13 +476,13 @@ Module MSyncCmd
         Dim AgentLogonRows() As AgentLogonsRow = Nothing
         Dim AgentLogonRow As AgentLogonsRow = Nothing
         Dim ExecID As Integer
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim AgentGguid As Guid
         Dim ProcessAgent As SPIAgentItem = Nothing
         Dim WorkSchedName As String = ""
         Dim GuidOut As Guid
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.FindRunningJob", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.FindRunningJob", -2)
             If cAdoNet Is Nothing Then '''' Create a new SPI_AdoNet object
                 cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
                 cAdoNet.SaveConnectionInfo() '''' Save Current Connection Information
@@ -545,7 +545,7 @@ Module MSyncCmd
             SPI_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
         Finally
             cAdoNet.CloseDB()
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
         Return ProcessAgent
     End Function
@@ -556,10 +556,10 @@ Module MSyncCmd
         Dim ObjName As String = ""
         Dim AdjUserAccount As String
         Dim ShellParms As SyncAsyncMsgs.AgentMsg_Shell
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim SysFolder As IntPtr
         Dim ptrOperands As IntPtr
-        IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.LaunchJobViaSched", -2)
+        RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.LaunchJobViaSched", -2)
         Try
             LaunchJobViaSched = False
 
@@ -633,7 +633,7 @@ Module MSyncCmd
             cSyncCommon.DebugNotify(WorkMessage & " ErrNum = " & cSPI.SPIErr_Number & ", Err Description = " & cSPI.SPIErr_Description)
         Finally
             If SysFolder <> IntPtr.Zero Then cSPI.SPI_MemoryFree(SysFolder) : SysFolder = IntPtr.Zero
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Function
 
@@ -643,8 +643,8 @@ Module MSyncCmd
     ''' </summary>
     Public Sub StopRunningJob(ByVal JobAgent As SPIAgentItem, ByVal AgentGuid As String)
         Dim ObjName As String = ""
-        Dim IdleCount As Integer
-        IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.StopRunningJob", -2)
+        Dim RoutineId As Integer
+        RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.StopRunningJob", -2)
         Try
             If Len(AgentGuid) > 0 Then ObjName = "AgentGuid=" & AgentGuid.ToString
             If Len(m_MonitorName) > 0 Then
@@ -675,7 +675,7 @@ Module MSyncCmd
                 & ". " & SPI_Msg(3372) & cSPI.SPIErr_Number & SPI_Msg(3373) & cSPI.SPIErr_Description)
 
         Finally
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
@@ -872,12 +872,12 @@ Module MSyncCmd
         Dim SourceFile As SPIAgentItem.SPI_FIND_DATA_MEMBER
         Dim FileRequest As SPIAgentItem.SPI_FILE_REQUEST2
         Dim ConnectSucceeded As Boolean
-        Dim HideProgressReports As Integer
+        Dim RoutineId As Integer
         Dim AgentInfo As SPIAgentItem.SPI_AGENT_INFO
         Dim AttachedAgentGuid As Guid
 
         Try
-            HideProgressReports = cSPI.SPI_RoutinePush("MSyncCmd.UpdateAgentService", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.UpdateAgentService", -2)
             If Len(m_UpdateSourceAgent) Then '''' If a source agent was specified
                 SourceServer = ServerSet.FindServer(m_UpdateSourceAgent)
                 SourceServerName = m_UpdateSourceAgent
@@ -1138,7 +1138,7 @@ LoopExit:
 
             End Try
         Finally
-            cSPI.SPI_RoutinePop(HideProgressReports)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
@@ -1150,11 +1150,11 @@ LoopExit:
     Private Function FirstFile(ByVal Directory As String, ByVal Agent As SPIAgentItem, Optional ByVal SearchString As String = "*") _
         As SPIAgentItem.SPI_FIND_DATA_MEMBER
         Dim NextFile As SPIAgentItem.SPI_FIND_DATA_MEMBER = Nothing
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim SPI_FIND_DATA_Ptr As SPIAgentItem.SPI_FIND_DATA
         NextFile.cFileName = ""
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.FirstFile", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.FirstFile", -2)
             m_ptrFindMember = Agent.SPIAgent_FindFirstFile(Directory & SearchString, m_ReleasePtr, 0, m_FindBuffSize)
             If m_ptrFindMember <> IntPtr.Zero Then
                 SPI_FIND_DATA_Ptr = CType(Marshal.PtrToStructure(m_ReleasePtr, _
@@ -1172,7 +1172,7 @@ LoopExit:
             SPI_AssertNotify(ex, , , MsgBoxStyle.Critical)
             Throw ex
         Finally
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
         Return NextFile
     End Function
@@ -1185,11 +1185,11 @@ LoopExit:
     ''' </summary>
     Private Function FindNextElement(ByVal Agent As SPIAgentItem) As SPIAgentItem.SPI_FIND_DATA_MEMBER
         Dim NextElement As SPIAgentItem.SPI_FIND_DATA_MEMBER = Nothing
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim SPI_FIND_DATA_Ptr As SPIAgentItem.SPI_FIND_DATA
         NextElement.cFileName = ""
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.FindNextElement", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.FindNextElement", -2)
             ' Entries are packed back to back between the buffer start and m_ptrFindBufferEnd.
             ' Reaching the end triggers the next fetch.
             If m_ptrFindMember.ToInt64 >= m_ptrFindBufferEnd.ToInt64 Then
@@ -1215,7 +1215,7 @@ LoopExit:
             ' caller's loop.
             SPI_AssertNotify(ex, , , MsgBoxStyle.Critical)
         Finally
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
         Return NextElement
     End Function
@@ -1225,11 +1225,11 @@ LoopExit:
     ''' logged rather than thrown, so the caller carries on.
     ''' </summary>
     Private Sub SendConnect(ByVal OtherAgent As SPIAgentItem)
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim SyncObjSecurity As New SyncObjSecurityLib.SyncObjSecurity(cSPI, cSyncCommon)
 
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.SendConnect", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.SendConnect", -2)
             cSPI.cSPILog.InsertMsg("Other Agent Name = " & OtherAgent.AgentName & ", Other Agent GUID = " & OtherAgent.AgentConnect.AgentId.TargetGUID.ToString("B"), True, True)
             If Not cSyncAsyncMsgs.ConnectToAgentForStatus( _
             OtherAgent.AgentName, OtherAgent.ServerId, OtherAgent.AgentConnect.AgentId.TargetGUID, _
@@ -1242,19 +1242,19 @@ LoopExit:
             cSyncCommon.DebugNotify(String.Format(SPI_Msg(3416) _
                 & SPI_Msg(3654), cSPI.SPIErr_Number, cSPI.SPIErr_Description))
         Finally
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
     Private Sub AgentSet_AgentConnectionLost(ByVal Agent As SPIAgentSetLib.SPIAgentItem) Handles AgentSet.AgentConnectionLost
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Try ' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.AgentSet_AgentConnectionLost", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.AgentSet_AgentConnectionLost", -2)
 
         Catch ex As Exception ' Handle unexpected exceptions
             cSPI.SPI_DebugNotify(ex, , MsgBoxStyle.Critical)
         Finally
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
@@ -1292,10 +1292,10 @@ LoopExit:
         ' Finally block clears the flag again, including on the Exit Sub paths inside the Try.
         If BusyWithMessages Then Exit Sub '''' No reentry
 
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim StringPointer As IntPtr
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.cSyncAsyncMsgs_AsyncEvent", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.cSyncAsyncMsgs_AsyncEvent", -2)
             BusyWithMessages = True '''' No reentry
             ' Once Main has started teardown, late records are ignored.
             If cSPI.SPI_TerminateProgram Then Exit Sub
@@ -1329,15 +1329,15 @@ LoopExit:
             cSyncCommon.DebugNotify(ex,,MsgBoxStyle.Critical)
         Finally
             BusyWithMessages = False '''' No reentry
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
     Private Sub cSyncAsyncMsgs_ConnectionDropped(ByVal Sender As SyncAsyncMsgsLib.SyncAsyncMsgs, ByVal Agent As SPIAgentSetLib.SPIAgentItem, ByVal IsPreview As Boolean) Handles cSyncAsyncMsgs.ConnectionDropped
         If BusyWithMessages Then Exit Sub '''' No reentry
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.cSyncAsyncMsgs_ConnectionDropped", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.cSyncAsyncMsgs_ConnectionDropped", -2)
             CmdResponse.Success = True
             ResponseMsg = ""
             MyEvent.Set()
@@ -1346,7 +1346,7 @@ LoopExit:
             cSyncCommon.DebugNotify(ex,,MsgBoxStyle.Critical)
         Finally
             BusyWithMessages = False '''' No reentry
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
@@ -1355,10 +1355,10 @@ LoopExit:
     ''' is reported and the next service is still tried.
     ''' </summary>
     Private Sub ServicesStart()
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim SchedCtl As ServiceController = Nothing
         Try
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.ServicesStart", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.ServicesStart", -2)
             SchedCtl = New ServiceController
             SchedCtl.MachineName = m_ServiceServer
             ServiceStart("SpiVssSvc", SchedCtl)
@@ -1368,7 +1368,7 @@ LoopExit:
             SPI_AssertNotify(ex, , , MsgBoxStyle.Critical)
         Finally
             If Not SchedCtl Is Nothing Then SchedCtl.Dispose() : SchedCtl = Nothing
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
@@ -1417,10 +1417,10 @@ LoopExit:
     ''' Stops the services in reverse order: scheduler first, VSS last.
     ''' </summary>
     Private Sub ServicesStop()
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim SchedCtl As ServiceController = Nothing
         Try
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.ServicesStop", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.ServicesStop", -2)
             SchedCtl = New ServiceController
             SchedCtl.MachineName = m_ServiceServer
             ServiceStop(cSPI.ProductName & "Scheduler", SchedCtl)
@@ -1430,7 +1430,7 @@ LoopExit:
             SPI_AssertNotify(ex, , , MsgBoxStyle.Critical)
         Finally
             If Not SchedCtl Is Nothing Then SchedCtl.Dispose() : SchedCtl = Nothing
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
