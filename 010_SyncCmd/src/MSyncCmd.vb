@@ -187,8 +187,8 @@ Module MSyncCmd
     Private Sub StopAllJobs()
         Dim RoutineId As Integer
         Dim JobCount As Integer
-        Dim TimeLineAgent As SPIAgentSetLib.SPIAgentItem
-        Dim TimeLineGuid As System.Guid
+        Dim SchedAgent As SPIAgentSetLib.SPIAgentItem
+        Dim OutGuid As System.Guid
         Dim AgentGuid As System.Guid
         Dim AgentLogonRow As SyncDBLib.DBTables.AgentLogonsRow
         Dim ConnectFailure As Exception
@@ -207,20 +207,20 @@ Module MSyncCmd
             For Each AgentLogonRow In cSyncDBAccess.Tables.AgentLogons.Rows
                 If AgentLogonRow.AgentPgmID = AgentPgmIDs.SyncSched Then
                     AgentGuid = New System.Guid(AgentLogonRow.AgentGUID)
-                    TimeLineAgent = AgentSet.FindAgentByGUID(AgentGuid)
-                    If TimeLineAgent Is Nothing Then
-                        TimeLineAgent = AgentSet.AttachAgent(AgentLogonRow.Computer, AgentLogonRow.AgentIPAddr, _
-                                                AgentLogonRow.AgentPort, 0, AgentGuid, TimeLineGuid, True)
+                    SchedAgent = AgentSet.FindAgentByGUID(AgentGuid)
+                    If SchedAgent Is Nothing Then
+                        SchedAgent = AgentSet.AttachAgent(AgentLogonRow.Computer, AgentLogonRow.AgentIPAddr, _
+                                                AgentLogonRow.AgentPort, 0, AgentGuid, OutGuid, True)
                         ' A non-empty GUID returned by AttachAgent is treated as a failed attach.
-                        If Not TimeLineAgent Is Nothing AndAlso TimeLineGuid <> Guid.Empty Then TimeLineAgent = Nothing
-                        If TimeLineAgent Is Nothing Then cSPI.cSPILog.InsertMsg( _
+                        If Not SchedAgent Is Nothing AndAlso OutGuid <> Guid.Empty Then SchedAgent = Nothing
+                        If SchedAgent Is Nothing Then cSPI.cSPILog.InsertMsg( _
                             String.Format(SPI_Msg(3984), AgentLogonRow.AgentIPAddr & "on " & AgentLogonRow.Computer) _
                             & SPI_Msg(3364), True, True)
                     End If
-                    If TimeLineAgent Is Nothing Then Continue For
+                    If SchedAgent Is Nothing Then Continue For
                     Threading.Thread.Sleep(1000)
-                    SendConnect(TimeLineAgent) '''' Send a Connect message for the Scheduler Agent
-                    StopRunningJob(TimeLineAgent, AgentLogonRow.AgentGUID)
+                    SendConnect(SchedAgent) '''' Send a Connect message for the Scheduler Agent
+                    StopRunningJob(SchedAgent, AgentLogonRow.AgentGUID)
                     JobCount += 1
                 End If
             Next
@@ -242,8 +242,8 @@ Module MSyncCmd
         Dim RoutineId As Integer
         Dim JobCount As Integer
         Dim LookupTimeout As DateTime
-        Dim TimeLineAgent As SPIAgentSetLib.SPIAgentItem
-        Dim TimeLineGuid As System.Guid
+        Dim SchedAgent As SPIAgentSetLib.SPIAgentItem
+        Dim OutGuid As System.Guid
         Dim AgentGuid As System.Guid
         Dim AgentLogonRow As SyncDBLib.DBTables.AgentLogonsRow
         Dim AgentLogonRows() As SyncDBLib.DBTables.AgentLogonsRow
@@ -273,7 +273,7 @@ Module MSyncCmd
             cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.Schedules)
             For Each ScheduleRow In cSyncDBAccess.Tables.Schedules.Rows
                 If ScheduleRow.ScheduleType = SyncObjType.SyncMon Then
-                    TimeLineAgent = Nothing '''' Initialize the agent object.
+                    SchedAgent = Nothing '''' Initialize the agent object.
                     If Len(ScheduleRow.SchedServer) Then '''' If a specific agent is to be used
                         ' A schedule that names a server must use that server unless
                         ' SPI_SchedDesignated is set; in that case any running scheduler may stand
@@ -325,23 +325,23 @@ Module MSyncCmd
                             End If
                         End If
                         AgentGuid = New System.Guid(AgentLogonRow.AgentGUID)
-                        TimeLineAgent = AgentSet.FindAgentByGUID(AgentGuid)
+                        SchedAgent = AgentSet.FindAgentByGUID(AgentGuid)
                         ' An agent whose GUID AgentSet already knows is reused without a second
                         ' attach.
-                        If Not TimeLineAgent Is Nothing Then Exit Do '''' See if we are already logged onto this agent
-                        TimeLineAgent = AgentSet.AttachAgent(AgentLogonRow.Computer, AgentLogonRow.AgentIPAddr, AgentLogonRow.AgentPort, 0, AgentGuid, TimeLineGuid, True)
-                        If Not TimeLineAgent Is Nothing AndAlso TimeLineAgent.Attached Then Exit Do
+                        If Not SchedAgent Is Nothing Then Exit Do '''' See if we are already logged onto this agent
+                        SchedAgent = AgentSet.AttachAgent(AgentLogonRow.Computer, AgentLogonRow.AgentIPAddr, AgentLogonRow.AgentPort, 0, AgentGuid, OutGuid, True)
+                        If Not SchedAgent Is Nothing AndAlso SchedAgent.Attached Then Exit Do
 
                         TimeoutMsg = String.Format(SPI_Msg(3982), ScheduleRow.ScheduleName) & SPI_Msg(3983)
                         cSPI.SPI_Sleep(5000)
                     Loop '' Find scheduler in ReadReady state
                     ' Reached only after the timeout. That monitor is skipped and not counted.
-                    If TimeLineAgent Is Nothing Then
+                    If SchedAgent Is Nothing Then
                         Continue For
                     End If
-                    SendConnect(TimeLineAgent) '''' Send a Connect message for the Scheduler Agent
+                    SendConnect(SchedAgent) '''' Send a Connect message for the Scheduler Agent
                     m_MonitorName = ScheduleRow.ScheduleName
-                    LaunchJobViaSched(TimeLineAgent) '''' Find Scheduler Agent, tell it to launch job, and wait for response
+                    LaunchJobViaSched(SchedAgent) '''' Find Scheduler Agent, tell it to launch job, and wait for response
                     JobCount += 1
                 End If
             Next
@@ -370,7 +370,7 @@ Module MSyncCmd
         Dim RoutineId As Integer
         Dim SchedServerFound As Boolean
         Dim AgentGuid As Guid
-        Dim TimeLineGuid As Guid
+        Dim OutGuid As Guid
         Dim ConnectFailure As Exception
         Dim TimeoutMsg As String
         Try '''' Set the SPI_Err parms for the current routine.
@@ -452,7 +452,7 @@ Module MSyncCmd
                     Exit Do
                 End If
                 DesignatedAgent = AgentSet.AttachAgent(AgentLogonRow.Computer, AgentLogonRow.AgentIPAddr, _
-                            AgentLogonRow.AgentPort, 0, AgentGuid, TimeLineGuid, True)
+                            AgentLogonRow.AgentPort, 0, AgentGuid, OutGuid, True)
                 If Not DesignatedAgent Is Nothing AndAlso DesignatedAgent.Attached Then Exit Do
                 TimeoutMsg = String.Format(SPI_Msg(3982), WorkSchedName) & SPI_Msg(3983)
                 cSPI.SPI_Sleep(5000)
