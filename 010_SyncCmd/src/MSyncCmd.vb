@@ -557,7 +557,7 @@ Module MSyncCmd
         Dim AdjUserAccount As String
         Dim ShellParms As SyncAsyncMsgs.AgentMsg_Shell
         Dim RoutineId As Integer
-        Dim SysFolder As IntPtr
+        Dim ptrShellParms As IntPtr
         Dim ptrOperands As IntPtr
         RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.LaunchJobViaSched", -2)
         Try
@@ -602,9 +602,9 @@ Module MSyncCmd
             ' The block is the AgentMsg_Shell structure followed directly by the operand text. Its
             ' size is the structure size plus LenCmdOperands, and that same total is passed to
             ' ASyncMsgSend.
-            SysFolder = cSPI.SPI_MemoryAllocate(Marshal.SizeOf(ShellParms) + ShellParms.LenCmdOperands)
-            Marshal.StructureToPtr(ShellParms, SysFolder, False)
-            ptrOperands = New IntPtr(SysFolder.ToInt64 + Marshal.SizeOf(ShellParms))
+            ptrShellParms = cSPI.SPI_MemoryAllocate(Marshal.SizeOf(ShellParms) + ShellParms.LenCmdOperands)
+            Marshal.StructureToPtr(ShellParms, ptrShellParms, False)
+            ptrOperands = New IntPtr(ptrShellParms.ToInt64 + Marshal.SizeOf(ShellParms))
             CopyMemoryString(ptrOperands, Parms.ToString, Len(Parms.ToString) * 2)
             WorkMessage = SPI_Msg(3370)
 
@@ -613,7 +613,7 @@ Module MSyncCmd
             ' it sets the event.
             MyEvent.Reset()
 
-            cSyncAsyncMsgs.ASyncMsgSend(AgentMsg_RecType.Shell, SysFolder, , _
+            cSyncAsyncMsgs.ASyncMsgSend(AgentMsg_RecType.Shell, ptrShellParms, , _
                                 SchedAgent, , , 0, 0, , Marshal.SizeOf(ShellParms) + ShellParms.LenCmdOperands)
             ' The wait ends on a CmdProcessedStatus record, a Disconnect record (a refusal) or a
             ' dropped connection, which sets Success to True. Sixty seconds with none of these is
@@ -632,7 +632,7 @@ Module MSyncCmd
             SPI_AssertErrAttach(ex)
             cSyncCommon.DebugNotify(WorkMessage & " ErrNum = " & cSPI.SPIErr_Number & ", Err Description = " & cSPI.SPIErr_Description)
         Finally
-            If SysFolder <> IntPtr.Zero Then cSPI.SPI_MemoryFree(SysFolder) : SysFolder = IntPtr.Zero
+            If ptrShellParms <> IntPtr.Zero Then cSPI.SPI_MemoryFree(ptrShellParms) : ptrShellParms = IntPtr.Zero
             cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Function
