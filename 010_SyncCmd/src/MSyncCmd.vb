@@ -1021,9 +1021,9 @@ Module MSyncCmd
                     End If
                     ' Reached when the staged copy is newer, equal, or at most 4 seconds older. In
                     ' that case a size difference alone forces the copy.
-                    Dim DestFileSize As Long = SPI_IntegersToLong(SourceFile.nFileSizeHigh, SourceFile.nFileSizeLow)
-                    Dim OldFileSize As Long = SPI_IntegersToLong(DestFileData.nFileSizeHigh, DestFileData.nFileSizeLow)
-                    If DestFileSize <> OldFileSize Then DoCopy = True
+                    Dim SourceFileSize As Long = SPI_IntegersToLong(SourceFile.nFileSizeHigh, SourceFile.nFileSizeLow)
+                    Dim StagedFileSize As Long = SPI_IntegersToLong(DestFileData.nFileSizeHigh, DestFileData.nFileSizeLow)
+                    If SourceFileSize <> StagedFileSize Then DoCopy = True
                 Else
                     ' A file not yet in the staging folder is always copied.
                     DoCopy = True
