@@ -862,7 +862,7 @@ Module MSyncCmd
         Dim DestFiles As New FileDataCollection
         Dim SourceAgent As SPIAgentItem = Nothing
         Dim DestAgent As SPIAgentItem = Nothing
-        Dim DestinationPath As String = ""
+        Dim SourcePath As String = ""
         Dim SourceServerName As String = ""
         Dim DestServerName As String = ""
         Dim DestServer As SPIServerItem
@@ -911,22 +911,22 @@ Module MSyncCmd
                 cSPI.cSPILog.InsertMsg(String.Format("Destination agent level {0}", SourceAgent.DLL_Version))
                 AgentInfo = Nothing
                 SourceAgent.SPIAgent_GetAgentInfo(AgentInfo)
-                ' DestinationPath holds the folder that files are read from on SourceAgent.
+                ' SourcePath holds the folder that files are read from on SourceAgent.
                 ' Surrounding spaces and quotes in the reported path are removed.
-                DestinationPath = AgentInfo.AgentPath.Trim.Trim(Chr(34))
+                SourcePath = AgentInfo.AgentPath.Trim.Trim(Chr(34))
             Else
                 ' For a local source, the folder is the directory of the SPIAgent6 service
                 ' executable. ImagePath may be quoted, so quotes are trimmed before the directory
                 ' is taken. A missing value stops the update.
                 Dim Val1 As Object = Registry.GetValue("HKEY_LOCAL_MACHINE\System\CurrentControlSet\Services\SPIAgent6", "ImagePath", Nothing)
                 If Not Val1 Is Nothing Then
-                    DestinationPath = Path.GetDirectoryName(Val1.ToString.Trim.Trim(Chr(34))) & "\"
+                    SourcePath = Path.GetDirectoryName(Val1.ToString.Trim.Trim(Chr(34))) & "\"
                 Else
                     cSPI.SPIMsgBox(SPI_Msg(3935), , , MsgBoxResult.Cancel)
                     Exit Sub
                 End If
             End If
-            DestinationPath = cSPI.SPI_BackslashAtEnd(DestinationPath)
+            SourcePath = cSPI.SPI_BackslashAtEnd(SourcePath)
             SourceAgent.CanSend = True
             Dim JobFlags As Integer
             DestServer = ServerSet.AddServer(m_UpdateDestAgent, "", "", Nothing, Nothing, False, 0, True)
@@ -955,7 +955,7 @@ Module MSyncCmd
             ' than written over that folder's files.
             TempPath = AgentInfo.AgentPath & "Updates\"
 
-            If Not SourceAgent.SPIAgent_DirExists(DestinationPath) Then
+            If Not SourceAgent.SPIAgent_DirExists(SourcePath) Then
                 cSPI.SPIMsgBox(SPI_Msg(3941), , , MsgBoxResult.Cancel)
                 Exit Sub
             End If
@@ -966,7 +966,7 @@ Module MSyncCmd
                     Exit Sub
                 End If
             End If
-            SourceFile = FirstFile(DestinationPath, SourceAgent)
+            SourceFile = FirstFile(SourcePath, SourceAgent)
             ' An empty cFileName marks the end of the enumeration, so an empty source folder stops
             ' the update here.
             If Len(SourceFile.cFileName) = 0 Then
@@ -1040,7 +1040,7 @@ LoopExit:
                         SPIAgentItem.SPI_File_Request_Flags2.UseFileCRCCache
                     ' Slot 0 is the source file and slot 1 the destination. SPIAgent_CopyFile and
                     ' the two SPIAgent_CloseFile calls below refer to these same slot numbers.
-                    Dim SourceFile1 As IntPtr = SourceAgent.SPIAgent_OpenFile(0, SourceServer.ServerName, DestinationPath & SourceFile.cFileName, "", _
+                    Dim SourceFile1 As IntPtr = SourceAgent.SPIAgent_OpenFile(0, SourceServer.ServerName, SourcePath & SourceFile.cFileName, "", _
                     SPIAgentItem.AccessFlags.genericread, SPIAgentItem.ShareFlags.Read, _
                     SPIAgentItem.CreationFlags.Open_Existing, SPIAgentItem.FileFlags.DeviceTranslation Or SPIAgentItem.FileFlags.BackupRestore, _
                     IntPtr.Zero, SPIAgentItem.SPI_File_Request_Flags.DoCopy, FileRequest, _
@@ -1049,7 +1049,7 @@ LoopExit:
                     If Not cSPI.SPI_ValidHandle(SourceFile1) Then
                         cSPI.SPI_ErrClear()
                         cSPI.SPI_ErrAttach(, , , , JobFlags)
-                        cSPI.SPIMsgBox("Error opening source file " & DestinationPath & SourceFile.cFileName _
+                        cSPI.SPIMsgBox("Error opening source file " & SourcePath & SourceFile.cFileName _
                             & " - " & cSPI.SPIErr_Description, , , MsgBoxResult.Cancel)
                         Exit Sub
                     End If
