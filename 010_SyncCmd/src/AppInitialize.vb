@@ -110,7 +110,7 @@ Friend Class AppInitialize
         Dim RestOfCmd As String
         Dim CmdKeywordValue As String
         Dim ErrMsg As New StringBuilder(512)
-		Dim parmServerName As String = ""
+		Dim parmJetPath As String = ""
         Dim parmDatabaseName As String = ""
         Dim parmInstanceName As String = ""
         Dim CmdKeyword As String
@@ -119,7 +119,7 @@ Friend Class AppInitialize
 		
 		ProcessCommandLine = False
 		
-		parmServerName = ""
+		parmJetPath = ""
 		RelationName = ""
 		ScheduleName = ""
 		MonitorName = ""
@@ -341,21 +341,21 @@ Friend Class AppInitialize
                         ' /J and /D are mutually exclusive and each may appear only once. /J
                         ' accepts an empty value, while /D requires one.
                         Case "/J"
-                            If Len(parmServerName) > 0 Then
+                            If Len(parmJetPath) > 0 Then
                                 ErrMsg.Append(String.Format(SPI_Msg(2838), CmdKeyword))
                                 ErrMsg.Append(vbCrLf)
                             ElseIf Len(parmDatabaseName) > 0 Then
                                 ErrMsg.Append(SPI_Msg(2839))
                                 ErrMsg.Append(vbCrLf)
                             Else
-                                parmServerName = cSPI.SPI_UNCPath(CmdKeywordValue)
+                                parmJetPath = cSPI.SPI_UNCPath(CmdKeywordValue)
                             End If
 
                         Case "/D"
                             If Len(parmDatabaseName) > 0 Then
                                 ErrMsg.Append(String.Format(SPI_Msg(2838), CmdKeyword))
                                 ErrMsg.Append(vbCrLf)
-                            ElseIf Len(parmServerName) > 0 Then
+                            ElseIf Len(parmJetPath) > 0 Then
                                 ErrMsg.Append(SPI_Msg(2839))
                                 ErrMsg.Append(vbCrLf)
                             ElseIf Len(CmdKeywordValue) = 0 Then
@@ -578,7 +578,7 @@ Friend Class AppInitialize
                 parmInstanceName = cSPI.SPI_GetComputerName
             End If
 
-            cAdoNet.SaveConnectionInfo(parmServerName, parmInstanceName, parmDatabaseName)
+            cAdoNet.SaveConnectionInfo(parmJetPath, parmInstanceName, parmDatabaseName)
             ' Any non-zero status is a failure. ProcessCommandLine then returns False, and AppInit
             ' closes the database.
             Dim aStatus As Integer = cAdoNet.OpenDatabase("")
