@@ -47,8 +47,8 @@ Public Class SPIRuleMasks
 
         Dim OldRoutine As Integer
         Dim i As Integer
-        Dim IllegalDirChars() As Char = {"\", "/", ":", Chr(34), "<", ">", "|", Chr(10), Chr(34)}
-        Dim IllegalFileChars() As Char = {":", Chr(34), "<", ">", "|", Chr(10), Chr(34)}
+        Dim IllegalFileMaskChars() As Char = {"\", "/", ":", Chr(34), "<", ">", "|", Chr(10), Chr(34)}
+        Dim IllegalDirMaskChars() As Char = {":", Chr(34), "<", ">", "|", Chr(10), Chr(34)}
         Dim ValDirs As String
 
         Try
@@ -89,7 +89,7 @@ Public Class SPIRuleMasks
                     pFileMasks(NumMasks).Exclude = True
                     pFileMasks(NumMasks).mask = Trim(Mid(pFileMasks(NumMasks).mask, 2))
                 End If
-                If pFileMasks(NumMasks).mask.IndexOfAny(IllegalDirChars) >= 0 Then
+                If pFileMasks(NumMasks).mask.IndexOfAny(IllegalFileMaskChars) >= 0 Then
                     NumBadMasks = NumBadMasks + 1
                     If NumBadMasks = 1 Then
                         pBadFileMasks = pFileMasks(NumMasks).mask
@@ -146,7 +146,7 @@ Public Class SPIRuleMasks
                     pDirMasks(NumDirMasks).SubDirMask = Mid(pDirMasks(NumDirMasks).SubDirMask, 2)
                 End If
 
-                If pDirMasks(NumDirMasks).SubDirMask.IndexOfAny(IllegalFileChars) >= 0 Then
+                If pDirMasks(NumDirMasks).SubDirMask.IndexOfAny(IllegalDirMaskChars) >= 0 Then
                     NumBadDirMasks = NumBadDirMasks + 1
                     If NumBadDirMasks = 1 Then
                         pBadDirMasks = pDirMasks(NumDirMasks).SubDirMask
