@@ -58,7 +58,7 @@ Partial Public Class SPISyncUtil
 
         Try
 
-            MyScope = cSPI.SPI_RoutinePush("SPISyncUtil.Dispose", SPIMsgManager.sembypass)
+            MyScope = cSPI.SPI_RoutinePush("SPISyncUtil.Dispose", SPIMsgManager.RoutinePushNoFlags)
 
             If cSyncDBAccess IsNot Nothing Then
                 ' Frees the data adapters before the access object itself is disposed.
@@ -118,7 +118,7 @@ Partial Public Class SPISyncUtil
 
         Try
 
-            MyScope = cSPI.SPI_RoutinePush("SPISyncUtil.CopyHistory", SPIMsgManager.sembypass)
+            MyScope = cSPI.SPI_RoutinePush("SPISyncUtil.CopyHistory", SPIMsgManager.RoutinePushNoFlags)
 
             Dim Name As String = SPI_Msg(3271) & RelRow.RelationName & vbNewLine
 
@@ -425,7 +425,7 @@ Partial Public Class SPISyncUtil
 
         Try
 
-            MyScope = cSPI.SPI_RoutinePush("SPISyncUtil.CopyHistoryByNodes", SPIMsgManager.sembypass)
+            MyScope = cSPI.SPI_RoutinePush("SPISyncUtil.CopyHistoryByNodes", SPIMsgManager.RoutinePushNoFlags)
 
             Dim Name As String = SPI_Msg(3271) & RelRow.RelationName & vbNewLine
 
@@ -690,7 +690,7 @@ Partial Public Class SPISyncUtil
         Dim MyScope As Integer
 
         Try
-            MyScope = cSPI.SPI_RoutinePush("SPISyncUtil.GetParentNode", SPIMsgManager.sembypass)
+            MyScope = cSPI.SPI_RoutinePush("SPISyncUtil.GetParentNode", SPIMsgManager.RoutinePushNoFlags)
             'Handle using the root path for the ParentNode
             If NodePath = "\" Then
                 NodeName = "\"

@@ -437,7 +437,7 @@ Public Module SPIMsgManager
     ''' <summary>
     ''' SPI_RoutinePush flag of routines pushed without flags.
     ''' </summary>
-    Public Const sembypass As Integer = SPICommon.SPI_NOFLAGS
+    Public Const RoutinePushNoFlags As Integer = SPICommon.SPI_NOFLAGS
 
     ''' <summary>
     ''' The date callers pass as the third argument of SyncControlValueGet.
