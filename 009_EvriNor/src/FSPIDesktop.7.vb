@@ -246,7 +246,7 @@ Partial Friend Class FSPIDesktop
             tmpOptions.DisplayOptionsForm()
 
 
-            OptTraceWrap = cSyncCommon.SyncControlValueGet("TraceWrap", OptTraceWrap, SPIMsgManager.cCOL)
+            OptTraceWrap = cSyncCommon.SyncControlValueGet("TraceWrap", OptTraceWrap, SPIMsgManager.ControlValueMinDate)
 
             ' The folder is compared without regard to case, so a change in casing alone does not
             ' restart the log.

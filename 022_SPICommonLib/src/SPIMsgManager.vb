@@ -442,6 +442,6 @@ Public Module SPIMsgManager
     ''' <summary>
     ''' The date callers pass as the third argument of SyncControlValueGet.
     ''' </summary>
-    Public Const cCOL As Date = #1/1/1900#
+    Public Const ControlValueMinDate As Date = #1/1/1900#
 
 End Module
