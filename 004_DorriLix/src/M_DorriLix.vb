@@ -24,8 +24,8 @@ Module M_DorriLix
     Friend m_UserFunction As Integer
     ''' <summary>
     ''' The one enum of the dialog mode: FDorriLix sets it as FromFunc.frmAlert_*, F_AddUser tests
-    ''' it as eFunction.* and F_AddProfile as the numbers 5 and 6. FromFunc and eFunction are
-    ''' project imports naming this enum.
+    ''' it as eFunction.* and F_AddProfile as FromFunc.frmAlert_AddProfile and _EditProfile.
+    ''' FromFunc and eFunction are project imports naming this enum.
     ''' </summary>
     Public Enum UserFunctionCodes
         NoOp = 1
@@ -50,8 +50,7 @@ Module M_DorriLix
     End Enum
 
     ''' <summary>
-    ''' Message numbers of the alert user dialog; where F_AddProfile shows the same message it
-    ''' passes the number given here.
+    ''' Message numbers of the alert user dialog, which F_AddProfile shows too.
     ''' </summary>
     Friend Enum eSPIMsg
         NM_EMPTY

@@ -181,7 +181,7 @@ Partial Public Class SPIServerItem
 
     Public ReadOnly Property ServerType() As SV_Constant
         Get
-            Return CType(m_SvrInfo.SV_Type, SV_Constant)
+            Return m_SvrInfo.SV_Type
         End Get
     End Property
 
@@ -257,7 +257,7 @@ Partial Public Class SPIServerItem
                 Err.Clear()
                 ' trace privileges
                 cSPI.cSPILog.InsertMsg("Setting privileges. Attempted=" & PrivilegesNeeded & ", Set=" & Me.PrivilegesEnabled & ", ErrorCode=" & ErrorCode & ", Agent=" & Agent.AgentName & ", Server=" & ServerName, True, True)
-                If (PrivilegesEnabled And &H400000) <> (PrivilegesNeeded And &H400000) Then
+                If (PrivilegesEnabled And TokenPrivileges.SE_MANAGE_VOLUME) <> (PrivilegesNeeded And TokenPrivileges.SE_MANAGE_VOLUME) Then
                     cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
                                          SPI_Msg(1995) & ServerName & _
@@ -265,7 +265,7 @@ Partial Public Class SPIServerItem
                                          String.Format(SPI_Msg(1998), SPI_Msg(1999), UserName), "", False, "", True, Nothing)
                 End If
 
-                If (PrivilegesEnabled And &H8) <> (PrivilegesNeeded And &H8) Then
+                If (PrivilegesEnabled And TokenPrivileges.SE_RESTORE) <> (PrivilegesNeeded And TokenPrivileges.SE_RESTORE) Then
                     cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
                                          SPI_Msg(1995) & ServerName & _
@@ -273,7 +273,7 @@ Partial Public Class SPIServerItem
                                          String.Format(SPI_Msg(1998), SPI_Msg(2618), UserName), "", False, "", True, Nothing)
                 End If
 
-                If (PrivilegesEnabled And &H10000) <> (PrivilegesNeeded And &H10000) Then
+                If (PrivilegesEnabled And TokenPrivileges.SE_TAKE_OWNERSHIP) <> (PrivilegesNeeded And TokenPrivileges.SE_TAKE_OWNERSHIP) Then
                     cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
                                          SPI_Msg(2002) & ServerName & _
@@ -281,7 +281,7 @@ Partial Public Class SPIServerItem
                                          String.Format(SPI_Msg(2003), SPI_Msg(2621), UserName), "", False, "", True, Nothing)
                 End If
 
-                If (PrivilegesEnabled And &H200000) <> (PrivilegesNeeded And &H200000) Then
+                If (PrivilegesEnabled And TokenPrivileges.SE_CHANGE_NOTIFY) <> (PrivilegesNeeded And TokenPrivileges.SE_CHANGE_NOTIFY) Then
                     cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
                                          SPI_Msg(2004) & ServerName & _
@@ -289,7 +289,7 @@ Partial Public Class SPIServerItem
                                          String.Format(SPI_Msg(2005), SPI_Msg(2622), UserName), "", False, "", True, Nothing)
                 End If
 
-                If (PrivilegesEnabled And &H4) <> (PrivilegesNeeded And &H4) Then
+                If (PrivilegesEnabled And TokenPrivileges.SE_BACKUP) <> (PrivilegesNeeded And TokenPrivileges.SE_BACKUP) Then
                     cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
                                          SPI_Msg(2006) & ServerName & _
@@ -297,7 +297,7 @@ Partial Public Class SPIServerItem
                                          String.Format(SPI_Msg(2007), SPI_Msg(2619), UserName), "", False, "", True, Nothing)
                 End If
 
-                If (PrivilegesEnabled And &H8000) <> (PrivilegesNeeded And &H8000) Then
+                If (PrivilegesEnabled And TokenPrivileges.SE_SECURITY) <> (PrivilegesNeeded And TokenPrivileges.SE_SECURITY) Then
                     cSPI.SPI_ErrAttach(0, "", True, False, ErrorCode, False, Nothing, Nothing, Nothing, "")
                     m_ServerSet.LogEvent(EventSeverity.Warning, EventCategory.No_Priv_Manage_Volume, _
                                          SPI_Msg(2008) & ServerName & _
@@ -580,8 +580,7 @@ Partial Public Class SPIServerItem
     Public ReadOnly Property IsWinNT() As Boolean
         Get
             ' Any non-zero result of the mask converts to True.
-            Dim boolVal As Boolean = m_SvrInfo.SV_Type And SPI_Type_Flags.SV_TYPE_NT
-            IsWinNT = boolVal
+            IsWinNT = m_SvrInfo.SV_Type And SPI_Type_Flags.SV_TYPE_NT
             Exit Property
         End Get
     End Property
@@ -640,16 +639,14 @@ Partial Public Class SPIServerItem
 
     Public ReadOnly Property IsServer() As Boolean
         Get
-            Dim boolVal As Boolean = m_SvrInfo.SV_Flags And SPI_Server_Info_Flags.SI_SERVER
-            IsServer = boolVal
+            IsServer = m_SvrInfo.SV_Flags And SPI_Server_Info_Flags.SI_SERVER
             Exit Property
         End Get
     End Property
 
     Public ReadOnly Property IsNetwareNet() As Boolean
         Get
-            Dim bln As Boolean = ((m_SvrInfo.NetType And NetworkTypes.NT_Mask) = NetworkTypes.NT_Netware)
-            IsNetwareNet = bln
+            IsNetwareNet = ((m_SvrInfo.NetType And NetworkTypes.NT_Mask) = NetworkTypes.NT_Netware)
             Exit Property
         End Get
     End Property
@@ -668,8 +665,7 @@ Partial Public Class SPIServerItem
 
     Public ReadOnly Property IsBanyanNet() As Boolean
         Get
-            Dim bln As Boolean = ((m_SvrInfo.NetType And NetworkTypes.NT_Mask) = NetworkTypes.NT_Banyan)
-            IsBanyanNet = bln
+            IsBanyanNet = ((m_SvrInfo.NetType And NetworkTypes.NT_Mask) = NetworkTypes.NT_Banyan)
             Exit Property
         End Get
     End Property
@@ -1194,8 +1190,8 @@ Partial Public Class SPIServerItem
                                 0S, 0, 0, "", 0, #1/1/1900#, "", "", "", "", _
                                 0, 0S, 0S, 0S, 0S, 0S)
                 With m_ServersRow
-                    ' A new row starts with only QuietAgent (&H2000) set.
-                    .Flags = &H2000
+                    ' A new row starts with only QuietAgent set.
+                    .Flags = ServersFlags.QuietAgent
 
                     ' clear path completely at new servers record
                     m_PathAgentReg1 = ""

@@ -29,13 +29,13 @@ Friend Class AppInitialize
 		'Object to access registry entries
 		Dim reg As Microsoft.Win32.RegistryKey = Nothing
 		
-		Dim stoper As Integer
+		Dim RoutineId As Integer
 		Dim ProductGUID As System.Guid
 		
 		AppInit = False
 		
 		Try
-			stoper = cSPI.SPI_RoutinePush("AppInitialize.AppInit")
+			RoutineId = cSPI.SPI_RoutinePush("AppInitialize.AppInit")
 			
 			' cAdoNet must exist before ProcessCommandLine, which saves the connection details and
 			' opens the database through it.
@@ -75,7 +75,7 @@ Friend Class AppInitialize
 				'UPGRADE_NOTE: Object reg may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
 				reg = Nothing
 			End If
-			cSPI.SPI_RoutinePop((stoper))
+			cSPI.SPI_RoutinePop((RoutineId))
 			
 		Catch ex As Exception
 			' An exception leaves AppInit False and is reported as critical.
@@ -110,16 +110,16 @@ Friend Class AppInitialize
         Dim RestOfCmd As String
         Dim CmdKeywordValue As String
         Dim ErrMsg As New StringBuilder(512)
-		Dim parmServerName As String = ""
+		Dim parmJetPath As String = ""
         Dim parmDatabaseName As String = ""
         Dim parmInstanceName As String = ""
         Dim CmdKeyword As String
 
-        Dim stoper As Integer
+        Dim RoutineId As Integer
 		
 		ProcessCommandLine = False
 		
-		parmServerName = ""
+		parmJetPath = ""
 		RelationName = ""
 		ScheduleName = ""
 		MonitorName = ""
@@ -127,7 +127,7 @@ Friend Class AppInitialize
 		LogsDir = ""
 		
 		Try
-			stoper = cSPI.SPI_RoutinePush((ModuleName & "." & "ProcessCommandLine"))
+			RoutineId = cSPI.SPI_RoutinePush((ModuleName & "." & "ProcessCommandLine"))
 			
 			RestOfCmd = Command()
 			
@@ -341,21 +341,21 @@ Friend Class AppInitialize
                         ' /J and /D are mutually exclusive and each may appear only once. /J
                         ' accepts an empty value, while /D requires one.
                         Case "/J"
-                            If Len(parmServerName) > 0 Then
+                            If Len(parmJetPath) > 0 Then
                                 ErrMsg.Append(String.Format(SPI_Msg(2838), CmdKeyword))
                                 ErrMsg.Append(vbCrLf)
                             ElseIf Len(parmDatabaseName) > 0 Then
                                 ErrMsg.Append(SPI_Msg(2839))
                                 ErrMsg.Append(vbCrLf)
                             Else
-                                parmServerName = cSPI.SPI_UNCPath(CmdKeywordValue)
+                                parmJetPath = cSPI.SPI_UNCPath(CmdKeywordValue)
                             End If
 
                         Case "/D"
                             If Len(parmDatabaseName) > 0 Then
                                 ErrMsg.Append(String.Format(SPI_Msg(2838), CmdKeyword))
                                 ErrMsg.Append(vbCrLf)
-                            ElseIf Len(parmServerName) > 0 Then
+                            ElseIf Len(parmJetPath) > 0 Then
                                 ErrMsg.Append(SPI_Msg(2839))
                                 ErrMsg.Append(vbCrLf)
                             ElseIf Len(CmdKeywordValue) = 0 Then
@@ -578,7 +578,7 @@ Friend Class AppInitialize
                 parmInstanceName = cSPI.SPI_GetComputerName
             End If
 
-            cAdoNet.SaveConnectionInfo(parmServerName, parmInstanceName, parmDatabaseName)
+            cAdoNet.SaveConnectionInfo(parmJetPath, parmInstanceName, parmDatabaseName)
             ' Any non-zero status is a failure. ProcessCommandLine then returns False, and AppInit
             ' closes the database.
             Dim aStatus As Integer = cAdoNet.OpenDatabase("")
@@ -597,7 +597,7 @@ Friend Class AppInitialize
 		Finally
 			' The pop is in Finally, so the routine stack stays balanced even when an exception is
 			' caught.
-			cSPI.SPI_RoutinePop((stoper))
+			cSPI.SPI_RoutinePop((RoutineId))
 		End Try
 		
 	End Function

@@ -185,15 +185,15 @@ Module MSyncCmd
     ''' requests sent, not confirmed stops.
     ''' </summary>
     Private Sub StopAllJobs()
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim JobCount As Integer
-        Dim TimeLineAgent As SPIAgentSetLib.SPIAgentItem
-        Dim TimeLineGuid As System.Guid
+        Dim SchedAgent As SPIAgentSetLib.SPIAgentItem
+        Dim OutGuid As System.Guid
         Dim AgentGuid As System.Guid
         Dim AgentLogonRow As SyncDBLib.DBTables.AgentLogonsRow
         Dim ConnectFailure As Exception
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.StopAllJobs", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.StopAllJobs", -2)
             If cAdoNet Is Nothing Then '''' Create a new SPI_AdoNet object
                 cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
                 cAdoNet.SaveConnectionInfo() '''' Save Current Connection Information
@@ -207,20 +207,20 @@ Module MSyncCmd
             For Each AgentLogonRow In cSyncDBAccess.Tables.AgentLogons.Rows
                 If AgentLogonRow.AgentPgmID = AgentPgmIDs.SyncSched Then
                     AgentGuid = New System.Guid(AgentLogonRow.AgentGUID)
-                    TimeLineAgent = AgentSet.FindAgentByGUID(AgentGuid)
-                    If TimeLineAgent Is Nothing Then
-                        TimeLineAgent = AgentSet.AttachAgent(AgentLogonRow.Computer, AgentLogonRow.AgentIPAddr, _
-                                                AgentLogonRow.AgentPort, 0, AgentGuid, TimeLineGuid, True)
+                    SchedAgent = AgentSet.FindAgentByGUID(AgentGuid)
+                    If SchedAgent Is Nothing Then
+                        SchedAgent = AgentSet.AttachAgent(AgentLogonRow.Computer, AgentLogonRow.AgentIPAddr, _
+                                                AgentLogonRow.AgentPort, 0, AgentGuid, OutGuid, True)
                         ' A non-empty GUID returned by AttachAgent is treated as a failed attach.
-                        If Not TimeLineAgent Is Nothing AndAlso TimeLineGuid <> Guid.Empty Then TimeLineAgent = Nothing
-                        If TimeLineAgent Is Nothing Then cSPI.cSPILog.InsertMsg( _
+                        If Not SchedAgent Is Nothing AndAlso OutGuid <> Guid.Empty Then SchedAgent = Nothing
+                        If SchedAgent Is Nothing Then cSPI.cSPILog.InsertMsg( _
                             String.Format(SPI_Msg(3984), AgentLogonRow.AgentIPAddr & "on " & AgentLogonRow.Computer) _
                             & SPI_Msg(3364), True, True)
                     End If
-                    If TimeLineAgent Is Nothing Then Continue For
+                    If SchedAgent Is Nothing Then Continue For
                     Threading.Thread.Sleep(1000)
-                    SendConnect(TimeLineAgent) '''' Send a Connect message for the Scheduler Agent
-                    StopRunningJob(TimeLineAgent, AgentLogonRow.AgentGUID)
+                    SendConnect(SchedAgent) '''' Send a Connect message for the Scheduler Agent
+                    StopRunningJob(SchedAgent, AgentLogonRow.AgentGUID)
                     JobCount += 1
                 End If
             Next
@@ -232,18 +232,18 @@ Module MSyncCmd
             ' cAdoNet is released so that a later routine opens a fresh connection.
             If Not cAdoNet Is Nothing Then cAdoNet.CloseDB() : cAdoNet = Nothing
             cSPI.cSPILog.InsertMsg(String.Format("{0} jobs stopped. ", JobCount), True, True)
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
     ''' <summary>
     ''' Launches every schedule of type SyncMon through a scheduler agent, one at a time.
     ''' </summary>
     Private Sub StartAllMonitors()
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim JobCount As Integer
         Dim LookupTimeout As DateTime
-        Dim TimeLineAgent As SPIAgentSetLib.SPIAgentItem
-        Dim TimeLineGuid As System.Guid
+        Dim SchedAgent As SPIAgentSetLib.SPIAgentItem
+        Dim OutGuid As System.Guid
         Dim AgentGuid As System.Guid
         Dim AgentLogonRow As SyncDBLib.DBTables.AgentLogonsRow
         Dim AgentLogonRows() As SyncDBLib.DBTables.AgentLogonsRow
@@ -254,7 +254,7 @@ Module MSyncCmd
         Dim SchedulerRequired As Boolean
         Dim WorkDateTime As Date
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.StartAllMonitors", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.StartAllMonitors", -2)
             If parmWaitSeconds > 0 Then cSPI.SPI_Sleep(parmWaitSeconds * 1000)  '''' Wait if /W was specified
             If cAdoNet Is Nothing Then '''' Create a new SPI_AdoNet object
                 cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
@@ -273,7 +273,7 @@ Module MSyncCmd
             cSyncDBAccess.DataAdapterFill(cSyncDBAccess.Tables.Schedules)
             For Each ScheduleRow In cSyncDBAccess.Tables.Schedules.Rows
                 If ScheduleRow.ScheduleType = SyncObjType.SyncMon Then
-                    TimeLineAgent = Nothing '''' Initialize the agent object.
+                    SchedAgent = Nothing '''' Initialize the agent object.
                     If Len(ScheduleRow.SchedServer) Then '''' If a specific agent is to be used
                         ' A schedule that names a server must use that server unless
                         ' SPI_SchedDesignated is set; in that case any running scheduler may stand
@@ -325,23 +325,23 @@ Module MSyncCmd
                             End If
                         End If
                         AgentGuid = New System.Guid(AgentLogonRow.AgentGUID)
-                        TimeLineAgent = AgentSet.FindAgentByGUID(AgentGuid)
+                        SchedAgent = AgentSet.FindAgentByGUID(AgentGuid)
                         ' An agent whose GUID AgentSet already knows is reused without a second
                         ' attach.
-                        If Not TimeLineAgent Is Nothing Then Exit Do '''' See if we are already logged onto this agent
-                        TimeLineAgent = AgentSet.AttachAgent(AgentLogonRow.Computer, AgentLogonRow.AgentIPAddr, AgentLogonRow.AgentPort, 0, AgentGuid, TimeLineGuid, True)
-                        If Not TimeLineAgent Is Nothing AndAlso TimeLineAgent.Attached Then Exit Do
+                        If Not SchedAgent Is Nothing Then Exit Do '''' See if we are already logged onto this agent
+                        SchedAgent = AgentSet.AttachAgent(AgentLogonRow.Computer, AgentLogonRow.AgentIPAddr, AgentLogonRow.AgentPort, 0, AgentGuid, OutGuid, True)
+                        If Not SchedAgent Is Nothing AndAlso SchedAgent.Attached Then Exit Do
 
                         TimeoutMsg = String.Format(SPI_Msg(3982), ScheduleRow.ScheduleName) & SPI_Msg(3983)
                         cSPI.SPI_Sleep(5000)
                     Loop '' Find scheduler in ReadReady state
                     ' Reached only after the timeout. That monitor is skipped and not counted.
-                    If TimeLineAgent Is Nothing Then
+                    If SchedAgent Is Nothing Then
                         Continue For
                     End If
-                    SendConnect(TimeLineAgent) '''' Send a Connect message for the Scheduler Agent
+                    SendConnect(SchedAgent) '''' Send a Connect message for the Scheduler Agent
                     m_MonitorName = ScheduleRow.ScheduleName
-                    LaunchJobViaSched(TimeLineAgent) '''' Find Scheduler Agent, tell it to launch job, and wait for response
+                    LaunchJobViaSched(SchedAgent) '''' Find Scheduler Agent, tell it to launch job, and wait for response
                     JobCount += 1
                 End If
             Next
@@ -351,7 +351,7 @@ Module MSyncCmd
         Finally
             If Not cAdoNet Is Nothing Then cAdoNet.CloseDB() : cAdoNet = Nothing
             cSPI.cSPILog.InsertMsg(String.Format("{0} jobs started. ", JobCount), True, True)
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
@@ -367,14 +367,14 @@ Module MSyncCmd
         Dim DesignatedAgent As SPIAgentItem = Nothing
         Dim LookupTimeout As DateTime
         Dim AgentLogonRow As AgentLogonsRow
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim SchedServerFound As Boolean
         Dim AgentGuid As Guid
-        Dim TimeLineGuid As Guid
+        Dim OutGuid As Guid
         Dim ConnectFailure As Exception
         Dim TimeoutMsg As String
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.DesignatedScheduler", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.DesignatedScheduler", -2)
             If cAdoNet Is Nothing Then '''' Create a new SPI_AdoNet object
                 cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
                 cAdoNet.SaveConnectionInfo() '''' Save Current Connection Information
@@ -452,7 +452,7 @@ Module MSyncCmd
                     Exit Do
                 End If
                 DesignatedAgent = AgentSet.AttachAgent(AgentLogonRow.Computer, AgentLogonRow.AgentIPAddr, _
-                            AgentLogonRow.AgentPort, 0, AgentGuid, TimeLineGuid, True)
+                            AgentLogonRow.AgentPort, 0, AgentGuid, OutGuid, True)
                 If Not DesignatedAgent Is Nothing AndAlso DesignatedAgent.Attached Then Exit Do
                 TimeoutMsg = String.Format(SPI_Msg(3982), WorkSchedName) & SPI_Msg(3983)
                 cSPI.SPI_Sleep(5000)
@@ -462,7 +462,7 @@ Module MSyncCmd
             cSPI.SPI_DebugNotify("", MsgBoxStyle.Critical)
         Finally
             cAdoNet.CloseDB()
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
         Return DesignatedAgent
     End Function
@@ -476,13 +476,13 @@ Module MSyncCmd
         Dim AgentLogonRows() As AgentLogonsRow = Nothing
         Dim AgentLogonRow As AgentLogonsRow = Nothing
         Dim ExecID As Integer
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim AgentGguid As Guid
         Dim ProcessAgent As SPIAgentItem = Nothing
         Dim WorkSchedName As String = ""
         Dim GuidOut As Guid
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.FindRunningJob", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.FindRunningJob", -2)
             If cAdoNet Is Nothing Then '''' Create a new SPI_AdoNet object
                 cAdoNet = New SPIDBLib.SPIAdoNet(cSPI)
                 cAdoNet.SaveConnectionInfo() '''' Save Current Connection Information
@@ -545,7 +545,7 @@ Module MSyncCmd
             SPI_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
         Finally
             cAdoNet.CloseDB()
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
         Return ProcessAgent
     End Function
@@ -556,10 +556,10 @@ Module MSyncCmd
         Dim ObjName As String = ""
         Dim AdjUserAccount As String
         Dim ShellParms As SyncAsyncMsgs.AgentMsg_Shell
-        Dim IdleCount As Integer
-        Dim SysFolder As IntPtr
+        Dim RoutineId As Integer
+        Dim ptrShellParms As IntPtr
         Dim ptrOperands As IntPtr
-        IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.LaunchJobViaSched", -2)
+        RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.LaunchJobViaSched", -2)
         Try
             LaunchJobViaSched = False
 
@@ -602,9 +602,9 @@ Module MSyncCmd
             ' The block is the AgentMsg_Shell structure followed directly by the operand text. Its
             ' size is the structure size plus LenCmdOperands, and that same total is passed to
             ' ASyncMsgSend.
-            SysFolder = cSPI.SPI_MemoryAllocate(Marshal.SizeOf(ShellParms) + ShellParms.LenCmdOperands)
-            Marshal.StructureToPtr(ShellParms, SysFolder, False)
-            ptrOperands = New IntPtr(SysFolder.ToInt64 + Marshal.SizeOf(ShellParms))
+            ptrShellParms = cSPI.SPI_MemoryAllocate(Marshal.SizeOf(ShellParms) + ShellParms.LenCmdOperands)
+            Marshal.StructureToPtr(ShellParms, ptrShellParms, False)
+            ptrOperands = New IntPtr(ptrShellParms.ToInt64 + Marshal.SizeOf(ShellParms))
             CopyMemoryString(ptrOperands, Parms.ToString, Len(Parms.ToString) * 2)
             WorkMessage = SPI_Msg(3370)
 
@@ -613,7 +613,7 @@ Module MSyncCmd
             ' it sets the event.
             MyEvent.Reset()
 
-            cSyncAsyncMsgs.ASyncMsgSend(AgentMsg_RecType.Shell, SysFolder, , _
+            cSyncAsyncMsgs.ASyncMsgSend(AgentMsg_RecType.Shell, ptrShellParms, , _
                                 SchedAgent, , , 0, 0, , Marshal.SizeOf(ShellParms) + ShellParms.LenCmdOperands)
             ' The wait ends on a CmdProcessedStatus record, a Disconnect record (a refusal) or a
             ' dropped connection, which sets Success to True. Sixty seconds with none of these is
@@ -632,8 +632,8 @@ Module MSyncCmd
             SPI_AssertErrAttach(ex)
             cSyncCommon.DebugNotify(WorkMessage & " ErrNum = " & cSPI.SPIErr_Number & ", Err Description = " & cSPI.SPIErr_Description)
         Finally
-            If SysFolder <> IntPtr.Zero Then cSPI.SPI_MemoryFree(SysFolder) : SysFolder = IntPtr.Zero
-            cSPI.SPI_RoutinePop(IdleCount)
+            If ptrShellParms <> IntPtr.Zero Then cSPI.SPI_MemoryFree(ptrShellParms) : ptrShellParms = IntPtr.Zero
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Function
 
@@ -643,8 +643,8 @@ Module MSyncCmd
     ''' </summary>
     Public Sub StopRunningJob(ByVal JobAgent As SPIAgentItem, ByVal AgentGuid As String)
         Dim ObjName As String = ""
-        Dim IdleCount As Integer
-        IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.StopRunningJob", -2)
+        Dim RoutineId As Integer
+        RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.StopRunningJob", -2)
         Try
             If Len(AgentGuid) > 0 Then ObjName = "AgentGuid=" & AgentGuid.ToString
             If Len(m_MonitorName) > 0 Then
@@ -675,7 +675,7 @@ Module MSyncCmd
                 & ". " & SPI_Msg(3372) & cSPI.SPIErr_Number & SPI_Msg(3373) & cSPI.SPIErr_Description)
 
         Finally
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
@@ -862,7 +862,7 @@ Module MSyncCmd
         Dim DestFiles As New FileDataCollection
         Dim SourceAgent As SPIAgentItem = Nothing
         Dim DestAgent As SPIAgentItem = Nothing
-        Dim DestinationPath As String = ""
+        Dim SourcePath As String = ""
         Dim SourceServerName As String = ""
         Dim DestServerName As String = ""
         Dim DestServer As SPIServerItem
@@ -872,12 +872,12 @@ Module MSyncCmd
         Dim SourceFile As SPIAgentItem.SPI_FIND_DATA_MEMBER
         Dim FileRequest As SPIAgentItem.SPI_FILE_REQUEST2
         Dim ConnectSucceeded As Boolean
-        Dim HideProgressReports As Integer
+        Dim RoutineId As Integer
         Dim AgentInfo As SPIAgentItem.SPI_AGENT_INFO
         Dim AttachedAgentGuid As Guid
 
         Try
-            HideProgressReports = cSPI.SPI_RoutinePush("MSyncCmd.UpdateAgentService", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.UpdateAgentService", -2)
             If Len(m_UpdateSourceAgent) Then '''' If a source agent was specified
                 SourceServer = ServerSet.FindServer(m_UpdateSourceAgent)
                 SourceServerName = m_UpdateSourceAgent
@@ -911,22 +911,22 @@ Module MSyncCmd
                 cSPI.cSPILog.InsertMsg(String.Format("Destination agent level {0}", SourceAgent.DLL_Version))
                 AgentInfo = Nothing
                 SourceAgent.SPIAgent_GetAgentInfo(AgentInfo)
-                ' DestinationPath holds the folder that files are read from on SourceAgent.
+                ' SourcePath holds the folder that files are read from on SourceAgent.
                 ' Surrounding spaces and quotes in the reported path are removed.
-                DestinationPath = AgentInfo.AgentPath.Trim.Trim(Chr(34))
+                SourcePath = AgentInfo.AgentPath.Trim.Trim(Chr(34))
             Else
                 ' For a local source, the folder is the directory of the SPIAgent6 service
                 ' executable. ImagePath may be quoted, so quotes are trimmed before the directory
                 ' is taken. A missing value stops the update.
                 Dim Val1 As Object = Registry.GetValue("HKEY_LOCAL_MACHINE\System\CurrentControlSet\Services\SPIAgent6", "ImagePath", Nothing)
                 If Not Val1 Is Nothing Then
-                    DestinationPath = Path.GetDirectoryName(Val1.ToString.Trim.Trim(Chr(34))) & "\"
+                    SourcePath = Path.GetDirectoryName(Val1.ToString.Trim.Trim(Chr(34))) & "\"
                 Else
                     cSPI.SPIMsgBox(SPI_Msg(3935), , , MsgBoxResult.Cancel)
                     Exit Sub
                 End If
             End If
-            DestinationPath = cSPI.SPI_BackslashAtEnd(DestinationPath)
+            SourcePath = cSPI.SPI_BackslashAtEnd(SourcePath)
             SourceAgent.CanSend = True
             Dim JobFlags As Integer
             DestServer = ServerSet.AddServer(m_UpdateDestAgent, "", "", Nothing, Nothing, False, 0, True)
@@ -955,7 +955,7 @@ Module MSyncCmd
             ' than written over that folder's files.
             TempPath = AgentInfo.AgentPath & "Updates\"
 
-            If Not SourceAgent.SPIAgent_DirExists(DestinationPath) Then
+            If Not SourceAgent.SPIAgent_DirExists(SourcePath) Then
                 cSPI.SPIMsgBox(SPI_Msg(3941), , , MsgBoxResult.Cancel)
                 Exit Sub
             End If
@@ -966,7 +966,7 @@ Module MSyncCmd
                     Exit Sub
                 End If
             End If
-            SourceFile = FirstFile(DestinationPath, SourceAgent)
+            SourceFile = FirstFile(SourcePath, SourceAgent)
             ' An empty cFileName marks the end of the enumeration, so an empty source folder stops
             ' the update here.
             If Len(SourceFile.cFileName) = 0 Then
@@ -1021,9 +1021,9 @@ Module MSyncCmd
                     End If
                     ' Reached when the staged copy is newer, equal, or at most 4 seconds older. In
                     ' that case a size difference alone forces the copy.
-                    Dim DestFileSize As Long = SPI_IntegersToLong(SourceFile.nFileSizeHigh, SourceFile.nFileSizeLow)
-                    Dim OldFileSize As Long = SPI_IntegersToLong(DestFileData.nFileSizeHigh, DestFileData.nFileSizeLow)
-                    If DestFileSize <> OldFileSize Then DoCopy = True
+                    Dim SourceFileSize As Long = SPI_IntegersToLong(SourceFile.nFileSizeHigh, SourceFile.nFileSizeLow)
+                    Dim StagedFileSize As Long = SPI_IntegersToLong(DestFileData.nFileSizeHigh, DestFileData.nFileSizeLow)
+                    If SourceFileSize <> StagedFileSize Then DoCopy = True
                 Else
                     ' A file not yet in the staging folder is always copied.
                     DoCopy = True
@@ -1040,7 +1040,7 @@ LoopExit:
                         SPIAgentItem.SPI_File_Request_Flags2.UseFileCRCCache
                     ' Slot 0 is the source file and slot 1 the destination. SPIAgent_CopyFile and
                     ' the two SPIAgent_CloseFile calls below refer to these same slot numbers.
-                    Dim SourceFile1 As IntPtr = SourceAgent.SPIAgent_OpenFile(0, SourceServer.ServerName, DestinationPath & SourceFile.cFileName, "", _
+                    Dim SourceFile1 As IntPtr = SourceAgent.SPIAgent_OpenFile(0, SourceServer.ServerName, SourcePath & SourceFile.cFileName, "", _
                     SPIAgentItem.AccessFlags.genericread, SPIAgentItem.ShareFlags.Read, _
                     SPIAgentItem.CreationFlags.Open_Existing, SPIAgentItem.FileFlags.DeviceTranslation Or SPIAgentItem.FileFlags.BackupRestore, _
                     IntPtr.Zero, SPIAgentItem.SPI_File_Request_Flags.DoCopy, FileRequest, _
@@ -1049,7 +1049,7 @@ LoopExit:
                     If Not cSPI.SPI_ValidHandle(SourceFile1) Then
                         cSPI.SPI_ErrClear()
                         cSPI.SPI_ErrAttach(, , , , JobFlags)
-                        cSPI.SPIMsgBox("Error opening source file " & DestinationPath & SourceFile.cFileName _
+                        cSPI.SPIMsgBox("Error opening source file " & SourcePath & SourceFile.cFileName _
                             & " - " & cSPI.SPIErr_Description, , , MsgBoxResult.Cancel)
                         Exit Sub
                     End If
@@ -1138,7 +1138,7 @@ LoopExit:
 
             End Try
         Finally
-            cSPI.SPI_RoutinePop(HideProgressReports)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
@@ -1150,11 +1150,11 @@ LoopExit:
     Private Function FirstFile(ByVal Directory As String, ByVal Agent As SPIAgentItem, Optional ByVal SearchString As String = "*") _
         As SPIAgentItem.SPI_FIND_DATA_MEMBER
         Dim NextFile As SPIAgentItem.SPI_FIND_DATA_MEMBER = Nothing
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim SPI_FIND_DATA_Ptr As SPIAgentItem.SPI_FIND_DATA
         NextFile.cFileName = ""
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.FirstFile", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.FirstFile", -2)
             m_ptrFindMember = Agent.SPIAgent_FindFirstFile(Directory & SearchString, m_ReleasePtr, 0, m_FindBuffSize)
             If m_ptrFindMember <> IntPtr.Zero Then
                 SPI_FIND_DATA_Ptr = CType(Marshal.PtrToStructure(m_ReleasePtr, _
@@ -1172,7 +1172,7 @@ LoopExit:
             SPI_AssertNotify(ex, , , MsgBoxStyle.Critical)
             Throw ex
         Finally
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
         Return NextFile
     End Function
@@ -1185,11 +1185,11 @@ LoopExit:
     ''' </summary>
     Private Function FindNextElement(ByVal Agent As SPIAgentItem) As SPIAgentItem.SPI_FIND_DATA_MEMBER
         Dim NextElement As SPIAgentItem.SPI_FIND_DATA_MEMBER = Nothing
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim SPI_FIND_DATA_Ptr As SPIAgentItem.SPI_FIND_DATA
         NextElement.cFileName = ""
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.FindNextElement", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.FindNextElement", -2)
             ' Entries are packed back to back between the buffer start and m_ptrFindBufferEnd.
             ' Reaching the end triggers the next fetch.
             If m_ptrFindMember.ToInt64 >= m_ptrFindBufferEnd.ToInt64 Then
@@ -1215,7 +1215,7 @@ LoopExit:
             ' caller's loop.
             SPI_AssertNotify(ex, , , MsgBoxStyle.Critical)
         Finally
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
         Return NextElement
     End Function
@@ -1225,11 +1225,11 @@ LoopExit:
     ''' logged rather than thrown, so the caller carries on.
     ''' </summary>
     Private Sub SendConnect(ByVal OtherAgent As SPIAgentItem)
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim SyncObjSecurity As New SyncObjSecurityLib.SyncObjSecurity(cSPI, cSyncCommon)
 
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.SendConnect", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.SendConnect", -2)
             cSPI.cSPILog.InsertMsg("Other Agent Name = " & OtherAgent.AgentName & ", Other Agent GUID = " & OtherAgent.AgentConnect.AgentId.TargetGUID.ToString("B"), True, True)
             If Not cSyncAsyncMsgs.ConnectToAgentForStatus( _
             OtherAgent.AgentName, OtherAgent.ServerId, OtherAgent.AgentConnect.AgentId.TargetGUID, _
@@ -1242,19 +1242,19 @@ LoopExit:
             cSyncCommon.DebugNotify(String.Format(SPI_Msg(3416) _
                 & SPI_Msg(3654), cSPI.SPIErr_Number, cSPI.SPIErr_Description))
         Finally
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
     Private Sub AgentSet_AgentConnectionLost(ByVal Agent As SPIAgentSetLib.SPIAgentItem) Handles AgentSet.AgentConnectionLost
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Try ' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.AgentSet_AgentConnectionLost", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.AgentSet_AgentConnectionLost", -2)
 
         Catch ex As Exception ' Handle unexpected exceptions
             cSPI.SPI_DebugNotify(ex, , MsgBoxStyle.Critical)
         Finally
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
@@ -1292,10 +1292,10 @@ LoopExit:
         ' Finally block clears the flag again, including on the Exit Sub paths inside the Try.
         If BusyWithMessages Then Exit Sub '''' No reentry
 
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim StringPointer As IntPtr
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.cSyncAsyncMsgs_AsyncEvent", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.cSyncAsyncMsgs_AsyncEvent", -2)
             BusyWithMessages = True '''' No reentry
             ' Once Main has started teardown, late records are ignored.
             If cSPI.SPI_TerminateProgram Then Exit Sub
@@ -1329,15 +1329,15 @@ LoopExit:
             cSyncCommon.DebugNotify(ex,,MsgBoxStyle.Critical)
         Finally
             BusyWithMessages = False '''' No reentry
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
     Private Sub cSyncAsyncMsgs_ConnectionDropped(ByVal Sender As SyncAsyncMsgsLib.SyncAsyncMsgs, ByVal Agent As SPIAgentSetLib.SPIAgentItem, ByVal IsPreview As Boolean) Handles cSyncAsyncMsgs.ConnectionDropped
         If BusyWithMessages Then Exit Sub '''' No reentry
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Try '''' Set the SPI_Err parms for the current routine.
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.cSyncAsyncMsgs_ConnectionDropped", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.cSyncAsyncMsgs_ConnectionDropped", -2)
             CmdResponse.Success = True
             ResponseMsg = ""
             MyEvent.Set()
@@ -1346,7 +1346,7 @@ LoopExit:
             cSyncCommon.DebugNotify(ex,,MsgBoxStyle.Critical)
         Finally
             BusyWithMessages = False '''' No reentry
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
@@ -1355,10 +1355,10 @@ LoopExit:
     ''' is reported and the next service is still tried.
     ''' </summary>
     Private Sub ServicesStart()
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim SchedCtl As ServiceController = Nothing
         Try
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.ServicesStart", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.ServicesStart", -2)
             SchedCtl = New ServiceController
             SchedCtl.MachineName = m_ServiceServer
             ServiceStart("SpiVssSvc", SchedCtl)
@@ -1368,7 +1368,7 @@ LoopExit:
             SPI_AssertNotify(ex, , , MsgBoxStyle.Critical)
         Finally
             If Not SchedCtl Is Nothing Then SchedCtl.Dispose() : SchedCtl = Nothing
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 
@@ -1417,10 +1417,10 @@ LoopExit:
     ''' Stops the services in reverse order: scheduler first, VSS last.
     ''' </summary>
     Private Sub ServicesStop()
-        Dim IdleCount As Integer
+        Dim RoutineId As Integer
         Dim SchedCtl As ServiceController = Nothing
         Try
-            IdleCount = cSPI.SPI_RoutinePush("MSyncCmd.ServicesStop", -2)
+            RoutineId = cSPI.SPI_RoutinePush("MSyncCmd.ServicesStop", -2)
             SchedCtl = New ServiceController
             SchedCtl.MachineName = m_ServiceServer
             ServiceStop(cSPI.ProductName & "Scheduler", SchedCtl)
@@ -1430,7 +1430,7 @@ LoopExit:
             SPI_AssertNotify(ex, , , MsgBoxStyle.Critical)
         Finally
             If Not SchedCtl Is Nothing Then SchedCtl.Dispose() : SchedCtl = Nothing
-            cSPI.SPI_RoutinePop(IdleCount)
+            cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Sub
 

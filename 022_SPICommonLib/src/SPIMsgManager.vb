@@ -437,11 +437,11 @@ Public Module SPIMsgManager
     ''' <summary>
     ''' SPI_RoutinePush flag of routines pushed without flags.
     ''' </summary>
-    Public Const sembypass As Integer = SPICommon.SPI_NOFLAGS
+    Public Const RoutinePushNoFlags As Integer = SPICommon.SPI_NOFLAGS
 
     ''' <summary>
     ''' The date callers pass as the third argument of SyncControlValueGet.
     ''' </summary>
-    Public Const cCOL As Date = #1/1/1900#
+    Public Const ControlValueMinDate As Date = #1/1/1900#
 
 End Module
