@@ -1,5 +1,5 @@
 // Compile-only stand-in for Telerik UI for WPF (Telerik.Windows.Controls, .GridView, .Navigation): the types
-// and members that 019_SyncStatus6 and 020_SyncStatusD use in code and XAML. Nothing here draws or sorts;
+// and members that SyncStatus6 and SyncStatusD use in code and XAML. Nothing here draws or sorts;
 // WPF does not run under Mono, so the windows that use it are built, not shown.
 using System;
 using System.Collections;
