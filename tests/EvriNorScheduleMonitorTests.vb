@@ -368,6 +368,25 @@ Public Class EvriNorScheduleMonitorTests
 		Desk.Dispose()
 	End Sub
 
+	' A new archive rule Keep, with an interval of two (three versions) and a never-ending one.
+	Private Shared Sub NewRuleWithTwoIntervals(ByVal Dlg As Form, ByVal Reply As Replies)
+		Reply.On("FArchiveRuleName", Sub(f)
+			                             Member(f, "txtRuleName").Text = "Keep"
+			                             Click(f, "cmdSave_Click")
+		                             End Sub)
+		Reply.On("FArchiveRuleInterval", Sub(f)
+			                                 Member(f, "nudCount").Value = 2
+			                                 Member(f, "nudMaxVersions").Value = 3
+			                                 Click(f, "cmdOK_Click")
+		                                 End Sub)
+		Click(Dlg, "cmdNewRule_Click")
+		Reply.On("FArchiveRuleInterval", Sub(f)
+			                                 Member(f, "chkNeverEnds").Checked = True
+			                                 Click(f, "cmdOK_Click")
+		                                 End Sub)
+		Click(Dlg, "cmdNewInterval_Click")
+	End Sub
+
 	<Fact>
 	Public Sub ArchiveRules_NewIntervalsRenameDelete()
 		Dim DB As String = "", Rel As Integer
@@ -380,18 +399,7 @@ Public Class EvriNorScheduleMonitorTests
 		                                                          End Sub
 		Using Reply As New Replies
 			Dlg.Show()
-			Reply.On("FArchiveRuleName", Name("Keep"))
-			Reply.On("FArchiveRuleInterval", Sub(f)
-				                                 Member(f, "nudCount").Value = 2
-				                                 Member(f, "nudMaxVersions").Value = 3
-				                                 Click(f, "cmdOK_Click")
-			                                 End Sub)
-			Click(Dlg, "cmdNewRule_Click")
-			Reply.On("FArchiveRuleInterval", Sub(f)
-				                                 Member(f, "chkNeverEnds").Checked = True
-				                                 Click(f, "cmdOK_Click")
-			                                 End Sub)
-			Click(Dlg, "cmdNewInterval_Click")
+			NewRuleWithTwoIntervals(Dlg, Reply)
 			Assert.Equal({"172800:3", "5983891200:2"}, Rows(DB, "SELECT IntervalEnd, MaxVersions FROM ArchiveRules WHERE ArchiveRuleName = 'Keep' ORDER BY IntervalEnd").Select(Function(r) CLng(r(0)) & ":" & r(1)))
 			' The never-ending interval opens as one and stays one.
 			CType(Member(Dlg, "lvwIntervals"), ListView).Items(1).Selected = True
@@ -421,21 +429,7 @@ Public Class EvriNorScheduleMonitorTests
 		Dim Dlg As Form = CType(Activator.CreateInstance(Asm.GetType("EvriNor.FArchiveRule"), True), Form)
 		Using Reply As New Replies
 			Dlg.Show()
-			Reply.On("FArchiveRuleName", Sub(f)
-				                             Member(f, "txtRuleName").Text = "Keep"
-				                             Click(f, "cmdSave_Click")
-			                             End Sub)
-			Reply.On("FArchiveRuleInterval", Sub(f)
-				                                 Member(f, "nudCount").Value = 2
-				                                 Member(f, "nudMaxVersions").Value = 3
-				                                 Click(f, "cmdOK_Click")
-			                                 End Sub)
-			Click(Dlg, "cmdNewRule_Click")
-			Reply.On("FArchiveRuleInterval", Sub(f)
-				                                 Member(f, "chkNeverEnds").Checked = True
-				                                 Click(f, "cmdOK_Click")
-			                                 End Sub)
-			Click(Dlg, "cmdNewInterval_Click")
+			NewRuleWithTwoIntervals(Dlg, Reply)
 			Dlg.Close()
 			' Opened again, the dialog shows the first interval selected; Remove Interval removes that one.
 			Dlg = CType(Activator.CreateInstance(Asm.GetType("EvriNor.FArchiveRule"), True), Form)
