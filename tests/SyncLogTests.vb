@@ -234,6 +234,15 @@ Public Class SyncLogTests
 	End Sub
 
 	<Fact>
+	Public Sub Events_DescendingOnTheDefaultColumns()
+		Dim AdoNet As SPIAdoNet = Start()
+		Dim R As Object = NewRetriever(102, AdoNet, SPICommon.EventSeverity.Severity_Dbg)
+		R.FileEventsFilter = "2"
+		R.SortAscending = False                                          ' no column set: EventTime, EventNum
+		Assert.Equal({47, 46, 45, 44, 37, 30, 23, 16, 9, 2, 1}, PagedEventNums(R))
+	End Sub
+
+	<Fact>
 	Public Sub Details_StepsThroughTheShownEvents()
 		Start()
 		Dim F As Form = MainForm(30)

@@ -419,7 +419,7 @@ Friend Class SPIJobLogDataRetriever
         Dim sortColumnValue As String = Me.m_SortOnColumns
         If Not Me.SortAscending AndAlso Not sortColumnValue.ToLower().EndsWith(" desc") Then
             '' We're supposed to sort in descending order; append 'DESC' to the column names being sorted in ascending
-            sortColumnValue = sortColumnValue + " desc"
+            sortColumnValue = sortColumnValue.Replace(",", " desc,") + " desc"
         End If
 
         Dim jetJoblogCmd As New System.Text.StringBuilder("SELECT ")
@@ -460,7 +460,7 @@ Friend Class SPIJobLogDataRetriever
                                   "ORDER BY {2} {3}", _
                                   CommaSeparatedListOfColumnNames, _
                                   BuildQueryWhereForDetails(), _
-                                  SortColumn, _
+                                  IIf(Expression:=SortAscending OrElse SortColumn.ToLower().EndsWith(" desc"), Truepart:=SortColumn, FalsePart:=SortColumn.Replace(",", " DESC,")), _
                                   IIf(Expression:=SortAscending OrElse SortColumn.ToLower().EndsWith(" desc"), Truepart:="", FalsePart:="DESC"))
         Return jetJoblogCmd.ToString()
     End Function
