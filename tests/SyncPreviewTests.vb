@@ -246,6 +246,24 @@ Public Class SyncPreviewTests
 		EndJob()
 	End Sub
 
+	' A file whose target errs (28) and whose source copies: the skip resolves its error, the undo counts it again.
+	<Fact>
+	Public Sub Override_UndoCountsTheErrorAgain()
+		OpenPreview()
+		Dim AdoNet As SPIAdoNet = OpenDB()
+		AdoNet.ExecuteCmd("UPDATE FileHistory SET FileAction = 28 WHERE FileName = 'a.txt' AND RootNumber = 2")
+		AdoNet.Dispose()
+		ShowRoot("a.txt")
+		Dim Errors As Integer = CInt(Member("NumErrors"))
+		Override(2, False)
+		Assert.Equal(Errors - 1, CInt(Member("NumErrors")))
+		Override(6, False)
+		Assert.Equal("5/0 28/0", Actions("a.txt"))
+		Assert.Equal(Errors, CInt(Member("NumErrors")))
+		Run("FSyncPreview_FormClosed", Form, Nothing)
+		EndJob()
+	End Sub
+
 	' The override menu of a grid row opened after one of the tree acts on that row alone, not on the node's files.
 	<Fact>
 	Public Sub Override_FromTheGridAfterTheTreeActsOnTheRow()

@@ -405,10 +405,10 @@ Partial Friend Class FSyncPreview
 
             'let's reset the errors count
             If AnyCopies Then
-                ErrorResolved = False
+                ErrorResolved = True
                 For Each ThisHistRec In FileActionsRow.GetFileHistoryRows()
-                    If ThisHistRec.FileAction <> SyncActions.cError Then
-                        ErrorResolved = True
+                    If ThisHistRec.FileAction = SyncActions.cError Then
+                        ErrorResolved = False
                     End If
                 Next
                 If ErrorResolved Then
