@@ -164,6 +164,23 @@ Public Class AgentTests
 		End Try
 	End Sub
 
+	' A stop in the service's first second, before its thread made the program's cSPI: the stop
+	' makes no stand-in cSPI, which would keep the thread's own from being set.
+	<Fact>
+	Public Sub AgentService_StopBeforeItsThreadStarted_LeavesCSPIToTheThread()
+		Dim Exe As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(AgentTests).Assembly.Location), "..", "..", "bin", "SPIAgentService.exe"))
+		Dim Saved As SPICommon = If(SPIMsgManager.IsSPICommonInitialized, SPIMsgManager.cSPI, Nothing)
+		SPIMsgManager.cSPI = Nothing
+		Try
+			Dim Service As Object = Activator.CreateInstance(Reflection.Assembly.LoadFrom(Exe).GetType("SPIAgentService.SPIAgentService"), True)
+			Service.GetType.GetMethod("OnStop", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Service, Nothing)
+			Assert.False(SPIMsgManager.IsSPICommonInitialized)
+		Finally
+			SPIMsgManager.cSPI = Nothing
+			SPIMsgManager.cSPI = Saved
+		End Try
+	End Sub
+
 	<Fact>
 	Public Sub AgentErrors_ReachTheCaller()
 		Dim Folder As String = NewFolder()

@@ -167,7 +167,9 @@ Class SPIAgentService
     Protected Overrides Sub OnStop()
         Dim hRtn As Integer
         Try
-            hRtn = SPIMsgManager.cSPI.SPI_RoutinePush("SPIAgentService.OnStop", -2)
+            ' A stop in the first second comes before ServiceThread creates cSPI; as in OnShutdown,
+            ' every use here is guarded so no default instance is made in its place.
+            If SPIMsgManager.IsSPICommonInitialized Then hRtn = SPIMsgManager.cSPI.SPI_RoutinePush("SPIAgentService.OnStop", -2)
 
             ' I don't think we should ever need this long, but we're being really careful
             ' and want to be sure we don't give back control to the SCM before we are ready
@@ -181,7 +183,7 @@ Class SPIAgentService
             ' tell these worker threads to exit as soon as possible (well within the RequestTime we just requested)
             ' this is a signal based system, and its really not safe to call kill or terminate on .NET threads much
             ' under the CLR like that, so we set flags that the threads respect
-            SPIMsgManager.cSPI.SPI_TerminateProgram = True
+            If SPIMsgManager.IsSPICommonInitialized Then SPIMsgManager.cSPI.SPI_TerminateProgram = True
 
             ' signal the service thread that the service should stop
             If Not threadService Is Nothing Then
@@ -195,10 +197,10 @@ Class SPIAgentService
             ' set a good exit code
             ExitCode() = 0
         Catch exp As Exception
-            SPIMsgManager.SPI_AssertNotify(exp, "", "", MsgBoxStyle.Critical)
+            If SPIMsgManager.IsSPICommonInitialized Then SPIMsgManager.SPI_AssertNotify(exp, "", "", MsgBoxStyle.Critical)
         Finally
             ' Pop runs in Finally so it is balanced with the push even when stopping throws.
-            SPIMsgManager.cSPI.SPI_RoutinePop(hRtn)
+            If SPIMsgManager.IsSPICommonInitialized Then SPIMsgManager.cSPI.SPI_RoutinePop(hRtn)
 
         End Try
 
