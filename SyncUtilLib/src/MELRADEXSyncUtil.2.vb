@@ -317,7 +317,7 @@ ErrorHandler:
 			' into an existing database or into SQL Server.
 			If Not CopyToExistingDB Then
 				If NewDBFormat = "Jet" Then
-					If Not RenameJetDatabase() Then : ConvertDatabase5xToCurrent = True : Exit Function : End If
+					If Not RenameJetDatabase() Then : ConvertDatabase5xToCurrent = False : Exit Function : End If
 				End If
 			End If
 

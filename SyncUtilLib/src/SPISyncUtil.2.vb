@@ -138,9 +138,9 @@ Partial Public Class SPISyncUtil
             If CopyToExistingDB = False AndAlso NewDBFormat = "Jet" Then
                 'we have the new one ready to rename
                 If RenameJetDatabase() = False Then
-                    ' A failed rename still returns True, so the Finally block neither restores
-                    ' the old connection nor deletes the copied file.
-                    Result = True
+                    ' A failed rename returns False. The old connection is already released
+                    ' above, so the Finally block neither restores it nor deletes the copied file.
+                    Result = False
                     Return Result
                 End If
             End If
@@ -337,9 +337,9 @@ Partial Public Class SPISyncUtil
             If CopyToExistingDB = False AndAlso NewDBFormat = "Jet" Then
                 'we have the new one ready to rename
                 If RenameJetDatabase() = False Then
-                    ' A failed rename still returns True, so the Finally block neither restores
-                    ' the old connection nor deletes the copied file.
-                    Result = True
+                    ' A failed rename returns False. The old connection is already released
+                    ' above, so the Finally block neither restores it nor deletes the copied file.
+                    Result = False
                     Return Result
                 End If
             End If
