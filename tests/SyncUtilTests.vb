@@ -219,6 +219,31 @@ Public Class SyncUtilTests
 		Assert.DoesNotContain(Name & "_copy", T.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
 	End Sub
 
+	' A copy of PriorityDefinitions stopped by a row it can't convert (one without LastAlterUser) closes its
+	' reader on the old database and takes its routine off the stack.
+	<Fact>
+	Public Sub CopyPriorityDefinitions_StoppedByARowReleasesItsReader()
+		Dim Name As String = NewConfigDB("suprio")
+		Execute(Name, "INSERT INTO PriorityDefinitions (PriorityId, PriorityName) VALUES (90, 'Bulk')")
+		Dim Util As New SPISyncUtil(cSPI), Old As SPIAdoNet = Open(Name), Target As SPIAdoNet = Open(Name)
+		Dim M As Type = GetType(SPISyncUtil).Assembly.GetType("SyncUtilLib.MSPISyncUtil"), S As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
+		Dim I As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+		M.GetField("cOldAdoNet", S).SetValue(Nothing, Old) : M.GetField("OldDB_SQLConnection", S).SetValue(Nothing, Old.SQLDBConnection)
+		M.GetField("cAdoNet", S).SetValue(Nothing, Target) : M.GetField("cSyncDBAccess", S).SetValue(Nothing, New SyncDBAccess(cSPI, Target))
+		GetType(SPISyncUtil).GetField("WelcomeForm", I).SetValue(Util, Activator.CreateInstance(GetType(SPISyncUtil).Assembly.GetType("SyncUtilLib.FSPISyncWelcome")))
+		Dim Depth As Integer = cSPI.SPI_StackEntries
+		Try
+			Assert.ThrowsAny(Of Exception)(Sub() GetType(SPISyncUtil).GetMethod("CopyPriorityDefinitionsTable", I).Invoke(Util, {60}))
+			Assert.Equal(Depth, cSPI.SPI_StackEntries)
+			Assert.Equal(1, CInt(New SqlClient.SqlCommand("SELECT 1", Old.SQLDBConnection).ExecuteScalar))
+		Finally
+			For Each F As String In {"cOldAdoNet", "OldDB_SQLConnection", "cAdoNet", "cSyncDBAccess"}
+				M.GetField(F, S).SetValue(Nothing, Nothing)
+			Next
+			Old.Dispose() : Target.Dispose() : Util.Dispose()
+		End Try
+	End Sub
+
 	' A drop that fails for good (no such database) gives up at once; only a database in use is retried, for up to five minutes.
 	<Fact>
 	Public Sub DropSQLDatabase_GivesUpOnAMissingDatabase()

@@ -234,10 +234,14 @@ Partial Public Class SPISyncUtil
         Catch Ex As System.Exception
             ' Throw rethrows and keeps the original stack trace.
             Throw
+        Finally
+            ' Closes the reader if the loop was left early and always pops the routine entry.
+            If rdrPriorityDefinitions IsNot Nothing Then
+                rdrPriorityDefinitions.Close()
+                rdrPriorityDefinitions = Nothing
+            End If
+            SPIMsgManager.cSPI.SPI_RoutinePop(liOldTab)
         End Try
-
-
-        SPIMsgManager.cSPI.SPI_RoutinePop(liOldTab)
     End Sub
 
     ''' <summary>
