@@ -442,6 +442,35 @@ Public Class EvriNorScheduleMonitorTests
 		Desk.Dispose()
 	End Sub
 
+	' A new interval left at its one day, when the rule has a one-day interval already, is refused.
+	<Fact>
+	Public Sub ArchiveRules_NewIntervalLikeAnotherIsRefused()
+		Dim DB As String = "", Rel As Integer
+		Dim Desk As Form = NewDesktop("/tmp/evad", DB, Rel)
+		Dim Dlg As Form = CType(Activator.CreateInstance(Asm.GetType("EvriNor.FArchiveRule"), True), Form)
+		Dim Intervals As Integer
+		Dim OneDay As Action(Of Form) = Sub(f)
+			                                Click(f, "cmdOK_Click")
+			                                Intervals = CInt(Member(Member(f, "ArchiveRuleItem"), "NumIntervals"))
+			                                If f.Visible Then Click(f, "cmdCancel_Click")
+		                                End Sub
+		Using Reply As New Replies
+			Dlg.Show()
+			Reply.On("FArchiveRuleName", Sub(f)
+				                             Member(f, "txtRuleName").Text = "Keep"
+				                             Click(f, "cmdSave_Click")
+			                             End Sub)
+			Reply.On("FArchiveRuleInterval", OneDay)
+			Click(Dlg, "cmdNewRule_Click")
+			Reply.On("FArchiveRuleInterval", OneDay)
+			Click(Dlg, "cmdNewInterval_Click")
+			Dlg.Close()
+		End Using
+		Assert.Equal(1, Intervals)
+		Assert.Equal({"86400"}, Rows(DB, "SELECT IntervalEnd FROM ArchiveRules").Select(Function(r) CStr(CLng(r(0)))))
+		Desk.Dispose()
+	End Sub
+
 	<Fact>
 	Public Sub Security_InheritanceOffCopiesTheFolderEntriesAndOnDropsThem()
 		Dim DB As String = "", Rel As Integer

@@ -128,7 +128,7 @@ Friend Class FArchiveRuleInterval
 
             'Verify the interval does not already exist 
             '(but if this is an existing interval, and the interval was not changed, don't check)
-            If CurrentUnit <> OrigUnit OrElse CurrentCount <> OrigCount Then
+            If CurrentInterval <= 0 OrElse CurrentUnit <> OrigUnit OrElse CurrentCount <> OrigCount Then
                 'It changed, see if it does already exist
                 For i = 1 To ArchiveRuleItem.NumIntervals
                     ' A match needs both the count and the unit to be equal, so 7 days and 1 week
