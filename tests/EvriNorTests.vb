@@ -350,6 +350,23 @@ Public Class EvriNorTests
 		Desk.Dispose()
 	End Sub
 
+	' Asked to start a scheduler a second time, the desktop asks again (with none there, each time two boxes).
+	<Fact>
+	Public Sub ActivateScheduler_AsksAgainOnTheNextCall()
+		Dim DB As String = ""
+		NewDB("/tmp/evactivate", DB)
+		Dim Desk As Form = Desktop(DB)
+		Globals.GetMethod("SchedulersLoadRows", AnyMember).Invoke(Nothing, Nothing)
+		Dim Overdue As Object = [Enum].ToObject(Asm.GetType("EvriNor.FSPIDesktop+LoadSchedPrompt"), 0)
+		Using Answer As New Answers
+			For Each Told As Integer In {2, 4}
+				Invoke(Desk, "ActivateScheduler", Overdue, "")
+				Assert.Equal(Told, Answer.Boxes)
+			Next
+		End Using
+		Desk.Dispose()
+	End Sub
+
 	' A delete asked for while another job holds the tree is refused and leaves that job's hold.
 	<Fact>
 	Public Sub Delete_WhileBusy_KeepsTheOtherJobsHold()

@@ -314,6 +314,7 @@ Partial Friend Class FSPIDesktop
     Public Function ActivateScheduler(ByRef Prompt As LoadSchedPrompt, ByVal ServerName As String) As Boolean
         Dim MsgText As String    'holds the prompt that will be displayed
         Dim RoutineId As Integer
+        Dim SetCi As Boolean     'this call set ci, so it clears it when done
 
         Try
             RoutineId = cSPI.SPI_RoutinePush("FSPIDesktop.ActivateScheduler", -2)
@@ -334,6 +335,7 @@ Partial Friend Class FSPIDesktop
                 Exit Try 'if we're already executing this function, don't mess with it
             End If
             ci = True
+            SetCi = True
 
             ' rsp starts as No, so a Prompt value not handled below shows nothing and changes
             ' nothing.
@@ -390,6 +392,7 @@ Partial Friend Class FSPIDesktop
 
             AssertDebugNotify(ex)
         Finally
+            If SetCi Then ci = False
             cSPI.SPI_RoutinePop(RoutineId)
         End Try
     End Function
