@@ -367,6 +367,24 @@ Public Class EvriNorTests
 		Desk.Dispose()
 	End Sub
 
+	' Running a relation takes the scheduler of this computer, though another one logged on after it.
+	<Fact>
+	Public Sub NodeToScheduler_KeepsThisComputersScheduler()
+		Dim DB As String = ""
+		NewDB("/tmp/evlocal", DB)
+		Dim Desk As Form = Desktop(DB)
+		Dim Access As New SyncDBAccess(SPIMsgManager.cSPI, Open(DB))
+		AddRow(Access, "AgentLogons", "AgentPgmID", CInt(SPICommon.AgentPgmIDs.Scheduler), "Computer", SPIMsgManager.cSPI.SPI_GetComputerName, "AgentGUID", "{00000000-0000-0000-0000-000000000001}", "Logon", Date.UtcNow.AddHours(-1))
+		AddRow(Access, "AgentLogons", "AgentPgmID", CInt(SPICommon.AgentPgmIDs.Scheduler), "Computer", "elsewhere", "AgentGUID", "{ffffffff-0000-0000-0000-000000000002}", "Logon", Date.UtcNow)
+		Access.AdoNet.Dispose()
+		Dim Args() As Object = {FindNode(Tree(Desk).Nodes, "Docs"), Nothing}
+		Using New Answers
+			Assert.True(CBool(Invoke(Desk, "NodeToScheduler", Args)))
+		End Using
+		Assert.Equal(SPIMsgManager.cSPI.SPI_GetComputerName, CStr(CallByName(Args(1), "Computer", CallType.Get)))
+		Desk.Dispose()
+	End Sub
+
 	' A delete asked for while another job holds the tree is refused and leaves that job's hold.
 	<Fact>
 	Public Sub Delete_WhileBusy_KeepsTheOtherJobsHold()

@@ -485,7 +485,7 @@ Partial Friend Class FSPIDesktop
                 ' Only rows with an AgentGUID count as a logged-on scheduler.
                 If Not SR.AgentGUID = "" Then
                     'The selected Computer is running a scheduler
-                    If SchedulerRow Is Nothing OrElse SchedulerRow.Computer.ToLower = cSPI.SPI_GetComputerName.ToLower Then
+                    If SchedulerRow Is Nothing OrElse SR.Computer.ToLower = cSPI.SPI_GetComputerName.ToLower Then
                         SchedulerRow = SR
                     End If
                 End If
