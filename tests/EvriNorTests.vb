@@ -385,6 +385,26 @@ Public Class EvriNorTests
 		Desk.Dispose()
 	End Sub
 
+	' A save whose relation another user deleted meanwhile keeps none of its other changes (the folder's new name).
+	<Fact>
+	Public Sub Save_ConflictOnALaterTableKeepsNoEarlierOne()
+		Dim DB As String = ""
+		NewDB("/tmp/evconflict", DB)
+		Dim Desk As Form = Desktop(DB)
+		Dim Folder As String = CStr(Query(DB, "SELECT FolderName FROM DesktopFolders").Single()(0))
+		Dim Tables As SyncDBLib.DBTables = CType(Globals.GetField("cSyncDBAccess", AnyMember).GetValue(Nothing), SyncDBAccess).Tables
+		Tables.DesktopFolders.Rows(0)("FolderName") = "Renamed"
+		Tables.RelationRoots.Rows(0)("RelationName") = "Docs 2"
+		Dim AdoNet As SPIAdoNet = Open(DB)
+		AdoNet.ExecuteCmd("DELETE FROM RelationRoots")
+		AdoNet.Dispose()
+		Using New Answers
+			Assert.ThrowsAny(Of Exception)(Function() Invoke(Desk, "SaveDBTables"))
+		End Using
+		Assert.Equal(Folder, CStr(Query(DB, "SELECT FolderName FROM DesktopFolders").Single()(0)))
+		Desk.Dispose()
+	End Sub
+
 	' A delete asked for while another job holds the tree is refused and leaves that job's hold.
 	<Fact>
 	Public Sub Delete_WhileBusy_KeepsTheOtherJobsHold()

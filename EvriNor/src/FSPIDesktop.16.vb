@@ -76,7 +76,7 @@ Partial Friend Class FSPIDesktop
 
         Catch ex As System.Data.DBConcurrencyException
             cSPI.cSPILog.InsertMsg(ex.ToString, True, True)
-            cAdoNet.CommitTransaction(False)
+            cAdoNet.RollbackTransaction()
             If bExit Then
                 cAdoNet.CloseDB(False)
             End If
