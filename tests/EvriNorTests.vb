@@ -405,6 +405,27 @@ Public Class EvriNorTests
 		Desk.Dispose()
 	End Sub
 
+	' A save whose new relation is refused by the database (its id taken meanwhile) keeps none of its other changes.
+	<Fact>
+	Public Sub Save_FailureOnALaterTableKeepsNoEarlierOne()
+		Dim DB As String = ""
+		NewDB("/tmp/evfailed", DB)
+		Dim Desk As Form = Desktop(DB)
+		Dim Folder As String = CStr(Query(DB, "SELECT FolderName FROM DesktopFolders").Single()(0))
+		Dim Tables As SyncDBLib.DBTables = CType(Globals.GetField("cSyncDBAccess", AnyMember).GetValue(Nothing), SyncDBAccess).Tables
+		Tables.DesktopFolders.Rows(0)("FolderName") = "Renamed"
+		Dim Copy As DataRow = Tables.RelationRoots.NewRow
+		Copy.ItemArray = Tables.RelationRoots.Rows(0).ItemArray
+		Copy("RelationId") = 99
+		Tables.RelationRoots.Rows.Add(Copy)
+		Dim AdoNet As SPIAdoNet = Open(DB)
+		AdoNet.ExecuteCmd("INSERT INTO RelationRoots (RelationId, RelationName, DesktopFolderId, Flags) VALUES (99, 'Pics', 0, 2048)")
+		AdoNet.Dispose()
+		Assert.ThrowsAny(Of Exception)(Function() Invoke(Desk, "SaveDBTables"))
+		Assert.Equal(Folder, CStr(Query(DB, "SELECT FolderName FROM DesktopFolders").Single()(0)))
+		Desk.Dispose()
+	End Sub
+
 	' A delete asked for while another job holds the tree is refused and leaves that job's hold.
 	<Fact>
 	Public Sub Delete_WhileBusy_KeepsTheOtherJobsHold()

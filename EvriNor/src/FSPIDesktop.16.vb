@@ -122,8 +122,8 @@ Partial Friend Class FSPIDesktop
             ' the data sets no longer hold unsaved changes.
             cSyncDBAccess.Tables.RejectChanges()
 
-            'Commit the transaction
-            cAdoNet.CommitTransaction(False)
+            'Roll back the transaction, so no table is saved in part
+            cAdoNet.RollbackTransaction()
             If bExit Then
                 cAdoNet.CloseDB(False)
             End If
