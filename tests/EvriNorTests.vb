@@ -350,6 +350,82 @@ Public Class EvriNorTests
 		Desk.Dispose()
 	End Sub
 
+	' Asked to start a scheduler a second time, the desktop asks again (with none there, each time two boxes).
+	<Fact>
+	Public Sub ActivateScheduler_AsksAgainOnTheNextCall()
+		Dim DB As String = ""
+		NewDB("/tmp/evactivate", DB)
+		Dim Desk As Form = Desktop(DB)
+		Globals.GetMethod("SchedulersLoadRows", AnyMember).Invoke(Nothing, Nothing)
+		Dim Overdue As Object = [Enum].ToObject(Asm.GetType("EvriNor.FSPIDesktop+LoadSchedPrompt"), 0)
+		Using Answer As New Answers
+			For Each Told As Integer In {2, 4}
+				Invoke(Desk, "ActivateScheduler", Overdue, "")
+				Assert.Equal(Told, Answer.Boxes)
+			Next
+		End Using
+		Desk.Dispose()
+	End Sub
+
+	' Running a relation takes the scheduler of this computer, though another one logged on after it.
+	<Fact>
+	Public Sub NodeToScheduler_KeepsThisComputersScheduler()
+		Dim DB As String = ""
+		NewDB("/tmp/evlocal", DB)
+		Dim Desk As Form = Desktop(DB)
+		Dim Access As New SyncDBAccess(SPIMsgManager.cSPI, Open(DB))
+		AddRow(Access, "AgentLogons", "AgentPgmID", CInt(SPICommon.AgentPgmIDs.Scheduler), "Computer", SPIMsgManager.cSPI.SPI_GetComputerName, "AgentGUID", "{00000000-0000-0000-0000-000000000001}", "Logon", Date.UtcNow.AddHours(-1))
+		AddRow(Access, "AgentLogons", "AgentPgmID", CInt(SPICommon.AgentPgmIDs.Scheduler), "Computer", "elsewhere", "AgentGUID", "{ffffffff-0000-0000-0000-000000000002}", "Logon", Date.UtcNow)
+		Access.AdoNet.Dispose()
+		Dim Args() As Object = {FindNode(Tree(Desk).Nodes, "Docs"), Nothing}
+		Using New Answers
+			Assert.True(CBool(Invoke(Desk, "NodeToScheduler", Args)))
+		End Using
+		Assert.Equal(SPIMsgManager.cSPI.SPI_GetComputerName, CStr(CallByName(Args(1), "Computer", CallType.Get)))
+		Desk.Dispose()
+	End Sub
+
+	' A save whose relation another user deleted meanwhile keeps none of its other changes (the folder's new name).
+	<Fact>
+	Public Sub Save_ConflictOnALaterTableKeepsNoEarlierOne()
+		Dim DB As String = ""
+		NewDB("/tmp/evconflict", DB)
+		Dim Desk As Form = Desktop(DB)
+		Dim Folder As String = CStr(Query(DB, "SELECT FolderName FROM DesktopFolders").Single()(0))
+		Dim Tables As SyncDBLib.DBTables = CType(Globals.GetField("cSyncDBAccess", AnyMember).GetValue(Nothing), SyncDBAccess).Tables
+		Tables.DesktopFolders.Rows(0)("FolderName") = "Renamed"
+		Tables.RelationRoots.Rows(0)("RelationName") = "Docs 2"
+		Dim AdoNet As SPIAdoNet = Open(DB)
+		AdoNet.ExecuteCmd("DELETE FROM RelationRoots")
+		AdoNet.Dispose()
+		Using New Answers
+			Assert.ThrowsAny(Of Exception)(Function() Invoke(Desk, "SaveDBTables"))
+		End Using
+		Assert.Equal(Folder, CStr(Query(DB, "SELECT FolderName FROM DesktopFolders").Single()(0)))
+		Desk.Dispose()
+	End Sub
+
+	' A save whose new relation is refused by the database (its id taken meanwhile) keeps none of its other changes.
+	<Fact>
+	Public Sub Save_FailureOnALaterTableKeepsNoEarlierOne()
+		Dim DB As String = ""
+		NewDB("/tmp/evfailed", DB)
+		Dim Desk As Form = Desktop(DB)
+		Dim Folder As String = CStr(Query(DB, "SELECT FolderName FROM DesktopFolders").Single()(0))
+		Dim Tables As SyncDBLib.DBTables = CType(Globals.GetField("cSyncDBAccess", AnyMember).GetValue(Nothing), SyncDBAccess).Tables
+		Tables.DesktopFolders.Rows(0)("FolderName") = "Renamed"
+		Dim Copy As DataRow = Tables.RelationRoots.NewRow
+		Copy.ItemArray = Tables.RelationRoots.Rows(0).ItemArray
+		Copy("RelationId") = 99
+		Tables.RelationRoots.Rows.Add(Copy)
+		Dim AdoNet As SPIAdoNet = Open(DB)
+		AdoNet.ExecuteCmd("INSERT INTO RelationRoots (RelationId, RelationName, DesktopFolderId, Flags) VALUES (99, 'Pics', 0, 2048)")
+		AdoNet.Dispose()
+		Assert.ThrowsAny(Of Exception)(Function() Invoke(Desk, "SaveDBTables"))
+		Assert.Equal(Folder, CStr(Query(DB, "SELECT FolderName FROM DesktopFolders").Single()(0)))
+		Desk.Dispose()
+	End Sub
+
 	' A delete asked for while another job holds the tree is refused and leaves that job's hold.
 	<Fact>
 	Public Sub Delete_WhileBusy_KeepsTheOtherJobsHold()

@@ -76,7 +76,7 @@ Partial Friend Class FSPIDesktop
 
         Catch ex As System.Data.DBConcurrencyException
             cSPI.cSPILog.InsertMsg(ex.ToString, True, True)
-            cAdoNet.CommitTransaction(False)
+            cAdoNet.RollbackTransaction()
             If bExit Then
                 cAdoNet.CloseDB(False)
             End If
@@ -122,8 +122,8 @@ Partial Friend Class FSPIDesktop
             ' the data sets no longer hold unsaved changes.
             cSyncDBAccess.Tables.RejectChanges()
 
-            'Commit the transaction
-            cAdoNet.CommitTransaction(False)
+            'Roll back the transaction, so no table is saved in part
+            cAdoNet.RollbackTransaction()
             If bExit Then
                 cAdoNet.CloseDB(False)
             End If
