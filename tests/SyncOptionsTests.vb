@@ -162,6 +162,15 @@ Public Class SyncOptionsTests
 	End Sub
 
 	<Fact>
+	Public Sub FtpProfile_StoresModernTlsBesidesTheTickedOldOnes()
+		Dim Common As SyncCommon = Desktop()
+		ShowOptions(Common, Tab(5), Pick("comboFTPProfile", "(New)"), Pick("comboFTPConnectionType", "FTP / FTPS"), Type("txtProfileName", "Site"),
+					Sub(F) CType(Ctl(F, "ckbSSL30"), CheckBox).Checked = False, Click("cmdOK"))
+		' TLS 1.0 (2), 1.1 (4) and 1.2 (8); SSL 3.0 (1) is not ticked.
+		Assert.Equal(14, CInt(Query(Common, "SELECT TlsProtocols FROM FtpProfiles")(0)(0)))
+	End Sub
+
+	<Fact>
 	Public Sub FailedSave_WritesNoTable()
 		Dim Common As SyncCommon = Desktop()
 		' Another desktop saves a profile under the id this dialog gives its new one, so the second

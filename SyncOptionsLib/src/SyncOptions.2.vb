@@ -285,7 +285,7 @@ Partial Public Class SyncOptions
                                End If
                            End If
                            If hWnd = IntPtr.Zero OrElse hWnd = ckbSSL30.Handle OrElse hWnd = ckbTLS10.Handle Then
-                               Protocols = Rebex.Net.TlsVersion.SSL30 Or Rebex.Net.TlsVersion.TLS10
+                               Protocols = Rebex.Net.TlsVersion.SSL30 Or Rebex.Net.TlsVersion.TLS10 Or Rebex.Net.TlsVersion.Tls11 Or Rebex.Net.TlsVersion.Tls12
                                If Not ckbSSL30.Checked Then
                                    Protocols = Protocols And Not Rebex.Net.TlsVersion.SSL30
                                End If

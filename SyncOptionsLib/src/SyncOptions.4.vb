@@ -334,7 +334,7 @@ Partial Public Class SyncOptions
         Row.Port = If(Row.ConnectionType = 1, 21, 22)
         Row.ProxyPort = Row.Port
         Row.Passive = True
-        Row.TlsProtocols = Rebex.Net.TlsVersion.SSL30 Or Rebex.Net.TlsVersion.TLS10
+        Row.TlsProtocols = Rebex.Net.TlsVersion.SSL30 Or Rebex.Net.TlsVersion.TLS10 Or Rebex.Net.TlsVersion.Tls11 Or Rebex.Net.TlsVersion.Tls12
         Row.TlsCipherSuites = 15001156
         Row.LastAlterUser = cSPI.SPI_GetLogonId
         cSyncDBAccess.Tables.FtpProfiles.AddFtpProfilesRow(Row)
