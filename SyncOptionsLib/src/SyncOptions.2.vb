@@ -227,7 +227,7 @@ Partial Public Class SyncOptions
                                        If PriorityRow(ColIndex).GetType().ToString().Equals("System.DateTime") Then
                                            OriginalTime = New DateTime(CDate(PriorityRow(ColIndex, DataRowVersion.Original)).TimeOfDay.Ticks)
                                            If PriorityRow(ColIndex, DataRowVersion.Current).Equals(OriginalTime) Then
-                                               Exit For
+                                               Continue For
                                            End If
                                            PriorityChanged = True
                                            Exit For
