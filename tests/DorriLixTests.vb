@@ -232,4 +232,22 @@ Public Class DorriLixTests
 		Assert.Equal(SPIMsgManager.SPI_Msg(4418), ErrorText)
 	End Sub
 
+	<Fact>
+	Public Sub SendEmail_OverSslSendsTheGivenCredentials()
+		Dim Folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, "dorrilix" & Guid.NewGuid.ToString("N"))).FullName
+		Dim Port As Integer
+		Dim Sink As Process = StartSink(Folder, Port)
+		Dim ErrorText As String = ""
+		Try
+			Using Mailer As New QuameVan.SendEmail(Common()) With {.EnableSsl = True, .Register1 = SPILicenseLib.SPICrypto.Symmetric.TranslateTo("mailer", 1), .Register2 = SPILicenseLib.SPICrypto.Symmetric.TranslateTo("s3cret", 2)}
+				Assert.False(Mailer.SendEmail(ErrorText, "Body", "ann@example.com", , "Subject", "alerts@example.com", , , "127.0.0.1", , , Port))
+				' The client goes to the server (which offers no TLS) as the given user, not as the logged-on one.
+				Assert.Contains("StatusCode=", ErrorText)
+				Assert.Equal("mailer", CType(CType(GetType(QuameVan.SendEmail).GetProperty("m_SmtpClient", AnyMember).GetValue(Mailer), Mail.SmtpClient).Credentials, NetworkCredential).UserName)
+			End Using
+		Finally
+			Sink.Kill()
+		End Try
+	End Sub
+
 End Class

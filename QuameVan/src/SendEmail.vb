@@ -384,7 +384,7 @@ Public Class SendEmail
 				End If
 			End If
 
-			If EnableSsl Then
+			If EnableSsl AndAlso m_SmtpClient.Credentials Is Nothing Then
 				cSPI.cSPILog.InsertMsg("Forcing Default Credential of currently logged on user. ", , True)
 				m_SmtpClient.UseDefaultCredentials = True
 			End If
