@@ -379,4 +379,20 @@ Public Class EvriNorTests
 		Desktop(DB).Dispose()
 		Assert.Equal("", CStr(Query(DB, "SELECT SchedServer FROM Schedules WHERE ScheduleName = 'Watch'")(0)(0)))
 	End Sub
+
+	' Sizing the columns of a hidden list (ObteLix) leaves it hidden, in its own container.
+	<Fact>
+	Public Sub AutoSizeColumns_OfAHiddenListLeavesItHidden()
+		Using F As New Form, Box As New Panel, List As New ListView With {.View = View.Details, .Visible = False}
+			List.Columns.Add("Name")
+			List.Items.Add("A rather long item text")
+			Box.Controls.Add(List)
+			F.Controls.Add(Box)
+			F.Show()
+			If Not SPIMsgManager.IsSPICommonInitialized Then SPIMsgManager.cSPI = New SPICommon("EvriNor", SPICommon.ProductIds.EvriNor, "1.0", "1.0", False, SPICommon.AgentPgmIDs.EvriNor)
+			Call New ObteLix.SPIForms(SPIMsgManager.cSPI).lvwAutoSizeColumns(List, False)
+			Assert.False(List.Visible)
+			Assert.Same(Box, List.Parent)
+		End Using
+	End Sub
 End Class

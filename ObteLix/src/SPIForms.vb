@@ -581,9 +581,11 @@ ExitRoutine:
 
     If Not Visibility Then
       With Column.ListView
-        ' Restore the original parent (may be Nothing) and it's left property value
+        ' Restore the original parent (may be Nothing) and it's left property value, and hide it
+        ' again when its parent is shown (under a hidden parent its own visibility cannot be told)
         .Parent = Parent
         .Left = Left
+        If Parent Is Nothing OrElse Parent.Visible Then .Visible = False
       End With
     End If
 
