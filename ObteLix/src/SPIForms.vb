@@ -185,7 +185,7 @@ ErrHandler:
       PictureBox = CType(Form.ActiveForm.ActiveControl, PictureBox)
 
       CB = New DataObject()
-      CB.SetData(DataFormats.Bitmap, PictureBox.Image)
+      CB.SetData(DataFormats.Bitmap, PictureBox.Image.Clone())
       Clipboard.SetDataObject(CB)
       PictureBox.Image.Dispose()
       PictureBox.Image = Nothing
