@@ -395,4 +395,17 @@ Public Class EvriNorTests
 			Assert.Same(Box, List.Parent)
 		End Using
 	End Sub
+
+	' A new FTP server (QuaroTo) keeps its type and check date once its properties are read.
+	<Fact>
+	Public Sub NewFtpServer_KeepsItsFtpValues()
+		Dim DB As String = SyncUtilTests.NewConfigDB("ev")
+		Dim Servers As New QuaroTo.SPIServerSet(SPIMsgManager.cSPI, New SPIAgentSetLib.SPIAgentSet(SPIMsgManager.cSPI, True), Open(DB))
+		Servers.Initialize()
+		Dim Ftp As QuaroTo.SPIServerItem = Servers.AddServer("ftp.example.com", "", "", Nothing, Nothing, True)
+		Assert.NotEqual(0, CInt(Ftp.Flags And QuaroTo.SPIServerItem.ServersFlags.FTP))
+		Assert.Equal(2, CInt(Ftp.ServerType))
+		Servers.UpdateDatabase()
+		Assert.True(CDate(Query(DB, "SELECT DateChecked FROM Servers WHERE ServerName = 'ftp.example.com'")(0)(0)).Year > 1900)
+	End Sub
 End Class

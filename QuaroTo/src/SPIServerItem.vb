@@ -1211,6 +1211,8 @@ Partial Public Class SPIServerItem
                         ' Valid FTP server
                         .DateChecked = Date.UtcNow
                         .Flags = .Flags Or ServersFlags.FTP
+                        ' Loaded here, so KeepRowCurrent keeps these values instead of reloading them.
+                        m_SvrInfo.StructVersion = -5535
                     ElseIf Agent Is Nothing Then
                         ' Load empty row, as agent is not ready.  Server class will
                         ' need to figure out how to handle this!
