@@ -1,4 +1,5 @@
 Imports System.Data
+Imports System.IO
 Imports System.Windows.Forms
 Imports Infragistics.Win.UltraWinEditors
 Imports Infragistics.Win.UltraWinTabControl
@@ -14,7 +15,20 @@ Imports Xunit
 ' default 14333), opened as the desktop opens it and worked through its own controls. Runs under Xvfb.
 <Collection("ConfigDB")>
 Public Class SyncOptionsTests
+	Implements IDisposable
 	Private Shared ReadOnly Server As String = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SPI_SQL_PORT"), "14333")
+	' The dialog saves the options into the suite's shared options file, which the desktop's tests
+	' read too (a delete confirms only while ConfirmDelete is on); each test leaves it as it was.
+	Private Shared ReadOnly OptionsFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "BravaDor", "EvriNor", "Options.xml")
+	Private ReadOnly KeptOptions As Byte() = If(File.Exists(OptionsFile), File.ReadAllBytes(OptionsFile), Nothing)
+
+	Public Sub Dispose() Implements IDisposable.Dispose
+		If KeptOptions IsNot Nothing Then
+			File.WriteAllBytes(OptionsFile, KeptOptions)
+		ElseIf File.Exists(OptionsFile) Then
+			File.Delete(OptionsFile)
+		End If
+	End Sub
 
 	' A new configuration database, opened as the desktop opens it; the user confirms no deletes.
 	Private Shared Function Desktop() As SyncCommon
