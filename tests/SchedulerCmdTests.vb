@@ -95,7 +95,7 @@ Public Class SchedulerFixture
 	End Function
 
 	' Adds a row to Table and saves it; Values are name, value pairs.
-	Private Shared Function Fill(ByVal Access As SyncDBAccess, ByVal Table As String, ByVal ParamArray Values() As Object) As DataRow
+	Public Shared Function Fill(ByVal Access As SyncDBAccess, ByVal Table As String, ByVal ParamArray Values() As Object) As DataRow
 		Dim T As DataTable = Access.Tables.Tables(Table)
 		Access.DataAdapterInit(T)
 		Dim Row As DataRow = T.NewRow
@@ -107,9 +107,9 @@ Public Class SchedulerFixture
 		Return Row
 	End Function
 
-	' The schedule's row as the database holds it now.
-	Public Function Schedule(ByVal Id As Integer) As DataRow
-		Dim AdoNet As SPIAdoNet = Open(NewSPI(SPICommon.AgentPgmIDs.cNone))
+	' The schedule's row as the database (DB, else the fixture's) holds it now.
+	Public Function Schedule(ByVal Id As Integer, Optional ByVal DB As String = Nothing) As DataRow
+		Dim AdoNet As SPIAdoNet = Open(NewSPI(SPICommon.AgentPgmIDs.cNone), DB)
 		Dim T As New DataTable
 		AdoNet.FillDataTable("SELECT * FROM Schedules WHERE ScheduleId = @Id", Nothing, CommandType.Text, 600, {Id}, {"@Id"}, False, T)
 		AdoNet.Dispose()
@@ -412,5 +412,31 @@ Public Class SchedulerCmdTests
 				Job.Msgs.DeleteSelfFromDB()
 			End Try
 		End Using
+	End Sub
+
+	' A scheduler without the job runner beside it fails again to start a schedule whose first failure set the
+	' retry flag (4): the schedule is counted (LastNumFilesScanned) and rescheduled ten minutes on.
+	<Fact>
+	Public Sub StartFailure_AfterTheRetryFlag_IsCountedAndRescheduled()
+		Dim DB As String = SyncUtilTests.NewConfigDB("retry")
+		Dim cSPI As SPICommon = SchedulerFixture.NewSPI(SPICommon.AgentPgmIDs.EvriNor)
+		Dim AdoNet As SPIAdoNet = fx.Open(cSPI, DB)
+		SchedulerFixture.Fill(New SyncDBAccess(cSPI, AdoNet), "Schedules", "ScheduleId", 1, "ScheduleName", "Retried", "ScheduleType", 0, "Status", "W", "DesktopFolderId", 0,
+		                      "SchedInterval", 1, "SchedServer", "", "NextExecution", Date.Now, "RunTime", 0.0, "ExecId", 0, "Flags", 4, "LastNumFilesScanned", 1, "AlertUserId", "")
+		AdoNet.Dispose()
+		Dim Folder As String = Directory.CreateDirectory(Path.Combine(fx.Folder, "nojobrunner")).FullName
+		For Each f As String In Directory.GetFiles(SchedulerFixture.Bin)
+			If Path.GetFileName(f) <> "SyncFiles.exe" Then File.Copy(f, Path.Combine(Folder, Path.GetFileName(f)))
+		Next
+		Using Service As New RegisteredService(Folder, "RetryScheduler", String.Format("SyncScheduler.exe /I{0} /D{1}", fx.Server, DB))
+			Service.Run()
+			Dim Until As Date = Date.UtcNow.AddSeconds(60)
+			Do While CInt(fx.Schedule(1, DB)("LastNumFilesScanned")) = 1 AndAlso Date.UtcNow < Until
+				Threading.Thread.Sleep(500)
+			Loop
+		End Using
+		Dim Row As DataRow = fx.Schedule(1, DB)
+		Assert.Equal(2, CInt(Row("LastNumFilesScanned")))
+		Assert.True(CDate(Row("NextExecution")) > Date.Now.AddMinutes(5))
 	End Sub
 End Class

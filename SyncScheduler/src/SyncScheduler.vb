@@ -1188,14 +1188,12 @@ Partial Public Class SyncScheduler
             rtnValue = SPIMsgManager.cSPI.SPI_RoutinePush("SyncScheduler.RescheduleOrHold")
             With ScheduleItem
 
-                If (.Flags And 4) <> 0 Then
-                    'Reschedule the schedule even though it failed, but only a limited number of times.
-                    If .LastNumFilesScanned > 14 Then
-                        cSPI.SPI_ErrClear()
-                        cSyncCommon.LogEvent(SPICommonLib.SPICommon.EventSeverity.MsgBoxOnMainThread, SPICommonLib.SPICommon.EventCategory.Scheduler, _
-                            String.Format(SPIMsgManager.SPI_Msg(313), .ScheduleName))
-                        .Status = "H"
-                    End If
+                If (.Flags And 4) <> 0 AndAlso .LastNumFilesScanned > 14 Then
+                    'A failed schedule is rescheduled only a limited number of times; then it is held.
+                    cSPI.SPI_ErrClear()
+                    cSyncCommon.LogEvent(SPICommonLib.SPICommon.EventSeverity.MsgBoxOnMainThread, SPICommonLib.SPICommon.EventCategory.Scheduler, _
+                        String.Format(SPIMsgManager.SPI_Msg(313), .ScheduleName))
+                    .Status = "H"
                 Else
                     'If Status = 'B' then it is a fresh start. If Status = 'R' then it is recovering just in case it was interrupted.
                     cSPI.SPI_ErrClear()
