@@ -174,6 +174,31 @@ Public Class SyncUtilTests
 		Assert.Equal({"FSPIDatabaseOpen2", "FSPIGetLockPath", "MessageBoxForm"}, Answer.Shown)
 	End Sub
 
+	' In create mode, browsing to an existing Jet file (the save box's Save, its overwrite question OK) and then
+	' cancelling the dialog leaves the file as it was: no database was created.
+	<Fact>
+	Public Sub ValidateDB_CreateCancelledAfterBrowseKeepsTheFile()
+		Dim Path As String = IO.Path.Combine(IO.Path.GetTempPath, "sukeep" & Guid.NewGuid.ToString("N") & ".mdb"), Jet As String = Path
+		IO.File.WriteAllText(Path, "data")
+		Dim Browsed As Boolean, Tmr As New Timer With {.Interval = 200}
+		AddHandler Tmr.Tick, Sub()
+								 Dim f As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x.Visible AndAlso x.GetType.Name <> "FSPISyncWelcome")
+								 If f Is Nothing Then Exit Sub
+								 Dim b As Button = f.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Name = If(Browsed, "cmdCancel", "cmdBrowsePath") OrElse x.Text = "Save" OrElse x.Text = "OK")
+								 Browsed = Browsed OrElse f.GetType.Name = "FSPIDatabaseOpen2"
+								 If b IsNot Nothing Then f.BeginInvoke(New MethodInvoker(AddressOf b.PerformClick))
+							 End Sub
+		Tmr.Start()
+		Dim Util As New SPISyncUtil(cSPI)
+		Try
+			Assert.Equal(1001, Util.ValidateDB("", Jet, Server, "", 0, SPISyncUtil.PromptOptions.PromptAlways))
+		Finally
+			Util.Dispose()
+			Tmr.Dispose()
+		End Try
+		Assert.Equal("data", IO.File.ReadAllText(Path))
+	End Sub
+
 	Private Shared Function Copy(ByVal Answer As Answers, ByRef DB As String) As Boolean
 		Dim Util As New SPISyncUtil(cSPI)
 		Dim Jet As String = "", Srv As String = Server

@@ -277,11 +277,10 @@ Friend Class FSPIDatabaseOpen2
             End If
             cmnDlg.FilterIndex = 0
             If cmnDlg.ShowDialog = Windows.Forms.DialogResult.OK Then
-                'remove existing jet database file if it exists
+                'an existing jet database file is made writable here; Continue replaces it when it creates the database
                 If optsOpenType.CheckedIndex = 0 AndAlso System.IO.File.Exists(cmnDlg.FileName) Then
                     Try
                         SetAttr(cmnDlg.FileName, FileAttribute.Normal)
-                        Kill(cmnDlg.FileName)
                     Catch ex As Exception
                         SPIMsgManager.SPI_AssertErrAttach(ex)
                         SPIMsgManager.cSPI.SPIMsgBox(SPIMsgManager.SPI_Msg(882) & vbCrLf _
