@@ -163,10 +163,14 @@ Partial Public Class SPISyncUtil : Implements IDisposable
         Cmd.CommandText = DdlText
         ' Unlike the SQL Server branch, ORDER BY does not stop a SELECT from becoming a view here.
         If IsNothing(ParamNames) AndAlso UCase(Left(LTrim(DdlText), 6)) = "SELECT" Then
-          ' If the delete fails, for example because no object has that name yet, the error is
-          ' logged and ignored.
+          ' The view and the procedure are deleted each on its own. A delete that fails, for
+          ' example because no view or no procedure has that name, is logged and ignored.
           Try
             DBCatalog.Views.Delete(ProcName)
+          Catch ex As Exception
+            Call cSPI.SPI_ErrAttach(, "", True, False, , , , , ex)
+          End Try
+          Try
             DBCatalog.Procedures.Delete(ProcName)
           Catch ex As Exception
             Call cSPI.SPI_ErrAttach(, "", True, False, , , , , ex)
@@ -178,6 +182,10 @@ Partial Public Class SPISyncUtil : Implements IDisposable
         Else
           Try
             DBCatalog.Views.Delete(ProcName)
+          Catch ex As Exception
+            Call cSPI.SPI_ErrAttach(, "", True, False, , , , , ex)
+          End Try
+          Try
             DBCatalog.Procedures.Delete(ProcName)
           Catch ex As Exception
             Call cSPI.SPI_ErrAttach(, "", True, False, , , , , ex)
