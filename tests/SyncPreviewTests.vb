@@ -264,6 +264,23 @@ Public Class SyncPreviewTests
 		EndJob()
 	End Sub
 
+	' A file whose source (root 1) gets a new copy from the target (root 2, copying): the skip takes it off the
+	' file count once, also when the record that counted it comes before the copying one.
+	<Fact>
+	Public Sub Override_SkipCountsTheFileOffOnce()
+		OpenPreview()
+		Dim AdoNet As SPIAdoNet = OpenDB()
+		AdoNet.ExecuteCmd("UPDATE FileHistory SET FileAction = 8 WHERE FileName = 'a.txt' AND RootNumber = 1")
+		AdoNet.ExecuteCmd("UPDATE FileHistory SET FileAction = 5 WHERE FileName = 'a.txt' AND RootNumber = 2")
+		AdoNet.Dispose()
+		ShowRoot("a.txt")
+		Dim Files As Integer = CInt(Member("NumFiles"))
+		Override(2, False)
+		Assert.Equal(Files - 1, CInt(Member("NumFiles")))
+		Run("FSyncPreview_FormClosed", Form, Nothing)
+		EndJob()
+	End Sub
+
 	' The override menu of a grid row opened after one of the tree acts on that row alone, not on the node's files.
 	<Fact>
 	Public Sub Override_FromTheGridAfterTheTreeActsOnTheRow()

@@ -278,6 +278,7 @@ Partial Friend Class FSyncPreview
                     ' because unchanged rows keep their totals.
                     If IsFolder = False And ThisHistRec.RowState = DataRowState.Modified Then
                         'if this historical record has already been modified, let's adjust the byte count
+                        ColnDone = False
                         Select Case CType(ThisHistRec("FileAction", DataRowVersion.Original), Byte)
                             Case SyncActions.cCopy, SyncActions.cArchive
                                 ColnByteCount = CLng(ThisHistRec.FileSize)
