@@ -281,6 +281,26 @@ Public Class SyncPreviewTests
 		EndJob()
 	End Sub
 
+	' With a second target (root 3) a.txt is copied twice: the skip takes both copies off the bytes to copy, the undo adds both back.
+	<Fact>
+	Public Sub Override_SkipAndUndoCountEachCopyOnce()
+		Dim AdoNet As SPIAdoNet = OpenDB()
+		AdoNet.ExecuteCmd("INSERT INTO RootPaths (RelationId, RootNumber, RootPath, ServerId, AgentId, Flags) VALUES (1, 3, @Path, 0, 0, 0)", , , {Dst & "2"}, {"@Path"})
+		AdoNet.ExecuteCmd("INSERT INTO RelationRulePaths (RelationId, RuleNumber, RootNumber, Action, Flags) VALUES (1, 1, 3, 5, 1)")
+		AdoNet.Dispose()
+		Directory.CreateDirectory(Dst & "2")
+		OpenPreview()
+		ShowRoot("a.txt")
+		Dim Bytes As Long = CLng(Member("NumBytesToCopy"))
+		Override(2, False)
+		Assert.Equal("2/5 2/8 2/8", Actions("a.txt"))
+		Assert.Equal(Bytes - 2 * 5, CLng(Member("NumBytesToCopy")))
+		Override(6, False)
+		Assert.Equal(Bytes, CLng(Member("NumBytesToCopy")))
+		Run("FSyncPreview_FormClosed", Form, Nothing)
+		EndJob()
+	End Sub
+
 	' The override menu of a grid row opened after one of the tree acts on that row alone, not on the node's files.
 	<Fact>
 	Public Sub Override_FromTheGridAfterTheTreeActsOnTheRow()

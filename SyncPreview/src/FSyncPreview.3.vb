@@ -132,6 +132,8 @@ Partial Friend Class FSyncPreview
             Dim AnyCopies As Boolean
             Dim NumCopies As Integer
             Dim ColnByteCount As Long
+            Dim ColnBytesCounted As Long
+            Dim BytesCounted As Long
             Dim ColnFileCount As Integer
             Dim ColnDone As Boolean
 
@@ -300,7 +302,8 @@ Partial Friend Class FSyncPreview
                         ' NumFiles counts records with a real destination action, so each one
                         ' is removed here and added back below if it still has one.
                         If ColnDone Then NumFiles -= 1
-                        NumBytesToCopy -= ColnByteCount * ColnFileCount
+                        NumBytesToCopy -= ColnByteCount * ColnFileCount - ColnBytesCounted
+                        ColnBytesCounted = ColnByteCount * ColnFileCount
 
                         'Now, let's count the record's current action
                         If ThisHistRec.FileAction = SyncActions.cNone Then
@@ -337,8 +340,10 @@ Partial Friend Class FSyncPreview
                         End Select
                         ' FileSize comes from a copy or archive record and NumCopies counts
                         ' the sync records of the same file. Both are running values within
-                        ' this file's loop.
-                        NumBytesToCopy += FileSize * NumCopies
+                        ' this file's loop, so only what their product grew since the last
+                        ' record is added (as above for the original actions).
+                        NumBytesToCopy += FileSize * NumCopies - BytesCounted
+                        BytesCounted = FileSize * NumCopies
                     ElseIf IsFolder = True And ThisHistRec.RowState = DataRowState.Modified Then
                         'if this historical record has been modified, let's check whether the folder still has an action
                         If ThisHistRec.DirAction = SyncActions.cNone Then
