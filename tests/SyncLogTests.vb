@@ -267,6 +267,22 @@ Public Class SyncLogTests
 		F.Dispose()
 	End Sub
 
+	' An event the details can't show (no user stored) is reported, not shown as if it were the one before.
+	<Fact>
+	Public Sub Details_ReportsAnEventItCannotShow()
+		Dim AdoNet As SPIAdoNet = Start()
+		AdoNet.ExecuteCmd("UPDATE JobLog SET UserId = NULL WHERE ExecId = 101 AND EventNum = 45")
+		Dim F As Form = MainForm(30)
+		Run(F, "RefreshJobList", 101)
+		Dim Dlg As Form = NewForm("FSPILogDetails")
+		Common().SPI_ErrClear()
+		WhenShown(Sub() Dlg.Close())
+		Run(Dlg, "DisplayDetails", Member(F, "JobLogCache"), 1, F)
+		Assert.Contains("UserId", Common().SPIErr_Description)
+		Common().SPI_ErrClear()
+		F.Dispose()
+	End Sub
+
 	<Fact>
 	Public Sub Delete_OlderThanDaysBelowTheChosenLevel()
 		Dim AdoNet As SPIAdoNet = Start()

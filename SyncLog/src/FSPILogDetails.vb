@@ -146,7 +146,7 @@ Friend Class FSPILogDetails
 
 
         Catch ex As Exception
-
+            cSyncCommon.DebugNotify(ex, "", MsgBoxStyle.Critical)
         Finally
             cSPI.SPI_RoutinePop(PushedRoutine)
         End Try
