@@ -472,6 +472,29 @@ Public Class EvriNorTests
 		End Using
 	End Sub
 
+	' Copy and cut (ObteLix) of the focused list box, filled with items, put its selected item on the clipboard.
+	<Fact>
+	Public Sub EditCopyCut_OfAListBoxPutsItsItemOnTheClipboard()
+		Using F As New Form, List As New ListBox
+			List.Items.AddRange({"Alpha", "Beta"})
+			F.Controls.Add(List)
+			F.Show()
+			F.ActiveControl = List
+			List.SelectedIndex = 1
+			' Xvfb has no window manager to activate the form: the X input focus makes it the active one.
+			Process.Start("xdotool", "windowfocus --sync " & F.Handle.ToString).WaitForExit()
+			Assert.Same(F, Form.ActiveForm)
+			If Not SPIMsgManager.IsSPICommonInitialized Then SPIMsgManager.cSPI = New SPICommon("EvriNor", SPICommon.ProductIds.EvriNor, "1.0", "1.0", False, SPICommon.AgentPgmIDs.EvriNor)
+			Dim Forms As New ObteLix.SPIForms(SPIMsgManager.cSPI)
+			Clipboard.SetText("before")
+			Assert.True(Forms.SPI_EditCopyProc())
+			Assert.Equal("Beta", Clipboard.GetText)
+			Clipboard.SetText("before")
+			Assert.True(Forms.SPI_EditCutProc())
+			Assert.Equal("Beta", Clipboard.GetText)
+		End Using
+	End Sub
+
 	' A new FTP server (QuaroTo) keeps its type and check date once its properties are read.
 	<Fact>
 	Public Sub NewFtpServer_KeepsItsFtpValues()

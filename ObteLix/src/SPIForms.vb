@@ -83,7 +83,7 @@ Public Class SPIForms
     Dim PictureBox As PictureBox
 
     ' Copies whatever the focused control of the active form holds: selected text, a picture, or a
-    ' list's selected value.
+    ' list's selected value (the selected item's text when the list is not bound).
     If TypeOf Form.ActiveForm.ActiveControl Is TextBox Then
 
       TextBox = CType(Form.ActiveForm.ActiveControl, TextBox)
@@ -120,7 +120,7 @@ Public Class SPIForms
 
       ListBox = CType(Form.ActiveForm.ActiveControl, ListBox)
       CB = New DataObject()
-      CB.SetData(DataFormats.Text, ListBox.SelectedValue)
+      CB.SetData(DataFormats.Text, If(ListBox.SelectedValue, ListBox.Text))
       Clipboard.SetDataObject(CB)
 
     Else
@@ -194,7 +194,7 @@ ErrHandler:
 
       ListBox = CType(Form.ActiveForm.ActiveControl, ListBox)
       CB = New DataObject()
-      CB.SetData(DataFormats.Text, ListBox.SelectedValue)
+      CB.SetData(DataFormats.Text, If(ListBox.SelectedValue, ListBox.Text))
       Clipboard.SetDataObject(CB)
 
     Else
