@@ -7,6 +7,7 @@ command -v mono-service >/dev/null || need="$need mono-complete"
 command -v xvfb-run >/dev/null || need="$need xvfb xauth"
 command -v import >/dev/null || need="$need imagemagick"
 command -v sqlite3 >/dev/null || need="$need sqlite3"
+command -v xdotool >/dev/null || need="$need xdotool"
 if [ -n "$need" ]; then
   export DEBIAN_FRONTEND=noninteractive
   SUDO=""; [ "$(id -u)" = 0 ] || SUDO=sudo
