@@ -250,4 +250,25 @@ Public Class DorriLixTests
 		End Try
 	End Sub
 
+	<Fact>
+	Public Sub SendEmail_TwiceOnOneInstance_SendsTheSecondMailOnlyToItsOwn()
+		Dim Folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, "dorrilix" & Guid.NewGuid.ToString("N"))).FullName
+		Dim Port As Integer
+		Dim Sink As Process = StartSink(Folder, Port)
+		Dim ErrorText As String = ""
+		Try
+			Using Mailer As New QuameVan.SendEmail(Common()) With {.HTMLText = "<p>Report</p>"}
+				Assert.True(Mailer.SendEmail(ErrorText, "Body", "ann@example.com", , "Subject", "alerts@example.com", , "desk@example.com", "127.0.0.1", , , Port))
+				Mailer.HTMLText = ""
+				Assert.True(Mailer.SendEmail(ErrorText, "Body", "bob@example.com", , "Subject", "alerts@example.com", , "help@example.com", "127.0.0.1", , , Port))
+			End Using
+			Dim Second As String = File.ReadAllText(Directory.GetFiles(Folder).OrderBy(Function(n) n).Last)
+			Assert.Contains("X-Rcpt-To: <bob@example.com>" & vbCrLf, Second)
+			Assert.DoesNotContain("desk@example.com", Second)
+			Assert.DoesNotContain("text/html", Second)
+		Finally
+			Sink.Kill()
+		End Try
+	End Sub
+
 End Class

@@ -249,8 +249,9 @@ Public Class SendEmail
 				Exit Try
 			End If
 
-			' m_MailMsg is created once per instance and never cleared, so a second call adds
-			' its recipients to those already in To and Bcc; only From is overwritten.
+			' m_MailMsg is created once per instance, so the recipients, Reply-To, body type and
+			' alternate views of an earlier call are cleared before this call adds its own.
+			m_MailMsg.To.Clear() : m_MailMsg.Bcc.Clear() : m_MailMsg.Headers.Remove("Reply-To") : m_MailMsg.AlternateViews.Clear() : m_MailMsg.IsBodyHtml = False
 			m_MailMsg.From = New MailAddress(m_MsgFrom, m_MsgFromName)
 
 			cSPI.cSPILog.InsertMsg(String.Format("From: <{0}>{1}", m_MailMsg.From.DisplayName, m_MailMsg.From.Address), , True)
