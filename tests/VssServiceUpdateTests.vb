@@ -132,4 +132,20 @@ Public Class VssServiceUpdateTests
 			Directory.Delete(Work, True)
 		End Try
 	End Sub
+
+	<Fact>
+	Public Sub ServiceUpdate_RelativeUpdatePath_CopiesIntoTheDestination()
+		Dim Work As String = Path.Combine(Path.GetTempPath(), "spiupdate_" & Guid.NewGuid().ToString("N"))
+		Directory.CreateDirectory(Path.Combine(Work, "upd", "lang"))
+		Directory.CreateDirectory(Path.Combine(Work, "dst"))
+		File.WriteAllText(Path.Combine(Work, "upd", "lang", "b.dll"), "new")
+		Try
+			' No /N: no service is stopped; the update folder is given relative to the working folder.
+			Dim Start As New ProcessStartInfo("mono", String.Format("""{0}"" /U""upd"" /D""{1}""", Path.Combine(SchedulerFixture.Bin, "SPIServiceUpdate.exe"), Path.Combine(Work, "dst"))) With {.UseShellExecute = False, .WorkingDirectory = Work}
+			Assert.True(Process.Start(Start).WaitForExit(60000))
+			Assert.Equal("new", File.ReadAllText(Path.Combine(Work, "dst", "lang", "b.dll")))
+		Finally
+			Directory.Delete(Work, True)
+		End Try
+	End Sub
 End Class

@@ -67,10 +67,11 @@ Module SPIServiceUpdate
         '
         RetryUntil = DateTime.UtcNow.AddSeconds(30)
         For Each SourceFile As FileInfo In aFilesSrc
-            ' This relies on paramUpdatePath having no trailing backslash, so the remainder starts
+            ' The update folder's full name (a relative /U is resolved) is cut off. This relies on
+            ' paramUpdatePath having no trailing backslash, so the remainder starts
             ' with "\". Example: update "C:\Upd", source "C:\Upd\bin\a.dll" and destination
             ' "C:\App" give "C:\App\bin\a.dll".
-            DestFile = paramDestPath & SourceFile.FullName.substring(paramUpdatePath.Length)
+            DestFile = paramDestPath & SourceFile.FullName.substring(DirSrc.FullName.Length)
             bCopy = True
             ' A file is skipped only when the same relative path exists in the destination,
             ' compared without case, with an identical UTC write time. An older source file is
