@@ -317,7 +317,7 @@ Partial Public Class SyncOptions
                                End If
                            End If
                            If hWnd = IntPtr.Zero OrElse hWnd = nudProxyPort.Handle Then
-                               If (FtpRow.IsProxyPortNull() AndAlso nudProxyPort.Value IsNot Nothing) OrElse FtpRow.ProxyPort <> CInt(nudProxyPort.Value) Then
+                               If If(FtpRow.IsProxyPortNull(), nudProxyPort.Value IsNot Nothing, FtpRow.ProxyPort <> CInt(nudProxyPort.Value)) Then
                                    FtpRow.ProxyPort = CInt(nudProxyPort.Value)
                                End If
                            End If
