@@ -271,4 +271,22 @@ Public Class DorriLixTests
 		End Try
 	End Sub
 
+	<Fact>
+	Public Sub SendEmail_TextAndHtml_SendsTheHtmlWithItsCharset()
+		Dim Folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, "dorrilix" & Guid.NewGuid.ToString("N"))).FullName
+		Dim Port As Integer
+		Dim Sink As Process = StartSink(Folder, Port)
+		Dim ErrorText As String = ""
+		Try
+			Using Mailer As New QuameVan.SendEmail(Common()) With {.HTMLText = "<p>Grüße</p>"}
+				Assert.True(Mailer.SendEmail(ErrorText, "Body", "ann@example.com", , "Subject", "alerts@example.com", , , "127.0.0.1", , , Port))
+			End Using
+			Dim Mail As String = File.ReadAllText(Directory.GetFiles(Folder).Single)
+			Assert.Matches("(?i)content-type: text/html; charset=utf-8", Mail)
+			Assert.DoesNotContain("iso-8859-1", Mail)
+		Finally
+			Sink.Kill()
+		End Try
+	End Sub
+
 End Class

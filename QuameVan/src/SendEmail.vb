@@ -365,8 +365,8 @@ Public Class SendEmail
 					' The HTML fragment is wrapped in a complete document before it is
 					' attached.
 					Dim avHTML As AlternateView = _
-					AlternateView.CreateAlternateViewFromString("<!DOCTYPE HTML PUBLIC ""-//W3C//DTD HTML 4.0 Transitional//EN""><HTML><HEAD><META http-equiv=Content-Type content=""text/html; charset=iso-8859-1""></HEAD><BODY>" & HTMLText & "</BODY></HTML>")
-					avHTML.ContentType = New Net.Mime.ContentType("text/html")
+					AlternateView.CreateAlternateViewFromString("<!DOCTYPE HTML PUBLIC ""-//W3C//DTD HTML 4.0 Transitional//EN""><HTML><HEAD><META http-equiv=Content-Type content=""text/html; charset=utf-8""></HEAD><BODY>" & HTMLText & "</BODY></HTML>")
+					avHTML.ContentType = New Net.Mime.ContentType("text/html; charset=utf-8")
 					m_MailMsg.AlternateViews.Add(avHTML)
 					m_MailMsg.Body = m_MsgText
 				End If
