@@ -304,7 +304,7 @@ Partial Public Class FileTask
 
             End If
             ' Find the first folder that has to be created and start there.
-            DestinationSubPath = Right(TopFolder, Len(TopFolder) - Len(FolderPath) - 1)
+            DestinationSubPath = Right(TopFolder, Len(TopFolder) - Len(FolderPath)).TrimStart("\"c)
             FolderPath = SPIMsgManager.cSPI.SPI_BackslashAtEnd(FolderPath, "\")
 
             ' Creates one level per pass, outermost first. For example, with TopFolder
