@@ -459,6 +459,24 @@ Public Class EvriNorRelationRuleTests
 		End Try
 	End Sub
 
+	' Tools > Import with no template updates relation Docs: its roots, agents and rule paths are replaced.
+	<Fact>
+	Public Sub TemplateImport_ReplacesTheRootsOfAnExistingRelation()
+		Dim DB As String = ""
+		Dim Desk As Form = NewDesktop("/tmp/evrj", DB, "INSERT INTO RelationAgents (RelationId, AgentId, AgentReg1, AgentReg2, Flags) SELECT RelationId, 0, '', '', 0 FROM RelationRoots")
+		Dim List As String = Path.Combine(Path.GetTempPath, "evrj" & Guid.NewGuid.ToString("N") & ".txt")
+		File.WriteAllLines(List, {"Template" & vbTab & "Relation Name" & vbTab & "Root Path", vbTab & "Docs" & vbTab & "/tmp/evrj/c", vbTab & "Docs" & vbTab & "/tmp/evrj/d"})
+		Using Dlg As Form = CType(Activator.CreateInstance(Asm.GetType("EvriNor.FTemplateJobs"), True), Form), Reply As New Replies
+			Member(Dlg, "txtImportPath").Text = List
+			Assert.True(CBool(Run(Dlg, "Import")))
+		End Using
+		Assert.Equal({"1:/tmp/evrj/c", "2:/tmp/evrj/d"}, Rows(DB, "SELECT RootNumber, RootPath FROM RootPaths ORDER BY RootNumber"))
+		Assert.Single(Rows(DB, "SELECT * FROM RelationAgents"))
+		Assert.Equal({"1:1", "1:2"}, Rows(DB, "SELECT RuleNumber, RootNumber FROM RelationRulePaths ORDER BY RootNumber"))
+		File.Delete(List)
+		Desk.Dispose()
+	End Sub
+
 	<Fact>
 	Public Sub RuleMasks_ARejectedExclusionLeavesTheNextMaskIncluded()
 		Dim Masks As Object = New SyncCommonLib.SPIRuleMasks

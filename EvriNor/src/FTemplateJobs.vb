@@ -801,12 +801,12 @@ FuncExit:
                 rpRA = New RelationAgentsDataTable()
                 cAdoNet.FillDataTable("Select * from RootPaths Where RelationId=" & RelId, Nothing, CommandType.Text, 600, _
                                       Nothing, Nothing, False, rpFTP, 0, Nothing, Nothing, False)
-                For Each NRP In rpFTP
+                For Each NRP In MSPIDesktop.cSyncDBAccess.Tables.RootPaths.Select("RelationId=" & RelId)
                     NRP.Delete()
                 Next
                 cAdoNet.FillDataTable("Select * from RelationAgents Where RelationId=" & RelId, Nothing, CommandType.Text, 600, _
                                       Nothing, Nothing, False, rpRA, 0, Nothing, Nothing, False)
-                For Each rowa In rpRA
+                For Each rowa In MSPIDesktop.cSyncDBAccess.Tables.RelationAgents.Select("RelationId=" & RelId)
                     rowa.Delete()
                 Next
             End If
@@ -945,7 +945,7 @@ FuncExit:
                 Dim rpRRP As DBTables.RelationRulePathsDataTable = New RelationRulePathsDataTable()
                 cAdoNet.FillDataTable("Select * from RelationRulePaths Where RelationId=" & RelId, Nothing, CommandType.Text, 600, _
                                       Nothing, Nothing, False, rpRRP, 0, Nothing, Nothing, False)
-                For Each RRP In rpRRP
+                For Each RRP In MSPIDesktop.cSyncDBAccess.Tables.RelationRulePaths.Select("RelationId=" & RelId)
                     RRP.Delete()
                 Next
             End If
