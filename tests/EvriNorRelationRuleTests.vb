@@ -193,7 +193,7 @@ Public Class EvriNorRelationRuleTests
 				Next
 				' The user does not allow the third root inside the first: the roots stay on screen.
 				Reply.Buttons.Enqueue("No")
-				Assert.Equal(SPICommonLib.SPIMsgManager.SPI_Msg(1257), Run(Wiz, "OverlappingRoots"))
+				Assert.Equal(SPICommonLib.SPIMsgManager.SPI_Msg(1257), Run(Wiz, "OverlappingRoots", False))
 				Reply.Buttons.Enqueue("No")
 				Reply.Buttons.Enqueue("No")
 				Run(Wiz, "StdPropClass_WizardNext")
@@ -457,6 +457,25 @@ Public Class EvriNorRelationRuleTests
 			StopAgent(Lock)
 			Directory.Delete(Root, True)
 		End Try
+	End Sub
+
+	' Roots a and a/sub of Docs overlap; with b removed, the quiet check made before the page closes asks nothing.
+	<Fact>
+	Public Sub RelationGeneral_QuietCheckOfOverlappingRootsAsksNothing()
+		Dim DB As String = ""
+		Dim Desk As Form = NewDesktop("/tmp/evrq", DB, "UPDATE RootPaths SET RootPath = '\tmp\evrq\a' WHERE RootNumber = 1;INSERT INTO RootPaths (RelationId, RootNumber, RootPath, ServerId, AgentId, Flags) SELECT RelationId, 3, '\tmp\evrq\a\sub', 1, 0, 0 FROM RelationRoots")
+		Using Reply As New Replies
+			Pick(Desk, Node(Desk))
+			Dim Rel As Object = Page(Desk)
+			Dim Paths As ListView = CType(Member(Rel, "listGenPaths"), ListView)
+			Dim Window As IntPtr = Paths.Handle
+			Paths.Items.Cast(Of ListViewItem).First(Function(i) CStr(CType(i.Tag, DataRow)("RootPath")) = "/tmp/evrq/b").Selected = True
+			ClickOn(Rel, "cmdGenRemovePath")
+			Reply.Buttons.Enqueue("No")
+			Run(Rel, "MonitorFormChange", IntPtr.Zero, True)
+			Assert.Single(Reply.Buttons)
+		End Using
+		Desk.Dispose()
 	End Sub
 
 	' Tools > Import with no template updates relation Docs: its roots, agents and rule paths are replaced.

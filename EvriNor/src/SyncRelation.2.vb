@@ -229,7 +229,7 @@ Partial Friend Class SyncRelation
 
                 'Check to see if path list has changed and validate new paths
                 If RootPathListChanged(PathChanged) Then
-                    OverlapString = OverlappingRoots()
+                    OverlapString = OverlappingRoots(Quiet)
                     If Len(OverlapString) > 0 Then
                         ' An "Itself" result blocks without asking. Only the focus moves.
                         If OverlapString = "Itself" Then
@@ -304,7 +304,7 @@ Partial Friend Class SyncRelation
 
                 'Check to see if path list has changed and validate new paths
                 If RootPathListChanged(PathChanged) Then
-                    OverlapString = OverlappingRoots()
+                    OverlapString = OverlappingRoots(Quiet)
                     If Len(OverlapString) > 0 Then
                         If OverlapString = "Itself" Then
                             listPaths.Focus()
@@ -362,9 +362,10 @@ Partial Friend Class SyncRelation
     ''' <summary>
     ''' Returns an empty string when nothing overlaps, otherwise text for the caller's message. The
     ''' first phase compares this relation's enabled roots with each other. The second compares them
-    ''' with roots of other relations that keep history.
+    ''' with roots of other relations that keep history. Quiet asks nothing and takes an overlap of
+    ''' its own roots as not allowed.
     ''' </summary>
-    Private Function OverlappingRoots() As String
+    Private Function OverlappingRoots(ByVal Quiet As Boolean) As String
         Dim Agent1, Agent2 As SPIAgentItem
         Dim PathIdx1, PathIdx2, RuleIdx As Integer
         Dim Path1, Path2, QueryString As String
@@ -406,10 +407,10 @@ Partial Friend Class SyncRelation
                                 ' On different agents, matching paths count only when Path1 is a
                                 ' UNC or ftp path. Those name the same location from either agent.
                                 If RootPathsRows(PathIdx1).AgentId = RootPathsRows(PathIdx2).AgentId Then
-                                    Select Case cSPI.SPIMsgBox(SPI_Msg(1254) & vbCrLf & vbCrLf & _
+                                    Select Case If(Quiet, MsgBoxResult.No, cSPI.SPIMsgBox(SPI_Msg(1254) & vbCrLf & vbCrLf & _
                                         SPI_Msg(1255) & SPI_Msg(1177) & vbCrLf & vbCrLf & _
                                         SPI_Msg(1178), MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.Critical, _
-                                         SPI_Msg(1256))
+                                         SPI_Msg(1256)))
                                         Case MsgBoxResult.Yes
                                             'Allow user to ignore this problem on the desktop
                                         Case Else
@@ -422,10 +423,10 @@ Partial Friend Class SyncRelation
                                 ElseIf Left(Path1, 2) = "\\" OrElse _
                                         StrComp(Left(Path1, 4), "ftp:", CompareMethod.Text) = 0 Then
                                     '2506-1: Check Destination Path with wrong Agent 
-                                    Select Case cSPI.SPIMsgBox(SPI_Msg(1254) & vbCrLf & vbCrLf & _
+                                    Select Case If(Quiet, MsgBoxResult.No, cSPI.SPIMsgBox(SPI_Msg(1254) & vbCrLf & vbCrLf & _
                                         SPI_Msg(1255) & SPI_Msg(1177) & vbCrLf & vbCrLf & _
                                         SPI_Msg(1178), MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.Critical, _
-                                         SPI_Msg(1256))
+                                         SPI_Msg(1256)))
                                         Case MsgBoxResult.Yes
                                             'Allow user to ignore this problem on the desktop
                                         Case Else
@@ -549,7 +550,7 @@ CheckRules:
             If hWnd = IntPtr.Zero Then
                 'Check to see if path list has changed and validate new paths
                 If RootPathListChanged(PathChanged) Then
-                    OverlapString = OverlappingRoots()
+                    OverlapString = OverlappingRoots(Quiet)
                     If Len(OverlapString) > 0 Then
                         ' A result equal to message 1258 blocks without asking. Any other overlap
                         ' asks unless the relation is a restore or the run is quiet.
