@@ -459,6 +459,30 @@ Public Class EvriNorRelationRuleTests
 		End Try
 	End Sub
 
+	' A machine added in the server settings (the folder browser opens them) and closed with No to saving
+	' is not written by the next save of the servers.
+	<Fact>
+	Public Sub ServerSettings_ANewMachineNotSavedStaysOutOfTheDatabase()
+		Dim DB As String = ""
+		Dim Desk As Form = NewDesktop("/tmp/evrm", DB)
+		Using Reply As New Replies, Settings As Form = CType(Activator.CreateInstance(Asm.GetType("EvriNor.FSPIServerSettings"), True), Form)
+			Reply.On("Form", Sub(f)
+				                 f.Controls.OfType(Of TextBox).First.Text = "newhost"
+				                 f.AcceptButton.PerformClick()
+			                 End Sub)
+			Reply.On("Form", Sub(f) f.CancelButton.PerformClick()) ' the list, filled again, asks once more
+			Settings.Show()
+			Dim Machines As ComboBox = CType(Member(Settings, "comboMachineName"), ComboBox)
+			Machines.SelectedIndex = Machines.Items.Cast(Of Object).ToList.FindIndex(Function(i) i.DataValue Is Nothing)
+			Assert.Equal("newhost", Machines.Text)
+			Reply.Buttons.Enqueue("No")
+			Click(Settings, "cmdClose_Click")
+		End Using
+		CType(Member(Globals, "ServerSet"), QuaroTo.SPIServerSet).UpdateDatabase()
+		Assert.Empty(Rows(DB, "SELECT * FROM Servers WHERE ServerName = 'newhost'"))
+		Desk.Dispose()
+	End Sub
+
 	' Roots a and a/sub of Docs overlap; with b removed, the quiet check made before the page closes asks nothing.
 	<Fact>
 	Public Sub RelationGeneral_QuietCheckOfOverlappingRootsAsksNothing()

@@ -105,6 +105,7 @@ Friend Class FSPIServerSettings
 			End If
 			If m_NewEntry Then
 				'Delete this entry from our list and clear everything
+				MSPIDesktop.ServerSet.Remove(m_ServerItem.ServerId, False)
 				Me.comboMachineName.Items.RemoveAt(Me.comboMachineName.SelectedIndex)
 				Me.comboMachineName.SelectedIndex = -1
 				Me.comboMachineName.Focus()

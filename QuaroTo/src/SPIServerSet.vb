@@ -415,6 +415,9 @@ Public Class SPIServerSet
             If DeleteServerRow Then
                 m_Servers(ServerId).DeleteServer()
                 UpdateDatabase()
+            ElseIf m_Servers(ServerId).m_ServersRow.RowState = DataRowState.Added Then
+                ' A row never saved goes with its item, so the next save does not write it.
+                m_Servers(ServerId).m_ServersRow.RejectChanges()
             End If
             ' The handler is unhooked before Dispose, so the disposed item keeps no reference to
             ' this set.
