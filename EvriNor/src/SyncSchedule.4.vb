@@ -190,7 +190,7 @@ Partial Friend Class SyncSchedule
           nudFilterFileSize.Enabled = (comboFilterFileSize.SelectedIndex > 0)
         End If
         If (hWnd = IntPtr.Zero) OrElse (hWnd = nudFilterFileSize.Handle) Then
-          SizeSign = CInt(comboFilterFileSize.SelectedItem.DataValue)
+          If comboFilterFileSize.SelectedIndex <> -1 Then SizeSign = CInt(comboFilterFileSize.SelectedItem.DataValue)
           If SizeSign <> 0 Then
             ' On a whole-page check this overwrites the value computed above; 5 in the spin box
             ' with a multiplier of 1024 stores 5 × 1024 × 1024 = 5,242,880.
