@@ -193,7 +193,7 @@ Public Class EvriNorRelationRuleTests
 				Next
 				' The user does not allow the third root inside the first: the roots stay on screen.
 				Reply.Buttons.Enqueue("No")
-				Assert.Equal(SPICommonLib.SPIMsgManager.SPI_Msg(1257), Run(Wiz, "OverlappingRoots"))
+				Assert.Equal(SPICommonLib.SPIMsgManager.SPI_Msg(1257), Run(Wiz, "OverlappingRoots", False))
 				Reply.Buttons.Enqueue("No")
 				Reply.Buttons.Enqueue("No")
 				Run(Wiz, "StdPropClass_WizardNext")
@@ -457,6 +457,67 @@ Public Class EvriNorRelationRuleTests
 			StopAgent(Lock)
 			Directory.Delete(Root, True)
 		End Try
+	End Sub
+
+	' A machine added in the server settings (the folder browser opens them) and closed with No to saving
+	' is not written by the next save of the servers.
+	<Fact>
+	Public Sub ServerSettings_ANewMachineNotSavedStaysOutOfTheDatabase()
+		Dim DB As String = ""
+		Dim Desk As Form = NewDesktop("/tmp/evrm", DB)
+		Using Reply As New Replies, Settings As Form = CType(Activator.CreateInstance(Asm.GetType("EvriNor.FSPIServerSettings"), True), Form)
+			Reply.On("Form", Sub(f)
+				                 f.Controls.OfType(Of TextBox).First.Text = "newhost"
+				                 f.AcceptButton.PerformClick()
+			                 End Sub)
+			Reply.On("Form", Sub(f) f.CancelButton.PerformClick()) ' the list, filled again, asks once more
+			Settings.Show()
+			Dim Machines As ComboBox = CType(Member(Settings, "comboMachineName"), ComboBox)
+			Machines.SelectedIndex = Machines.Items.Cast(Of Object).ToList.FindIndex(Function(i) i.DataValue Is Nothing)
+			Assert.Equal("newhost", Machines.Text)
+			Reply.Buttons.Enqueue("No")
+			Click(Settings, "cmdClose_Click")
+		End Using
+		CType(Member(Globals, "ServerSet"), QuaroTo.SPIServerSet).UpdateDatabase()
+		Assert.Empty(Rows(DB, "SELECT * FROM Servers WHERE ServerName = 'newhost'"))
+		Desk.Dispose()
+	End Sub
+
+	' Roots a and a/sub of Docs overlap; with b removed, the quiet check made before the page closes asks nothing.
+	<Fact>
+	Public Sub RelationGeneral_QuietCheckOfOverlappingRootsAsksNothing()
+		Dim DB As String = ""
+		Dim Desk As Form = NewDesktop("/tmp/evrq", DB, "UPDATE RootPaths SET RootPath = '\tmp\evrq\a' WHERE RootNumber = 1;INSERT INTO RootPaths (RelationId, RootNumber, RootPath, ServerId, AgentId, Flags) SELECT RelationId, 3, '\tmp\evrq\a\sub', 1, 0, 0 FROM RelationRoots")
+		Using Reply As New Replies
+			Pick(Desk, Node(Desk))
+			Dim Rel As Object = Page(Desk)
+			Dim Paths As ListView = CType(Member(Rel, "listGenPaths"), ListView)
+			Dim Window As IntPtr = Paths.Handle
+			Paths.Items.Cast(Of ListViewItem).First(Function(i) CStr(CType(i.Tag, DataRow)("RootPath")) = "/tmp/evrq/b").Selected = True
+			ClickOn(Rel, "cmdGenRemovePath")
+			Reply.Buttons.Enqueue("No")
+			Run(Rel, "MonitorFormChange", IntPtr.Zero, True)
+			Assert.Single(Reply.Buttons)
+		End Using
+		Desk.Dispose()
+	End Sub
+
+	' Tools > Import with no template updates relation Docs: its roots, agents and rule paths are replaced.
+	<Fact>
+	Public Sub TemplateImport_ReplacesTheRootsOfAnExistingRelation()
+		Dim DB As String = ""
+		Dim Desk As Form = NewDesktop("/tmp/evrj", DB, "INSERT INTO RelationAgents (RelationId, AgentId, AgentReg1, AgentReg2, Flags) SELECT RelationId, 0, '', '', 0 FROM RelationRoots")
+		Dim List As String = Path.Combine(Path.GetTempPath, "evrj" & Guid.NewGuid.ToString("N") & ".txt")
+		File.WriteAllLines(List, {"Template" & vbTab & "Relation Name" & vbTab & "Root Path", vbTab & "Docs" & vbTab & "/tmp/evrj/c", vbTab & "Docs" & vbTab & "/tmp/evrj/d"})
+		Using Dlg As Form = CType(Activator.CreateInstance(Asm.GetType("EvriNor.FTemplateJobs"), True), Form), Reply As New Replies
+			Member(Dlg, "txtImportPath").Text = List
+			Assert.True(CBool(Run(Dlg, "Import")))
+		End Using
+		Assert.Equal({"1:/tmp/evrj/c", "2:/tmp/evrj/d"}, Rows(DB, "SELECT RootNumber, RootPath FROM RootPaths ORDER BY RootNumber"))
+		Assert.Single(Rows(DB, "SELECT * FROM RelationAgents"))
+		Assert.Equal({"1:1", "1:2"}, Rows(DB, "SELECT RuleNumber, RootNumber FROM RelationRulePaths ORDER BY RootNumber"))
+		File.Delete(List)
+		Desk.Dispose()
 	End Sub
 
 	<Fact>
