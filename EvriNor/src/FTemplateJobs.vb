@@ -699,8 +699,6 @@ FuncExit:
         Dim nSvrId As Integer
         Dim iFTPId As Integer
         Dim flg As Integer
-        Dim rpFTP As DBTables.RootPathsDataTable
-        Dim rpRA As DBTables.RelationAgentsDataTable
         Dim rowa As DBTables.RelationAgentsRow
         Dim FilterMode As Boolean
         Dim RRP As DBTables.RelationRulePathsRow
@@ -797,15 +795,9 @@ FuncExit:
                 End If
             End If
             If FilterMode Then
-                rpFTP = New RootPathsDataTable()
-                rpRA = New RelationAgentsDataTable()
-                cAdoNet.FillDataTable("Select * from RootPaths Where RelationId=" & RelId, Nothing, CommandType.Text, 600, _
-                                      Nothing, Nothing, False, rpFTP, 0, Nothing, Nothing, False)
                 For Each NRP In MSPIDesktop.cSyncDBAccess.Tables.RootPaths.Select("RelationId=" & RelId)
                     NRP.Delete()
                 Next
-                cAdoNet.FillDataTable("Select * from RelationAgents Where RelationId=" & RelId, Nothing, CommandType.Text, 600, _
-                                      Nothing, Nothing, False, rpRA, 0, Nothing, Nothing, False)
                 For Each rowa In MSPIDesktop.cSyncDBAccess.Tables.RelationAgents.Select("RelationId=" & RelId)
                     rowa.Delete()
                 Next
@@ -942,9 +934,6 @@ FuncExit:
             End If
 
             If FilterMode Then
-                Dim rpRRP As DBTables.RelationRulePathsDataTable = New RelationRulePathsDataTable()
-                cAdoNet.FillDataTable("Select * from RelationRulePaths Where RelationId=" & RelId, Nothing, CommandType.Text, 600, _
-                                      Nothing, Nothing, False, rpRRP, 0, Nothing, Nothing, False)
                 For Each RRP In MSPIDesktop.cSyncDBAccess.Tables.RelationRulePaths.Select("RelationId=" & RelId)
                     RRP.Delete()
                 Next
